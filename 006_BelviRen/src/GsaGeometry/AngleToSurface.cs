@@ -1,0 +1,17 @@
+using System;
+
+namespace BelviRen.GsaGeometry
+{
+    /// <summary>
+    /// Carries no state or behavior.
+    /// </summary>
+    [Serializable]
+    internal class AngleToSurface
+    {
+        public AngleToSurface()
+        {
+
+        }
+
+    }
+}

@@ -1,0 +1,7 @@
+namespace BelviRen.GsaGeometry
+{
+	public interface IAutoConnectEnabled
+	{
+		bool AutoConnectEnabled { get; set; }
+	}
+}

@@ -1,0 +1,9 @@
+using System.Collections.Generic;
+
+namespace BelviRen.GsaGeometry
+{
+	public interface IGeomWithRefPoints
+	{
+		IEnumerable<string> GetMyRefPointIds();
+	}
+}

@@ -1,0 +1,10 @@
+using BelviRen.RpnCalc;
+
+namespace BelviRen.GsaGeometry
+{
+	public interface IHasRPNStack
+	{
+		RpnStack GetRpnStack();
+		void SetRpnStack(RpnStack stack);
+	}
+}

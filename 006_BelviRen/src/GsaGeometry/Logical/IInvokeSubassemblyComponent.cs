@@ -1,0 +1,7 @@
+namespace BelviRen.GsaGeometry.Logical
+{
+	public interface IInvokeSubassemblyComponent
+	{
+		string SubassemblyName { get; set; }
+	}
+}

@@ -1,0 +1,12 @@
+namespace BelviRen.GsaGeometry.Points_Complex
+{
+    /// <summary>
+    /// Has only an empty constructor.
+    /// </summary>
+    internal class SaSLogo
+    {
+        public SaSLogo()
+        {
+        }
+    }
+}

@@ -1,0 +1,11 @@
+namespace BelviRen.GsaGeometry {
+	using BelviRen.Autodesk.Civil.Runtime;
+	using BelviRen.Enumerations;
+	using BelviRen.GsaGeometry;
+	using BelviRen.SaGeometryBase;
+
+	using SybeTraAppUtils.Collections;
+
+	using GsaGeometryHelper;
+	using BelviRen.Properties;
+}

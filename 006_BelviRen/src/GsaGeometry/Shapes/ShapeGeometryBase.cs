@@ -1,0 +1,20 @@
+namespace BelviRen.GsaGeometry.Shapes {
+	using System;
+
+	using BelviRen.Enumerations;
+	using BelviRen.GsaGeometry.Math;
+	using BelviRen.SaGeometryBase;
+
+	using GsaGeometryHelper;
+
+	[Serializable]
+	public abstract class ShapeGeometryBase : GsaGeometryBase, IShapeComponent {
+		public virtual string GetDefaultCodesList() {
+			return string.Empty;
+		}
+
+		protected ShapeGeometryBase()
+			: base() {
+		}
+	}
+}

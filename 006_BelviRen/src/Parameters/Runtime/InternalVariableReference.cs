@@ -1,0 +1,6 @@
+namespace BelviRen.Parameters.Runtime
+{
+    internal class InternalVariableReference
+    {
+    }
+}

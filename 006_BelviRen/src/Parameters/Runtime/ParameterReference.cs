@@ -1,0 +1,6 @@
+namespace BelviRen.Parameters.Runtime
+{
+    public class ParameterReference
+    {
+    }
+}

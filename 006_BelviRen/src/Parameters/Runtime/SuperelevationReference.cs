@@ -1,0 +1,9 @@
+namespace BelviRen.Parameters.Runtime
+{
+    internal class SuperelevationReference
+    {
+        public SuperelevationReference()
+        {
+        }
+    }
+}

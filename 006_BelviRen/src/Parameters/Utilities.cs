@@ -1,0 +1,9 @@
+namespace BelviRen.Parameters
+{
+    internal class Utilities
+    {
+        public Utilities()
+        {
+        }
+    }
+}

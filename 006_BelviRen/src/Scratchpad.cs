@@ -1,0 +1,12 @@
+namespace BelviRen
+{
+    /// <summary>
+    /// Empty class with no members.
+    /// </summary>
+    class Scratchpad
+    {
+        public Scratchpad()
+        {
+        }
+    }
+}

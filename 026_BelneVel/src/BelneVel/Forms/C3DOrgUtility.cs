@@ -1,0 +1,42 @@
+using Microsoft.Win32;
+using System;
+
+namespace BelneVel.Forms
+{
+    /// <summary>
+    /// Resolves the organisation setting from the environment first, then the machine registry,
+    /// returning an empty string when none is found.
+    /// </summary>
+    public static class C3DOrgUtility
+    {
+        public static string FDOTORDOrganizationForC3D()
+        {
+            string peltelinOrg = string.Empty;
+            // The versioned variable wins over the plain one; both must be non-empty to be used.
+            peltelinOrg = Environment.GetEnvironmentVariable("PELTELIN_ORGANIZATION_10.10");
+            if (!string.IsNullOrEmpty(peltelinOrg))
+            {
+                return peltelinOrg;
+            }
+            peltelinOrg = Environment.GetEnvironmentVariable("PELTELIN_ORGANIZATION");
+            if (!string.IsNullOrEmpty(peltelinOrg))
+            {
+                return peltelinOrg;
+            }
+            // The unversioned registry key is checked before the versioned one, the reverse of the
+            // environment order, and a present key returns its value even if that value is missing
+            // or not a string.
+            RegistryKey registryKey = Registry.LocalMachine.OpenSubKey("Software\\PELTELIN\\PELTELIN_CONNECT");
+            if (registryKey != null)
+            {
+                return registryKey.GetValue("PELTELIN_ORGANIZATION") as string;
+            }
+            registryKey = Registry.LocalMachine.OpenSubKey("Software\\PELTELIN\\PELTELIN_CONNECT_10.10");
+            if (registryKey != null)
+            {
+                return registryKey.GetValue("PELTELIN_ORGANIZATION") as string;
+            }
+            return string.Empty;
+        }
+    }
+}

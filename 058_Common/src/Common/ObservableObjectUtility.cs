@@ -1,0 +1,24 @@
+using System;
+using System.Collections.Generic;
+using System.Runtime.CompilerServices;
+
+namespace Common;
+
+public static class ObservableObjectUtility
+{
+    /// <summary>
+    /// Assigns and raises the change notice only when the value differs; returns whether anything
+    /// changed.
+    /// </summary>
+    public static bool SetProperty<T>(ref T storage, T value, Action<string> notifyPropertyChanged, [CallerMemberName] string propertyName = "")
+    {
+        if (EqualityComparer<T>.Default.Equals(storage, value))
+        {
+            return false;
+        }
+
+        storage = value;
+        notifyPropertyChanged(propertyName);
+        return true;
+    }
+}
