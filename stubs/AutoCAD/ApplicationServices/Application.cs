@@ -1,0 +1,25 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.ApplicationServices.Application (see stubs/AutoCAD): as Core.Application, plus
+// the WinForms dialogs parts show (they open for real; under a script, on Xvfb).
+using System.Windows.Forms;
+
+namespace Autodesk.AutoCAD.ApplicationServices
+{
+    public static class Application
+    {
+        public static DocumentCollection DocumentManager => Core.Application.DocumentManager;
+
+        public static object GetSystemVariable(string name) => Core.Application.GetSystemVariable(name);
+
+        public static void SetSystemVariable(string name, object value) => Core.Application.SetSystemVariable(name, value);
+
+        public static void ShowAlertDialog(string message) => Core.Application.ShowAlertDialog(message);
+
+        public static DialogResult ShowModalDialog(Form formToShow) => formToShow.ShowDialog();
+
+        public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow, bool persist) => formToShow.ShowDialog(owner);
+
+        public static void ShowModelessDialog(Form formToShow) => formToShow.Show();
+
+        public static void ShowModelessDialog(IWin32Window owner, Form formToShow, bool persist) => formToShow.Show(owner);
+    }
+}

@@ -1,0 +1,51 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.ApplicationServices.Document (see stubs/AutoCAD): a drawing open in the session.
+using System.Collections;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.EditorInput;
+
+namespace Autodesk.AutoCAD.ApplicationServices
+{
+    public sealed class Document
+    {
+        internal Document(Database database, string name)
+        {
+            Database = database;
+            Name = name;
+            Editor = new Editor(this);
+        }
+
+        public Database Database { get; }
+        public Editor Editor { get; }
+        public TransactionManager TransactionManager => Database.TransactionManager;
+        public bool IsReadOnly => false;
+        public Hashtable UserData { get; } = new Hashtable();
+
+        /// <summary>The drawing's full path, or DrawingN.dwg before it is saved.</summary>
+        public string Name { get; internal set; }
+
+        public event CommandEventHandler CommandWillStart;
+        public event CommandEventHandler CommandEnded;
+        public event CommandEventHandler CommandFailed;
+        public event CommandEventHandler CommandCancelled;
+
+        public DocumentLock LockDocument() => new DocumentLock();
+
+        public DocumentLock LockDocument(DocumentLockMode lockMode, string globalCommandName, string localCommandName, bool promptIfFails) => new DocumentLock();
+
+        /// <summary>Queues the text to run once the current command ends, as if typed (space or newline ends each item).</summary>
+        public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand) =>
+            StandIn.CommandLine.Queue(command);
+
+        internal void OnCommand(string name, string stage)
+        {
+            var e = new CommandEventArgs(name.ToUpperInvariant());
+            switch (stage)
+            {
+                case "WillStart": CommandWillStart?.Invoke(this, e); break;
+                case "Ended": CommandEnded?.Invoke(this, e); break;
+                case "Failed": CommandFailed?.Invoke(this, e); break;
+                default: CommandCancelled?.Invoke(this, e); break;
+            }
+        }
+    }
+}

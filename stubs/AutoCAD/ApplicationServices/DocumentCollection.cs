@@ -1,0 +1,60 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.ApplicationServices.DocumentCollection (see stubs/AutoCAD): the open drawings.
+using System.Collections;
+using System.Collections.Generic;
+using System.IO;
+using Autodesk.AutoCAD.DatabaseServices;
+
+namespace Autodesk.AutoCAD.ApplicationServices
+{
+    public sealed class DocumentCollection : IEnumerable
+    {
+        private readonly List<Document> documents = new List<Document>();
+        private int untitled;
+
+        internal DocumentCollection() { }
+
+        public Document MdiActiveDocument { get; set; }
+        public int Count => documents.Count;
+
+        public event DocumentCollectionEventHandler DocumentCreated;
+        public event DocumentCollectionEventHandler DocumentActivated;
+        public event DocumentCollectionEventHandler DocumentToBeDestroyed;
+
+        public IEnumerator GetEnumerator() => documents.GetEnumerator();
+
+        /// <summary>A new drawing (the template is not read: the stand-in's default drawing is used).</summary>
+        internal Document New()
+        {
+            return Added(new Document(new Database(true, false), "Drawing" + ++untitled + ".dwg"));
+        }
+
+        internal Document Open(string fileName)
+        {
+            var db = new Database(false, false);
+            db.ReadDwgFile(fileName, FileShare.Read, false, null);
+            return Added(new Document(db, db.Filename));
+        }
+
+        internal void Close(Document document)
+        {
+            DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(document));
+            documents.Remove(document);
+            if (MdiActiveDocument == document) Activate(documents.Count == 0 ? null : documents[documents.Count - 1]);
+        }
+
+        private Document Added(Document document)
+        {
+            documents.Add(document);
+            DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(document));
+            Activate(document);
+            return document;
+        }
+
+        private void Activate(Document document)
+        {
+            MdiActiveDocument = document;
+            HostApplicationServices.WorkingDatabase = document?.Database;
+            if (document != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(document));
+        }
+    }
+}

@@ -1,0 +1,67 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.BlockTableRecord (see stubs/AutoCAD): a block definition or a
+// space; enumerating gives the ids of its entities not erased.
+using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.Runtime;
+using StandIn;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public sealed class BlockTableRecord : SymbolTableRecord, IEnumerable<ObjectId>
+    {
+        public const string ModelSpace = "*Model_Space";
+        public const string PaperSpace = "*Paper_Space";
+
+        private readonly List<Entity> entities = new List<Entity>();
+
+        public Point3d Origin { get; set; }
+        public string Comments { get; set; } = "";
+
+        public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
+        public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
+        public bool IsFromExternalReference => false;
+        public bool HasAttributeDefinitions => entities.Any(e => e is AttributeDefinition && !e.IsErased);
+
+        public ObjectId AppendEntity(Entity entity)
+        {
+            if (Database == null) throw new Runtime.Exception(ErrorStatus.NotInDatabase);
+            if (entity.Layer == null) entity.SetDatabaseDefaults(Database);
+            Database.AddObject(entity, this);
+            entities.Add(entity);
+            return entity.ObjectId;
+        }
+
+        /// <summary>The block references (in any space or block) that insert this block.</summary>
+        public ObjectIdCollection GetBlockReferenceIds(bool directOnly, bool forceValidity) =>
+            new ObjectIdCollection(Database.Objects.Values.OfType<BlockReference>()
+                .Where(r => !r.IsErased && r.BlockTableRecord == ObjectId && !(r is AttributeReference)).Select(r => r.ObjectId));
+
+        public IEnumerator<ObjectId> GetEnumerator() =>
+            entities.Where(e => !e.IsErased).Select(e => e.ObjectId).ToList().GetEnumerator();
+
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+
+        internal override IEnumerable<KeyValuePair<string, DBObject>> Owned() =>
+            entities.Where(e => !e.IsErased).Select(e => new KeyValuePair<string, DBObject>(null, e));
+
+        internal override void Own(string key, DBObject child) => entities.Add((Entity)child);
+
+        internal override void Disown(DBObject child) => entities.Remove(child as Entity);
+
+        protected internal override void WriteTo(DrawingFiler filer)
+        {
+            base.WriteTo(filer);
+            if (Origin != Point3d.Origin) filer.Write("origin", Origin);
+            if (Comments != "") filer.Write("comments", Comments);
+        }
+
+        protected internal override void ReadFrom(DrawingFiler filer)
+        {
+            base.ReadFrom(filer);
+            Origin = filer.ReadPoint3d("origin");
+            Comments = filer.ReadString("comments", "");
+        }
+    }
+}

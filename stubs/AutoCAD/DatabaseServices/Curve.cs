@@ -1,0 +1,117 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Curve (see stubs/AutoCAD): parameters, distances and closest
+// points, computed from the curve's segments. Segment i covers the parameters ParamOf(i, 0) .. ParamOf(i, 1).
+using System;
+using System.Collections.Generic;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.Runtime;
+using StandIn;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public abstract class Curve : Entity
+    {
+        /// <summary>Parameter at fraction t of segment i (polylines: i + t).</summary>
+        internal virtual double ParamOf(int i, double t) => i + t;
+
+        public virtual Point3d StartPoint
+        {
+            get => GetPointAtParameter(StartParam);
+            set => throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + ".StartPoint can't be set");
+        }
+
+        public virtual Point3d EndPoint
+        {
+            get => GetPointAtParameter(EndParam);
+            set => throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + ".EndPoint can't be set");
+        }
+        public double StartParam => ParamOf(0, 0);
+        public double EndParam => ParamOf(Segments().Count - 1, 1);
+        public virtual bool Closed => StartPoint.IsEqualTo(EndPoint);
+        public bool IsPeriodic => false;
+
+        private void Locate(double param, out int index, out double t)
+        {
+            IList<Segment> segments = Segments();
+            if (param < StartParam - 1e-9 || param > EndParam + 1e-9) throw new Runtime.Exception(ErrorStatus.InvalidInput, "parameter off the curve");
+            for (index = 0; index < segments.Count - 1 && param > ParamOf(index, 1); index++) { }
+            double from = ParamOf(index, 0), to = ParamOf(index, 1);
+            t = to == from ? 0 : (param - from) / (to - from);
+        }
+
+        public Point3d GetPointAtParameter(double value)
+        {
+            Locate(value, out int i, out double t);
+            return Segments()[i].PointAt(t);
+        }
+
+        public double GetDistanceAtParameter(double value)
+        {
+            Locate(value, out int i, out double t);
+            IList<Segment> segments = Segments();
+            double distance = 0;
+            for (int k = 0; k < i; k++) distance += segments[k].Length;
+            return distance + segments[i].Length * t;
+        }
+
+        public double GetParameterAtDistance(double dist)
+        {
+            IList<Segment> segments = Segments();
+            if (dist < -1e-9) throw new Runtime.Exception(ErrorStatus.InvalidInput, "distance off the curve");
+            for (int i = 0; i < segments.Count; i++)
+            {
+                double length = segments[i].Length;
+                if (dist <= length + 1e-9 || i == segments.Count - 1)
+                {
+                    if (dist > length + 1e-9) throw new Runtime.Exception(ErrorStatus.InvalidInput, "distance off the curve");
+                    return ParamOf(i, length == 0 ? 0 : Math.Min(1, dist / length));
+                }
+                dist -= length;
+            }
+            throw new Runtime.Exception(ErrorStatus.InvalidInput, "empty curve");
+        }
+
+        public Point3d GetPointAtDist(double value) => GetPointAtParameter(GetParameterAtDistance(value));
+
+        public double GetParameterAtPoint(Point3d point)
+        {
+            Closest(point, false, out int i, out double t, out double distance);
+            if (distance > 1e-6) throw new Runtime.Exception(ErrorStatus.InvalidInput, "point not on the curve");
+            return ParamOf(i, t);
+        }
+
+        public double GetDistAtPoint(Point3d point) => GetDistanceAtParameter(GetParameterAtPoint(point));
+
+        public Point3d GetClosestPointTo(Point3d givenPoint, bool extend)
+        {
+            Closest(givenPoint, extend && Extendable, out int i, out double t, out double _);
+            return Segments()[i].PointAt(t);
+        }
+
+        public Vector3d GetFirstDerivative(double value)
+        {
+            Locate(value, out int i, out double t);
+            return Segments()[i].DerivativeAt(t) / (ParamOf(i, 1) - ParamOf(i, 0));
+        }
+
+        public Vector3d GetFirstDerivative(Point3d point) => GetFirstDerivative(GetParameterAtPoint(point));
+
+        private void Closest(Point3d point, bool extend, out int index, out double t, out double distance)
+        {
+            IList<Segment> segments = Segments();
+            index = 0;
+            t = 0;
+            distance = double.MaxValue;
+            for (int i = 0; i < segments.Count; i++)
+            {
+                double ti = segments[i].ClosestT(point, extend);
+                double d = segments[i].PointAt(ti).DistanceTo(point);
+                if (d < distance)
+                {
+                    distance = d;
+                    index = i;
+                    t = ti;
+                }
+            }
+        }
+    }
+}

@@ -1,0 +1,63 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Line (see stubs/AutoCAD): its parameter is the distance from the start.
+using System.Collections.Generic;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
+using StandIn;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class Line : Curve
+    {
+        private Point3d start, end;
+
+        public Line() { }
+
+        public Line(Point3d pointer1, Point3d pointer2)
+        {
+            start = pointer1;
+            end = pointer2;
+        }
+
+        public override Point3d StartPoint
+        {
+            get => start;
+            set => start = value;
+        }
+
+        public override Point3d EndPoint
+        {
+            get => end;
+            set => end = value;
+        }
+
+        public double Length => start.DistanceTo(end);
+        public Vector3d Delta => end - start;
+        public double Angle => new Vector2d(end.X - start.X, end.Y - start.Y).Angle;
+
+        internal override IList<Segment> Segments() => new Segment[] { new LineSegment(start, end) };
+        internal override bool Extendable => true;
+        internal override double ParamOf(int i, double t) => t * Length;
+
+        public override void TransformBy(Matrix3d transform)
+        {
+            start = transform * start;
+            end = transform * end;
+        }
+
+        protected internal override bool SubWorldDraw(WorldDraw wd) => wd.Geometry.WorldLine(start, end);
+
+        protected internal override void WriteTo(DrawingFiler filer)
+        {
+            base.WriteTo(filer);
+            filer.Write("start", start);
+            filer.Write("end", end);
+        }
+
+        protected internal override void ReadFrom(DrawingFiler filer)
+        {
+            base.ReadFrom(filer);
+            start = filer.ReadPoint3d("start");
+            end = filer.ReadPoint3d("end");
+        }
+    }
+}

@@ -1,0 +1,45 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.ObjectId (see stubs/AutoCAD): refers to one database-resident object.
+using System;
+using Autodesk.AutoCAD.Runtime;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public struct ObjectId : IEquatable<ObjectId>
+    {
+        internal ObjectId(DBObject target)
+        {
+            Target = target;
+        }
+
+        internal DBObject Target { get; }
+
+        public static ObjectId Null => default(ObjectId);
+
+        public bool IsNull => Target == null;
+        public bool IsValid => Target != null && Target.Database != null;
+        public bool IsErased => Target != null && Target.IsErased;
+        public bool IsEffectivelyErased => IsErased;
+        public bool IsResident => IsValid;
+        public Handle Handle => Target == null ? new Handle(0) : Target.Handle;
+        public Database Database => Target?.Database;
+        public RXClass ObjectClass => Target == null ? null : RXObject.GetClass(Target.GetType());
+
+        /// <summary>Opens the object in the database's top transaction.</summary>
+        public DBObject GetObject(OpenMode mode) => GetObject(mode, false);
+
+        public DBObject GetObject(OpenMode mode, bool openErased)
+        {
+            if (Target == null) throw new Runtime.Exception(ErrorStatus.NullObjectId);
+            Transaction tr = Target.Database?.TransactionManager.TopTransaction;
+            if (tr == null) throw new Runtime.Exception(ErrorStatus.NoActiveTransactions);
+            return tr.GetObject(this, mode, openErased);
+        }
+
+        public static bool operator ==(ObjectId a, ObjectId b) => a.Target == b.Target;
+        public static bool operator !=(ObjectId a, ObjectId b) => a.Target != b.Target;
+        public bool Equals(ObjectId other) => Target == other.Target;
+        public override bool Equals(object obj) => obj is ObjectId id && Equals(id);
+        public override int GetHashCode() => Target == null ? 0 : Target.GetHashCode();
+        public override string ToString() => "(" + Handle + ")";
+    }
+}

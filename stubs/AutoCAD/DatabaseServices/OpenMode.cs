@@ -1,0 +1,10 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.OpenMode (see stubs/AutoCAD).
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public enum OpenMode
+    {
+        ForRead = 0,
+        ForWrite = 1,
+        ForNotify = 2
+    }
+}

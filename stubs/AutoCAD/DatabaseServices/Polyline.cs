@@ -1,0 +1,154 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Polyline (lightweight polyline, see stubs/AutoCAD): 2D vertices
+// with bulges at one elevation; its parameter is the vertex index plus the fraction of the segment after it.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Xml.Linq;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
+using Autodesk.AutoCAD.Runtime;
+using StandIn;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class Polyline : Curve
+    {
+        private sealed class Vertex
+        {
+            public Point2d Point;
+            public double Bulge, StartWidth, EndWidth;
+        }
+
+        private List<Vertex> vertices = new List<Vertex>();
+
+        public Polyline() { }
+
+        public Polyline(int vertices) { }
+
+        public double Elevation { get; set; }
+        public Vector3d Normal => Vector3d.ZAxis;
+        public new bool Closed { get; set; }
+        public int NumberOfVertices => vertices.Count;
+
+        public double Length => Segments().Sum(s => s.Length);
+
+        public void AddVertexAt(int index, Point2d pt, double bulge, double startWidth, double endWidth)
+        {
+            if (index < 0 || index > vertices.Count) throw new Runtime.Exception(ErrorStatus.InvalidIndex);
+            vertices.Insert(index, new Vertex { Point = pt, Bulge = bulge, StartWidth = startWidth, EndWidth = endWidth });
+        }
+
+        public void RemoveVertexAt(int index) => vertices.RemoveAt(Check(index));
+
+        private int Check(int index)
+        {
+            if (index < 0 || index >= vertices.Count) throw new Runtime.Exception(ErrorStatus.InvalidIndex);
+            return index;
+        }
+
+        public Point2d GetPoint2dAt(int index) => vertices[Check(index)].Point;
+        public Point3d GetPoint3dAt(int index) => new Point3d(GetPoint2dAt(index).X, GetPoint2dAt(index).Y, Elevation);
+        public void SetPointAt(int index, Point2d point) => vertices[Check(index)].Point = point;
+        public double GetBulgeAt(int index) => vertices[Check(index)].Bulge;
+        public void SetBulgeAt(int index, double bulge) => vertices[Check(index)].Bulge = bulge;
+        public double GetStartWidthAt(int index) => vertices[Check(index)].StartWidth;
+        public double GetEndWidthAt(int index) => vertices[Check(index)].EndWidth;
+
+        /// <summary>Area enclosed by the closed outline (straight edges plus each bulge's circular segment).</summary>
+        public double Area
+        {
+            get
+            {
+                double area = 0;
+                for (int i = 0; i < vertices.Count; i++)
+                {
+                    Point2d a = vertices[i].Point, b = vertices[(i + 1) % vertices.Count].Point;
+                    area += (a.X * b.Y - b.X * a.Y) / 2;
+                    double bulge = vertices[i].Bulge;
+                    if (bulge != 0)
+                    {
+                        double sweep = 4 * Math.Atan(bulge), chord = a.GetDistanceTo(b), r = chord / (2 * Math.Sin(Math.Abs(sweep) / 2));
+                        area += Math.Sign(sweep) * r * r * (Math.Abs(sweep) - Math.Sin(Math.Abs(sweep))) / 2;
+                    }
+                }
+                return Math.Abs(area);
+            }
+        }
+
+        internal override IList<Segment> Segments()
+        {
+            var segments = new List<Segment>();
+            int count = Closed ? vertices.Count : vertices.Count - 1;
+            for (int i = 0; i < count; i++)
+                segments.Add(SegmentFrom(vertices[i], vertices[(i + 1) % vertices.Count]));
+            if (segments.Count == 0 && vertices.Count == 1) segments.Add(new LineSegment(GetPoint3dAt(0), GetPoint3dAt(0)));
+            return segments;
+        }
+
+        private Segment SegmentFrom(Vertex from, Vertex to)
+        {
+            var a = new Point3d(from.Point.X, from.Point.Y, Elevation);
+            var b = new Point3d(to.Point.X, to.Point.Y, Elevation);
+            if (from.Bulge == 0 || a.IsEqualTo(b)) return new LineSegment(a, b);
+            double sweep = 4 * Math.Atan(from.Bulge);
+            Vector3d chord = b - a;
+            var left = new Vector3d(-chord.Y, chord.X, 0) / chord.Length;
+            double offset = chord.Length / 2 * (1 - from.Bulge * from.Bulge) / (2 * from.Bulge);
+            Point3d center = a + chord / 2 + left * offset;
+            return new ArcSegment(center, center.DistanceTo(a), Math.Atan2(a.Y - center.Y, a.X - center.X), sweep);
+        }
+
+        public override void TransformBy(Matrix3d transform)
+        {
+            bool mirrored = transform[0, 0] * transform[1, 1] - transform[0, 1] * transform[1, 0] < 0;
+            foreach (Vertex v in vertices)
+            {
+                Point3d p = transform * new Point3d(v.Point.X, v.Point.Y, Elevation);
+                v.Point = new Point2d(p.X, p.Y);
+                if (mirrored) v.Bulge = -v.Bulge;
+            }
+            if (vertices.Count > 0) Elevation = (transform * new Point3d(0, 0, Elevation)).Z;
+        }
+
+        protected internal override bool SubWorldDraw(WorldDraw wd)
+        {
+            foreach (Segment s in Segments())
+                if (s is ArcSegment arc)
+                    wd.Geometry.Record("arc center " + arc.Center + " radius " + Point3d.Format(arc.Radius) + " from " + arc.PointAt(0) + " to " + arc.PointAt(1));
+                else
+                    wd.Geometry.WorldLine(s.PointAt(0), s.PointAt(1));
+            return true;
+        }
+
+        protected internal override void WriteTo(DrawingFiler filer)
+        {
+            base.WriteTo(filer);
+            if (Elevation != 0) filer.Write("elevation", Elevation);
+            if (Closed) filer.Write("closed", true);
+            foreach (Vertex v in vertices)
+            {
+                var e = new XElement("vertex");
+                var f = new DrawingFiler(e);
+                f.Write("at", v.Point);
+                if (v.Bulge != 0) f.Write("bulge", v.Bulge);
+                if (v.StartWidth != 0) f.Write("startWidth", v.StartWidth);
+                if (v.EndWidth != 0) f.Write("endWidth", v.EndWidth);
+                filer.Element.Add(e);
+            }
+        }
+
+        protected internal override void ReadFrom(DrawingFiler filer)
+        {
+            base.ReadFrom(filer);
+            Elevation = filer.ReadDouble("elevation");
+            Closed = filer.ReadBool("closed");
+            vertices = filer.Element.Elements("vertex").Select(e => new DrawingFiler(e)).Select(f => new Vertex
+            {
+                Point = f.ReadPoint2d("at"),
+                Bulge = f.ReadDouble("bulge"),
+                StartWidth = f.ReadDouble("startWidth"),
+                EndWidth = f.ReadDouble("endWidth")
+            }).ToList();
+        }
+    }
+}

@@ -1,0 +1,44 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.SelectionFilter (see stubs/AutoCAD): the stand-in tests the entity kind
+// (code 0, DXF names like LINE, LWPOLYLINE, INSERT, TEXT, MTEXT, comma lists and * wildcards), the layer (8), the block name
+// of inserts (2) and XData applications (1001); all conditions must hold (no -4 operators yet).
+using System;
+using System.Linq;
+using System.Text.RegularExpressions;
+using Autodesk.AutoCAD.DatabaseServices;
+
+namespace Autodesk.AutoCAD.EditorInput
+{
+    public class SelectionFilter
+    {
+        private readonly TypedValue[] values;
+
+        public SelectionFilter(TypedValue[] value)
+        {
+            values = value;
+        }
+
+        public TypedValue[] GetFilter() => values;
+
+        internal bool Matches(Entity entity) => values.All(v => Matches(entity, v));
+
+        private static bool Matches(Entity entity, TypedValue v)
+        {
+            string pattern = Convert.ToString(v.Value);
+            switch (v.TypeCode)
+            {
+                case 0: return Like(DxfName(entity), pattern);
+                case 8: return Like(entity.Layer, pattern);
+                case 2: return entity is BlockReference r && Like(r.Name, pattern);
+                case 1001: return entity.GetXDataForApplication(pattern) != null;
+                default: throw new NotSupportedException("selection filter code " + v.TypeCode + " is not in the stand-in yet");
+            }
+        }
+
+        private static string DxfName(Entity e) =>
+            e is Polyline ? "LWPOLYLINE" : e is AttributeReference ? "ATTRIB" : e is BlockReference ? "INSERT" : e is DBText ? "TEXT" :
+            e is DBPoint ? "POINT" : e.GetRXClass().DxfName;
+
+        private static bool Like(string value, string pattern) =>
+            pattern.Split(',').Any(p => Regex.IsMatch(value ?? "", "^" + Regex.Escape(p.Trim()).Replace("\\*", ".*").Replace("\\?", ".") + "$", RegexOptions.IgnoreCase));
+    }
+}

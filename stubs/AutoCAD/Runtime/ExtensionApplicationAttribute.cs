@@ -1,0 +1,16 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.Runtime.ExtensionApplicationAttribute (see stubs/AutoCAD).
+using System;
+
+namespace Autodesk.AutoCAD.Runtime
+{
+    [AttributeUsage(AttributeTargets.Assembly)]
+    public sealed class ExtensionApplicationAttribute : Attribute
+    {
+        public ExtensionApplicationAttribute(Type type)
+        {
+            Type = type;
+        }
+
+        public Type Type { get; }
+    }
+}

@@ -1,0 +1,90 @@
+// The stand-in's command line: the command table, the script's pending input lines (commands and answers to prompts) and
+// the output the editor writes. Everything begins with "\n", as on AutoCAD's command line.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using Autodesk.AutoCAD.ApplicationServices;
+using Autodesk.AutoCAD.Internal;
+
+namespace StandIn
+{
+    public static class CommandLine
+    {
+        internal static readonly Dictionary<string, CommandCallback> Commands = new Dictionary<string, CommandCallback>(StringComparer.OrdinalIgnoreCase);
+        private static readonly LinkedList<string> input = new LinkedList<string>();
+        private static readonly List<string> queued = new List<string>();
+
+        /// <summary>Where editor messages go (standard output unless the host captures them).</summary>
+        public static TextWriter Output { get; set; } = Console.Out;
+
+        public static void Write(string text) => Output.Write(text);
+
+        /// <summary>Runs the lines: each is a command name, or the answer to the prompt that the running command shows.</summary>
+        public static void RunScript(IEnumerable<string> lines)
+        {
+            foreach (string line in lines) input.AddLast(line);
+            while (input.Count > 0)
+            {
+                string line = Read().Trim();
+                if (line.Length > 0) Execute(line);
+            }
+        }
+
+        /// <summary>Runs one command now; the inputs go ahead of the script's lines.</summary>
+        public static void Execute(string name, IEnumerable<string> inputs)
+        {
+            LinkedListNode<string> first = input.First;
+            foreach (string line in inputs)
+                if (first == null) input.AddLast(line);
+                else input.AddBefore(first, line);
+            Execute(name);
+        }
+
+        public static void Execute(string name)
+        {
+            string global = name.TrimStart('_', '.', '-');
+            Write("\nCommand: " + name);
+            if (!Commands.TryGetValue(global, out CommandCallback command))
+            {
+                Write("\nUnknown command \"" + global.ToUpperInvariant() + "\".");
+                return;
+            }
+            Document doc = Application.DocumentManager.MdiActiveDocument;
+            doc?.OnCommand(global, "WillStart");
+            try
+            {
+                command();
+                doc?.OnCommand(global, "Ended");
+            }
+            catch (Exception e)
+            {
+                Exception inner = e is System.Reflection.TargetInvocationException && e.InnerException != null ? e.InnerException : e;
+                Write("\n" + inner.GetType().Name + ": " + inner.Message);
+                doc?.OnCommand(global, "Failed");
+            }
+            LinkedListNode<string> first = input.First;
+            foreach (string line in queued)
+                if (first == null) input.AddLast(line);
+                else input.AddBefore(first, line);
+            queued.Clear();
+            if (System.Windows.Forms.Application.OpenForms.Count > 0) System.Windows.Forms.Application.DoEvents();
+        }
+
+        /// <summary>The next script line, or null when the script has ended.</summary>
+        internal static string Read()
+        {
+            if (input.Count == 0) return null;
+            string line = input.First.Value;
+            input.RemoveFirst();
+            return line;
+        }
+
+        /// <summary>SendStringToExecute: runs when the current command ends; a space or newline ends each item, as typed.</summary>
+        internal static void Queue(string text)
+        {
+            string[] items = text.Replace("\r", "").Split(' ', '\n');
+            queued.AddRange(text.EndsWith(" ") || text.EndsWith("\n") ? items.Take(items.Length - 1) : items);
+        }
+    }
+}

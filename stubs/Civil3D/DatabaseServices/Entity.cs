@@ -1,0 +1,7 @@
+// Stand-in for Civil 3D's Autodesk.Civil.DatabaseServices.Entity (see stubs/Civil3D): the base of Civil 3D's drawing objects.
+namespace Autodesk.Civil.DatabaseServices
+{
+    public abstract class Entity : Autodesk.AutoCAD.DatabaseServices.Entity
+    {
+    }
+}

@@ -1,0 +1,41 @@
+// The stand-in host program's start: mono stubs/Host/bin/Debug/Host.exe [/i drawing] [/s script] [/p plugin-list]
+// Without /s the script is read from standard input; without /p the list is stubs/Host/plugins.txt.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+
+namespace Host
+{
+    public static class Program
+    {
+        [STAThread]
+        public static int Main(string[] args)
+        {
+            string drawing = null, script = null, plugins = null;
+            for (int i = 0; i + 1 < args.Length; i += 2)
+            {
+                switch (args[i].ToLowerInvariant())
+                {
+                    case "/i": drawing = args[i + 1]; break;
+                    case "/s": script = args[i + 1]; break;
+                    case "/p": plugins = args[i + 1]; break;
+                    default:
+                        Console.Error.WriteLine("usage: Host.exe [/i drawing] [/s script] [/p plugin-list]");
+                        return 2;
+                }
+            }
+            var session = new Session(Console.Out);
+            session.LoadPluginList(plugins ?? Path.Combine(Session.RepositoryRoot, "stubs", "Host", "plugins.txt"));
+            session.Open(drawing);
+            session.Run(script == null ? ReadAll(Console.In).ToArray() : File.ReadAllLines(script));
+            Console.WriteLine();
+            return 0;
+        }
+
+        private static IEnumerable<string> ReadAll(TextReader reader)
+        {
+            for (string line = reader.ReadLine(); line != null; line = reader.ReadLine()) yield return line;
+        }
+    }
+}
