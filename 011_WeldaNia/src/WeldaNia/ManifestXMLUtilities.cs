@@ -103,7 +103,7 @@ namespace WeldaNia
             // The disposed flag makes repeated calls do nothing.
             if (!disposed)
             {
-                CloseHandle(handle);
+                if (handle != IntPtr.Zero) CloseHandle(handle);
                 handle = IntPtr.Zero;
             }
             disposed = true;

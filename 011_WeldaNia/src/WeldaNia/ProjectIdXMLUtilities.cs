@@ -194,7 +194,7 @@ namespace WeldaNia
         {
             if (!this.disposed)
             {
-                CloseHandle(handle);
+                if (handle != IntPtr.Zero) CloseHandle(handle);
                 handle = IntPtr.Zero;
             }
 

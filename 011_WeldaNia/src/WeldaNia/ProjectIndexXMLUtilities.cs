@@ -94,7 +94,7 @@ namespace WeldaNia
             // Guarded by the flag, so this runs at most once per instance.
             if (!this.disposed)
             {
-                CloseHandle(handle);
+                if (handle != IntPtr.Zero) CloseHandle(handle);
                 handle = IntPtr.Zero;
             }
 

@@ -290,7 +290,7 @@ namespace WeldaNia
             // The flag makes repeated Dispose calls, and the finalizer after Dispose, do nothing.
             if (!this.disposed)
             {
-                CloseHandle(handle);
+                if (handle != IntPtr.Zero) CloseHandle(handle);
                 handle = IntPtr.Zero;
             }
 

@@ -305,9 +305,7 @@ namespace WeldaNia
                 while (xmlReader.ReadToFollowing("County"))
                 {
                     CountiesXMLData.CountyData currentCountyData = new CountiesXMLData.CountyData();
-                    // Reads the "Number" attribute, while the CountyCode property serializes as
-                    // the attribute "CountyCode".
-                    currentCountyData.CountyCode = xmlReader.GetAttribute("Number");
+                    currentCountyData.CountyCode = xmlReader.GetAttribute("CountyCode");
                     // ReadString returns the element's text content, which is trimmed of the
                     // whitespace around the name.
                     currentCountyData.CountyName = xmlReader.ReadString().Trim();
