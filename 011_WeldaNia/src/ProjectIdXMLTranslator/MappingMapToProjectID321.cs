@@ -1576,11 +1576,8 @@ private class seq12_seq_ : IEnumerable {
 				}
 				case 67: {
 					state = 70;
-					// Soils is handled differently from the other disciplines. YES is written
-					// whenever a Soils element exists, whatever its content, and NO is never
-					// written.
 					if (!Core.Exists(Altova.Functions.Core.FilterElements(closure.var45_create_qname, closure.var46_filter_elements))) goto case 70;
-						current = Core.CreateElement(closure.var45_create_qname, Core.Box("YES"));
+						current = Core.CreateElement(closure.var45_create_qname, Core.Box((string)Core.First(new seq34_if_cast(Altova.Functions.Core.FilterElements(closure.var45_create_qname, closure.var46_filter_elements)))));
 						pos++;
 					return true;
 				}

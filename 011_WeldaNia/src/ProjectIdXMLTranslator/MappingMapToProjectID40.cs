@@ -1562,11 +1562,12 @@ using Altova.Mapforce;
 									}
 									
 									// Normalises the county code by parsing it as a decimal,
-									// truncating to an integer and writing it back as text. For
-									// example, "07" becomes "7" and "12.0" becomes "12". The same
+									// truncating to an integer and writing it back as text of at
+									// least two digits, like the keys of vmf2_inputtoresult. For
+									// example, "7" and "07" give "07" and "12.0" gives "12". The same
 									// normalised text is used for CountyCode and as the lookup key
 									// for CountyName, so the two always agree.
-									var2_cast = CoreTypes.DecimalToString(CoreTypes.LongToDecimal(CoreTypes.IntToLong(CoreTypes.LongToInt(CoreTypes.DecimalToLong(CoreTypes.DecimalToInteger(CoreTypes.ParseDecimal(CoreTypes.NodeToString((IMFNode)Functions.First(closure.var1_filter_elements)))))))));
+									var2_cast = CoreTypes.DecimalToString(CoreTypes.LongToDecimal(CoreTypes.IntToLong(CoreTypes.LongToInt(CoreTypes.DecimalToLong(CoreTypes.DecimalToInteger(CoreTypes.ParseDecimal(CoreTypes.NodeToString((IMFNode)Functions.First(closure.var1_filter_elements))))))))).PadLeft(2, '0');
 									
 									// Cached so that case 3 can both test the lookup result and
 									// read it without running it again. If the lookup yields

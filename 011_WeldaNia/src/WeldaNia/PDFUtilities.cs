@@ -82,13 +82,13 @@ namespace WeldaNia
                             contentByte.AddTemplate(page, 1, 0, 0, 1, 0, 0);
                             break;
                         case 90:
-                            contentByte.AddTemplate(page, 0, -1f, 1, 0, 0, reader.GetPageSizeWithRotation(1).Height);
+                            contentByte.AddTemplate(page, 0, -1f, 1, 0, 0, reader.GetPageSizeWithRotation(i).Height);
                             break;
                         case 180:
                             contentByte.AddTemplate(page, -1f, 0, 0, -1f, 0, 0);
                             break;
                         case 270:
-                            contentByte.AddTemplate(page, 0, 1f, -1, 0, reader.GetPageSizeWithRotation(1).Width, 0);
+                            contentByte.AddTemplate(page, 0, 1f, -1, 0, reader.GetPageSizeWithRotation(i).Width, 0);
                             break;
                         default:
                             break;

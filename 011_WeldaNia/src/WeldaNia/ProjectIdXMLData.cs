@@ -44,7 +44,7 @@ namespace WeldaNia
         [XmlAttribute]
         public string SoftwareVersion { get { return softwareVersion; } set { softwareVersion = value.Trim(); } }
         [XmlAttribute]
-        public string CreateDateTime { get { return createDateTime; } set { createDateTime = System.DateTime.Now.ToString("o"); } }
+        public string CreateDateTime { get { return createDateTime; } set { createDateTime = value.Trim(); } }
         [XmlElement("Identification")]
         public IdentificationXmlData Identification { get { return identification; } set { identification = value; } }
         [XmlElement("Location")]

@@ -56,7 +56,7 @@ namespace WeldaNia
         public String CreateDateTime
         {
             get { return createDateTime; }
-            set { createDateTime = DateTime.Now.ToString("o"); }
+            set { createDateTime = value; }
         }
 
         /*

@@ -87,9 +87,7 @@ namespace WeldaNia
         public string CreatedBy
         {
             get { return createdBy; }
-            // The incoming value is ignored, so a deserialized CreatedBy is always replaced by
-            // this assembly's name.
-            set { createdBy = Assembly.GetExecutingAssembly().GetName().Name; }
+            set { createdBy = value.Trim(); }
         }
 
         /// <summary>
@@ -99,9 +97,7 @@ namespace WeldaNia
         public string Version
         {
             get { return version; }
-            // The incoming value is ignored, so a read manifest always reports this assembly's
-            // version, not the one it was written with.
-            set { version = Assembly.GetExecutingAssembly().GetName().Version.ToString(); }
+            set { version = value.Trim(); }
         }
 
         /// <summary>
