@@ -13,7 +13,7 @@ namespace WeldaNia
         public static List<string> GetSheetSetFilesList(string projectDirectory)
         {
             List<string> projectSheetSetList = new List<string>();
-            string peltelinMasterSheetSetFilePath = projectDirectory.ToUpper() + "\\DATA\\PELTELIN MASTER SHEET SET TEMPLATE.DST";
+            string peltelinMasterSheetSetFilePath = Path.Combine(projectDirectory.ToUpper(), "DATA", "PELTELIN MASTER SHEET SET TEMPLATE.DST");
 
             GetProjectFilesByExtension(projectDirectory, "*.dst", ref projectSheetSetList);
 
