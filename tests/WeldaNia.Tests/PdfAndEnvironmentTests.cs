@@ -55,7 +55,7 @@ namespace WeldaNia.Tests
             string second = Path.Combine(root, "second.pdf");
             WritePdf(first, PageSize.Legal, PageSize.Ledger.Rotate());
             WritePdf(second, PageSize.Letter);
-            File.WriteAllText(Path.Combine(PELTELINAutoCADEnvironment.GSTempDirectory, "left.tmp"), "");
+            File.WriteAllText(Path.Combine(Directory.CreateDirectory(PELTELINAutoCADEnvironment.GSTempDirectory).FullName, "left.tmp"), "");
 
             Assert.True(GSUtilities.CreateProjectPDF(root, new List<string> { first, second }));
 
