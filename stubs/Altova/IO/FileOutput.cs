@@ -3,7 +3,7 @@ namespace Altova.IO
 {
     public class FileOutput : Output
     {
-        public FileOutput(string filename) : base(System.IO.File.Create(filename), filename)
+        public FileOutput(string filename) : base(System.IO.File.Create(filename))
         {
         }
     }

@@ -9,11 +9,9 @@ namespace Altova.Mapforce
         public DOMDocumentNodeAsMFNodeAdapter(XmlNode node, string filename)
         {
             Node = node;
-            Filename = filename;
         }
 
         public XmlNode Node { get; }
-        public string Filename { get; }
 
         public MFNodeKind NodeKind
         {

@@ -13,10 +13,5 @@ namespace Altova.Types
         public string NamespaceURI { get; }
         public string Prefix { get; }
         public string LocalName { get; }
-
-        public override string ToString()
-        {
-            return Prefix.Length == 0 ? LocalName : Prefix + ":" + LocalName;
-        }
     }
 }
