@@ -44,4 +44,13 @@ Namespace My
             End Get
         End Property
     End Class
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.PayitemNormalize.My.MySettings
+            Get
+                Return Global.PayitemNormalize.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
