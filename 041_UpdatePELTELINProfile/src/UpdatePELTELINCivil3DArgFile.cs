@@ -48,15 +48,14 @@ namespace UpdatePELTELINProfile
 
 
             // Format replacement as escape chracters
-            replacement = replacement.Replace("\\", @"\\");
+            replacement = replacement.Replace("\\", @"\\") + @"\\";
 
 
             //Write revised text to file 
             using (StreamWriter sw = new StreamWriter(argFilePath))
             {
-                // Backslashes are doubled before this, so "D:\Tel" becomes "D:\\TEL"; the
-                // pattern's trailing backslashes are also dropped, so the folder text meets the
-                // following path text directly.
+                // Backslashes are doubled before this, so "D:\Tel" becomes "D:\\TEL\\", keeping
+                // the separator that each pattern ends in.
                 string replacedString = profileString.Replace(pattern1, replacement.ToUpper());
                 replacedString = replacedString.Replace(pattern2, replacement.ToUpper());
                 replacedString = replacedString.Replace(pattern3, replacement.ToUpper());
