@@ -309,7 +309,7 @@ namespace LayerRules {
                     }
                     // The critical list is filled whether or not any level used the row.
                     if (Operators.CompareString(excelRowData[0], "", false) != 0) {
-                        _criticalFileList.Add(ruleFile);
+                        _criticalFileList.Add(ruleFile.ToLower());
                     }
                 }
 
