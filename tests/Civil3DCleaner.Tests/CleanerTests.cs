@@ -29,7 +29,8 @@ namespace Civil3DCleaner.Tests
         {
             Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", savedConfigHome);
             Directory.Delete(root, true);
-            Registry.CurrentUser.DeleteSubKeyTree(hadAutodeskKey ? Sibling : @"Software\Autodesk", false);
+            foreach (string key in hadAutodeskKey ? new[] { Key, Sibling } : new[] { @"Software\Autodesk" })
+                Registry.CurrentUser.DeleteSubKeyTree(key, false);
         }
 
         // Runs Main, closing each message box it shows; returns the boxes as "caption|text".
