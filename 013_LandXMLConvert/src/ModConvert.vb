@@ -94,7 +94,7 @@ Module ModConvert
                         frmMain.StatusStrip1.Refresh()
                     End If
 
-                    Dim xDoc As LandXML = XMLGroupBy(Group, sw, frmMain.CheckBoxRemoveSurveyMetadata.Checked)
+                    Dim xDoc As LandXML = XMLGroupBy(Group, sw, WindowsFormEnabled AndAlso frmMain.CheckBoxRemoveSurveyMetadata.Checked)
                     If OutputCgPoints = False Then
                         xDoc.CgPoints = Nothing
                     End If

@@ -238,7 +238,7 @@ Public Class LandXMLConvert
                     End If
 
                     'Perform main task
-                    ModConvert.Convert(CallArg, LandXMLNamespace.GroupBy.Feature)
+                    ModConvert.Convert(CallArg, LandXMLNamespace.GroupBy.Feature, frmMain, WindowsFormEnabled, AttachedToConsole)
                     Exit Sub
                 Else
                     ' Raised here so the Catch below reports a missing input file the same way as

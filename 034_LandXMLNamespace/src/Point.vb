@@ -31,6 +31,7 @@ Public Enum GroupBy
     Code = 2
     Role = 3
     Zone = 4
+    Feature = 5
 End Enum
 
 
