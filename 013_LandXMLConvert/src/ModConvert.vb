@@ -57,6 +57,8 @@ Module ModConvert
                     ' they still run, and their own failures are logged separately.
                     lxml = LandXML.Read(ParamInput)
                 Catch ex As Exception
+                    ' Drops the data of an earlier conversion, so the later stages fail instead of writing it again.
+                    lxml = Nothing
                     Dim readError As String = ex.Message
                     ' Both messages are kept and joined by "; " so the log shows the underlying
                     ' cause as well.
