@@ -22,6 +22,18 @@ Public Class PointTests
     End Sub
 
     <Fact>
+    Public Sub XTWFNDWritesIndentedXmlWithoutDeclaration()
+        Dim text As New StringWriter()
+        Using writer As New XTWFND(text)
+            writer.WriteStartDocument()
+            writer.WriteStartElement("a")
+            writer.WriteElementString("b", "1")
+            writer.WriteEndElement()
+        End Using
+        Assert.Equal("<a>" & vbLf & "  <b>1</b>" & vbLf & "</a>", text.ToString().Replace(vbCrLf, vbLf))
+    End Sub
+
+    <Fact>
     Public Sub SurveyChainLeavesOutSeeCommentDescriptionsAndKeepsPlainComments()
         Dim chain As New PointValue.SurveyChain("C") With {.Description = "See Comment", .Comments = "plain note"}
         Dim text As String = Written(chain)
