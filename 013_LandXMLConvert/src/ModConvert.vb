@@ -57,6 +57,8 @@ Module ModConvert
                     ' they still run, and their own failures are logged separately.
                     lxml = LandXML.Read(ParamInput)
                 Catch ex As Exception
+                    ' Drops the data of an earlier conversion, so the later stages fail instead of writing it again.
+                    lxml = Nothing
                     Dim readError As String = ex.Message
                     ' Both messages are kept and joined by "; " so the log shows the underlying
                     ' cause as well.
@@ -94,7 +96,7 @@ Module ModConvert
                         frmMain.StatusStrip1.Refresh()
                     End If
 
-                    Dim xDoc As LandXML = XMLGroupBy(Group, sw, frmMain.CheckBoxRemoveSurveyMetadata.Checked)
+                    Dim xDoc As LandXML = XMLGroupBy(Group, sw, WindowsFormEnabled AndAlso frmMain.CheckBoxRemoveSurveyMetadata.Checked)
                     If OutputCgPoints = False Then
                         xDoc.CgPoints = Nothing
                     End If
