@@ -54,7 +54,17 @@ namespace Host
 
             Type appType = assembly.GetCustomAttribute<ExtensionApplicationAttribute>()?.Type ??
                            types.FirstOrDefault(t => typeof(IExtensionApplication).IsAssignableFrom(t) && !t.IsAbstract && !t.IsInterface);
-            if (appType != null) ((IExtensionApplication)Activator.CreateInstance(appType, true)).Initialize();
+            if (appType == null) return;
+            try
+            {
+                ((IExtensionApplication)Activator.CreateInstance(appType, true)).Initialize();
+            }
+            catch (System.Exception e)
+            {
+                // AutoCAD reports a failing Initialize and goes on loading
+                System.Exception inner = e is TargetInvocationException && e.InnerException != null ? e.InnerException : e;
+                CommandLine.Write("\n" + assembly.GetName().Name + ": Initialize failed: " + inner.GetType().Name + ": " + inner.Message);
+            }
         }
 
         private static void Invoke(MethodInfo method)
