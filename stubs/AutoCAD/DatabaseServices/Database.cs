@@ -100,6 +100,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             obj.OwnerId = owner == null ? ObjectId.Null : owner.ObjectId;
             Objects.Add(handle, obj);
             TransactionManager.TopTransaction?.Created(obj);
+            foreach (KeyValuePair<string, DBObject> owned in obj.Owned())
+                if (owned.Value.Database == null) AddObject(owned.Value, obj);
             return obj.ObjectId;
         }
 

@@ -54,26 +54,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public double GetStartWidthAt(int index) => vertices[Check(index)].StartWidth;
         public double GetEndWidthAt(int index) => vertices[Check(index)].EndWidth;
 
-        /// <summary>Area enclosed by the closed outline (straight edges plus each bulge's circular segment).</summary>
-        public double Area
-        {
-            get
-            {
-                double area = 0;
-                for (int i = 0; i < vertices.Count; i++)
-                {
-                    Point2d a = vertices[i].Point, b = vertices[(i + 1) % vertices.Count].Point;
-                    area += (a.X * b.Y - b.X * a.Y) / 2;
-                    double bulge = vertices[i].Bulge;
-                    if (bulge != 0)
-                    {
-                        double sweep = 4 * Math.Atan(bulge), chord = a.GetDistanceTo(b), r = chord / (2 * Math.Sin(Math.Abs(sweep) / 2));
-                        area += Math.Sign(sweep) * r * r * (Math.Abs(sweep) - Math.Sin(Math.Abs(sweep))) / 2;
-                    }
-                }
-                return Math.Abs(area);
-            }
-        }
+        /// <summary>Area enclosed by the outline closed back to its first vertex.</summary>
+        public double Area => Math.Abs(Segment.Area(Enumerable.Range(0, vertices.Count).Select(i => SegmentFrom(vertices[i], vertices[(i + 1) % vertices.Count]))));
 
         internal override IList<Segment> Segments()
         {
@@ -85,18 +67,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return segments;
         }
 
-        private Segment SegmentFrom(Vertex from, Vertex to)
-        {
-            var a = new Point3d(from.Point.X, from.Point.Y, Elevation);
-            var b = new Point3d(to.Point.X, to.Point.Y, Elevation);
-            if (from.Bulge == 0 || a.IsEqualTo(b)) return new LineSegment(a, b);
-            double sweep = 4 * Math.Atan(from.Bulge);
-            Vector3d chord = b - a;
-            var left = new Vector3d(-chord.Y, chord.X, 0) / chord.Length;
-            double offset = chord.Length / 2 * (1 - from.Bulge * from.Bulge) / (2 * from.Bulge);
-            Point3d center = a + chord / 2 + left * offset;
-            return new ArcSegment(center, center.DistanceTo(a), Math.Atan2(a.Y - center.Y, a.X - center.X), sweep);
-        }
+        private Segment SegmentFrom(Vertex from, Vertex to) =>
+            Segment.FromBulge(new Point3d(from.Point.X, from.Point.Y, Elevation), new Point3d(to.Point.X, to.Point.Y, Elevation), from.Bulge);
 
         public override void TransformBy(Matrix3d transform)
         {

@@ -19,6 +19,34 @@ namespace StandIn
 
         public abstract IEnumerable<Point3d> ExtentPoints();
 
+        /// <summary>The piece from a to b: straight, or a circular arc of sweep 4 atan(bulge) (positive: counter-clockwise).</summary>
+        public static Segment FromBulge(Point3d a, Point3d b, double bulge)
+        {
+            if (bulge == 0 || a.IsEqualTo(b)) return new LineSegment(a, b);
+            Vector3d chord = b - a;
+            var left = new Vector3d(-chord.Y, chord.X, 0) / chord.Length;
+            double offset = chord.Length / 2 * (1 - bulge * bulge) / (2 * bulge);
+            Point3d center = a + chord / 2 + left * offset;
+            return new ArcSegment(center, center.DistanceTo(a), Math.Atan2(a.Y - center.Y, a.X - center.X), 4 * Math.Atan(bulge));
+        }
+
+        /// <summary>Signed area enclosed by a closed chain of segments (positive counter-clockwise).</summary>
+        public static double Area(IEnumerable<Segment> loop)
+        {
+            double area = 0;
+            foreach (Segment s in loop)
+            {
+                Point3d a = s.PointAt(0), b = s.PointAt(1);
+                area += (a.X * b.Y - b.X * a.Y) / 2;
+                if (s is ArcSegment arc)
+                {
+                    double sweep = Math.Abs(arc.Sweep);
+                    area += Math.Sign(arc.Sweep) * arc.Radius * arc.Radius * (sweep - Math.Sin(sweep)) / 2;
+                }
+            }
+            return area;
+        }
+
         public static List<Point3d> Intersections(Segment a, bool extendA, Segment b, bool extendB)
         {
             if (a is LineSegment la && b is LineSegment lb) return LineLine(la, extendA, lb, extendB);
