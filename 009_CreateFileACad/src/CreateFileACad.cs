@@ -207,8 +207,6 @@ namespace CreateFileACad
                         success = CopyFile(createFile.seedFilename, createFile.outputFilename);
                         if (success)
                         {
-                            createFile.IncrementSequenceNumber();
-
                             // Passing false opens the new drawing for editing rather than
                             // read-only.
                             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Open(createFile.outputFilename,false);

@@ -6,6 +6,8 @@ namespace Autodesk.Windows
 {
     public class RibbonButton : RibbonCommandItem
     {
-        public Orientation Orientation { get; set; } = Orientation.Horizontal;
+        private int orientation; // Horizontal; an int field: see RibbonItem
+
+        public Orientation Orientation { get => (Orientation)orientation; set => orientation = (int)value; }
     }
 }

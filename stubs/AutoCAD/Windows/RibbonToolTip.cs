@@ -10,11 +10,13 @@ namespace Autodesk.Windows
         public string Command { get; set; }
         public object Content { get; set; }
         public object ExpandedContent { get; set; }
-        public ImageSource ExpandedImage { get; set; }
+        private object expandedImage, image; // object fields: see RibbonItem
+
+        public ImageSource ExpandedImage { get => (ImageSource)expandedImage; set => expandedImage = value; }
         public Uri ExpandedVideo { get; set; }
         public Uri HelpSource { get; set; }
         public string HelpTopic { get; set; }
-        public ImageSource Image { get; set; }
+        public ImageSource Image { get => (ImageSource)image; set => image = value; }
         public bool IsHelpEnabled { get; set; }
     }
 }

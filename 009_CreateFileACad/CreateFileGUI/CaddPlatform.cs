@@ -1,0 +1,12 @@
+namespace CreateFileGUI
+{
+    /// <summary>
+    /// The CADD product the form creates files for; it is shown in the form's title.
+    /// </summary>
+    public enum CaddPlatform
+    {
+        OpenRoads,
+        AutoCAD,
+        Civil3D
+    }
+}
