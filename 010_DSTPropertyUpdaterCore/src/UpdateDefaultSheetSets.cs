@@ -66,9 +66,9 @@ namespace DSTPropertyUpdaterCore
 
                         // Goes up one folder from the set's own folder, e.g. "C:\Projects\P1\Data"
                         // gives "C:\Projects\P1", so sheetLocation below is that same Data folder
-                        // again. A path with no backslash makes LastIndexOf return -1, Substring
-                        // throws, and the catch handles that file.
-                        var projectRoot = dstFileDir.Substring(0, dstFileDir.LastIndexOf("\\"));
+                        // again. A path with no directory separator makes LastIndexOf return -1,
+                        // Substring throws, and the catch handles that file.
+                        var projectRoot = dstFileDir.Substring(0, dstFileDir.LastIndexOf(Path.DirectorySeparatorChar));
 
 
                         // Open DST Database
@@ -209,15 +209,6 @@ namespace DSTPropertyUpdaterCore
                         //################################################################
                         // Master Sheet Set
                         //################################################################
-
-
-                        IAcSmFileReference pMasterNewSheetLocation = pMasterSheetSet.GetNewSheetLocation();
-
-
-
-                        // Set New Sheet Location To The DST File
-                        pMasterNewSheetLocation.SetFileName(dstFilePath);
-                        pMasterSheetSet.SetNewSheetLocation(pMasterNewSheetLocation);
 
 
                         // Prompt for DWT 
