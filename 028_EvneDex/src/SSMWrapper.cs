@@ -19,8 +19,8 @@ namespace EvneDex
             Editor ed = Application.DocumentManager.MdiActiveDocument.Editor;
             // Closes the previous database through the previous manager before both are replaced.
             if (mgr != null && db != null) mgr.Close(db);
-            db = (AcSmDatabase)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("106B0FB7-A9A0-47BF-8F47-A4D875FEB079")));
-            mgr = (AcSmSheetSetMgr)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("BCFA0AB8-CEFC-43E9-841B-8141F44FE240")));
+            db = new AcSmDatabase();
+            mgr = new AcSmSheetSetMgr();
             try
             {
                 db = mgr.OpenDatabase(db_path, false);

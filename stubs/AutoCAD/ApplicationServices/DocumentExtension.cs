@@ -3,6 +3,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
 {
     public static class DocumentExtension
     {
+        /// <summary>The document's COM object (AcadDocument).</summary>
+        public static object GetAcadDocument(this Document document) => new Interop.AcadDocument(document);
+
         public static void CloseAndDiscard(this Document document) => Application.DocumentManager.Close(document);
 
         public static void CloseAndSave(this Document document, string fileName)

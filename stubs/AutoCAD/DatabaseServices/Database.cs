@@ -37,6 +37,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId RegAppTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
+        /// <summary>The layout dictionary (ACAD_LAYOUT in the named-objects dictionary), added when the drawing has none.</summary>
+        public ObjectId LayoutDictionaryId
+        {
+            get
+            {
+                var named = Table<DBDictionary>(NamedObjectsDictionaryId);
+                if (!named.Contains("ACAD_LAYOUT")) named.SetAt("ACAD_LAYOUT", new DBDictionary());
+                return named.GetAt("ACAD_LAYOUT");
+            }
+        }
+
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
 
         public ObjectId Clayer

@@ -19,6 +19,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string Linetype { get; set; } = "ByLayer";
         public double LinetypeScale { get; set; } = 1;
         public bool Visible { get; set; } = true;
+        public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
 
         public int ColorIndex
         {
@@ -49,6 +50,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Color = Color.FromColorIndex(ColorMethod.ByLayer, 256);
             Linetype = "ByLayer";
             LinetypeScale = 1;
+            LineWeight = LineWeight.ByLayer;
         }
 
         /// <summary>Points whose box is the entity's extents (empty: no extents).</summary>
@@ -128,6 +130,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (Linetype != "ByLayer") filer.Write("linetype", Linetype);
             if (LinetypeScale != 1) filer.Write("linetypeScale", LinetypeScale);
             if (!Visible) filer.Write("visible", false);
+            if (LineWeight != LineWeight.ByLayer) filer.Write("lineweight", (int)LineWeight);
             base.WriteTo(filer);
         }
 
@@ -138,6 +141,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Linetype = filer.ReadString("linetype", "ByLayer");
             LinetypeScale = filer.ReadDouble("linetypeScale", 1);
             Visible = filer.ReadBool("visible", true);
+            LineWeight = (LineWeight)filer.ReadInt("lineweight", (int)LineWeight.ByLayer);
             base.ReadFrom(filer);
         }
     }

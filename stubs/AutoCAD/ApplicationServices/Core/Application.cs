@@ -18,6 +18,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
 
         public static object GetSystemVariable(string name)
         {
+            // DWGTITLED: 1 once the active drawing has a file of its own
+            if (string.Equals(name, "DWGTITLED", StringComparison.OrdinalIgnoreCase) && DocumentManager.MdiActiveDocument != null)
+                return (short)(System.IO.Path.IsPathRooted(DocumentManager.MdiActiveDocument.Name) ? 1 : 0);
             Dictionary<string, object> variables = Owner(name);
             if (variables == null) throw new Runtime.Exception(ErrorStatus.InvalidInput, "unknown system variable " + name);
             return variables[name];
