@@ -238,7 +238,7 @@ namespace EvneDex
             lblSSMPath.Name = "lblSSMPath";
             lblSSMPath.Size = new System.Drawing.Size(98, 15);
             lblSSMPath.TabIndex = 11;
-            lblSSMPath.Text = "Template Layout:";
+            lblSSMPath.Text = "Sheet Set File:";
             // 
             // btnLoadSummary
             // 
