@@ -23,7 +23,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId AppendAttribute(AttributeReference attributeReference)
         {
             if (owner.Database == null) throw new Runtime.Exception(ErrorStatus.NotInDatabase, "append the block reference first");
-            if (attributeReference.Layer == null) attributeReference.SetDatabaseDefaults(owner.Database);
+            if (attributeReference.Layer == null) attributeReference.Layer = owner.Layer;
             owner.Database.AddObject(attributeReference, owner);
             Items.Add(attributeReference);
             return attributeReference.ObjectId;

@@ -27,7 +27,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId AppendEntity(Entity entity)
         {
             if (Database == null) throw new Runtime.Exception(ErrorStatus.NotInDatabase);
-            if (entity.Layer == null) entity.SetDatabaseDefaults(Database);
+            if (entity.Layer == null) entity.Layer = (string)Database.Variables["CLAYER"];
             Database.AddObject(entity, this);
             entities.Add(entity);
             return entity.ObjectId;
