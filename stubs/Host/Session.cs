@@ -21,7 +21,7 @@ namespace Host
         public Session(TextWriter echo = null)
         {
             this.echo = echo;
-            foreach (Assembly standIn in StandIns) ObjectTypes.Load(standIn);
+            foreach (Assembly standIn in StandIns) ObjectTypes.Add(standIn);
             BuiltInCommands.Register();
         }
 

@@ -3,19 +3,30 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 using Autodesk.AutoCAD.DatabaseServices;
 
 namespace StandIn
 {
     public static class ObjectTypes
     {
-        /// <summary>Makes sure the assembly is loaded, so that its kinds are found (the host calls it for each stand-in).</summary>
-        public static void Load(System.Reflection.Assembly assembly) { }
+        private static readonly HashSet<Assembly> added = new HashSet<Assembly>();
+        private static List<Type> known = new List<Type>();
+        private static int scanned = -1;
 
-        private static List<Type> Known() =>
-            AppDomain.CurrentDomain.GetAssemblies().Where(a => !a.IsDynamic)
+        /// <summary>Makes the assembly's kinds known even before anything else loads it (the host adds each stand-in).</summary>
+        public static void Add(Assembly assembly) => added.Add(assembly);
+
+        private static List<Type> Known()
+        {
+            Assembly[] assemblies = AppDomain.CurrentDomain.GetAssemblies().Union(added).Where(a => !a.IsDynamic).ToArray();
+            if (assemblies.Length == scanned) return known;
+            scanned = assemblies.Length;
+            known = assemblies
                 .SelectMany(a => { try { return a.GetExportedTypes(); } catch { return new Type[0]; } })
                 .Where(t => typeof(DBObject).IsAssignableFrom(t) && !t.IsAbstract).ToList();
+            return known;
+        }
 
         public static string ElementName(Type type) =>
             Known().Count(t => t.Name == type.Name) > 1 ? type.FullName : type.Name;
