@@ -3,7 +3,6 @@
 using System;
 using System.Collections.Generic;
 using Autodesk.AutoCAD.Geometry;
-using Autodesk.AutoCAD.GraphicsInterface;
 using StandIn;
 
 namespace Autodesk.AutoCAD.DatabaseServices
@@ -52,12 +51,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             double a = Math.Atan2(start.Y - Center.Y, start.X - Center.X), b = Math.Atan2(end.Y - Center.Y, end.X - Center.X);
             StartAngle = mirrored ? b : a;
             EndAngle = mirrored ? a : b;
-        }
-
-        protected internal override bool SubWorldDraw(WorldDraw wd)
-        {
-            wd.Geometry.Record("arc center " + Center + " radius " + Point3d.Format(Radius) + " from " + StartPoint + " to " + EndPoint);
-            return true;
         }
 
         protected internal override void WriteTo(DrawingFiler filer)

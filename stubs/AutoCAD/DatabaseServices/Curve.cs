@@ -3,6 +3,7 @@
 using System;
 using System.Collections.Generic;
 using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.AutoCAD.Runtime;
 using StandIn;
 
@@ -91,6 +92,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             Locate(value, out int i, out double t);
             return Segments()[i].DerivativeAt(t) / (ParamOf(i, 1) - ParamOf(i, 0));
+        }
+
+        protected internal override bool SubWorldDraw(WorldDraw wd)
+        {
+            foreach (Segment s in Segments()) s.Draw(wd.Geometry);
+            return true;
         }
 
         public Vector3d GetFirstDerivative(Point3d point) => GetFirstDerivative(GetParameterAtPoint(point));

@@ -1,7 +1,6 @@
 // Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Line (see stubs/AutoCAD): its parameter is the distance from the start.
 using System.Collections.Generic;
 using Autodesk.AutoCAD.Geometry;
-using Autodesk.AutoCAD.GraphicsInterface;
 using StandIn;
 
 namespace Autodesk.AutoCAD.DatabaseServices
@@ -43,8 +42,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             start = transform * start;
             end = transform * end;
         }
-
-        protected internal override bool SubWorldDraw(WorldDraw wd) => wd.Geometry.WorldLine(start, end);
 
         protected internal override void WriteTo(DrawingFiler filer)
         {

@@ -5,7 +5,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Xml.Linq;
 using Autodesk.AutoCAD.Geometry;
-using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.AutoCAD.Runtime;
 using StandIn;
 
@@ -80,16 +79,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 if (mirrored) v.Bulge = -v.Bulge;
             }
             if (vertices.Count > 0) Elevation = (transform * new Point3d(0, 0, Elevation)).Z;
-        }
-
-        protected internal override bool SubWorldDraw(WorldDraw wd)
-        {
-            foreach (Segment s in Segments())
-                if (s is ArcSegment arc)
-                    wd.Geometry.Record("arc center " + arc.Center + " radius " + Point3d.Format(arc.Radius) + " from " + arc.PointAt(0) + " to " + arc.PointAt(1));
-                else
-                    wd.Geometry.WorldLine(s.PointAt(0), s.PointAt(1));
-            return true;
         }
 
         protected internal override void WriteTo(DrawingFiler filer)

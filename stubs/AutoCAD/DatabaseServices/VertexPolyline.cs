@@ -4,7 +4,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using Autodesk.AutoCAD.Geometry;
-using Autodesk.AutoCAD.GraphicsInterface;
 using StandIn;
 
 namespace Autodesk.AutoCAD.DatabaseServices
@@ -42,16 +41,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override void TransformBy(Matrix3d transform)
         {
             foreach (T v in Vertices) v.TransformBy(transform);
-        }
-
-        protected internal override bool SubWorldDraw(WorldDraw wd)
-        {
-            foreach (Segment s in Segments())
-                if (s is ArcSegment arc)
-                    wd.Geometry.Record("arc center " + arc.Center + " radius " + Point3d.Format(arc.Radius) + " from " + arc.PointAt(0) + " to " + arc.PointAt(1));
-                else
-                    wd.Geometry.WorldLine(s.PointAt(0), s.PointAt(1));
-            return true;
         }
 
         public IEnumerator GetEnumerator() => Live.Select(v => v.ObjectId).ToList().GetEnumerator();

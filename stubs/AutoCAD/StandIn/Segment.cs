@@ -3,6 +3,7 @@
 using System;
 using System.Collections.Generic;
 using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
 
 namespace StandIn
 {
@@ -18,6 +19,8 @@ namespace StandIn
         public abstract double ClosestT(Point3d p, bool extend);
 
         public abstract IEnumerable<Point3d> ExtentPoints();
+
+        public abstract void Draw(WorldGeometry geometry);
 
         /// <summary>The piece from a to b: straight, or a circular arc of sweep 4 atan(bulge) (positive: counter-clockwise).</summary>
         public static Segment FromBulge(Point3d a, Point3d b, double bulge)
@@ -129,6 +132,8 @@ namespace StandIn
         }
 
         public override IEnumerable<Point3d> ExtentPoints() => new[] { Start, End };
+
+        public override void Draw(WorldGeometry geometry) => geometry.WorldLine(Start, End);
     }
 
     internal sealed class ArcSegment : Segment
@@ -183,6 +188,9 @@ namespace StandIn
             if (along <= sweep || extend) return along / sweep;
             return along - sweep < 2 * Math.PI - along ? 1 : 0;
         }
+
+        public override void Draw(WorldGeometry geometry) =>
+            geometry.Record("arc center " + Center + " radius " + Point3d.Format(Radius) + " from " + PointAt(0) + " to " + PointAt(1));
 
         public override IEnumerable<Point3d> ExtentPoints()
         {
