@@ -203,10 +203,10 @@ Public Class formEditAddAEC
                 ' Example: a target at 2 with 3 copied rows is now at 5.
                 iPosition = .SelectedRows().Item(0).Index
 
-                ' Now I have to delete the rows that were selected to copy....but they shifted below when i pasted
+                ' Now I have to delete the rows that were selected to copy, wherever the paste moved them.
                 For Each aRow As DataGridViewRow In CopyRows
                     Try
-                        DataGridViewAdhocs.Rows.Remove(.Rows(iPosition))
+                        DataGridViewAdhocs.Rows.Remove(aRow)
                     Catch
                     End Try
                 Next
@@ -328,7 +328,10 @@ Public Class formEditAddAEC
             .AdhocGroup.Adhocs = getAdhocsFromGridAEC(DataGridViewAdhocs)
         End With
         If CheckBoxAddPayItem.Checked Then
-            If col Is Nothing Then col = New List(Of AECPayItems.PayItem)
+            If col Is Nothing Then
+                col = New List(Of AECPayItems.PayItem)
+                ListViewPayitems.Tag = col
+            End If
             col.Add(pi)
         End If
         ' The dialog closes only here, after every check has passed.

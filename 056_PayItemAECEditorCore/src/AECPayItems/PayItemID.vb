@@ -1,0 +1,5 @@
+Namespace AECPayItems
+    Public Class PayItemID
+        Public Property ID As String
+    End Class
+End Namespace
