@@ -158,6 +158,21 @@ Public Class FormEditAddAECTests
     End Sub
 
     <Fact>
+    Public Sub DeleteRemovesTheSelectedRows()
+        Dim pi = Mobilization()
+        pi.AdhocGroup.Adhocs = Adhocs("A", "1", "B", "2", "C", "3", "D", "4")
+        Using dialog = OpenDialog(New List(Of AECPayItems.PayItem) From {pi}, 0)
+            Dim grid = dialog.DataGridViewAdhocs
+            dialog.TabControl1.SelectedIndex = 1
+            grid.ClearSelection()
+            grid.Rows(1).Selected = True
+            grid.Rows(3).Selected = True
+            dialog.DeleteToolStripMenuItem.PerformClick()
+            Assert.Equal({"A", "C"}, getAdhocsFromGridAEC(grid).Select(Function(a) a.Name))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ChoosingAnotherComputeMethodReplacesTheAdhocs()
         Using dialog = OpenDialog(New List(Of AECPayItems.PayItem) From {Mobilization()}, 0)
             dialog.ComboBoxComputeMethod.SelectedIndex = 2
