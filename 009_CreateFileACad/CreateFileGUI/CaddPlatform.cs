@@ -5,8 +5,6 @@ namespace CreateFileGUI
     /// </summary>
     public enum CaddPlatform
     {
-        OpenRoads,
-        AutoCAD,
-        Civil3D
+        OpenRoads
     }
 }

@@ -9,8 +9,6 @@ namespace ACSMCOMPONENTS25Lib
         public AcSmDatabase GetDatabase() => Database;
         public string GetTypeName() => "AcSmSheet";
         public string GetName() => Title;
-        public string GetTitle() => Title;
-        public string GetNumber() => Number;
 
         public void SetTitle(string title)
         {

@@ -26,8 +26,6 @@ namespace ACSMCOMPONENTS25Lib
             NewSheetLocation = location;
         }
 
-        public bool GetPromptForDwt() => PromptForDwt;
-
         public void SetPromptForDwt(bool askForTemplate)
         {
             Database.CheckLocked();

@@ -19,8 +19,6 @@ namespace System.Windows.Media.Imaging
             {
                 PixelWidth = image.Width;
                 PixelHeight = image.Height;
-                Width = image.Width * 96.0 / image.HorizontalResolution;
-                Height = image.Height * 96.0 / image.VerticalResolution;
             }
         }
     }
