@@ -42,6 +42,7 @@ namespace Host
                 {
                     var entity = (Entity)tr.GetObject(id, OpenMode.ForRead);
                     Print(DrawingFile.ToXml(entity, null), 1);
+                    if (Display.Highlighted.Contains(entity)) CommandLine.Write("\n    highlighted");
                     foreach (string primitive in Display.Draw(entity)) CommandLine.Write("\n    drawn: " + primitive);
                 }
                 tr.Commit();

@@ -85,6 +85,33 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Filename = Path.GetFullPath(fileName);
         }
 
+        /// <summary>
+        /// Copies the block definitions (with their entities) of another drawing into the block table of this one;
+        /// a name already here is kept as it is with Ignore, replaced with Replace.
+        /// </summary>
+        public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
+        {
+            var blocks = (BlockTable)id.Target;
+            foreach (ObjectId sourceId in identifiers)
+            {
+                if (!(sourceId.Target is BlockTableRecord source))
+                    throw new Runtime.Exception(ErrorStatus.NotApplicable, "the stand-in clones block definitions only");
+                if (blocks.Has(source.Name))
+                {
+                    if (cloning != DuplicateRecordCloning.Replace)
+                    {
+                        mapping.Add(new IdPair(sourceId, blocks[source.Name], false));
+                        continue;
+                    }
+                    blocks[source.Name].Target.Erase();
+                }
+                var copy = new BlockTableRecord { Name = source.Name, Origin = source.Origin, Comments = source.Comments };
+                blocks.Add(copy);
+                foreach (ObjectId entityId in source) copy.AppendEntity((Entity)entityId.Target.Clone());
+                mapping.Add(new IdPair(sourceId, copy.ObjectId, true));
+            }
+        }
+
         internal T Table<T>(ObjectId id) where T : DBObject => (T)id.Target;
 
         internal bool HasRegApp(string name) => !RegAppTableId.IsNull && Table<RegAppTable>(RegAppTableId).Has(name);

@@ -41,6 +41,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId BlockId => OwnerId;
         public string BlockName => (OwnerId.Target as BlockTableRecord)?.Name;
 
+        /// <summary>Shows the entity highlighted (display only: not saved; LIST says so).</summary>
+        public void Highlight() => Display.Highlighted.Add(this);
+
+        public void Unhighlight() => Display.Highlighted.Remove(this);
+
         public void SetDatabaseDefaults() => SetDatabaseDefaults(HostApplicationServices.WorkingDatabase);
 
         public void SetDatabaseDefaults(Database database)

@@ -21,6 +21,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public TypedValue[] AsArray() => values.ToArray();
 
-        public IEnumerator GetEnumerator() => values.GetEnumerator();
+        /// <summary>foreach (var v in buffer) gives TypedValues.</summary>
+        public ResultBufferEnumerator GetEnumerator() => new ResultBufferEnumerator(values);
+
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 }

@@ -7,6 +7,10 @@ namespace Autodesk.AutoCAD.EditorInput
         public string MessageForRemoval { get; set; } = "Remove objects:";
         public bool SingleOnly { get; set; }
         public bool AllowDuplicates { get; set; }
+        public bool RejectObjectsFromNonCurrentSpace { get; set; }
+        public bool RejectObjectsOnLockedLayers { get; set; }
+        public bool RejectPaperspaceViewport { get; set; }
+        public bool SinglePickInSpace { get; set; }
         public KeywordCollection Keywords { get; } = new KeywordCollection();
     }
 }

@@ -1,7 +1,9 @@
 // Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.SelectionFilter (see stubs/AutoCAD): the stand-in tests the entity kind
 // (code 0, DXF names like LINE, LWPOLYLINE, INSERT, TEXT, MTEXT, comma lists and * wildcards), the layer (8), the block name
-// of inserts (2) and XData applications (1001); all conditions must hold (no -4 operators yet).
+// of inserts (2) and XData applications (1001); all conditions must hold, unless -4 groups them (<or or>, <and and>,
+// <not not>, <xor xor>).
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using System.Text.RegularExpressions;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -19,7 +21,32 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public TypedValue[] GetFilter() => values;
 
-        internal bool Matches(Entity entity) => values.All(v => Matches(entity, v));
+        internal bool Matches(Entity entity)
+        {
+            int i = 0;
+            return Group(entity, ref i, "and");
+        }
+
+        /// <summary>The conditions from values[i] up to the group's closing operator, combined by op.</summary>
+        private bool Group(Entity entity, ref int i, string op)
+        {
+            var results = new List<bool>();
+            while (i < values.Length)
+            {
+                TypedValue v = values[i++];
+                string text = Convert.ToString(v.Value).ToLowerInvariant();
+                if (v.TypeCode != -4) results.Add(Matches(entity, v));
+                else if (text.StartsWith("<")) results.Add(Group(entity, ref i, text.Substring(1)));
+                else break;
+            }
+            switch (op)
+            {
+                case "or": return results.Any(r => r);
+                case "xor": return results.Count(r => r) == 1;
+                case "not": return !results.All(r => r);
+                default: return results.All(r => r);
+            }
+        }
 
         private static bool Matches(Entity entity, TypedValue v)
         {

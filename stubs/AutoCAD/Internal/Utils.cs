@@ -1,5 +1,8 @@
 // Stand-in for AutoCAD's Autodesk.AutoCAD.Internal.Utils (see stubs/AutoCAD): the command table (the host registers every
 // [CommandMethod] and its built-in commands through AddCommand).
+using System.Linq;
+using Autodesk.AutoCAD.ApplicationServices.Core;
+using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Runtime;
 using StandIn;
 
@@ -11,6 +14,17 @@ namespace Autodesk.AutoCAD.Internal
             CommandLine.Commands[cmdGlobalName] = func;
 
         public static void RemoveCommand(string cmdGroupName, string cmdGlobalName) => CommandLine.Commands.Remove(cmdGlobalName);
+
+        /// <summary>The newest entity of the active drawing's model or paper space that is not erased (ObjectId.Null when none).</summary>
+        public static ObjectId EntLast()
+        {
+            Database db = Application.DocumentManager.MdiActiveDocument?.Database;
+            if (db == null) return ObjectId.Null;
+            Entity last = db.Objects.Values.OfType<Entity>()
+                .Where(e => !e.IsErased && e.OwnerId.Target is BlockTableRecord space && space.IsLayout)
+                .OrderBy(e => e.HandleValue).LastOrDefault();
+            return last?.ObjectId ?? ObjectId.Null;
+        }
 
         public static bool IsCommandDefined(string cmdName) => CommandLine.Commands.ContainsKey(cmdName.TrimStart('_', '.'));
     }

@@ -18,7 +18,15 @@ namespace Autodesk.AutoCAD.Runtime
 
         public string Name => (Type.Namespace ?? "").StartsWith("Autodesk.AutoCAD") ? "AcDb" + Type.Name : Type.Name;
 
-        public string DxfName => Type.Name.ToUpperInvariant();
+        /// <summary>The kind's DXF name (LINE, LWPOLYLINE, INSERT, ...).</summary>
+        public string DxfName => DxfNames.TryGetValue(Type.Name, out string name) ? name : Type.Name.ToUpperInvariant();
+
+        private static readonly Dictionary<string, string> DxfNames = new Dictionary<string, string>
+        {
+            ["Polyline"] = "LWPOLYLINE", ["Polyline2d"] = "POLYLINE", ["Polyline3d"] = "POLYLINE", ["BlockReference"] = "INSERT",
+            ["AttributeReference"] = "ATTRIB", ["AttributeDefinition"] = "ATTDEF", ["DBText"] = "TEXT", ["DBPoint"] = "POINT",
+            ["Alignment"] = "AECC_ALIGNMENT"
+        };
 
         public RXClass MyParent => Type.BaseType == null ? null : For(Type.BaseType);
 

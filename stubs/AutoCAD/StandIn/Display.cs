@@ -8,6 +8,9 @@ namespace StandIn
 {
     public static class Display
     {
+        /// <summary>The entities shown highlighted (Entity.Highlight).</summary>
+        public static readonly HashSet<Entity> Highlighted = new HashSet<Entity>();
+
         public static List<string> Draw(Entity entity)
         {
             var wd = new WorldDraw();

@@ -4,5 +4,8 @@ namespace Autodesk.Civil.ApplicationServices
 {
     public static class CivilApplication
     {
+        /// <summary>The Civil 3D view of the active drawing.</summary>
+        public static CivilDocument ActiveDocument =>
+            new CivilDocument(Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database);
     }
 }

@@ -1,0 +1,44 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.Windows.PaletteSet (see stubs/AutoCAD): a floating window with one tab a palette;
+// it opens for real (under a script, on Xvfb).
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace Autodesk.AutoCAD.Windows
+{
+    public class PaletteSet
+    {
+        private readonly Form window = new Form();
+        private readonly TabControl tabs = new TabControl { Dock = DockStyle.Fill };
+
+        public PaletteSet(string name, string cmd, Guid toolID)
+        {
+            Name = name;
+            window.Text = name;
+            window.Controls.Add(tabs);
+        }
+
+        public string Name { get; set; }
+
+        public Size Size
+        {
+            get => window.Size;
+            set => window.Size = value;
+        }
+
+        public bool Visible
+        {
+            get => window.Visible;
+            set => window.Visible = value;
+        }
+
+        /// <summary>Adds the control as a new tab (palette) named name.</summary>
+        public void Add(string name, Control control)
+        {
+            var page = new TabPage(name);
+            control.Dock = DockStyle.Fill;
+            page.Controls.Add(control);
+            tabs.TabPages.Add(page);
+        }
+    }
+}
