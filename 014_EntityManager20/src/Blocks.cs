@@ -130,9 +130,9 @@ namespace EntityManager20
                     break;
             }
 
-            // When no library file lists the name, an empty BlockFileXmlData is returned, not
-            // null; callers must check its contents.
-            return blockFile;
+            // When no library file lists the name, null is returned, so callers report the
+            // block as not found.
+            return found ? blockFile : null;
         }
 
         public static BlockXmlData GetLibraryBlocks() 

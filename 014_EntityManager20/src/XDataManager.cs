@@ -251,9 +251,9 @@ namespace EntityManager20
                             itemXmlData.TreeViewFullPath = rightSubstring;
                             break;
                         case "Placeable":
-                            // Only the exact lowercase text "true" sets Placeable. Any other
-                            // value, including a different casing, gives false.
-                            if (rightSubstring == "true")
+                            // "True" (as the writer stores bool.ToString()) sets Placeable, in any
+                            // casing. Any other value gives false.
+                            if (string.Equals(rightSubstring, "true", StringComparison.OrdinalIgnoreCase))
                             {
                                 itemXmlData.Placeable = true;
                             }

@@ -28,6 +28,8 @@ namespace Host
             Add("LINE", Line);
             Add("PLINE", Pline);
             Add("POLYLINE", Pline);
+            DrawingCommands.Register();
+            WindowCommands.Register();
         }
 
         private static void Add(string name, CommandCallback command) => Utils.AddCommand("HOST", name, name, CommandFlags.Modal, command);

@@ -30,6 +30,8 @@ namespace Host
             session.Open(drawing);
             session.Run(script == null ? ReadAll(Console.In).ToArray() : File.ReadAllLines(script));
             Console.WriteLine();
+            // windows the parts left open (palettes) are disposed here, not by finalizers (Mono's WinForms crashes there)
+            foreach (System.Windows.Forms.Form form in System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().ToList()) form.Dispose();
             return 0;
         }
 

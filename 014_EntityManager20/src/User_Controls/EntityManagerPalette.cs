@@ -561,12 +561,11 @@ namespace EntityManager20.User_Controls
                             bool layerExists = Layers.IsLayerInActiveDocument(itemXmlDataDC.Layer);
                             if (layerExists)
                             {
-                                // The flag is set before the unit type is checked. If the item is
-                                // neither Linear nor has a block, no command is queued and the
-                                // flag stays set until the next command ends.
-                                myCommand = true;
+                                // The flag is set only when a command is queued: an item that is
+                                // neither Linear nor has a block queues nothing.
                                 UnitOfMeasureXmlData uomDataDC = UnitsOfMeasureXmlData.GetUnitOfMeasure(itemXmlDataDC.UnitOfMeasure);
                                 bool blockInDatatable = (!string.IsNullOrWhiteSpace(itemXmlDataDC.Block));
+                                myCommand = uomDataDC.Type == "Linear" || blockInDatatable;
                                 // A Linear unit takes priority over a block, so a linear item that
                                 // also names a block is drawn as a polyline.
                                 if (uomDataDC.Type == "Linear")
@@ -592,6 +591,7 @@ namespace EntityManager20.User_Controls
                                             else
                                             {
                                                 MessageBox.Show($"Block \"{itemXmlDataDC.Block}\" Not Found in PELTELIN Block Library.", "Insert Block", MessageBoxButtons.OK, MessageBoxIcon.Error);//Message Box
+                                            myCommand = false;
                                             return;
                                             }                                        
                                         }                                        
@@ -683,6 +683,7 @@ namespace EntityManager20.User_Controls
                                 else
                                 {
                                     MessageBox.Show($"Block \"{item.Block}\" Not Found in PELTELIN Block Library.", "Insert Block", MessageBoxButtons.OK, MessageBoxIcon.Error);//Message Box
+                                    myCommand = false;
                                     return;
                                 }
                             }
@@ -904,7 +905,7 @@ namespace EntityManager20.User_Controls
                                     doc.SendStringToExecute("_.ELLIPSE ", true, false, true);
                                     break;
                                 case "toolStripButtonDrawEllipseArc":
-                                    doc.SendStringToExecute("_.ELLISPEARC ", true, false, true);
+                                    doc.SendStringToExecute("_.ELLIPSE _A ", true, false, true);
                                     break;
                                 case "toolStripButtonDrawOffset":
                                     doc.SendStringToExecute("_.OFFSET ", true, false, true);
@@ -929,6 +930,7 @@ namespace EntityManager20.User_Controls
                                         else
                                         {
                                             MessageBox.Show($"Block \"{item.Block}\" Not Found in PELTELIN Block Library.", "Insert Block", MessageBoxButtons.OK, MessageBoxIcon.Error);//Message Box
+                                            myCommand = false;
                                             return;
                                         }
                                     }

@@ -38,12 +38,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
             IsErased = erasing;
         }
 
-        /// <summary>All XData; setting it replaces the data of each application it names (a lone 1001 removes that application's).</summary>
+        /// <summary>All XData; setting it replaces the data of each application it names (a lone 1001 removes that application's; null changes nothing).</summary>
         public ResultBuffer XData
         {
             get => xdata.Count == 0 ? null : new ResultBuffer(xdata.ToArray());
             set
             {
+                if (value == null) return;
                 foreach (List<TypedValue> group in Groups(value.AsArray()))
                 {
                     string app = (string)group[0].Value;

@@ -15,6 +15,9 @@ namespace StandIn
         private static readonly LinkedList<string> input = new LinkedList<string>();
         private static readonly List<string> queued = new List<string>();
 
+        /// <summary>The host's commands that stand for a user's action in a window (a click): they raise no command events.</summary>
+        public static readonly HashSet<string> WindowActions = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+
         /// <summary>Where editor messages go (standard output unless the host captures them).</summary>
         public static TextWriter Output { get; set; } = Console.Out;
 
@@ -50,7 +53,7 @@ namespace StandIn
                 Write("\nUnknown command \"" + global.ToUpperInvariant() + "\".");
                 return;
             }
-            Document doc = Application.DocumentManager.MdiActiveDocument;
+            Document doc = WindowActions.Contains(global) ? null : Application.DocumentManager.MdiActiveDocument;
             doc?.OnCommand(global, "WillStart");
             try
             {

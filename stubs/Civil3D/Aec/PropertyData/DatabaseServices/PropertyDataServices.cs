@@ -37,9 +37,12 @@ namespace Autodesk.Aec.PropertyData.DatabaseServices
             return new ObjectIdCollection(sets.Cast<DBDictionaryEntry>().Where(e => tr.GetObject(e.Value, OpenMode.ForRead) is PropertySet).Select(e => e.Value).ToArray());
         });
 
+        /// <summary>Detaches the set of that definition (nothing when none is attached).</summary>
         public static void RemovePropertySet(DBObject dbObject, ObjectId propertySetDefinitionId) => AecDictionary.Use(dbObject.Database, tr =>
         {
-            ObjectId id = GetPropertySet(dbObject, propertySetDefinitionId);
+            string name = Name(tr, propertySetDefinitionId);
+            ObjectId id = GetPropertySets(dbObject).Cast<ObjectId>().FirstOrDefault(s => ((PropertySet)tr.GetObject(s, OpenMode.ForRead)).PropertySetDefinitionName == name);
+            if (id.IsNull) return 0;
             var sets = (DBDictionary)tr.GetObject(dbObject.ExtensionDictionary, OpenMode.ForWrite);
             sets.Remove(id);
             tr.GetObject(id, OpenMode.ForWrite).Erase();
