@@ -333,6 +333,8 @@ namespace QuantityTakeoffManager20
                         {
                             string value = typedValue.Value.ToString();
 
+                            // CYCLES, DURATION and FREQUENCY go where the formula and the summary
+                            // read them, with the object's ad-hoc values.
                             // The variable named after the unit of measure overrides the quantity
                             // value itself. Because this check comes first, a unit that happens to
                             // equal a keyword such as "RATE" would set QuantityValue instead of
@@ -351,15 +353,15 @@ namespace QuantityTakeoffManager20
                             }
                             else if (variable == "CYCLES")
                             {
-                                payItemData.ComputeMethodData.Cycles = value;
+                                quantityTakeoffObjectData.EntityManagerData.Cycles = value;
                             }
                             else if (variable == "DURATION")
                             {
-                                payItemData.ComputeMethodData.Duration = value;
+                                quantityTakeoffObjectData.EntityManagerData.Duration = value;
                             }
                             else if (variable == "FREQUENCY")
                             {
-                                payItemData.ComputeMethodData.Frequency = value;
+                                quantityTakeoffObjectData.EntityManagerData.Frequency = value;
                             }
                             else if (variable == "EXTRALENGTH")
                             {

@@ -60,6 +60,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Definition.Cast<ObjectId>().Select(id => (Entity)id.Target).Where(e => !(e is AttributeDefinition))
                 .Select(e => e.GetTransformedCopy(BlockTransform));
 
+        internal override IEnumerable<Entity> ExplodedParts() => PlacedEntities().ToList();
+
         internal override IEnumerable<Point3d> ExtentPoints() =>
             PlacedEntities().Concat(AttributeCollection.Items.Where(a => !a.IsErased)).SelectMany(e => e.ExtentPoints());
 

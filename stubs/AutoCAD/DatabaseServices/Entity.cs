@@ -89,6 +89,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public virtual void TransformBy(Matrix3d transform) =>
             throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be transformed in the stand-in yet");
 
+        /// <summary>The simpler entities this one is made of, not in a database (an insert: its block's entities, placed).</summary>
+        public void Explode(DBObjectCollection entitySet)
+        {
+            foreach (Entity part in ExplodedParts()) entitySet.Add(part);
+        }
+
+        internal virtual IEnumerable<Entity> ExplodedParts() =>
+            throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be exploded in the stand-in yet");
+
         public Entity GetTransformedCopy(Matrix3d transform)
         {
             var copy = (Entity)Clone();

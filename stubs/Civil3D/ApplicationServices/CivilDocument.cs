@@ -15,13 +15,17 @@ namespace Autodesk.Civil.ApplicationServices
             this.database = database;
         }
 
-        /// <summary>The alignments of the drawing's model space, in drawing order.</summary>
-        public ObjectIdCollection GetAlignmentIds()
+        /// <summary>The alignments (surfaces) of the drawing's model space, in drawing order.</summary>
+        public ObjectIdCollection GetAlignmentIds() => Ids<Alignment>();
+
+        public ObjectIdCollection GetSurfaceIds() => Ids<Surface>();
+
+        private ObjectIdCollection Ids<T>()
         {
             using (Transaction tr = database.TransactionManager.StartTransaction())
             {
                 var space = (BlockTableRecord)tr.GetObject(database.CurrentSpaceId, OpenMode.ForRead);
-                var ids = new ObjectIdCollection(space.Cast<ObjectId>().Where(id => tr.GetObject(id, OpenMode.ForRead) is Alignment).ToArray());
+                var ids = new ObjectIdCollection(space.Cast<ObjectId>().Where(id => tr.GetObject(id, OpenMode.ForRead) is T).ToArray());
                 tr.Commit();
                 return ids;
             }
