@@ -1,6 +1,7 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Hatch (see stubs/AutoCAD): a filled region whose loops are copied
-// from closed boundary curves (polylines, circles); its Area is the sum of the loops' areas (islands are not subtracted).
-// In the drawing file: <Hatch pattern="SOLID"><loop type="Outermost"><vertex at="x,y" bulge="b"/>...</loop></Hatch>.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Hatch (see stubs/AutoCAD): a pattern name and boundary loops, each
+// loop kept as the straight and circular pieces of the curves it was made from (in the drawing file:
+// <loop type="Default"><vertex at="x,y" bulge="b"/>...</loop>). A loop that lies inside another is a hole in the Area.
+// The pattern's lines are not generated.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -14,56 +15,98 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public class Hatch : Entity
     {
-        private List<KeyValuePair<HatchLoopTypes, Polyline>> loops = new List<KeyValuePair<HatchLoopTypes, Polyline>>();
+        private sealed class Loop
+        {
+            public HatchLoopTypes Type;
+            public List<KeyValuePair<Point2d, double>> Vertices = new List<KeyValuePair<Point2d, double>>(); // point, bulge to the next
+        }
 
-        public string PatternName { get; private set; } = "SOLID";
+        private List<Loop> loops = new List<Loop>();
+
         public HatchPatternType PatternType { get; private set; } = HatchPatternType.PreDefined;
+        public string PatternName { get; private set; } = "SOLID";
+        public double PatternScale { get; set; } = 1;
+        public double PatternAngle { get; set; }
+        public bool Associative { get; set; }
+        public double Elevation { get; set; }
         public int NumberOfLoops => loops.Count;
-        public double Area => loops.Sum(l => l.Value.Area);
 
-        public void SetHatchPattern(HatchPatternType patternType, string patternName)
+        public void SetHatchPattern(HatchPatternType patType, string patName)
         {
-            PatternType = patternType;
-            PatternName = patternName;
+            PatternType = patType;
+            PatternName = patName;
         }
 
-        /// <summary>Adds one loop for each closed curve (a polyline, or a circle as two half circles).</summary>
-        public void AppendLoop(HatchLoopTypes loopType, ObjectIdCollection dbObjectIds)
+        /// <summary>A loop from boundary curves (joined end to end, in the order given).</summary>
+        public void AppendLoop(HatchLoopTypes loopType, ObjectIdCollection dbObjIds)
         {
-            foreach (ObjectId id in dbObjectIds)
+            var loop = new Loop { Type = loopType };
+            foreach (ObjectId id in dbObjIds)
             {
-                var outline = new Polyline { Closed = true };
-                switch (id.Target)
+                if (!(id.Target is Curve curve)) throw new Runtime.Exception(ErrorStatus.InvalidInput, "a hatch boundary must be curves");
+                foreach (Segment s in curve.Segments())
                 {
-                    case Polyline p when p.Closed:
-                        for (int i = 0; i < p.NumberOfVertices; i++) outline.AddVertexAt(i, p.GetPoint2dAt(i), p.GetBulgeAt(i), 0, 0);
-                        outline.Elevation = p.Elevation;
-                        break;
-                    case Circle c:
-                        outline.AddVertexAt(0, new Point2d(c.Center.X - c.Radius, c.Center.Y), 1, 0, 0);
-                        outline.AddVertexAt(1, new Point2d(c.Center.X + c.Radius, c.Center.Y), 1, 0, 0);
-                        outline.Elevation = c.Center.Z;
-                        break;
-                    default:
-                        throw new Runtime.Exception(ErrorStatus.InvalidInput, "a hatch loop needs a closed polyline or a circle");
+                    Elevation = s.PointAt(0).Z;
+                    if (s is ArcSegment arc && Math.Abs(arc.Sweep) > Math.PI)
+                    {
+                        // a bulge can't hold more than a half turn: split
+                        loop.Vertices.Add(Vertex(arc.PointAt(0), Math.Tan(arc.Sweep / 8)));
+                        loop.Vertices.Add(Vertex(arc.PointAt(0.5), Math.Tan(arc.Sweep / 8)));
+                    }
+                    else loop.Vertices.Add(Vertex(s.PointAt(0), s is ArcSegment a ? Math.Tan(a.Sweep / 4) : 0));
                 }
-                loops.Add(new KeyValuePair<HatchLoopTypes, Polyline>(loopType, outline));
             }
+            loops.Add(loop);
         }
+
+        private static KeyValuePair<Point2d, double> Vertex(Point3d p, double bulge) => new KeyValuePair<Point2d, double>(new Point2d(p.X, p.Y), bulge);
 
         public void EvaluateHatch(bool underEstimateNumLines) { }
 
-        internal override IList<Segment> Segments() => loops.SelectMany(l => l.Value.Segments()).ToList();
+        private List<Segment> Segments(Loop loop) =>
+            Enumerable.Range(0, loop.Vertices.Count).Select(i =>
+            {
+                Point2d a = loop.Vertices[i].Key, b = loop.Vertices[(i + 1) % loop.Vertices.Count].Key;
+                return Segment.FromBulge(new Point3d(a.X, a.Y, Elevation), new Point3d(b.X, b.Y, Elevation), loop.Vertices[i].Value);
+            }).ToList();
+
+        /// <summary>Sum of the loops' areas, a loop inside an odd number of others counting as a hole.</summary>
+        public double Area =>
+            loops.Sum(loop =>
+            {
+                Point2d probe = loop.Vertices[0].Key;
+                int around = loops.Count(other => other != loop && Inside(probe, other));
+                return (around % 2 == 0 ? 1 : -1) * Math.Abs(Segment.Area(Segments(loop)));
+            });
+
+        private static bool Inside(Point2d p, Loop loop)
+        {
+            bool inside = false;
+            for (int i = 0, j = loop.Vertices.Count - 1; i < loop.Vertices.Count; j = i++)
+            {
+                Point2d a = loop.Vertices[i].Key, b = loop.Vertices[j].Key;
+                if ((a.Y > p.Y) != (b.Y > p.Y) && p.X < (b.X - a.X) * (p.Y - a.Y) / (b.Y - a.Y) + a.X) inside = !inside;
+            }
+            return inside;
+        }
+
+        internal override IList<Segment> Segments() => loops.SelectMany(Segments).ToList();
 
         public override void TransformBy(Matrix3d transform)
         {
-            foreach (KeyValuePair<HatchLoopTypes, Polyline> loop in loops) loop.Value.TransformBy(transform);
+            foreach (Loop loop in loops)
+                loop.Vertices = loop.Vertices.Select(v =>
+                {
+                    Point3d p = transform * new Point3d(v.Key.X, v.Key.Y, Elevation);
+                    return Vertex(p, v.Value);
+                }).ToList();
+            Elevation = (transform * new Point3d(0, 0, Elevation)).Z;
         }
 
         protected internal override bool SubWorldDraw(WorldDraw wd)
         {
-            wd.Geometry.Record("hatch " + PatternName + " area " + DrawingFiler.Format(Area));
-            foreach (KeyValuePair<HatchLoopTypes, Polyline> loop in loops) loop.Value.SubWorldDraw(wd);
+            foreach (Loop loop in loops)
+                wd.Geometry.Record("hatch " + PatternName + " loop " + string.Join(" ", Segments(loop).Select(s => s.PointAt(0).ToString())));
             return true;
         }
 
@@ -72,13 +115,21 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.WriteTo(filer);
             filer.Write("pattern", PatternName);
             if (PatternType != HatchPatternType.PreDefined) filer.Write("patternType", PatternType.ToString());
-            foreach (KeyValuePair<HatchLoopTypes, Polyline> loop in loops)
+            if (PatternScale != 1) filer.Write("patternScale", PatternScale);
+            if (PatternAngle != 0) filer.Write("patternAngle", PatternAngle);
+            if (Associative) filer.Write("associative", true);
+            if (Elevation != 0) filer.Write("elevation", Elevation);
+            foreach (Loop loop in loops)
             {
-                var element = new XElement("loop", new XAttribute("type", loop.Key));
-                var outline = new XElement("outline");
-                loop.Value.WriteTo(new DrawingFiler(outline));
-                element.Add(outline.Elements("vertex"));
-                filer.Element.Add(element);
+                var e = new XElement("loop", new XAttribute("type", loop.Type.ToString()));
+                foreach (KeyValuePair<Point2d, double> v in loop.Vertices)
+                {
+                    var f = new DrawingFiler(new XElement("vertex"));
+                    f.Write("at", v.Key);
+                    if (v.Value != 0) f.Write("bulge", v.Value);
+                    e.Add(f.Element);
+                }
+                filer.Element.Add(e);
             }
         }
 
@@ -87,11 +138,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.ReadFrom(filer);
             PatternName = filer.ReadString("pattern", "SOLID");
             PatternType = filer.ReadEnum("patternType", HatchPatternType.PreDefined);
-            loops = filer.Element.Elements("loop").Select(e =>
+            PatternScale = filer.ReadDouble("patternScale", 1);
+            PatternAngle = filer.ReadDouble("patternAngle");
+            Associative = filer.ReadBool("associative");
+            Elevation = filer.ReadDouble("elevation");
+            loops = filer.Element.Elements("loop").Select(e => new Loop
             {
-                var outline = new Polyline();
-                outline.ReadFrom(new DrawingFiler(new XElement("outline", new XAttribute("closed", "true"), new XAttribute("layer", "0"), e.Elements("vertex"))));
-                return new KeyValuePair<HatchLoopTypes, Polyline>((HatchLoopTypes)Enum.Parse(typeof(HatchLoopTypes), (string)e.Attribute("type")), outline);
+                Type = (HatchLoopTypes)Enum.Parse(typeof(HatchLoopTypes), (string)e.Attribute("type") ?? "Default"),
+                Vertices = e.Elements("vertex").Select(v => new DrawingFiler(v)).Select(f => Vertex(new Point3d(f.ReadPoint2d("at").X, f.ReadPoint2d("at").Y, 0), f.ReadDouble("bulge"))).ToList()
             }).ToList();
         }
     }

@@ -11,6 +11,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         Polyline = 2,
         Derived = 4,
         Textbox = 8,
-        Outermost = 16
+        Outermost = 16,
+        NotClosed = 32,
+        SelfIntersecting = 64,
+        TextIsland = 128,
+        Duplicate = 256
     }
 }

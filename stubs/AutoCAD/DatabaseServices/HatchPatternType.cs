@@ -3,8 +3,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum HatchPatternType
     {
-        UserDefined,
-        PreDefined,
-        CustomDefined
+        UserDefined = 0,
+        PreDefined = 1,
+        CustomDefined = 2
     }
 }

@@ -3,6 +3,7 @@
 using System;
 using System.Collections.Generic;
 using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
 
 namespace StandIn
 {
@@ -18,6 +19,36 @@ namespace StandIn
         public abstract double ClosestT(Point3d p, bool extend);
 
         public abstract IEnumerable<Point3d> ExtentPoints();
+
+        public abstract void Draw(WorldGeometry geometry);
+
+        /// <summary>The piece from a to b: straight, or a circular arc of sweep 4 atan(bulge) (positive: counter-clockwise).</summary>
+        public static Segment FromBulge(Point3d a, Point3d b, double bulge)
+        {
+            if (bulge == 0 || a.IsEqualTo(b)) return new LineSegment(a, b);
+            Vector3d chord = b - a;
+            var left = new Vector3d(-chord.Y, chord.X, 0) / chord.Length;
+            double offset = chord.Length / 2 * (1 - bulge * bulge) / (2 * bulge);
+            Point3d center = a + chord / 2 + left * offset;
+            return new ArcSegment(center, center.DistanceTo(a), Math.Atan2(a.Y - center.Y, a.X - center.X), 4 * Math.Atan(bulge));
+        }
+
+        /// <summary>Signed area enclosed by a closed chain of segments (positive counter-clockwise).</summary>
+        public static double Area(IEnumerable<Segment> loop)
+        {
+            double area = 0;
+            foreach (Segment s in loop)
+            {
+                Point3d a = s.PointAt(0), b = s.PointAt(1);
+                area += (a.X * b.Y - b.X * a.Y) / 2;
+                if (s is ArcSegment arc)
+                {
+                    double sweep = Math.Abs(arc.Sweep);
+                    area += Math.Sign(arc.Sweep) * arc.Radius * arc.Radius * (sweep - Math.Sin(sweep)) / 2;
+                }
+            }
+            return area;
+        }
 
         public static List<Point3d> Intersections(Segment a, bool extendA, Segment b, bool extendB)
         {
@@ -101,6 +132,8 @@ namespace StandIn
         }
 
         public override IEnumerable<Point3d> ExtentPoints() => new[] { Start, End };
+
+        public override void Draw(WorldGeometry geometry) => geometry.WorldLine(Start, End);
     }
 
     internal sealed class ArcSegment : Segment
@@ -155,6 +188,9 @@ namespace StandIn
             if (along <= sweep || extend) return along / sweep;
             return along - sweep < 2 * Math.PI - along ? 1 : 0;
         }
+
+        public override void Draw(WorldGeometry geometry) =>
+            geometry.Record("arc center " + Center + " radius " + Point3d.Format(Radius) + " from " + PointAt(0) + " to " + PointAt(1));
 
         public override IEnumerable<Point3d> ExtentPoints()
         {
