@@ -50,9 +50,10 @@ namespace EntityManager20.User_Controls
             var autoCompleteCollection = new AutoCompleteStringCollection();
             autoCompleteCollection.AddRange(itemnames.ToArray());
             toolStripTextBoxPayItemSearch.AutoCompleteCustomSource = autoCompleteCollection;
-            // Subscribes only to the document that is active when the palette is built. Commands
-            // that end in other documents do not reach ActiveDocument_EndCommand.
+            // Subscribes to the document active now and to each document as it becomes active, so
+            // that drawing in any document reaches ActiveDocument_EndCommand (once per document).
             Application.DocumentManager.MdiActiveDocument.CommandEnded += ActiveDocument_EndCommand;
+            Application.DocumentManager.DocumentActivated += (sender, e) => { e.Document.CommandEnded -= ActiveDocument_EndCommand; e.Document.CommandEnded += ActiveDocument_EndCommand; };
     }
         #region TreeView and DataGridView Methods          
         private void LoadTreeViewCategories(EntityManagerItemXmlData entityManagerXmlData)
