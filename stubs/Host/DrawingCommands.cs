@@ -1,6 +1,10 @@
-// The host's drawing commands that parts send (014's palette: CIRCLE, ARC, RECTANG, POLYGON, OFFSET, INSERT), each plain:
+// The host's drawing commands that parts send (014's palette: CIRCLE, ARC, RECTANG, POLYGON, ELLIPSE, SPLINE, MLINE, OFFSET,
+// INSERT), each plain:
 //   CIRCLE   center, radius                       ARC      start point, second point, end point (through all three)
 //   RECTANG  first corner, other corner           POLYGON  number of sides, center, [Inscribed/Circumscribed] <I>, radius
+//   ELLIPSE  [Arc/Center]: axis endpoint, other endpoint (or center, axis endpoint), distance to other axis; with Arc
+//            then start and end angle (degrees from the first axis endpoint's direction, counter-clockwise)
+//   SPLINE   fit points until Enter                MLINE    vertices until Enter (scale 1, centred)
 //   OFFSET   distance, then (object, side point) pairs until Enter: lines, arcs, circles and polylines without arcs
 //   INSERT   block name, insertion point, rotation <0> (degrees)
 using System;
@@ -28,6 +32,9 @@ namespace Host
             Add("RECTANG", Rectangle);
             Add("RECTANGLE", Rectangle);
             Add("POLYGON", Polygon);
+            Add("ELLIPSE", Ellipse);
+            Add("SPLINE", Spline);
+            Add("MLINE", Mline);
             Add("OFFSET", Offset);
             Add("INSERT", Insert);
         }
@@ -91,6 +98,81 @@ namespace Host
             double r = k.StringResult == "Circumscribed" ? radius / Math.Cos(Math.PI / n) : radius;
             double start = k.StringResult == "Circumscribed" ? Math.PI / n - Math.PI / 2 : -Math.PI / 2;
             Append(Closed(Enumerable.Range(0, n).Select(i => center + new Vector3d(r * Math.Cos(start + 2 * Math.PI * i / n), r * Math.Sin(start + 2 * Math.PI * i / n), 0))));
+        }
+
+        private static void Ellipse()
+        {
+            var first = new PromptPointOptions("Specify axis endpoint of ellipse");
+            first.Keywords.Add("Arc");
+            first.Keywords.Add("Center");
+            PromptPointResult r = Ed.GetPoint(first);
+            bool arc = r.Status == PromptStatus.Keyword && r.StringResult == "Arc";
+            if (arc)
+            {
+                first.Keywords.Clear();
+                first.Keywords.Add("Center");
+                r = Ed.GetPoint(first);
+            }
+            Point3d center, axisEnd;
+            if (r.Status == PromptStatus.Keyword && r.StringResult == "Center")
+            {
+                if (!Point("Specify center of ellipse:", out center) || !Point("Specify endpoint of axis:", out axisEnd)) return;
+            }
+            else
+            {
+                if (r.Status != PromptStatus.OK || !Point("Specify other endpoint of axis:", out Point3d other)) return;
+                center = new Point3d((r.Value.X + other.X) / 2, (r.Value.Y + other.Y) / 2, r.Value.Z);
+                axisEnd = r.Value;
+            }
+            if (!Number("Specify distance to other axis:", out double other2)) return;
+            Vector3d axis = axisEnd - center;
+            double ratio = other2 / axis.Length;
+            if (ratio > 1)
+            {
+                axis = new Vector3d(-axis.Y, axis.X, 0).GetNormal() * other2;
+                ratio = 1 / ratio;
+            }
+            double start = 0, end = 2 * Math.PI;
+            if (arc)
+            {
+                double offset = Math.Atan2((axisEnd - center).Y, (axisEnd - center).X) - Math.Atan2(axis.Y, axis.X);
+                PromptDoubleResult a = Ed.GetDouble("Specify start angle:");
+                if (a.Status != PromptStatus.OK) return;
+                PromptDoubleResult b = Ed.GetDouble("Specify end angle:");
+                if (b.Status != PromptStatus.OK) return;
+                start = a.Value * Math.PI / 180 + offset;
+                end = b.Value * Math.PI / 180 + offset;
+            }
+            Append(new Ellipse(center, Vector3d.ZAxis, axis, ratio, start, end));
+        }
+
+        /// <summary>Points until Enter (at least two).</summary>
+        private static List<Point3d> Points(string first, string next)
+        {
+            var points = new List<Point3d>();
+            if (!Point(first, out Point3d p)) return points;
+            points.Add(p);
+            while (true)
+            {
+                PromptPointResult r = Ed.GetPoint(new PromptPointOptions(next) { AllowNone = true });
+                if (r.Status != PromptStatus.OK) return r.Status == PromptStatus.Cancel ? new List<Point3d>() : points;
+                points.Add(r.Value);
+            }
+        }
+
+        private static void Spline()
+        {
+            List<Point3d> points = Points("Specify first point:", "Enter next point:");
+            if (points.Count > 1) Append(new Spline(new Point3dCollection(points.ToArray()), 4, 0));
+        }
+
+        private static void Mline()
+        {
+            List<Point3d> points = Points("Specify start point:", "Specify next point:");
+            if (points.Count < 2) return;
+            var mline = new Mline();
+            foreach (Point3d p in points) mline.AppendSegment(p);
+            Append(mline);
         }
 
         private static void Offset()

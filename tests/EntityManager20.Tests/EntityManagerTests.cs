@@ -105,7 +105,9 @@ namespace EntityManager20.Tests
                 "UICLICK", "toolStripButtonDrawCircle", "300,50", "10",
                 "UICLICK", "toolStripButtonDrawPolygon", "6", "400,50", "", "10",
                 "UICLICK", "toolStripButtonDrawOffset", "5", "45,-30", "45,-40", "",
-                "UICLICK", "toolStripButtonDrawEllipseArc");
+                "UICLICK", "toolStripButtonDrawEllipseArc", "0,60", "20,60", "5", "0", "180",
+                "UICLICK", "toolStripButtonDrawSpline", "0,100", "10,110", "20,100", "",
+                "UICLICK", "toolStripButtonDrawMLine", "0,200", "50,200", "");
             var tagged = new List<string>();
             using (Transaction tr = session.Document.TransactionManager.StartTransaction())
             {
@@ -115,8 +117,7 @@ namespace EntityManager20.Tests
             }
             string withoutAlignment = session.Run("UISELECT", "toolStripComboBoxAlignments", "None", "UICLICK", "toolStripButtonDrawLine");
 
-            Assert.Equal(new[] { "Polyline", "Circle", "Polyline", "Polyline" }, tagged);
-            Assert.Contains("Command: _.OFFSET", drawn);
+            Assert.Equal(new[] { "Polyline", "Circle", "Polyline", "Polyline", "Ellipse", "Spline", "Mline" }, tagged);
             Assert.Contains("Command: _.ELLIPSE", drawn);
             Assert.Contains("[Entity Manager 2.0] Alignment Not Selected!", withoutAlignment);
             Assert.DoesNotContain("Command: _.LINE", withoutAlignment);

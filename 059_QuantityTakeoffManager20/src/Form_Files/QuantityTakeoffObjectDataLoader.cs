@@ -50,7 +50,8 @@ namespace QuantityTakeoffManager20.Form_Files
                 case Curve curve:
                     double length = curve.GetDistanceAtParameter(curve.EndParam);
                     quantityTakeoffObjectData.Length = length;
-                    quantityTakeoffObjectData.Area = curve is Polyline polyline && polyline.Closed ? polyline.Area : curve is Circle circle ? circle.Area : 0;
+                    quantityTakeoffObjectData.Area = curve is Polyline polyline && polyline.Closed ? polyline.Area : curve is Circle circle ? circle.Area :
+                        curve is Ellipse ellipse && ellipse.Closed ? ellipse.Area : 0;
                     if (curve is Polyline vertices)
                     {
                         for (int i = 0; i < vertices.NumberOfVertices; i++) quantityTakeoffObjectData.DataPoints.Add(vertices.GetPoint3dAt(i));
