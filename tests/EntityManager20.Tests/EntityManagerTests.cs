@@ -249,6 +249,21 @@ namespace EntityManager20.Tests
         }
 
         [Fact]
+        public void AssignPropertySetToPoint_TakesAValueAndAPointOnly()
+        {
+            string drawing = Path.Combine(Path.GetTempPath(), "point-" + Guid.NewGuid().ToString("N") + ".dwg");
+            File.WriteAllText(drawing, "<Drawing><BlockTable><BlockTableRecord name=\"*Model_Space\"><Line start=\"0,0\" end=\"10,0\" />" +
+                                       "<DBPoint position=\"50,50\" /></BlockTableRecord></BlockTable></Drawing>");
+            session.Open(drawing);
+            File.Delete(drawing);
+            string ran = session.Run("AssignPropertySetToPoint", "A value", "5,0", "50,50", "LIST", "50,50", "");
+
+            Assert.Contains("Selected object must be a point.", ran);
+            Assert.Contains("DBPoint handle=", ran);
+            Assert.DoesNotContain("A value", ran.Substring(ran.IndexOf("Command: LIST")));
+        }
+
+        [Fact]
         public void PlaceBlockGroupAndPavementMarking_ReportTheirMissingAssemblies()
         {
             Pick("Drainage", "0425 1 351");
