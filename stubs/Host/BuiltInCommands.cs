@@ -1,5 +1,5 @@
 // The host's own commands, each plain: LIST (the screen: kind, handle, fields, XData, owned objects and what is drawn),
-// REGEN, OPEN, SAVE, SAVEAS, NETLOAD, and LINE and PLINE (POLYLINE), which parts send and scripts use to make input.
+// REGEN, OPEN, SAVE, SAVEAS, NETLOAD, REBUILDCORRIDOR (Civil 3D's), and LINE and PLINE (POLYLINE), which parts send and scripts use to make input.
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
@@ -28,6 +28,7 @@ namespace Host
             Add("LINE", Line);
             Add("PLINE", Pline);
             Add("POLYLINE", Pline);
+            Add("REBUILDCORRIDOR", RebuildCorridor);
         }
 
         private static void Add(string name, CommandCallback command) => Utils.AddCommand("HOST", name, name, CommandFlags.Modal, command);
@@ -122,6 +123,21 @@ namespace Host
                     if (next.Status != PromptStatus.Cancel && pline.NumberOfVertices > 1) Append(pline);
                     return;
                 }
+            }
+        }
+
+        /// <summary>Civil 3D's corridor rebuild: every corridor of the drawing runs its assembly again at each station.</summary>
+        private static void RebuildCorridor()
+        {
+            using (Transaction tr = Doc.TransactionManager.StartTransaction())
+            {
+                foreach (ObjectId id in (BlockTableRecord)tr.GetObject(Doc.Database.CurrentSpaceId, OpenMode.ForRead))
+                    if (tr.GetObject(id, OpenMode.ForWrite) is Autodesk.Civil.DatabaseServices.Corridor corridor)
+                    {
+                        corridor.Rebuild();
+                        CommandLine.Write("\nCorridor " + corridor.Name + " rebuilt.");
+                    }
+                tr.Commit();
             }
         }
 
