@@ -78,7 +78,7 @@ Public Class FDOTSAUtilities
     ''' </summary>
     Public Shared Function GetMarkedPoint(name As String, corridorState As CorridorState) As ParamPoint
         Dim x, y, z As Double
-        If Not corridorState.GetMarkedPoint(name, x, y, z) Then Throw New ArgumentException("no marked point named " & name)
+        If Not corridorState.GetMarkedPoint(name, x, y, z) Then Throw New Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.KeyNotFound, "no marked point named " & name)
         Return New ParamPoint(x, y, z)
     End Function
 
@@ -110,7 +110,7 @@ Public Class FDOTSAUtilities
         Dim lane As Boolean = superElevationType \ 10 = 1
         Dim inside As Boolean = superElevationType Mod 10 = 1
         If superElevationType \ 10 < 1 OrElse superElevationType \ 10 > 2 OrElse superElevationType Mod 10 < 1 OrElse superElevationType Mod 10 > 2 Then
-            Throw New ArgumentException("unknown superelevation type " & superElevationType)
+            Throw New Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput, "unknown superelevation type " & superElevationType)
         End If
         Dim segment As SuperelevationCrossSegmentType
         If side = 1 Then

@@ -97,7 +97,7 @@ Public Class PELTELINLaneWithCG
         paramsstr.Add("CodeFace", CodePointFaceDefault)
         paramsstr.Add("CodeBack", CodePointBackDefault)
         paramsstr.Add("CodeTop", CodeLinkTopDefault)
-        paramsstr.Add("CodeCurb", CodeLinkTopDefault)
+        paramsstr.Add("CodeCurb", CodeShapeCurbDefault)
     End Sub
 
     ''' <summary>

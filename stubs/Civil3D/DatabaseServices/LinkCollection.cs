@@ -24,7 +24,7 @@ namespace Autodesk.Civil.DatabaseServices
         public Link Add(IPoint[] points, string[] codes)
         {
             if (points.Length < 2 || points.Any(p => p == null)) throw new ArgumentException("a link needs two or more points");
-            var link = new Link(links.Count, points);
+            var link = new Link(links.Count, (IPoint[])points.Clone());
             link.Codes.Add(codes);
             links.Add(link);
             return link;

@@ -19,7 +19,7 @@ namespace Autodesk.Civil.DatabaseServices
         public Shape Add(Link[] links, string[] codes)
         {
             if (links.Length == 0 || links.Any(l => l == null)) throw new ArgumentException("a shape needs its links");
-            var shape = new Shape(shapes.Count, links);
+            var shape = new Shape(shapes.Count, (Link[])links.Clone());
             shape.Codes.Add(codes);
             shapes.Add(shape);
             return shape;

@@ -1,6 +1,7 @@
 // The stand-in's own (see stubs/Civil3D): the common part of the Param*Collection classes. Names are case-sensitive; Add
 // on a name already there replaces its value (display name and access stay), as the subassemblies expect when they write
-// their outputs back; Value of a missing name throws, which the subassemblies catch to fall back on their defaults.
+// their outputs back; Value of a missing name throws (an AutoCAD runtime exception, which the subassemblies catch to fall
+// back on their defaults).
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -29,7 +30,7 @@ namespace Autodesk.Civil.Runtime
         public TParam this[int index] => items[index];
 
         public TParam this[string name] => items.FirstOrDefault(p => p.Name == name) ??
-                                             throw new ArgumentException("no parameter named " + name, nameof(name));
+                                             throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.KeyNotFound, "no parameter named " + name);
 
         public bool Contains(string name) => items.Any(p => p.Name == name);
 
