@@ -7,8 +7,11 @@ Imports Autodesk.Civil.Runtime
 ''' <summary>
 ''' Helpers the subassemblies share: codes, errors, the origin and the baseline, targets, surfaces, marked points,
 ''' superelevation and measures of links and shapes. Alignments and surfaces are opened in the corridor's transaction.
+''' Scan (drawing linework crossing the section) and the signed offset to a target come from PELTELINUtilities, the file of
+''' 051 built here.
 ''' </summary>
 Public Class FDOTSAUtilities
+    Inherits PELTELINUtilities
 
     ''' <summary>
     ''' Splits a list of codes on the separator, trims each, and drops empty ones and repeats (the first stays):
@@ -46,12 +49,7 @@ Public Class FDOTSAUtilities
     ''' </summary>
     Public Shared Function CalcAlignmentOffsetToThisAlignment(alignmentId As ObjectId, station As Double, target As WidthOffsetTarget,
                                                               side As AlignmentSide, ByRef offset As Double, ByRef x As Double, ByRef y As Double) As Boolean
-        Try
-            offset = target.GetDistanceToAlignment(alignmentId, station, side, x, y)
-            Return True
-        Catch ex As System.Exception
-            Return False
-        End Try
+        Return CalcSignedAlignmentOffsetToThisAlignment(alignmentId, station, target, side, offset, x, y)
     End Function
 
     ''' <summary>As above, on either side: the nearest crossing.</summary>

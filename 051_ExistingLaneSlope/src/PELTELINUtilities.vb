@@ -472,7 +472,7 @@ Public Class PELTELINUtilities
         ' The transaction only reads and is never committed.
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             If Not (ss Is Nothing) Then
-                Dim nmax As Integer = ss.Count
+                Dim nmax As Integer = ss.Count - 1
                 For nobj As Integer = 0 To nmax
                     Dim objObjectId As Autodesk.AutoCAD.DatabaseServices.ObjectId = ss(nobj).ObjectId
                     Try

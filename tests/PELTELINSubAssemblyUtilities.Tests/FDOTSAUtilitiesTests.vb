@@ -1,3 +1,7 @@
+Imports System.IO
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry
+Imports Autodesk.Civil.DatabaseServices
 Imports Autodesk.Civil.Runtime
 Imports Xunit
 
@@ -33,6 +37,21 @@ Public Class FDOTSAUtilitiesTests
     Public Sub StationValueIsWrittenInHundreds()
         Assert.Equal("12+34.50", FDOTSAUtilities.ConvertStationValueToString(1234.5, 2))
         Assert.Equal("0+05.0", FDOTSAUtilities.ConvertStationValueToString(5, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ScanFindsTheLinesCrossingTheSectionFromLeftToRight()
+        ' road.xml: lines 24 left and 20 right of CL (east from 0,0); the section at 50 runs from 30 left to 30 right.
+        Dim session As New Host.Session()
+        session.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "road.xml"))
+        Dim points As New Point3dCollection(), ids As New ObjectIdCollection()
+        Using tr As Transaction = session.Document.Database.TransactionManager.StartTransaction()
+            Dim id As ObjectId = session.Document.Database.GetObjectId(False, New Handle(&H1A), 0)
+            FDOTSAUtilities.Scan(tr.GetObject(id, OpenMode.ForRead), 50, 30, 30, {"0"}, {"LINE"}, New String() {}, points, ids, False)
+        End Using
+        Assert.Equal(2, points.Count)
+        Assert.True(points(0).IsEqualTo(New Point3d(50, 24, 0)) AndAlso points(1).IsEqualTo(New Point3d(50, -20, 0)))
+        Assert.Equal(New Handle(&H2B), ids(0).Handle)
     End Sub
 
 End Class

@@ -22,6 +22,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
         public bool IsFromExternalReference => false;
+
+        /// <summary>The stand-in holds no external references: there is no database to give.</summary>
+        public Database GetXrefDatabase(bool incrementalXrefs) => null;
         public bool HasAttributeDefinitions => entities.Any(e => e is AttributeDefinition && !e.IsErased);
 
         public ObjectId AppendEntity(Entity entity)

@@ -35,6 +35,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId LinetypeTableId { get; internal set; }
         public ObjectId TextStyleTableId { get; internal set; }
         public ObjectId RegAppTableId { get; internal set; }
+        public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
@@ -71,7 +72,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (!File.Exists(fileName)) throw new Runtime.Exception(ErrorStatus.FileNotFound, fileName);
             Objects.Clear();
             handSeed = 1;
-            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = NamedObjectsDictionaryId = ObjectId.Null;
+            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = ViewTableId = NamedObjectsDictionaryId = ObjectId.Null;
             DrawingFile.Read(this, fileName);
             Filename = Path.GetFullPath(fileName);
         }
@@ -124,6 +125,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             LinetypeTableId = Ensure(LinetypeTableId, () => new LinetypeTable());
             TextStyleTableId = Ensure(TextStyleTableId, () => new TextStyleTable());
             RegAppTableId = Ensure(RegAppTableId, () => new RegAppTable());
+            ViewTableId = Ensure(ViewTableId, () => new ViewTable());
             NamedObjectsDictionaryId = Ensure(NamedObjectsDictionaryId, () => new DBDictionary());
             EnsureRecord(LinetypeTableId, "ByBlock", () => new LinetypeTableRecord());
             EnsureRecord(LinetypeTableId, "ByLayer", () => new LinetypeTableRecord());

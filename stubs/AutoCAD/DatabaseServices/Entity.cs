@@ -39,6 +39,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public ObjectId BlockId => OwnerId;
+        public ObjectId Id => ObjectId;
         public string BlockName => (OwnerId.Target as BlockTableRecord)?.Name;
 
         public void SetDatabaseDefaults() => SetDatabaseDefaults(HostApplicationServices.WorkingDatabase);
@@ -106,6 +107,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     foreach (Point3d p in Segment.Intersections(a, extendThis, b, extendOther))
                         if (!points.Any(q => q.IsEqualTo(p))) points.Add(p);
         }
+
+        /// <summary>Crossings seen in a plane: the stand-in's curves lie in planes parallel to XY, so this is the plain
+        /// intersection in plan.</summary>
+        public void IntersectWith(Entity entityPointer, Intersect intersectType, Plane projectionPlane, Point3dCollection points, IntPtr thisGraphicSystemMarker, IntPtr otherGraphicSystemMarker) =>
+            IntersectWith(entityPointer, intersectType, points, thisGraphicSystemMarker, otherGraphicSystemMarker);
 
         public void IntersectWith(Entity entityPointer, Intersect intersectType, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
             IntersectWith(entityPointer, intersectType, points, IntPtr.Zero, IntPtr.Zero);

@@ -27,6 +27,19 @@ namespace Autodesk.AutoCAD.DatabaseServices
             AddPoint(other.MaxPoint);
         }
 
+        /// <summary>The box around the eight transformed corners.</summary>
+        public void TransformBy(Matrix3d transform)
+        {
+            Point3d a = MinPoint, b = MaxPoint;
+            var box = new Extents3d(transform * a, transform * a);
+            foreach (double x in new[] { a.X, b.X })
+                foreach (double y in new[] { a.Y, b.Y })
+                    foreach (double z in new[] { a.Z, b.Z })
+                        box.AddPoint(transform * new Point3d(x, y, z));
+            MinPoint = box.MinPoint;
+            MaxPoint = box.MaxPoint;
+        }
+
         public override string ToString() => "(" + MinPoint + "," + MaxPoint + ")";
     }
 }

@@ -33,6 +33,13 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public void UpdateScreen() { }
 
+        private ViewTableRecord currentView = new ViewTableRecord();
+
+        /// <summary>A copy of the current view (the stand-in has no screen: the view is only kept).</summary>
+        public ViewTableRecord GetCurrentView() => currentView.Copy();
+
+        public void SetCurrentView(ViewTableRecord value) => currentView = value.Copy();
+
         /// <summary>Runs a command now: the name, then its inputs (points, numbers, ids, text; "" is Enter).</summary>
         public void Command(params object[] parameter)
         {

@@ -51,6 +51,14 @@ namespace Autodesk.AutoCAD.Geometry
 
         public static Matrix3d Mirroring(Point3d point) => Scaling(-1, point);
 
+        /// <summary>From the coordinates of the plane through the origin with this normal to world coordinates (the plane's
+        /// X axis by the arbitrary-axis rule).</summary>
+        public static Matrix3d PlaneToWorld(Vector3d normal)
+        {
+            Vector3d n = normal.GetNormal(), x = n.GetPerpendicularVector();
+            return AlignCoordinateSystem(Point3d.Origin, Vector3d.XAxis, Vector3d.YAxis, Vector3d.ZAxis, Point3d.Origin, x, n.CrossProduct(x), n);
+        }
+
         public Matrix3d PreMultiplyBy(Matrix3d left) => left * this;
         public Matrix3d PostMultiplyBy(Matrix3d right) => this * right;
 

@@ -33,6 +33,12 @@ namespace Autodesk.AutoCAD.Runtime
             }
         }
 
+        /// <summary>One RXClass per type, so equal classes are the same object.</summary>
+        public static bool operator ==(RXClass a, RXClass b) => ReferenceEquals(a, b);
+        public static bool operator !=(RXClass a, RXClass b) => !ReferenceEquals(a, b);
+        public override bool Equals(object obj) => ReferenceEquals(this, obj);
+        public override int GetHashCode() => Type.GetHashCode();
+
         public override string ToString() => Name;
     }
 }

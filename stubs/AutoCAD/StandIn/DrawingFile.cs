@@ -21,7 +21,7 @@ namespace StandIn
             var header = new XElement("header", db.Variables.Select(v =>
                 new XAttribute(v.Key, v.Value is IFormattable f ? f.ToString(null, CultureInfo.InvariantCulture) : v.Value)));
             var root = new XElement("Drawing", header);
-            foreach (ObjectId id in new[] { db.LinetypeTableId, db.LayerTableId, db.TextStyleTableId, db.RegAppTableId, db.BlockTableId, db.NamedObjectsDictionaryId })
+            foreach (ObjectId id in new[] { db.LinetypeTableId, db.LayerTableId, db.TextStyleTableId, db.RegAppTableId, db.ViewTableId, db.BlockTableId, db.NamedObjectsDictionaryId })
                 root.Add(ToXml(id.Target, null));
             return new XDocument(root);
         }
@@ -57,6 +57,7 @@ namespace StandIn
                 else if (obj is LinetypeTable) db.LinetypeTableId = obj.ObjectId;
                 else if (obj is TextStyleTable) db.TextStyleTableId = obj.ObjectId;
                 else if (obj is RegAppTable) db.RegAppTableId = obj.ObjectId;
+                else if (obj is ViewTable) db.ViewTableId = obj.ObjectId;
                 else if (obj is DBDictionary) db.NamedObjectsDictionaryId = obj.ObjectId;
             }
             // records first: entities name their layers, styles and blocks

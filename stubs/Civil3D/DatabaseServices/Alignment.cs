@@ -83,6 +83,13 @@ namespace Autodesk.Civil.DatabaseServices
             }
         }
 
+        /// <summary>As above, with the z of the plan alignment (0).</summary>
+        public void PointLocation(double station, double offset, double tolerance, ref double easting, ref double northing, ref double z)
+        {
+            PointLocation(station, offset, ref easting, ref northing);
+            z = 0;
+        }
+
         /// <summary>Station and offset of a plan point; it must lie square to the alignment between its ends.</summary>
         public void StationOffset(double easting, double northing, ref double station, ref double offset)
         {

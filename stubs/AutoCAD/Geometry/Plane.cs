@@ -1,0 +1,15 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.Geometry.Plane (see stubs/AutoCAD): the plane through a point with a normal.
+namespace Autodesk.AutoCAD.Geometry
+{
+    public class Plane
+    {
+        public Plane(Point3d origin, Vector3d normal)
+        {
+            PointOnPlane = origin;
+            Normal = normal.GetNormal();
+        }
+
+        public Point3d PointOnPlane { get; }
+        public Vector3d Normal { get; }
+    }
+}
