@@ -11,7 +11,7 @@ Imports PELTELINSubAssemblyUtilities
 ''' from the finish grade target. Side 1 mirrors every offset.
 ''' </summary>
 Public Class BrineRia
-    Inherits Autodesk.Civil.DatabaseServices.Templates.SATemplate
+    Inherits PELTELINSubAssemblyUtilities.SATemplate
 
 #Region "Geometry and Code Parameters"
 

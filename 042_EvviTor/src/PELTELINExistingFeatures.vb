@@ -22,7 +22,7 @@ Imports PELTELINSubAssemblyUtilities.FDOTSAUtilities
 ''' below serve both as registered values and as fallbacks when a read fails.
 ''' </summary>
 Public Class PELTELINExistingFeatures
-    Inherits Autodesk.Civil.Runtime.SATemplate
+    Inherits PELTELINSubAssemblyUtilities.SATemplate
 
 #Region " Defaults "
 
