@@ -39,19 +39,39 @@ Public Class FDOTSAUtilitiesTests
         Assert.Equal("0+05.0", FDOTSAUtilities.ConvertStationValueToString(5, 1))
     End Sub
 
+    Private Shared ReadOnly Session As New Lazy(Of Host.Session)(
+        Function()
+            Dim s As New Host.Session()
+            s.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "road.xml"))
+            Return s
+        End Function)
+
+    Private Shared Function Id(handle As Long) As ObjectId
+        Return Session.Value.Document.Database.GetObjectId(False, New Handle(handle), 0)
+    End Function
+
     <Fact>
     Public Sub ScanFindsTheLinesCrossingTheSectionFromLeftToRight()
         ' road.xml: lines 24 left and 20 right of CL (east from 0,0); the section at 50 runs from 30 left to 30 right.
-        Dim session As New Host.Session()
-        session.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "road.xml"))
         Dim points As New Point3dCollection(), ids As New ObjectIdCollection()
-        Using tr As Transaction = session.Document.Database.TransactionManager.StartTransaction()
-            Dim id As ObjectId = session.Document.Database.GetObjectId(False, New Handle(&H1A), 0)
-            FDOTSAUtilities.Scan(tr.GetObject(id, OpenMode.ForRead), 50, 30, 30, {"0"}, {"LINE"}, New String() {}, points, ids, False)
+        Using tr As Transaction = Session.Value.Document.Database.TransactionManager.StartTransaction()
+            FDOTSAUtilities.Scan(tr.GetObject(Id(&H1A), OpenMode.ForRead), 50, 30, 30, {"0"}, {"LINE"}, New String() {}, points, ids, False)
         End Using
         Assert.Equal(2, points.Count)
         Assert.True(points(0).IsEqualTo(New Point3d(50, 24, 0)) AndAlso points(1).IsEqualTo(New Point3d(50, -20, 0)))
         Assert.Equal(New Handle(&H2B), ids(0).Handle)
+    End Sub
+
+    <Fact>
+    Public Sub ElevationOnSurfaceIsTheTinsAtTheStationAndOffsetAndStaysOffIt()
+        ' Surface EG rises 6 over x from -50 to 250: at station 50, 10 right of CL (50,-10) it is 90 + 100 / 50 = 92.
+        Dim elevation As Double = -1
+        Using tr As Transaction = Session.Value.Document.Database.TransactionManager.StartTransaction()
+            FDOTSAUtilities.CalcElevationOnSurface(Id(&H4A), Id(&H1A), 50, 10, elevation)
+            Assert.Equal(92, elevation, 9)
+            FDOTSAUtilities.CalcElevationOnSurface(Id(&H4A), Id(&H1A), 50, 80, elevation)
+            Assert.Equal(92, elevation, 9)
+        End Using
     End Sub
 
 End Class

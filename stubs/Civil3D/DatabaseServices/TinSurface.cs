@@ -28,6 +28,36 @@ namespace Autodesk.Civil.DatabaseServices
             throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.InvalidInput, "point " + x + "," + y + " is outside surface " + Name);
         }
 
+        /// <summary>The surface along a plan line from a to b: at each end on the surface and where the line crosses a triangle
+        /// edge, the part of the way (0 to 1) and the elevation, in order.</summary>
+        internal List<KeyValuePair<double, double>> Sample(Point2d a, Point2d b)
+        {
+            var ts = new List<double> { 0, 1 };
+            foreach (int[] t in triangles)
+                for (int i = 0; i < 3; i++)
+                {
+                    Point3d p = points[t[i]], q = points[t[(i + 1) % 3]];
+                    double dx = b.X - a.X, dy = b.Y - a.Y, ex = q.X - p.X, ey = q.Y - p.Y;
+                    double den = dx * ey - dy * ex;
+                    if (System.Math.Abs(den) < 1e-12) continue;
+                    double u = ((p.X - a.X) * ey - (p.Y - a.Y) * ex) / den, v = ((p.X - a.X) * dy - (p.Y - a.Y) * dx) / den;
+                    if (u >= 0 && u <= 1 && v >= -1e-9 && v <= 1 + 1e-9) ts.Add(u);
+                }
+            var samples = new List<KeyValuePair<double, double>>();
+            foreach (double u in ts.OrderBy(u => u))
+            {
+                if (samples.Count > 0 && u - samples[samples.Count - 1].Key < 1e-9) continue;
+                try
+                {
+                    samples.Add(new KeyValuePair<double, double>(u, FindElevationAtXY(a.X + (b.X - a.X) * u, a.Y + (b.Y - a.Y) * u)));
+                }
+                catch (Autodesk.AutoCAD.Runtime.Exception)
+                {
+                }
+            }
+            return samples;
+        }
+
         protected override void WriteTo(DrawingFiler filer)
         {
             base.WriteTo(filer);
