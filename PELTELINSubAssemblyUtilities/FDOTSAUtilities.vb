@@ -126,6 +126,16 @@ Public Class FDOTSAUtilities
         Return corridorState.CurrentOffset + offset
     End Function
 
+    ''' <summary>The Civil 3D release the corridor runs in, as "R" and its year.</summary>
+    Public Shared Function GetVersion(corridorState As CorridorState) As String
+        Return "R" & GetVersionInt(corridorState)
+    End Function
+
+    ''' <summary>The year of the Civil 3D release the corridor runs in.</summary>
+    Public Shared Function GetVersionInt(corridorState As CorridorState) As Integer
+        Return corridorState.GetType().Assembly.GetName().Version.Major
+    End Function
+
     ''' <summary>Length of a link along its points.</summary>
     Public Shared Function LinkLength(link As Link) As Double
         Dim length As Double = 0
