@@ -18,7 +18,7 @@ using System.Collections;
 using BelviRen.GsaGeometry;
 using BelviRen.GsaGeometry.Logical;
 using BelviRen.GsaGeometry.Logical.Intellassembly;
-using BelviRen.GsaGeometry.GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.RpnCalc;
 using SybeTraAppUtils;
 using SybeTraAppUtils.Collections;

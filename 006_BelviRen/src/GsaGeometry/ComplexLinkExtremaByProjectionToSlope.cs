@@ -11,7 +11,7 @@ using BelviRen.Enumerations;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 using BelviRen.TxtHlpr;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.UiUtilities;
 
 

@@ -10,7 +10,7 @@ using BelviRen.TxtHlpr;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 #endregion // Using
 

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using BelviRen.Enumerations;
 using SybeTraAppUtils.ObjectSystemUtils.Attributes;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using BelviRen.GsaGeometry.Logical;
 using BelviRen.Autodesk.Civil.Runtime;

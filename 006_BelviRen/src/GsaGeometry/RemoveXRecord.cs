@@ -10,7 +10,7 @@ namespace BelviRen.GsaGeometry {
 
 	using SybeTraAppUtils.Collections;
 
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 	using BelviRen.Properties;
 
 	/// <summary>

@@ -6,6 +6,6 @@ namespace BelviRen.GsaGeometry {
 
 	using SybeTraAppUtils.Collections;
 
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 	using BelviRen.Properties;
 }

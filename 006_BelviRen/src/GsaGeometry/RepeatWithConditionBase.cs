@@ -12,7 +12,7 @@ namespace BelviRen.GsaGeometry {
 
 	using SybeTraAppUtils.Collections;
 	using SybeTraAppUtils.Conversion;
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 	using SybeTraUiAttributes.PropertyGrid;
 	using System.Collections;

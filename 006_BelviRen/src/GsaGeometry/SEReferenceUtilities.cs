@@ -5,7 +5,7 @@ namespace BelviRen.GsaGeometry {
 	using BelviRen.Enumerations;
 	using BelviRen.GsaGeometry;
 
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 	using BelviRen.Utilities;
 	using System.Windows;
 

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using BelviRen.Parameters;

@@ -1,6 +1,6 @@
 using System;
 using System.Xml.Serialization;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.Parameters
 {

@@ -7,7 +7,7 @@ using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.MathUtils;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using LayoutGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Links

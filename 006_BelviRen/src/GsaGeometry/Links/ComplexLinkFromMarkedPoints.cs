@@ -1,7 +1,7 @@
 using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using LayoutGeometryHelper;
 using System;
 using System.Collections.Generic;

@@ -6,7 +6,7 @@ using System.Linq;
 
 using System.Windows;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;

@@ -159,7 +159,7 @@ namespace BelviRen.GsaGeometry.Links
 
     [Serializable]
     [GsaGeometry.GeometryTypeCode(Enumerations.GeometryTypeCodeEnum.LinkWithRefPoint)]
-    [GsaGeometry.GeometrySubcategory("Straight")]
+    [GeometrySubcategory("Straight")]
     [GsaGeometry.MinimumFeatureSet(Enumerations.FeatureSetEnum.ProfessionalEdition)]
     public class LinkWithRefPoint : LinkBase, IGeomWithRefPt
     {
@@ -225,7 +225,7 @@ namespace BelviRen.GsaGeometry.Links
     [Serializable]
     [GsaGeometry.MinimumFeatureSet(Enumerations.FeatureSetEnum.BasicEdition)]
     [GsaGeometry.GeometryTypeCode(Enumerations.GeometryTypeCodeEnum.Link)]
-    [GsaGeometry.GeometrySubcategory("Straight")]
+    [GeometrySubcategory("Straight")]
     public class Link : LinkBase
     {
         public Link()
@@ -242,7 +242,7 @@ namespace BelviRen.GsaGeometry.Links
 
     [Serializable]
     [GsaGeometry.MinimumFeatureSet(Enumerations.FeatureSetEnum.StandardEdition)]
-    [GsaGeometry.GeometrySubcategory("Complex")]
+    [GeometrySubcategory("Complex")]
     [GsaGeometry.GeometryTypeCode(Enumerations.GeometryTypeCodeEnum.MultiPointLink)]
     public class MultiPointLink : Link
     {

@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
@@ -82,7 +82,7 @@ namespace BelviRen.GsaGeometry.Links
                          Math.Abs(EndPoint.Offset - offset) >= Math.Abs(delta);
                          offset = offset + delta)
                     {
-                        var p = GsaGeometryHelper.GsaGeometryHelper.CalcPointOnParabola(StartPoint.ToPoint(),
+                        var p = GsaGeometryHelper.CalcPointOnParabola(StartPoint.ToPoint(),
                                                                                       EndPoint.ToPoint(), offset);
 
 

@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using System.Windows;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Collections.Generic;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;

@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using System.Windows;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Collections.Generic;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
@@ -11,7 +11,7 @@ using Point = System.Windows.Point;
 
 namespace BelviRen.GsaGeometry.Links
 {
-    [global::System.Serializable(), GsaGeometryHelper.GeometryTypeCode(BelviRen.Enumerations.GeometryTypeCodeEnum.TwoPointHeightArcLink), global::BelviRen.GsaGeometry.GeometrySubcategory("Curved"), global::BelviRen.GsaGeometry.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.BasicEdition)]
+    [global::System.Serializable(), GeometryTypeCode(BelviRen.Enumerations.GeometryTypeCodeEnum.TwoPointHeightArcLink), global::BelviRen.GeometrySubcategory("Curved"), global::BelviRen.GsaGeometry.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.BasicEdition)]
     public class TwoPointHeightArcLink : LinkBase, IRequiresSetDefaultValuesInEditor
     {
         public TwoPointHeightArcLink()

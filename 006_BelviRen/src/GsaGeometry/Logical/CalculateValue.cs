@@ -2,7 +2,7 @@ using BelviRen.DataAccess.Provider;
 using BelviRen.Equations;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Linq;

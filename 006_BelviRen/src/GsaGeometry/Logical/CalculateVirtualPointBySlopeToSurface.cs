@@ -11,7 +11,7 @@ using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 using SybeTraUiAttributes;
 
@@ -55,46 +55,46 @@ namespace BelviRen.GsaGeometry.Logical
 
         protected override GeometryTypeCodeEnum GetMyGeometryTypeCode() { return GeometryTypeCodeEnum.CalculateVirtualPointBySlopeToSurface; }
 
-        [SybeTraUiAttributes.Param("Target Offset Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [BelviRen.Param("Target Offset Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string OffsetVariableName { get; set; }
 
-        [SybeTraUiAttributes.Param("Target Offset Parameter Name", ParamAttribute.ParamTypeEnum.ParamName, Category = "Postback Result Targets")]
+        [BelviRen.Param("Target Offset Parameter Name", ParamAttribute.ParamTypeEnum.ParamName, Category = "Postback Result Targets")]
         public string OffsetParamName { get; set; }
 
-        [SybeTraUiAttributes.Param("Target Elevation Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [BelviRen.Param("Target Elevation Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string ElevationVariableName { get; set; }
 
-        [SybeTraUiAttributes.Param("Target Elevation Parameter Name", ParamAttribute.ParamTypeEnum.ParamName, Category = "Postback Result Targets")]
+        [BelviRen.Param("Target Elevation Parameter Name", ParamAttribute.ParamTypeEnum.ParamName, Category = "Postback Result Targets")]
         public string ElevationParamName { get; set; }
 
-        [SybeTraUiAttributes.Param("Target DeltaOffset Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [BelviRen.Param("Target DeltaOffset Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string DeltaOffsetVariableName { get; set; }
 
-        [SybeTraUiAttributes.Param("Target DeltaOffset Parameter Name", ParamAttribute.ParamTypeEnum.ParamName, Category = "Postback Result Targets")]
+        [BelviRen.Param("Target DeltaOffset Parameter Name", ParamAttribute.ParamTypeEnum.ParamName, Category = "Postback Result Targets")]
         public string DeltaOffsetParamName { get; set; }
 
-        [SybeTraUiAttributes.Param("Target DeltaElevation Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [BelviRen.Param("Target DeltaElevation Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string DeltaElevationVariableName { get; set; }
 
-        [SybeTraUiAttributes.Param("Target DeltaElevation Parameter Name", ParamAttribute.ParamTypeEnum.ParamName, Category = "Postback Result Targets")]
+        [BelviRen.Param("Target DeltaElevation Parameter Name", ParamAttribute.ParamTypeEnum.ParamName, Category = "Postback Result Targets")]
         public string DeltaElevationParamName { get; set; }
 
-        [SybeTraUiAttributes.Param("Layout Delta Offset", ParamAttribute.ParamTypeEnum.LayoutDeltaOffset, false, Category = "Layout Geometry")]
+        [BelviRen.Param("Layout Delta Offset", ParamAttribute.ParamTypeEnum.LayoutDeltaOffset, false, Category = "Layout Geometry")]
         public string LayoutDeltaOffset { get; set; }
 
-        [SybeTraUiAttributes.Param("Target Surface Parameter Name", ParamAttribute.ParamTypeEnum.TargetSurface, false, Category = "Target Parameters")]
+        [BelviRen.Param("Target Surface Parameter Name", ParamAttribute.ParamTypeEnum.TargetSurface, false, Category = "Target Parameters")]
         public string TargetSurface { get; set; }
 
-        [SybeTraUiAttributes.Param("Slope", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
+        [BelviRen.Param("Slope", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
         public virtual string Slope { get; set; }
 
-        [SybeTraUiAttributes.Param("Abort subassembly on Fail", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+        [BelviRen.Param("Abort subassembly on Fail", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
         public string AbortOnFail { get; set; }
 
-        [SybeTraUiAttributes.Param("On Fail Message", ParamAttribute.ParamTypeEnum.GenericString, Category = "Misc")]
+        [BelviRen.Param("On Fail Message", ParamAttribute.ParamTypeEnum.GenericString, Category = "Misc")]
         public string OnFailMessage { get; set; }
 
-        [SybeTraUiAttributes.Param("Write NaN on Fail", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+        [BelviRen.Param("Write NaN on Fail", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
         public string WriteNaNOnFail { get; set; }
 
         protected override IEnumerable<string> GetModifiedVariablesImplement()

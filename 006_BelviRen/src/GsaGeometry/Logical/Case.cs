@@ -1,7 +1,7 @@
 using BelviRen.Enumerations;
 using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

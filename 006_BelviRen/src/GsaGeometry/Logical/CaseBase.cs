@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
 using BelviRen.Enumerations;
-using BelviRen.GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using BelviRen.Subassemblies;
 using SybeTraAppUtils.Conversion;

@@ -9,7 +9,7 @@ using BelviRen.SaGeometryBase;
 using BelviRen.SaUtils;
 using BelviRen.Parameters;
 using SybeTraUiAttributes;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

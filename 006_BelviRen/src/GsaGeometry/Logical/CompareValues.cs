@@ -7,7 +7,7 @@ using BelviRen.Enumerations;
 using BelviRen.GsaGeometry.Logical;
 using BelviRen.SaGeometryBase;
 using BelviRen.Properties;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

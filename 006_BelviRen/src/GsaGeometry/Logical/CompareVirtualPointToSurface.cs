@@ -6,7 +6,7 @@ using System.Windows;
 using BelviRen.SaGeometryBase;
 using BelviRen.GsaGeometry;
 using BelviRen.Enumerations;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using SybeTraAppUtils.Conversion;
 namespace BelviRen.GsaGeometry.Logical
 {

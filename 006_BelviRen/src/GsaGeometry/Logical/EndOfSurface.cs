@@ -11,7 +11,7 @@ using System.Collections;
 using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
 using System.Windows;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Diagnostics.Contracts;
 using BelviRen.Utils.CodingUtils;
 

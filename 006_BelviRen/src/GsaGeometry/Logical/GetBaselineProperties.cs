@@ -8,7 +8,7 @@ using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 using SybeTraUiAttributes;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {
@@ -38,34 +38,34 @@ namespace BelviRen.GsaGeometry.Logical
 
         #region PARAMS
 
-        [Param("Alignment Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Alignment Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string AlignmentName { get; set; }
 
-        [Param("Profile Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Profile Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string ProfileName { get; set; }
 
-        [Param("Alignment Start Station", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Alignment Start Station", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string AlignmentStartStation { get; set; }
 
-        [Param("Alignment End Station", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Alignment End Station", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string AlignmentEndStation { get; set; }
 
-        [Param("Profile Start Station", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Profile Start Station", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string ProfileStartStation { get; set; }
 
-        [Param("Profile End Station", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Profile End Station", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string ProfileEndStation { get; set; }
 
-        [Param("Profile Max. Elevation", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Profile Max. Elevation", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string ProfileMaxElevation { get; set; }
 
-        [Param("Profile Min. Elevation", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Profile Min. Elevation", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string ProfileMinElevation { get; set; }
 
-        [Param("Region Start Station", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Region Start Station", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string RegionStartStation { get; set; }
 
-        [Param("Region End Station", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Region End Station", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string RegionEndStation { get; set; }
 
         protected override GeometryTypeCodeEnum GetMyGeometryTypeCode() { return GeometryTypeCodeEnum.GetBaselineProperties; }

@@ -8,7 +8,7 @@ using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 using SybeTraUiAttributes;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {
@@ -30,10 +30,10 @@ namespace BelviRen.GsaGeometry.Logical
 
         #region PARAMS
 
-        [Param("Corridor Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Corridor Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string CorridorName { get; set; }
 
-        [Param("Corridor Description", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Corridor Description", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string CorridorDescription { get; set; }
 
         protected override GeometryTypeCodeEnum GetMyGeometryTypeCode() { return GeometryTypeCodeEnum.GetCorridorProperties; }

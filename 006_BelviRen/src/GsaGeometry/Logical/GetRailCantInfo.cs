@@ -8,7 +8,7 @@ using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 using SybeTraUiAttributes;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {
@@ -36,28 +36,28 @@ namespace BelviRen.GsaGeometry.Logical
 
         #region PARAMS
 
-        [Param("Track Width Target Variable Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Track Width Target Variable Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string TrackWidthVariableName { get; set; }
 
-        [Param("Applied Cant Target Variable Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Applied Cant Target Variable Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string AppliedCantVariableName { get; set; }
 
-        [Param("Pivot Target Variable Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Pivot Target Variable Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string PivotVariableName { get; set; }
 
-        [Param("Left Rail Elevation Difference Target Variable Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Left Rail Elevation Difference Target Variable Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string LeftRailElevationDifferenceVariableName { get; set; }
 
-        [Param("Right Rail Elevation Difference Target Variable Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Right Rail Elevation Difference Target Variable Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string RightRailElevationDifferenceVariableName { get; set; }
 
-        [Param("Calculated Slope Target Variable Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Calculated Slope Target Variable Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string SlopeTargetVariableName { get; set; }
 
-        [Param("Delta Elevation At Centerline Target Variable Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Delta Elevation At Centerline Target Variable Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string DeltaElevationAtCenterlineTargetVariableName { get; set; }
 
-        [Param("Cant Data Retrieved Target Variable Name", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+        [Param("Cant Data Retrieved Target Variable Name", BelviRen.ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
         public string CANTDataRetrievedTargetVariableName { get; set; }
 
         protected override GeometryTypeCodeEnum GetMyGeometryTypeCode() { return GeometryTypeCodeEnum.GetRailCantInfo; }

@@ -5,7 +5,7 @@ using SybeTraAppUtils.ObjectSystemUtils.Attributes;
 using BelviRen.Enumerations;
 using BelviRen.GsaGeometry;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.Autodesk.Civil.Runtime;
 using BelviRen.Properties;
 using TordaVel.Enumerations;

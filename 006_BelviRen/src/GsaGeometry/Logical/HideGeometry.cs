@@ -3,7 +3,7 @@ using System.Linq;
 using BelviRen.Enumerations;
 using BelviRen.Utilities;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

@@ -3,6 +3,7 @@ using BelviRen.Enumerations;
 using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;
 
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 namespace BelviRen.GsaGeometry.Logical
 {
     /// <summary>

@@ -5,6 +5,7 @@ using System.Collections.Generic;
 using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 namespace BelviRen.GsaGeometry.Logical
 {
     /// <summary>

@@ -163,7 +163,7 @@ namespace BelviRen.GsaGeometry.Logical
     }
 
     [Serializable]
-    [GsaGeometry.GeometrySubcategory("Misc")]
+    [GeometrySubcategory("Misc")]
     [GsaGeometry.MinimumFeatureSet(Enumerations.FeatureSetEnum.ProfessionalEdition)]
     [GsaGeometry.GeometryTypeCode(Enumerations.GeometryTypeCodeEnum.GetDwgName)]
     public class GetDwgName : SingleVirtualPointFlowBase
@@ -299,7 +299,7 @@ namespace BelviRen.GsaGeometry.Logical
     }
 
     [Serializable]
-    [GsaGeometry.GeometrySubcategory("Misc")]
+    [GeometrySubcategory("Misc")]
     [GsaGeometry.GeometryTypeCode(Enumerations.GeometryTypeCodeEnum.InsertMidpointOnLink)]
     [GsaGeometry.MinimumFeatureSet(Enumerations.FeatureSetEnum.ProfessionalEdition)]
     public class InsertMidpointOnLink : SingleVirtualPointFlowBase
@@ -440,7 +440,7 @@ namespace BelviRen.GsaGeometry.Logical
     }
 
     [Serializable]
-    [GsaGeometry.GeometrySubcategory("Misc")]
+    [GeometrySubcategory("Misc")]
     [GsaGeometry.MinimumFeatureSet(Enumerations.FeatureSetEnum.ProfessionalEdition)]
     [GsaGeometry.GeometryTypeCode(Enumerations.GeometryTypeCodeEnum.LinkToText)]
     public class LinkToText : SingleVirtualPointFlowBase

@@ -7,6 +7,7 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Properties;
 using SybeTraAppUtils.ErrorHandling;
 
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 namespace BelviRen.GsaGeometry.Logical
 {
     /// <summary>

@@ -6,6 +6,7 @@ using BelviRen.SaGeometryBase;
 using SybeTraAppUtils.Conversion;
 using System.Linq;
 
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 namespace BelviRen.GsaGeometry.Logical
 {
     /// <summary>

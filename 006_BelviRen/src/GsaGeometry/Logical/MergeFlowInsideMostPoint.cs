@@ -6,6 +6,7 @@ using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;
 using SybeTraAppUtils.Conversion;
 
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 namespace BelviRen.GsaGeometry.Logical
 {
     /// <summary>

@@ -7,7 +7,7 @@ using BelviRen.SaGeometryBase;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Collection;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

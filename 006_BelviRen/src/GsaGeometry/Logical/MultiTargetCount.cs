@@ -10,7 +10,7 @@ using BelviRen.Parameters;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

@@ -22,7 +22,7 @@ using BelviRen.SaGeometryBase;
 using BelviRen.SaGeometryBase.GeometricEntities;
 
 using GsaCorridor;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

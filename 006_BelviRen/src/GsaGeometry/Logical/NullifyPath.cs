@@ -3,7 +3,7 @@ using BelviRen.Enumerations;
 using BelviRen.GsaGeometry.Logical.ReferenceParameter;
 using BelviRen.GsaGeometry.Parameter;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Xml.Serialization;

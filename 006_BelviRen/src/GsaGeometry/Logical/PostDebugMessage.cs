@@ -4,7 +4,7 @@ using System.Linq;
 using BelviRen.Autodesk.Civil.Runtime;
 using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
-using BelviRen.GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.Properties;
 
 namespace BelviRen.GsaGeometry.Logical

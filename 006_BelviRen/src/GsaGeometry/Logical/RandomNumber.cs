@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
-using BelviRen.GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.Properties;
 using SybeTraAppUtils.Conversion;
 

@@ -1,6 +1,6 @@
 using System;
 using BelviRen.Enumerations;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using System.Linq;
 using BelviRen.Utilities;

@@ -7,7 +7,7 @@ namespace BelviRen.GsaGeometry.Logical {
 
 	using SybeTraAppUtils.Conversion;
 
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 	[Serializable]
 	[GeometryTypeCode( GeometryTypeCodeEnum.RepeatUntilConditionIsTrue )]

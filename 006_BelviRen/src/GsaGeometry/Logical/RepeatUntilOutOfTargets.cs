@@ -10,7 +10,7 @@ namespace BelviRen.GsaGeometry.Logical {
 
 	using SybeTraAppUtils.Conversion;
 
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 	[Serializable]
 	[MinimumFeatureSet( FeatureSetEnum.ProfessionalEdition )]

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using BelviRen.Enumerations;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;
 using BelviRen.Properties;

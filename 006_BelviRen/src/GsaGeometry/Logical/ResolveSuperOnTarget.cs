@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using BelviRen.Enumerations;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using System.Linq;
 using BelviRen.Aecos;

@@ -19,7 +19,7 @@ using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;
 using BelviRen.SaGeometryBase.GeometricEntities;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {
@@ -205,7 +205,7 @@ namespace BelviRen.GsaGeometry.Logical
 						// added twice as a midpoint.
 						for (double ToOffset = RefPointPoint.Offset + MidSectionPerElevation; Math.Abs(NewPoint.Offset - ToOffset) >= Math.Abs(MidSectionPerElevation); ToOffset += MidSectionPerElevation)
 						{
-							Point PointOnParabola = GsaGeometryHelper.GsaGeometryHelper.CalcPointOnParabola(RefPointPoint.ToPoint(), NewPoint.ToPoint(), ToOffset);
+							Point PointOnParabola = GsaGeometryHelper.CalcPointOnParabola(RefPointPoint.ToPoint(), NewPoint.ToPoint(), ToOffset);
 							ISaPointBase NewPointOnParabola = new SaPointBase();
 							NewPointOnParabola.FromPoint(PointOnParabola);
 							NewPointOnParabola.Id = -1;

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper.Geometry;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Properties;
 using BelviRen.Parameters;

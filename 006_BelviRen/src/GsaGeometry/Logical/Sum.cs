@@ -20,7 +20,7 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Serialization;
 using BelviRen.Utilities;
 using BelviRen.Validation;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using CdRtAppUtils.Conversion;
 
 using BelviRen.Extensions.PropertyGridExtensions;

@@ -1,5 +1,5 @@
 using System.Linq;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.Enumerations;
 using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;

@@ -5,7 +5,7 @@ using System.Windows;
 using BelviRen.SaGeometryBase;
 using BelviRen.GsaGeometry;
 using BelviRen.Enumerations;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 namespace BelviRen.GsaGeometry.Logical
 {
 	/// <summary>

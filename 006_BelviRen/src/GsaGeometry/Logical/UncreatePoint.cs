@@ -4,7 +4,7 @@ using BelviRen.Enumerations;
 using BelviRen.GsaGeometry.Logical;
 using BelviRen.SaGeometryBase;
 using BelviRen.Parameters;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

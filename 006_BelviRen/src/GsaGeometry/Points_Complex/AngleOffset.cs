@@ -4,7 +4,7 @@ using System.Collections.Generic;
 using System.Windows;
 using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
-using BelviRen.GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using BelviRen.Properties;
 

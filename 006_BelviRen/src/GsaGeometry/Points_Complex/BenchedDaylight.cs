@@ -7,7 +7,7 @@ using System.Windows.Media;
 using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

@@ -4,7 +4,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
     using BelviRen.Enumerations;
     using BelviRen.GsaGeometry;
     using BelviRen.SaGeometryBase;
-    using GsaGeometryHelper;
+    using static BelviRen.GsaGeometry.GsaGeometryHelper;
     using System;
     using System.Collections.Generic;
     using System.Linq;

@@ -3,7 +3,7 @@ using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 using BelviRen.MicroCad;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -269,7 +269,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 sb = sb.Append("(" + BackPointId + ")");
                 if (BackPointCodes.Trim() != string.Empty)
                 {
-                    string codes = GsaGeometryHelper.GsaGeometryHelper.GetParamValueGseLayout(BackPointCodes, GetParentSubassembly(), null, GetPointCodesMethod, 1.0);
+                    string codes = GsaGeometryHelper.GetParamValueGseLayout(BackPointCodes, GetParentSubassembly(), null, GetPointCodesMethod, 1.0);
                     sb = sb.Append(" Codes: " + codes);
                 }
                 LabelText = sb.ToString();
@@ -292,7 +292,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 sb = sb.Append("[" + this.UpperLinkId + "]");
                 if (this.UpperLinkCodes.Trim() != string.Empty)
                 {
-                    string codes = GsaGeometryHelper.GsaGeometryHelper.GetParamValueGseLayout(this.UpperLinkCodes, this.GetParentSubassembly(),null, GetPointCodesMethod, 1.0);
+                    string codes = GsaGeometryHelper.GetParamValueGseLayout(this.UpperLinkCodes, this.GetParentSubassembly(),null, GetPointCodesMethod, 1.0);
                     sb = sb.Append(" Codes: " + codes);
                 }
                 LabelText = sb.ToString();
@@ -305,7 +305,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 sb = sb.Append("[" + this.LowerLinkId + "]");
                 if (this.LowerLinkCodes.Trim() != string.Empty)
                 {
-                    string codes = GsaGeometryHelper.GsaGeometryHelper.GetParamValueGseLayout(this.LowerLinkCodes, this.GetParentSubassembly(),null, GetPointCodesMethod, 1.0);
+                    string codes = GsaGeometryHelper.GetParamValueGseLayout(this.LowerLinkCodes, this.GetParentSubassembly(),null, GetPointCodesMethod, 1.0);
                     sb = sb.Append(" Codes: " + codes);
                 }
                 LabelText = sb.ToString();
@@ -326,7 +326,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 sb = sb.Append("{" + this.ShapeId + "}");
                 if (this.ShapeCodes.Trim() != string.Empty)
                 {
-                    string codes = GsaGeometryHelper.GsaGeometryHelper.GetParamValueGseLayout(this.ShapeCodes, this.GetParentSubassembly(), null, GetPointCodesMethod, 1.0);
+                    string codes = GsaGeometryHelper.GetParamValueGseLayout(this.ShapeCodes, this.GetParentSubassembly(), null, GetPointCodesMethod, 1.0);
                     sb = sb.Append(" Codes: " + codes);
                 }
                 LabelText = sb.ToString();
@@ -573,7 +573,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
             Point p1 = p0 + cornerOffset + (new Vector(((dWidth - bWidth) / 2.0), 0.0));
 
             // All points are added only when the fillet succeeds; otherwise both lists stay empty.
-            if ( GsaGeometryHelper.GsaGeometryHelper.FilletCurve( p0, p1, dCurbSlopeRadians, 0.0, dRadius, out fcArcCenter, out fcArcStart, out fcArcEnd,out fcPoint ) )
+            if ( GsaGeometryHelper.FilletCurve( p0, p1, dCurbSlopeRadians, 0.0, dRadius, out fcArcCenter, out fcArcStart, out fcArcEnd,out fcPoint ) )
             {
                 parsedVal = 0.0;
                 if (ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue().Invoke(BackCurbDz, GetParentSubassembly(), SaRtUtils.GetPoint(), Int32.Parse(RefPoint), side), out parsedVal))
@@ -585,7 +585,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 {
                     BackCurbPoints.Add( fcArcCenter );
                 }
-                BackCurbPoints.AddRange( GsaGeometryHelper.GsaGeometryHelper.SweepCurve( dRadius, fcArcEnd, fcArcCenter, fcArcStart, dSegs ).ToArray() );
+                BackCurbPoints.AddRange( GsaGeometryHelper.SweepCurve( dRadius, fcArcEnd, fcArcCenter, fcArcStart, dSegs ).ToArray() );
                 BackCurbPoints.Add(fcArcStart);
                 // The vertical offset takes the sign of the width so that it steps toward the back
                 // of the curb on either side.
@@ -602,7 +602,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 Point pt7 = pt6 + new Vector(-1 * dRadius * dWidth / Math.Abs(dWidth), dRadius);
                 Point pt8 = pt7 + new Vector(0.0, -1 * dRadius);
                 BackCurbPoints.Add(pt7);
-                BackCurbPoints.AddRange(GsaGeometryHelper.GsaGeometryHelper.SweepCurve(dRadius, pt8, pt7, pt6, dSegs).ToArray());
+                BackCurbPoints.AddRange(GsaGeometryHelper.SweepCurve(dRadius, pt8, pt7, pt6, dSegs).ToArray());
                 BackCurbPoints.Add(pt6);
                 // The final back point is raised by BackCurbDz above pt6; its default equals R.
                 BackCurbPoints.Add(pt6 + new Vector(0.0, TauDrop));

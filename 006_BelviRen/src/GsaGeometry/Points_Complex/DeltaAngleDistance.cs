@@ -6,7 +6,7 @@ using BelviRen.Enumerations;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 using BelviRen.TxtHlpr;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 using System.Collections.Generic;
 

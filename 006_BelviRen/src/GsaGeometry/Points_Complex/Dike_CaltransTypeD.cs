@@ -42,25 +42,25 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 
 		#region Serializable Properties
 
-		[SybeTraUiAttributes.Param("Height", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
+		[BelviRen.Param("Height", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
 		public virtual string Height { get; set; }
 
-		[SybeTraUiAttributes.Param("Base Width", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
+		[BelviRen.Param("Base Width", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
 		public virtual string BaseWidth { get; set; }
 
-		[SybeTraUiAttributes.Param("Front Face Slope", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
+		[BelviRen.Param("Front Face Slope", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
 		public virtual string FrontFaceSlope { get; set; }
 
-		[SybeTraUiAttributes.Param("Front Face Width", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
+		[BelviRen.Param("Front Face Width", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
 		public virtual string FrontFaceWidth { get; set; }
 
-		[SybeTraUiAttributes.Param("Radius 1", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
+		[BelviRen.Param("Radius 1", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
 		public virtual string Radius1 { get; set; }
 
-		[SybeTraUiAttributes.Param("Radius 2", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
+		[BelviRen.Param("Radius 2", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
 		public virtual string Radius2 { get; set; }
 
-		[SybeTraUiAttributes.Param("Number of Curve Segments", ParamAttribute.ParamTypeEnum.IntegerLiteral, false, Category = "Logical Properties")]
+		[BelviRen.Param("Number of Curve Segments", ParamAttribute.ParamTypeEnum.IntegerLiteral, false, Category = "Logical Properties")]
 		public string NumSegs { get; set; }
 
 		#endregion

@@ -47,40 +47,40 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 
 		#region Serializable Properties
 
-		[SybeTraUiAttributes.Param("Include Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+		[BelviRen.Param("Include Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
 		public string IncludeLinks { get; set; }
 
-		[SybeTraUiAttributes.Param("Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
+		[BelviRen.Param("Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
 		public string LinkCodes { get; set; }
 
-		[SybeTraUiAttributes.Param("LinkId", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
+		[BelviRen.Param("LinkId", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
 		public string LinkId { get; set; }
 
-		[SybeTraUiAttributes.Param("Flip Slope 2", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+		[BelviRen.Param("Flip Slope 2", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
 		public string FlipSlope2 { get; set; }
 
-		[SybeTraUiAttributes.Param("Radius", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
+		[BelviRen.Param("Radius", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
 		public string Radius { get; set; }
 
-		[SybeTraUiAttributes.Param("Tangent Point 2 Id", ParamAttribute.ParamTypeEnum.PointId, true, Category = "_Identity")]
+		[BelviRen.Param("Tangent Point 2 Id", ParamAttribute.ParamTypeEnum.PointId, true, Category = "_Identity")]
 		public string Point2Id { get; set; }
 
-		[SybeTraUiAttributes.Param("Tangent Point 2 Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
+		[BelviRen.Param("Tangent Point 2 Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
 		public string Point2Codes { get; set; }
 
-		[SybeTraUiAttributes.Param("Number of Segments", ParamAttribute.ParamTypeEnum.IntegerLiteral, false, Category = "Logical Properties")]
+		[BelviRen.Param("Number of Segments", ParamAttribute.ParamTypeEnum.IntegerLiteral, false, Category = "Logical Properties")]
 		public string NumSegs { get; set; }
 
-		[SybeTraUiAttributes.Param("PI Offset Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+		[BelviRen.Param("PI Offset Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
 		public string PIOffsetVariableName { get; set; }
 
-		[SybeTraUiAttributes.Param("PI Elevation Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+		[BelviRen.Param("PI Elevation Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
 		public string PIElevationVariableName { get; set; }
 
-		[SybeTraUiAttributes.Param("Arc Center Offset Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+		[BelviRen.Param("Arc Center Offset Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
 		public string ArcCenterOffsetVariableName { get; set; }
 
-		[SybeTraUiAttributes.Param("Arc Center Elevation Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
+		[BelviRen.Param("Arc Center Elevation Variable Name", ParamAttribute.ParamTypeEnum.VarName, Category = "Postback Result Targets")]
 		public string ArcCenterElevationVariableName { get; set; }
 		
 		#endregion

@@ -9,7 +9,7 @@ using BelviRen;
 using System.Collections;
 using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.Utils.CodingUtils;
 
     /// <summary>

@@ -9,6 +9,7 @@ using System.Windows;
 using SybeTraAppUtils.Conversion;
 using BelviRen.Properties;
 
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 namespace BelviRen.GsaGeometry.Points_Complex
 {
     /// <summary>

@@ -29,7 +29,7 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 
 		#region Serializable Properties
 
-		[SybeTraUiAttributes.Param("Reference Point 2 Id", ParamAttribute.ParamTypeEnum.PointId, Category = "_References")]
+		[BelviRen.Param("Reference Point 2 Id", ParamAttribute.ParamTypeEnum.PointId, Category = "_References")]
 		public string RefPoint2 { get; set; }
 
 		#endregion

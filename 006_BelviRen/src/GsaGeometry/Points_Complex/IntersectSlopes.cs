@@ -4,7 +4,7 @@ using System.Text;
 using System.Windows;
 using BelviRen.Enumerations;
 using BelviRen.Properties;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using SybeTraAppUtils.Conversion;
 using Point = System.Windows.Point;
@@ -156,7 +156,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 }
 
                 // When the lines do not intersect the point falls back to (0, 0).
-                if (!GsaGeometryHelper.GsaGeometryHelper.IntersectLines(Pb1.ToPoint(), Pb2.ToPoint(), slope1Value, slope2Value, out PInt))
+                if (!GsaGeometryHelper.IntersectLines(Pb1.ToPoint(), Pb2.ToPoint(), slope1Value, slope2Value, out PInt))
                     PInt = new Point();
             }
             else
@@ -233,7 +233,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
 
                 if (Link1Codes.Trim() != string.Empty)
                 {
-                    string Codes = GsaGeometryHelper.GsaGeometryHelper.GetParamValueGseLayout(Link1Codes, this.GetParentSubassembly(), null,
+                    string Codes = GsaGeometryHelper.GetParamValueGseLayout(Link1Codes, this.GetParentSubassembly(), null,
                                                                               GetPointCodesMethod, 1);
                     strB = strB.Append(" Codes: " + Codes);
                 }
@@ -251,7 +251,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
 
                 if (Link2Codes.Trim() != string.Empty)
                 {
-                    string Codes = GsaGeometryHelper.GsaGeometryHelper.GetParamValueGseLayout(Link2Codes, this.GetParentSubassembly(), null, GetPointCodesMethod, 1);
+                    string Codes = GsaGeometryHelper.GetParamValueGseLayout(Link2Codes, this.GetParentSubassembly(), null, GetPointCodesMethod, 1);
                     strB = strB.Append(" Codes: " + Codes);
                 }
 

@@ -30,10 +30,10 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 
 		#region Serializable Properties
 
-		[SybeTraUiAttributes.Param("Slope1", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
+		[BelviRen.Param("Slope1", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
 		public virtual string Slope1 { get; set; }
 
-		[SybeTraUiAttributes.Param("Slope2", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
+		[BelviRen.Param("Slope2", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
 		public virtual string Slope2 { get; set; }
 
 		#endregion

@@ -9,7 +9,7 @@ using System.Collections;
 using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
 using System.Windows;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

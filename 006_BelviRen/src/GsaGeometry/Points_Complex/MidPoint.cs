@@ -1,7 +1,7 @@
 using BelviRen.Enumerations;
 using BelviRen.GsaGeometry;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Windows;

@@ -10,7 +10,7 @@ using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Math;
 using SybeTraAppUtils;
 using SybeTraAppUtils.Extensions;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 #endregion
 

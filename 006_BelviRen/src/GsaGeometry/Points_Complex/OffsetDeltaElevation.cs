@@ -2,12 +2,12 @@ using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 using BelviRen.GsaGeometry;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Windows;
-using ParamAttribute = BelviRen.GsaGeometry.ParamAttribute;
-using ParamTypeEnum = BelviRen.GsaGeometry.ParamAttribute.ParamTypeEnum;
+using ParamAttribute = BelviRen.ParamAttribute;
+using ParamTypeEnum = BelviRen.ParamAttribute.ParamTypeEnum;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

@@ -2,7 +2,7 @@ using BelviRen.AssemblyInfo.PropertyAttributes;
 using BelviRen.GsaGeometry.Links;
 using BelviRen.GsaGeometry.Parameter;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Windows;
 using System.Windows.Media;

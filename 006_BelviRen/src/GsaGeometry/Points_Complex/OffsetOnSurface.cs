@@ -3,13 +3,13 @@ using BelviRen.Enumerations;
 using BelviRen.GsaGeometry;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
-using ParamAttribute = BelviRen.GsaGeometry.ParamAttribute;
-using ParamTypeEnum = BelviRen.GsaGeometry.ParamAttribute.ParamTypeEnum;
+using ParamAttribute = BelviRen.ParamAttribute;
+using ParamTypeEnum = BelviRen.ParamAttribute.ParamTypeEnum;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

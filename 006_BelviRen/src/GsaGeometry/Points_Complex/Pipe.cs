@@ -6,7 +6,7 @@ using CdRtAppUtils.Conversion;
 using BelviRen.Enumerations;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

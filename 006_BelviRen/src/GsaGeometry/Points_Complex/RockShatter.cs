@@ -6,7 +6,7 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Utilities;
 using BelviRen.Utilities.BaseGeometry;
 using BelviRen.Utilities.Geometry.Polygons;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections;
 using System.Collections.Generic;

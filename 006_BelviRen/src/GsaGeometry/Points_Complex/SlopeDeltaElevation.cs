@@ -10,7 +10,7 @@ using SybeTraAppUtils;
 using SybeTraAppUtils.Extensions;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 #endregion
 

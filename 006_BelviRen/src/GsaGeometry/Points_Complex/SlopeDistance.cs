@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper.Geometry;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Properties;
 using BelviRen.Geometry.Extensions;

@@ -9,7 +9,7 @@ using BelviRen.Enumerations;
 using BelviRen.Geometry;
 using BelviRen.SaGeometryBase;
 using BelviRen.Utilities;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using BelviRen.GsaGeometry;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using System.Windows;
@@ -99,73 +99,73 @@ namespace BelviRen.GsaGeometry.Points_Complex
         /// <summary>
         /// This value is side-adjusted; i.e. in the xml it is not side adjusted but once it comes into the object it will be.
         /// </summary>
-        [SybeTraUiAttributes.Param("Lower Slope", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
+        [BelviRen.Param("Lower Slope", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
         public virtual string LowerSlope { get; set; }
-        [SybeTraUiAttributes.Param("Lower Superelevation", ParamAttribute.ParamTypeEnum.Superelevation, false, Category = "Geometry")]
+        [BelviRen.Param("Lower Superelevation", ParamAttribute.ParamTypeEnum.Superelevation, false, Category = "Geometry")]
         public virtual string LowerSuperelevation { get; set; }
 
-        [SybeTraUiAttributes.Param("Upper Elevation Target Parameter Name", ParamAttribute.ParamTypeEnum.ElevationTarget, false, Category = "Target Parameters")]
+        [BelviRen.Param("Upper Elevation Target Parameter Name", ParamAttribute.ParamTypeEnum.ElevationTarget, false, Category = "Target Parameters")]
         public string ElevationTarget { get; set; }
 
-        [SybeTraUiAttributes.Param("Upper Width", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
+        [BelviRen.Param("Upper Width", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
         public string UpperWidth { get; set; }
 
-        [SybeTraUiAttributes.Param("Lower Outer Width Delta", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
+        [BelviRen.Param("Lower Outer Width Delta", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
         public string LowerWidthDelta { get; set; }
-        [SybeTraUiAttributes.Param("Lower Inner Width Delta", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
+        [BelviRen.Param("Lower Inner Width Delta", ParamAttribute.ParamTypeEnum.DeltaDistance, false, Category = "Geometry")]
         public string LowerInnerWidthDelta { get; set; }
 
-        [SybeTraUiAttributes.Param("Upper Offset Target Parameter Name", ParamAttribute.ParamTypeEnum.OffsetTarget, false, Category = "Target Parameters")]
+        [BelviRen.Param("Upper Offset Target Parameter Name", ParamAttribute.ParamTypeEnum.OffsetTarget, false, Category = "Target Parameters")]
         public string OffsetTarget { get; set; }
-        [SybeTraUiAttributes.Param("Lower Inside Point Id", ParamAttribute.ParamTypeEnum.PointId, true, Category = "_Identity")]
+        [BelviRen.Param("Lower Inside Point Id", ParamAttribute.ParamTypeEnum.PointId, true, Category = "_Identity")]
         public string LowerInsidePointId { get; set; }
-        [SybeTraUiAttributes.Param("Lower Inside Point Codes", ParamAttribute.ParamTypeEnum.CodeList, Category = "Codes")]
+        [BelviRen.Param("Lower Inside Point Codes", ParamAttribute.ParamTypeEnum.CodeList, Category = "Codes")]
         public string LowerInsidePointCodes { get; set; }
-        [SybeTraUiAttributes.Param("Lower Outside Point Id", ParamAttribute.ParamTypeEnum.PointId, true, Category = "_Identity")]
+        [BelviRen.Param("Lower Outside Point Id", ParamAttribute.ParamTypeEnum.PointId, true, Category = "_Identity")]
         public string LowerOutsidePointId { get; set; }
-        [SybeTraUiAttributes.Param("Lower Outside Point Codes", ParamAttribute.ParamTypeEnum.CodeList, Category = "Codes")]
+        [BelviRen.Param("Lower Outside Point Codes", ParamAttribute.ParamTypeEnum.CodeList, Category = "Codes")]
         public string LowerOutsidePointCodes { get; set; }
 
-        [SybeTraUiAttributes.Param("Inside Link Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
+        [BelviRen.Param("Inside Link Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
         public string InsideLinkId { get; set; }
-        [SybeTraUiAttributes.Param("Inside Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
+        [BelviRen.Param("Inside Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
         public string InsideLinkCodes { get; set; }
-        [SybeTraUiAttributes.Param("Outside Link Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
+        [BelviRen.Param("Outside Link Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
         public string OutsideLinkId { get; set; }
-        [SybeTraUiAttributes.Param("Outside Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
+        [BelviRen.Param("Outside Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
         public string OutsideLinkCodes { get; set; }
-        [SybeTraUiAttributes.Param("Upper Link Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
+        [BelviRen.Param("Upper Link Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
         public string UpperLinkId { get; set; }
-        [SybeTraUiAttributes.Param("Upper Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
+        [BelviRen.Param("Upper Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
         public string UpperLinkCodes { get; set; }
-        [SybeTraUiAttributes.Param("Lower Link Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
+        [BelviRen.Param("Lower Link Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
         public string LowerLinkId { get; set; }
-        [SybeTraUiAttributes.Param("Lower Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
+        [BelviRen.Param("Lower Link Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
         public string LowerLinkCodes { get; set; }
 
-        [SybeTraUiAttributes.Param("Omit Inside Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+        [BelviRen.Param("Omit Inside Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
         public string OmitInsideLink { get; set; }
-        [SybeTraUiAttributes.Param("Omit Outside Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+        [BelviRen.Param("Omit Outside Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
         public string OmitOutsideLink { get; set; }
-        [SybeTraUiAttributes.Param("Omit Upper Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+        [BelviRen.Param("Omit Upper Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
         public string OmitUpperLink { get; set; }
-        [SybeTraUiAttributes.Param("Omit Lower Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+        [BelviRen.Param("Omit Lower Link", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
         public string OmitLowerLink { get; set; }
 
-        [SybeTraUiAttributes.Param("Depth", ParamAttribute.ParamTypeEnum.DeltaElevation, false, Category = "Geometry")]
+        [BelviRen.Param("Depth", ParamAttribute.ParamTypeEnum.DeltaElevation, false, Category = "Geometry")]
         public string Depth { get; set; }
 
-        [SybeTraUiAttributes.Param("Shape Id", ParamAttribute.ParamTypeEnum.ShapeId, true, Category = "_Identity")]
+        [BelviRen.Param("Shape Id", ParamAttribute.ParamTypeEnum.ShapeId, true, Category = "_Identity")]
         public string ShapeId { get; set; }
-        [SybeTraUiAttributes.Param("Shape Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
+        [BelviRen.Param("Shape Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
         public string ShapeCodes { get; set; }
-        [SybeTraUiAttributes.Param("Omit Shape", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+        [BelviRen.Param("Omit Shape", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
         public string OmitShape { get; set; }
-        [SybeTraUiAttributes.Param("Top Link Orientation", ParamAttribute.ParamTypeEnum.BoolRightLeft, Category = "Logical Properties")]
+        [BelviRen.Param("Top Link Orientation", ParamAttribute.ParamTypeEnum.BoolRightLeft, Category = "Logical Properties")]
         public string TopLinkOrientation { get; set; }
-        [SybeTraUiAttributes.Param("Collapse And Hide On Zero Depth", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+        [BelviRen.Param("Collapse And Hide On Zero Depth", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
         public string CollapseAndHideOnZeroDepth { get; set; }
-        [SybeTraUiAttributes.Param("Collapse And Hide On Zero Width", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
+        [BelviRen.Param("Collapse And Hide On Zero Width", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]
         public string CollapseAndHideOnZeroWidth { get; set; }
 
         /// <summary>

@@ -9,7 +9,7 @@ using SybeTraAppUtils.Conversion;
 
 using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

@@ -14,7 +14,7 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 	using SybeTraAppUtils.Conversion;
 	using SybeTraAppUtils.Collections;
 
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 
 	[Serializable]

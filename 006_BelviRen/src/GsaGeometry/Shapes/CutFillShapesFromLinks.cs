@@ -16,7 +16,7 @@ namespace BelviRen.GsaGeometry.Shapes
     using BelviRen.Utilities.BaseGeometry;
     using BelviRen.Utilities.Geometry.Polygons;
 
-    using GsaGeometryHelper;
+    using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
     [Serializable]
     [MinimumFeatureSet(FeatureSetEnum.ProfessionalEdition)]

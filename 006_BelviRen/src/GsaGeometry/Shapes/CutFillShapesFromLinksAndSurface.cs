@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using BelviRen.Utilities;

@@ -32,32 +32,32 @@ namespace BelviRen.GsaGeometry.Shapes
 			return GeometryTypeCodeEnum.GenericShapesFromLinks;
 		}
 
-		[SybeTraUiAttributes.Param("Target Surfaces Link Codes", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
+		[BelviRen.Param("Target Surfaces Link Codes", BelviRen.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
 		public string TargetSurfacesLinkCodes
 		{
 			get;
 			set;
 		}
-		[SybeTraUiAttributes.Param("Target Surfaces Link Ids", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
+		[BelviRen.Param("Target Surfaces Link Ids", BelviRen.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
 		public string TargetSurfacesLinkIds
 		{
 			get;
 			set;
 		}
 
-		[SybeTraUiAttributes.Param("Material Table", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
+		[BelviRen.Param("Material Table", BelviRen.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
 		public string MatTable
 		{
 			get;
 			set;
 		}
-		[SybeTraUiAttributes.Param("Material Code Map", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
+		[BelviRen.Param("Material Code Map", BelviRen.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
 		public string MaterialIndexCodeMap
 		{
 			get;
 			set;
 		}
-		[SybeTraUiAttributes.Param("Link Index Code Map", SybeTraUiAttributes.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
+		[BelviRen.Param("Link Index Code Map", BelviRen.ParamAttribute.ParamTypeEnum.GenericString, false, Category = "Geometry")]
 		public string LinkIndexCodeMap
 		{
 			get;

@@ -5,7 +5,7 @@ namespace BelviRen.GsaGeometry.Shapes {
 	using BelviRen.GsaGeometry.Math;
 	using BelviRen.SaGeometryBase;
 
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 	[Serializable]
 	public abstract class ShapeGeometryBase : GsaGeometryBase, IShapeComponent {

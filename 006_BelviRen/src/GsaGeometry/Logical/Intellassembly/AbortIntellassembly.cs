@@ -3,7 +3,7 @@ using System.Linq;
 using TordaVel;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.Utilities;
 
 namespace BelviRen.GsaGeometry.Logical.Intellassembly

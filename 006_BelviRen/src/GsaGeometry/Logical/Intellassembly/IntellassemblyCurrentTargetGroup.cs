@@ -6,7 +6,7 @@ using System.Windows;
 using BelviRen.GsaGeometry.Logical;
 using BelviRen.GeomParams;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using SybeTraAppUtils.OSUtils;
 using SybeTraAppUtils.Messaging;
 using SybeTraAppUtils.DbAccessUtils;

@@ -1,0 +1,26 @@
+using System;
+
+namespace BelviRen.RpnCalc.Operations
+{
+    /// <summary>
+    /// 1 when the lower operand is greater than the top one, otherwise 0.
+    /// </summary>
+    [Serializable]
+    public class IsGreaterThan : RpnConditionalBase
+    {
+        public IsGreaterThan() : base() { }
+        public IsGreaterThan(int RefPtId) : base(RefPtId) { }
+        protected override bool Compare(double x, double y)
+        {
+            return x > y;
+        }
+        protected override string ToStringImplement()
+        {
+            return ">";
+        }
+        protected override object CloneImplement()
+        {
+            return new IsGreaterThan();
+        }
+    }
+}

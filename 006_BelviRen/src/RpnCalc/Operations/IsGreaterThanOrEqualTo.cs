@@ -1,0 +1,26 @@
+using System;
+
+namespace BelviRen.RpnCalc.Operations
+{
+    /// <summary>
+    /// 1 when the lower operand is greater than or equal to the top one, otherwise 0.
+    /// </summary>
+    [Serializable]
+    public class IsGreaterThanOrEqualTo : RpnConditionalBase
+    {
+        public IsGreaterThanOrEqualTo() : base() { }
+        public IsGreaterThanOrEqualTo(int RefPtId) : base(RefPtId) { }
+        protected override bool Compare(double x, double y)
+        {
+            return x >= y;
+        }
+        protected override string ToStringImplement()
+        {
+            return ">=";
+        }
+        protected override object CloneImplement()
+        {
+            return new IsGreaterThanOrEqualTo();
+        }
+    }
+}

@@ -1,0 +1,26 @@
+using System;
+
+namespace BelviRen.RpnCalc.Operations
+{
+    /// <summary>
+    /// 1 when the lower operand is less than the top one, otherwise 0.
+    /// </summary>
+    [Serializable]
+    public class IsLessThan : RpnConditionalBase
+    {
+        public IsLessThan() : base() { }
+        public IsLessThan(int RefPtId) : base(RefPtId) { }
+        protected override bool Compare(double x, double y)
+        {
+            return x < y;
+        }
+        protected override string ToStringImplement()
+        {
+            return "<";
+        }
+        protected override object CloneImplement()
+        {
+            return new IsLessThan();
+        }
+    }
+}
