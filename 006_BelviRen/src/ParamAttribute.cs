@@ -499,7 +499,7 @@ namespace BelviRen
         /// </summary>
         public ParamAttribute(string DisplayName, bool IsReadOnly,
             bool AllowInternalVarRef, bool AllowExternalParamRef, bool AllowPointRef, 
-            ParamDataTypeEnum[] AllowableParamTypeInfoValues, ParamLogicalNameType[] AllowableTargetTypeValues)
+            ParamDataTypeEnum[] AllowableParamTypeInfoValues, ParamLogicalNameType[] AllowableTargetTypeValues = null)
         {
             ParamType = ParamAttribute.ParamTypeEnum.Custom;
             SetValues(DisplayName, IsReadOnly, 
@@ -511,7 +511,7 @@ namespace BelviRen
         /// Overload without a multi-target flag. It passes false, which is why multi-target kinds
         /// must set their flag after calling it.
         /// </summary>
-        private void SetValues(string DisplayName, bool IsReadOnly, bool AllowInternalVarRef, bool AllowExternalParamRef, bool AllowPointRef, ParamDataTypeEnum[] AllowableParamTypeInfoValues, ParamLogicalNameType[] AllowableTargetTypeValues)
+        private void SetValues(string DisplayName, bool IsReadOnly, bool AllowInternalVarRef, bool AllowExternalParamRef, bool AllowPointRef, ParamDataTypeEnum[] AllowableParamTypeInfoValues, ParamLogicalNameType[] AllowableTargetTypeValues = null)
         {
             SetValues(DisplayName, IsReadOnly, AllowInternalVarRef, 
                         AllowExternalParamRef, AllowPointRef,

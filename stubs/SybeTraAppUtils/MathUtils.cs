@@ -11,6 +11,11 @@ namespace SybeTraAppUtils.Math
             return a == b || System.Math.Abs(a - b) <= tolerance;
         }
 
+        public static bool FuzzyEquals(System.Windows.Vector a, System.Windows.Vector b, double tolerance = DefaultTolerance)
+        {
+            return FuzzyEquals(a.X, b.X, tolerance) && FuzzyEquals(a.Y, b.Y, tolerance);
+        }
+
         /// <summary>-1, 0 or 1; values within tolerance of zero give 0.</summary>
         public static double Sign(double value, double tolerance)
         {

@@ -1,7 +1,5 @@
-using SybeTraAppUtils.Utilities;
 using BelviRen.GsaGeometry;
 using BelviRen.GsaGeometry.Points_Complex;
-using BelviRen.Modeler;
 using BelviRen.Utilities;
 using System;
 using System.Linq;

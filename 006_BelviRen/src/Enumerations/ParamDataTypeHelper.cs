@@ -1,5 +1,4 @@
 using System.Linq;
-using BelviRen.Attributes.ParamElementParameters;
 
 namespace BelviRen.Enumerations
 {

@@ -7,7 +7,9 @@ namespace BelviRen.Enumerations
         /// foot is 0, so a default value means feet.
         /// </summary>
         foot = 0,
-        m = 1
+        m = 1,
+        English = foot,
+        Metric = m
     }
 
 }

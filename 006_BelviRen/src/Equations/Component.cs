@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using BelviRen.Interfaces;
 using BelviRen.Parameters;
 using BelviRen.GsaGeometry;
 

@@ -1,6 +1,4 @@
 using BelviRen.GsaGeometry;
-using BelviRen.Interfaces;
-using TordaVel.ParamDatabase;
 
 namespace BelviRen.GraphicsElements
 {

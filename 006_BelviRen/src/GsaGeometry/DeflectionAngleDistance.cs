@@ -6,7 +6,6 @@ using System.Windows;
 
 using SybeTraAppUtils.Conversion;
 
-using BelviRen.TxtHlpr;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 

@@ -1142,7 +1142,7 @@ namespace BelviRen.GsaGeometry
 
                 if (ParamValueString.StartsWith(@"\\MOD["))
                 {
-                    ParamValueString = Strings.Right(ParamValueString, ParamValueString.Length - @"\\MOD[".Length);
+                    ParamValueString = Microsoft.VisualBasic.Strings.Right(ParamValueString, ParamValueString.Length - @"\\MOD[".Length);
 
                     val = string.Empty;
 
@@ -1153,12 +1153,12 @@ namespace BelviRen.GsaGeometry
                     // "\\XPWidth". An empty "[]" only strips the bracket.
                     if (i == 0)
                     {
-                        ParamValueString = Strings.Right(ParamValueString, ParamValueString.Length - "]".Length);
+                        ParamValueString = Microsoft.VisualBasic.Strings.Right(ParamValueString, ParamValueString.Length - "]".Length);
                     }
                     else if (i > 0)
                     {
                         val = ParamValueString.Substring(0, i);
-                        ParamValueString = Strings.Right(ParamValueString, ParamValueString.Length - "]".Length - val.Length);
+                        ParamValueString = Microsoft.VisualBasic.Strings.Right(ParamValueString, ParamValueString.Length - "]".Length - val.Length);
 
                         switch ((val.ToUpper()))
                         {
@@ -1291,7 +1291,7 @@ namespace BelviRen.GsaGeometry
                 //Check if f'ing user wants to access internal data
                 if (ParamValueString.StartsWith(@"\\UV"))
                 {
-                    string name = Strings.Right(ParamValueString, ParamValueString.Length - @"\\UV".Length);
+                    string name = Microsoft.VisualBasic.Strings.Right(ParamValueString, ParamValueString.Length - @"\\UV".Length);
 
                     val = GetInternalParameterValue(name, ActiveSubassembly);
                     // The data type of the looked-up parameter decides which numeric modifiers
@@ -1307,7 +1307,7 @@ namespace BelviRen.GsaGeometry
                 else if (ParamValueString.StartsWith(@"\\XP"))
                 {
 
-                    string name = Strings.Right(ParamValueString, ParamValueString.Length - @"\\XP".Length);
+                    string name = Microsoft.VisualBasic.Strings.Right(ParamValueString, ParamValueString.Length - @"\\XP".Length);
 
                     val = GetExternalParameterValue(name, ActiveSubassembly);
 
@@ -1318,28 +1318,28 @@ namespace BelviRen.GsaGeometry
                 else if (ParamValueString.StartsWith(@"\\PT("))
                 {
 
-                    val = Strings.Right(ParamValueString, ParamValueString.Length - @"\\PT(".Length);
+                    val = Microsoft.VisualBasic.Strings.Right(ParamValueString, ParamValueString.Length - @"\\PT(".Length);
                     string IDString = string.Empty;
 
-                    if (Strings.Right(val, ").OFFSET".Length) == ").OFFSET")
+                    if (Microsoft.VisualBasic.Strings.Right(val, ").OFFSET".Length) == ").OFFSET")
                     {
-                        IDString = Strings.Left(val, val.Length - ").OFFSET".Length);
+                        IDString = Microsoft.VisualBasic.Strings.Left(val, val.Length - ").OFFSET".Length);
                         // Offsets are multiplied by side so that mirrored subassemblies report
                         // offsets in their own local direction. Elevations are not side-dependent.
                         val = (side * GetPointMethod(IDString).Offset).ToString();
                         WorkingDataType = ParamDataTypeCategoryEnum.Double;
                     }
-                    else if (Strings.Right(val, ").ELEVATION".Length) == ").ELEVATION")
+                    else if (Microsoft.VisualBasic.Strings.Right(val, ").ELEVATION".Length) == ").ELEVATION")
                     {
 
-                        IDString = Strings.Left(val, val.Length - ").ELEVATION".Length);
+                        IDString = Microsoft.VisualBasic.Strings.Left(val, val.Length - ").ELEVATION".Length);
                         val = (GetPointMethod(IDString).Elevation).ToString();
                         WorkingDataType = ParamDataTypeCategoryEnum.Double;
                     }
-                    else if (Strings.Right(val, ").CODES".Length) == ").CODES")
+                    else if (Microsoft.VisualBasic.Strings.Right(val, ").CODES".Length) == ").CODES")
                     {
 
-                        IDString = Strings.Left(val, val.Length - ").CODES".Length);
+                        IDString = Microsoft.VisualBasic.Strings.Left(val, val.Length - ").CODES".Length);
                         string codes = GetPointMethod(IDString).Codes;
 
                         // if the codes are embedded elsewhere in the data store, such as
@@ -1348,12 +1348,12 @@ namespace BelviRen.GsaGeometry
                         val = codes.StartsWith(@"\\") ? GetParamValueGseLayout(codes, ActiveSubassembly, GetPointMethod, Mode, side) : codes;
 
                     }
-                    else if (Strings.Right(val, ").SLOPE".Length) == ").SLOPE")
+                    else if (Microsoft.VisualBasic.Strings.Right(val, ").SLOPE".Length) == ").SLOPE")
                     {
 
                         WorkingDataType = ParamDataTypeCategoryEnum.Double;
 
-                        IDString = Strings.Left(val, val.Length - ").SLOPE".Length);
+                        IDString = Microsoft.VisualBasic.Strings.Left(val, val.Length - ").SLOPE".Length);
 
                         val = "0.0";
 

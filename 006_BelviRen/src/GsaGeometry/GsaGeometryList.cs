@@ -11,6 +11,7 @@ using BelviRen.GsaGeometry.Logical;
 using BelviRen.GsaGeometry.Logical.Intellassembly;
 using BelviRen.GsaGeometry.Points_Complex;
 using BelviRen.GsaGeometry.Shapes;
+using BelviRen.GsaGeometry.Strings;
 using BelviRen.Properties;
 
 namespace BelviRen.GsaGeometry

@@ -6,7 +6,6 @@ using System.Linq;
 using System.Text;
 using System.Windows;
 using BelviRen.GsaGeometry;
-using BelviRen.SaGeometry;
 using BelviRen.SaGeometryBase;
 
 #endregion

@@ -28,10 +28,10 @@ namespace BelviRen.GsaGeometry
             LayoutDeltaElevation   = "0";
          }
 
-        [Param("Layout Delta Offset", ParamAttribute.ParamTypeEnum.LayoutDeltaOffset, Optional: false, Category = "Layout Geometry")]
+        [Param("Layout Delta Offset", ParamAttribute.ParamTypeEnum.LayoutDeltaOffset, Category = "Layout Geometry")]
         public string LayoutDeltaOffset { get; set; }
 
-        [Param("Layout Delta Elevation", ParamAttribute.ParamTypeEnum.LayoutDeltaElevation, Optional: false, Category = "Layout Geometry")]
+        [Param("Layout Delta Elevation", ParamAttribute.ParamTypeEnum.LayoutDeltaElevation, Category = "Layout Geometry")]
         public string LayoutDeltaElevation { get; set; }
 
         [Param("Point Id",ParamAttribute.ParamTypeEnum.PointId, true, Category = "_Identity")]
@@ -42,7 +42,7 @@ namespace BelviRen.GsaGeometry
             return string.Empty;
         }
         
-        public override string GetPointLabelText(string Id, BelviRen.GsaGeometryHelper.GetPointCodesDelegate GetPointCodesMethod )
+        public override string GetPointLabelText(string Id, GsaGeometryHelper.GetPointCodesDelegate GetPointCodesMethod )
         {
             string strRetVal = string.Empty;
 

@@ -5,7 +5,6 @@ using System.Text;
 using System.Xml.Serialization;
 
 using BelviRen.RpnCalc.Operations;
-using BelviRen.Utils;
 using SybeTraAppUtils.Strings;
 using BelviRen.Enumerations;
 

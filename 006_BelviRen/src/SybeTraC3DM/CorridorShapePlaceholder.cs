@@ -1,4 +1,3 @@
-using MideLia.Models;
 using System.Windows;
 
 namespace BelviRen.SybeTraC3DM

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Media.Media3D;
+using Media3D = System.Windows.Media.Media3D;
 using BelviRen.SaGeometryBase;
 
 namespace BelviRen.SybeTraC3DM

@@ -4,11 +4,9 @@ using System.Linq;
 using System.Windows;
 
 using SybeTraAppUtils.Conversion;
-using SybeTraAppUtils.MathUtils;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
-using LayoutGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Links
 {
@@ -67,7 +65,7 @@ namespace BelviRen.GsaGeometry.Links
 
                 // Only links that exist and come from invoked subassemblies are considered;
                 // ValidateLinkCodes decides the code match.
-                var targLinks = linksColl.Cast<BelviRen.SaGeometryBase.SaLinkBase>().Where(l => l.Exists && l.IsInvokedSa && BelviRen.GsaGeometry.LinkUtilities.ValidateLinkCodes(l.Codes, tgtCodes));
+                var targLinks = linksColl.Cast<BelviRen.SaGeometryBase.SaLinkBase>().Where(l => l.Exists && l.IsInvokedSa && BelviRen.GsaGeometry.Links.LinkUtilities.ValidateLinkCodes(l.Codes, tgtCodes));
                 if (targLinks.Count() > 0)
                 {
                     List<Point> lpl = new List<Point>();

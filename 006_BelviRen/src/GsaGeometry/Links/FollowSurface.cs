@@ -11,8 +11,6 @@ using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using BelviRen.Properties;
-using BelviRen.TxtHlpr;
-using BelviRen.UiUtilities;
 
 using SybeTraAppUtils.Conversion;
 

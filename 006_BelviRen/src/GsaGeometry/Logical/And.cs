@@ -15,7 +15,7 @@ namespace BelviRen.GsaGeometry.Logical
     /// </summary>
     [Serializable()]
     [GeometryTypeCode(GeometryTypeCodeEnum.And)]
-    [BelviRen.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.ProfessionalEdition)]
+    [BelviRen.GsaGeometry.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.ProfessionalEdition)]
     public class And : MergeFlow
     {
 

@@ -7,7 +7,6 @@ using SybeTraAppUtils.Collections;
 using SybeTraAppUtils.Conversion;
 
 using BelviRen.Enumerations;
-using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 

@@ -18,7 +18,7 @@ namespace BelviRen.GsaGeometry.Logical
 	[GeometryTypeCode(GeometryTypeCodeEnum.CompareVirtualPointToSurface)]
 	[GeometrySubcategory("Surface")]
 	[GeometrySubcategory("Conditions")]
-	public class CompareVirtualPointToSurface : BelviRen.GsaGeometry.LogicalGeometryBase, IHasConditionalBranches
+	public class CompareVirtualPointToSurface : BelviRen.GsaGeometry.Logical.LogicalGeometryBase, IHasConditionalBranches
 	{
 		/// <summary>
 		/// Labels are looked up by the same index as the four point ids returned by GetMyPointIds,

@@ -13,7 +13,6 @@ using BelviRen.Autodesk.Civil.Runtime;
 using System.Windows;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using SybeTraAppUtils.Conversion;
-using BelviRen.Utils.CodingUtils;
 
     /// <summary>
     /// Conditional that keeps exactly one user test case; evaluation hands the whole list to the
@@ -33,7 +32,7 @@ using BelviRen.Utils.CodingUtils;
         {
             ComplexCondition tc = new ComplexCondition();
             tc.Description = "Test Case";
-            Condition c = new Condition();
+            GsaGeometry.Condition c = new GsaGeometry.Condition();
             tc.GetConditionsSource().Add(c);
 
             // The list always starts with one case holding one empty condition, so TestCase's
@@ -65,7 +64,7 @@ using BelviRen.Utils.CodingUtils;
         #region public property
         [SybeTraUiAttributes.PropertyGrid.Ignore()]
         [Param("Test Case", ParamAttribute.ParamTypeEnum.Condition, Category="Logical Properties")]
-        public BelviRen.ComplexCondition TestCase
+        public BelviRen.GsaGeometry.ComplexCondition TestCase
         {
             set
             {

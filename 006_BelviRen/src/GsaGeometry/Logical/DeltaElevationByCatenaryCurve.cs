@@ -9,7 +9,6 @@ using BelviRen.Enumerations;
 
 using SybeTraAppUtils.Collections;
 using SybeTraAppUtils.Conversion;
-using SybeTraAppUtils.Envelopes;
 
 namespace BelviRen.GsaGeometry.Logical
 {

@@ -13,7 +13,6 @@ using BelviRen.Autodesk.Civil.Runtime;
 using System.Windows;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Diagnostics.Contracts;
-using BelviRen.Utils.CodingUtils;
 
     /// <summary>
     /// Finds the last point of a target surface in the search direction and writes its offset and

@@ -14,7 +14,7 @@ namespace BelviRen.GsaGeometry.Logical
     [MinimumFeatureSet(FeatureSetEnum.ProfessionalEdition)]
     [GeometrySubcategory("Marked Point")]
     public class GetMarkedPointCoordinates 
-        : BelviRen.GsaGeometry.SingleVirtualPointFlowBase
+        : BelviRen.GsaGeometry.Logical.SingleVirtualPointFlowBase
     {
         /// <summary>
         /// Defaults to empty names and "No", so a new instance fails FindErrors until a point name

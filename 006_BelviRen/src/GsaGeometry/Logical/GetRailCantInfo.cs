@@ -4,7 +4,6 @@ using System.Linq;
 
 
 using BelviRen.Enumerations;
-using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 using SybeTraUiAttributes;

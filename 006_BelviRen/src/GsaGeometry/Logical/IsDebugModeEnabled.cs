@@ -8,7 +8,7 @@ namespace BelviRen.GsaGeometry.Logical
     /// also tested in layout.
     /// </summary>
     [Serializable()]
-    [BelviRen.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.ProfessionalEdition)]
+    [BelviRen.GsaGeometry.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.ProfessionalEdition)]
     [GeometryTypeCode(GeometryTypeCodeEnum.IsDebugModeEnabled)]
     public class IsDebugModeEnabled : ConditionalBase
     {

@@ -9,7 +9,7 @@ namespace BelviRen.GsaGeometry.Logical
     /// tolerance when both parse, otherwise as exact strings.
     /// </summary>
     [Serializable()]
-    [BelviRen.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.ProfessionalEdition)]
+    [BelviRen.GsaGeometry.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.ProfessionalEdition)]
     [GeometryTypeCode(GeometryTypeCodeEnum.IsEqualTo)]
     [System.Xml.Serialization.XmlType("IsEqualToConditional")]
     public class IsEqualTo : ConditionalBase

@@ -13,7 +13,7 @@ namespace BelviRen.GsaGeometry.Logical
     /// </summary>
     [Serializable()]
     [GeometrySubcategory("Flow Control")]
-    [BelviRen.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.BasicEdition)]
+    [BelviRen.GsaGeometry.MinimumFeatureSet(BelviRen.Enumerations.FeatureSetEnum.BasicEdition)]
     [GeometryTypeCode(GeometryTypeCodeEnum.MergeFlow)]
 
     public class MergeFlow : LogicalGeometryBase, ITerminatesTraceForward, IRequiresSetDefaultValuesInEditor

@@ -5,7 +5,6 @@ using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 
 using SybeTraAppUtils.Conversion;
-using SybeTraAppUtils.Collection;
 
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 

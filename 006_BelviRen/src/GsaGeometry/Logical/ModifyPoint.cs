@@ -25,22 +25,18 @@ namespace BelviRen.GsaGeometry.Logical
     public class ModifyPoint : SingleVirtualPointFlowBase
     {
         [Param("Target Point Id", ParamAttribute.ParamTypeEnum.PointId, 
-          Optional: false, 
           Category = "_References")]
         public string TargetPointId { get; set; }
 
         [Param("Elevation", ParamAttribute.ParamTypeEnum.Elevation,
-            Optional: false,
             Category = "Geometry")]
         public string Elev { get; set; }
 
         [Param("Offset", ParamAttribute.ParamTypeEnum.Distance,
-            Optional: false,
             Category = "Geometry")]
         public string Offset { get; set; }
 
         [Param("Point Codes", ParamAttribute.ParamTypeEnum.CodeList,
-            Optional: false,
             Category = "Codes")]
         public string PointCodes { get; set; }
 

@@ -1,7 +1,4 @@
-using BelviRen.AssemblyInfo.PropertyAttributes;
 using BelviRen.Enumerations;
-using BelviRen.GsaGeometry.Logical.ReferenceParameter;
-using BelviRen.GsaGeometry.Parameter;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;

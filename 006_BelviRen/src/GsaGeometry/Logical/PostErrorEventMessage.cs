@@ -6,7 +6,6 @@ using System.ComponentModel;
 using System.Linq;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Math;
-using SybeTraAppUtils.Xml;
 using SybeTraAppUtils;
 using SybeTraAppUtils.Extensions;
 using BelviRen.Enumerations;

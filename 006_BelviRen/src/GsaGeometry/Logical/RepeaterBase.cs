@@ -9,7 +9,6 @@ using BelviRen.Parameters;
 using BelviRen.Enumerations;
 using BelviRen.GraphicsElements;
 using BelviRen.SaGeometryBase;
-using BelviRen.GsaGeometry.Data;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Cloning;
 using SybeTraAppUtils.Strings;

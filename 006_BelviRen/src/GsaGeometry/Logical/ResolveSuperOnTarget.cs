@@ -4,7 +4,6 @@ using BelviRen.Enumerations;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using System.Linq;
-using BelviRen.Aecos;
 using BelviRen.Parameters;
 using BelviRen.Utilities;
 using SybeTraAppUtils.Conversion;

@@ -8,22 +8,12 @@ using System.Windows;
 
 using MoreLinq;
 
-using BelviRen.Controls.TypeEditors;
-using BelviRen.Controls.Views;
-using BelviRen.Discovery;
 using BelviRen.Enumerations;
-using BelviRen.Extensions.LinqExtensions;
-using BelviRen.GsaGeometry.Logical.BaseClasses;
-using BelviRen.Interfaces;
-using BelviRen.Models;
 using BelviRen.SaGeometryBase;
-using BelviRen.Serialization;
 using BelviRen.Utilities;
-using BelviRen.Validation;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using CdRtAppUtils.Conversion;
 
-using BelviRen.Extensions.PropertyGridExtensions;
 
 namespace BelviRen.GsaGeometry.Logical
 {
@@ -31,7 +21,7 @@ namespace BelviRen.GsaGeometry.Logical
   [GeometrySubcategory("Calculations")]
   [MinimumFeatureSet(FeatureSetEnum.StandardEdition)]
   [GeometryTypeCode(GeometryTypeCodeEnum.Sum)]
-  [ObsoleteGeometryComponent(previousGeometry: GeometryTypeCodeEnum.RPNCalculator)]
+  [ObsoleteGeometryComponent(null, GeometryTypeCodeEnum.RPNCalculator)]
   public class Sum: SingleVirtualPointFlowBase
   {
     public Sum(): base()

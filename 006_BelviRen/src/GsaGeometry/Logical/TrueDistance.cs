@@ -15,7 +15,7 @@ namespace BelviRen.GsaGeometry.Logical
 	[GeometryTypeCode(GeometryTypeCodeEnum.CalculateDistanceBetweenPoints)]
 	[GeometrySubcategory("Calculations")]
 	[MinimumFeatureSet(FeatureSetEnum.StandardEdition)]
-	public class CalculateDistanceBetweenPoints : BelviRen.GsaGeometry.SingleVirtualPointFlowBase
+	public class CalculateDistanceBetweenPoints : BelviRen.GsaGeometry.Logical.SingleVirtualPointFlowBase
 	{
 		[Param("Target Variable Name",
 			ParamAttribute.ParamTypeEnum.VarName,
@@ -178,7 +178,7 @@ namespace BelviRen.GsaGeometry.Logical
 	[GeometryTypeCode(GeometryTypeCodeEnum.CalculateSlopeBetweenPoints)]
 	[MinimumFeatureSet(FeatureSetEnum.StandardEdition)]
 	[GeometrySubcategory("Calculations")]
-	public class CalculateSlopeBetweenPoints : BelviRen.GsaGeometry.SingleVirtualPointFlowBase
+	public class CalculateSlopeBetweenPoints : BelviRen.GsaGeometry.Logical.SingleVirtualPointFlowBase
 	{
 		[Param("Target Variable Name",
 			ParamAttribute.ParamTypeEnum.VarName,

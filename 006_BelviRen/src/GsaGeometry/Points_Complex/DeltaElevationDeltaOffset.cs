@@ -11,7 +11,6 @@ using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
 using System.Diagnostics.Contracts;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
-using BelviRen.Utils.CodingUtils;
 
     /// <summary>
     /// Point placed from the reference point by an offset delta and an elevation delta, each of

@@ -11,7 +11,6 @@ using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
 using System.Diagnostics.Contracts;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
-using BelviRen.Utils.CodingUtils;
 
     /// <summary>
     /// Point at an absolute elevation, offset by a delta from the reference point; targets can

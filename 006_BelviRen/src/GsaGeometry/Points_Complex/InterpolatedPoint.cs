@@ -10,7 +10,6 @@ using System.Collections;
 using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
-using BelviRen.Utils.CodingUtils;
 
     /// <summary>
     /// Point at a fraction of the way from RefPoint to RefPoint2; 0.5 is the midpoint and values

@@ -12,7 +12,6 @@ using BelviRen.Autodesk.Civil.Runtime;
 using System.Windows;
 using System.Diagnostics.Contracts;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
-using BelviRen.Utils.CodingUtils;
 
 
     /// <summary>

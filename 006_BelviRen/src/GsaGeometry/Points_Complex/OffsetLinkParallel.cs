@@ -1,6 +1,4 @@
-using BelviRen.AssemblyInfo.PropertyAttributes;
 using BelviRen.GsaGeometry.Links;
-using BelviRen.GsaGeometry.Parameter;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
@@ -15,7 +13,6 @@ using BelviRen.Utilities;
 using fastJSON;
 using MoreLinq;
 using StringExtensions = BelviRen.Utilities.StringExtensions;
-using BelviRen.GsaGeometry.Logical.ReferenceParameter;
 using SybeTraAppUtils.Conversion;
 
 namespace BelviRen.GsaGeometry.Points_Complex

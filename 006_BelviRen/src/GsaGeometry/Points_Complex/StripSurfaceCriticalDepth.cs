@@ -12,7 +12,6 @@ using BelviRen;
 using BelviRen.Utilities;
 using BelviRen.GsaGeometry.Links;
 using BelviRen.SaGeometryBase;
-using SybeTraAppUtils.ErrorHandling.GseInformation;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

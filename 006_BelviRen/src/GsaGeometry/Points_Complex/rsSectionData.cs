@@ -1,6 +1,5 @@
 using SybeTraAppUtils;
 using BelviRen.Utilities;
-using BelviRen.Utilities.Geometry.SectionSurfaces;
 using BelviRen.Utilities.Geometry.Polygons;
 
 namespace BelviRen.GsaGeometry.Points_Complex

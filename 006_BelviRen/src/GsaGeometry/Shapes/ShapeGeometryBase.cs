@@ -2,7 +2,6 @@ namespace BelviRen.GsaGeometry.Shapes {
 	using System;
 
 	using BelviRen.Enumerations;
-	using BelviRen.GsaGeometry.Math;
 	using BelviRen.SaGeometryBase;
 
 	using static BelviRen.GsaGeometry.GsaGeometryHelper;

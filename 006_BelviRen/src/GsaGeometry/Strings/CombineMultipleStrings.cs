@@ -4,6 +4,7 @@ using System.Linq;
 using System.Windows;
 using BelviRen.Enumerations;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
+using BelviRen.GsaGeometry.Logical;
 using BelviRen.SaGeometryBase;
 
 namespace BelviRen.GsaGeometry.Strings

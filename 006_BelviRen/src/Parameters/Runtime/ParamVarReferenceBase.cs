@@ -1,7 +1,5 @@
 using System;
 using System.Linq;
-using BelviRen.Components.summaryDataHandlers;
-using BelviRen.CorridorParameters;
 using BelviRen.Parameters.Modifiers;
 
 

@@ -1,6 +1,15 @@
 namespace BelviRen.SybeTraC3DM.Enumerations
 {
     /// <summary>
+    /// The kind of a corridor error recorded through IC3DManager.RecordError; None is 0.
+    /// </summary>
+    [System.Serializable]
+    public enum CorridorError
+    {
+        None
+    }
+
+    /// <summary>
     /// None is 0 and the default; severity rises with the value up to Severe at 3.
     /// </summary>
     [System.Serializable]

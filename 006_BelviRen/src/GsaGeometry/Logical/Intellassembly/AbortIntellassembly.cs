@@ -31,7 +31,7 @@ namespace BelviRen.GsaGeometry.Logical.Intellassembly
                 SaRtUtils.GetRefPoint()(RefPoint, out isActualRef);
                 if (isActualRef)
                 {
-                    SaRtUtils.SetIntellassemblySpecialInstruction()(new SpecialInstruction(SpecialInstruction.SpecialInstructionEnum.Abort, null));
+                    SaRtUtils.SetIntellassemblySpecialInstruction()(new SpecialInstruction(SpecialInstruction.SpecialInstructionEnum.abort, null));
                 }
             }
             // The base geometry is still produced whether or not the abort was issued.

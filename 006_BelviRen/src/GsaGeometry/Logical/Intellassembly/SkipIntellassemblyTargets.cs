@@ -47,7 +47,7 @@ namespace BelviRen.GsaGeometry.Logical.Intellassembly
                 {
                     // The count is passed as its raw string; validity rests on FindErrors, not on
                     // this call.
-                    SaRtUtils.SetIntellassemblySpecialInstruction()(new TordaVel.SpecialInstruction(TordaVel.SpecialInstruction.SpecialInstructionEnum.SkipIntellassemblyTargets, new IConvertible[] { NumTargetsToSkip }));
+                    SaRtUtils.SetIntellassemblySpecialInstruction()(new TordaVel.SpecialInstruction(TordaVel.SpecialInstruction.SpecialInstructionEnum.skipTargets, new IConvertible[] { NumTargetsToSkip }));
                 } // end if
             } // end if
             // The base call runs in every mode, so the flow point exists even when no instruction

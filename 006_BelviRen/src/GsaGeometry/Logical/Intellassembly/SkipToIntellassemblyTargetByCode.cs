@@ -5,7 +5,6 @@ using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Properties;
-using BelviRen.Geometry.Extensions;
 using BelviRen.Enumerations;
 using TordaVel;    
 
@@ -57,7 +56,7 @@ namespace BelviRen.GsaGeometry.Logical.Intellassembly
                     // order.
                     if (target != string.Empty)
                     {
-                        SaRtUtils.SetIntellassemblySpecialInstruction()(new SpecialInstruction(SpecialInstruction.SpecialInstructionEnum.SkipToTarget, new IConvertible[] { target })); 
+                        SaRtUtils.SetIntellassemblySpecialInstruction()(new SpecialInstruction(SpecialInstruction.SpecialInstructionEnum.skipToCode, new IConvertible[] { target })); 
                     }
                 }
             }

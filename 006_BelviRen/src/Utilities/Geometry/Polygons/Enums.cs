@@ -10,7 +10,8 @@ namespace BelviRen.Utilities.Geometry.Polygons
         Below,
         On,
         EnclosedBy,
-        None
+        None,
+        Surface
     }
 
     public enum SectionMaterialType

@@ -1,4 +1,3 @@
-using SybeTraAppUtils.BaseMathProcessing;
 using BelviRen.Utilities.BaseGeometry;
 using System;
 using System.Collections.Generic;

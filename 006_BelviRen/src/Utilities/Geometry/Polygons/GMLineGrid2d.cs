@@ -7,7 +7,7 @@ using ch = System.Collections.Generic.Dictionary<int, System.Collections.Generic
 
 
 using BelviRen.Utilities.BaseGeometry;
-using BelviRen.Utilities.BaseGeometry.Utils;
+using static BelviRen.Utilities.BaseGeometry.Utils;
 using System.Collections;
 
 namespace BelviRen.Utilities.Geometry.Polygons

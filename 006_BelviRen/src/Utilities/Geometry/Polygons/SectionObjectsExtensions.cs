@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
 
-using BelviRen.Extensions;
 
 namespace BelviRen.Utilities.Geometry.Polygons
 {

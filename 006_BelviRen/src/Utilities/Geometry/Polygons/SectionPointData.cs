@@ -4,7 +4,6 @@ using System.Windows;
 
 using fastJSON;
 
-using BelviRen.Extensions;
 using BelviRen.Utilities.BaseGeometry;
 
 namespace BelviRen.Utilities.Geometry.Polygons

@@ -4,7 +4,6 @@ using System.Linq;
 using System.Data;
 using System.Windows;
 
-using BelviRen.Extensions;
 using BelviRen.Utilities.BaseGeometry;
 
 namespace BelviRen.Utilities.Geometry.Polygons

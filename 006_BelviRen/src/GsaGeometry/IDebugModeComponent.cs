@@ -1,0 +1,9 @@
+namespace BelviRen.GsaGeometry
+{
+    /// <summary>
+    /// A component that acts only while debug mode is on.
+    /// </summary>
+    public interface IDebugModeComponent
+    {
+    }
+}
