@@ -7,5 +7,10 @@ namespace CdRtAppUtils.Conversion
         {
             return SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(text, out value);
         }
+
+        public static double ParseDouble(string text)
+        {
+            return SybeTraAppUtils.Conversion.ConversionUtils.ParseDouble(text);
+        }
     }
 }

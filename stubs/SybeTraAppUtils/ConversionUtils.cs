@@ -6,7 +6,7 @@ namespace SybeTraAppUtils.Conversion
     public static class ConversionUtils
     {
         /// <summary>Parses a number written with the invariant or the current culture; false (and NaN) when it is not one.</summary>
-        public static bool TryParseDouble(string text, out double value)
+        public static bool TryParseDouble(this string text, out double value)
         {
             value = double.NaN;
             if (text == null) return false;

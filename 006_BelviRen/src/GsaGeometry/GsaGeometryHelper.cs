@@ -1724,7 +1724,7 @@ namespace BelviRen.GsaGeometry
 
         [Obsolete]
         public static string GetParamValueGseLayout(string ParamValueString, Subassembly ActiveSubassembly,
-        GetPointCoordsDelegate GetPointCoordsMethod, GetPointCodesDelegate GetPointCodesMethod, double side)
+        GetPointCoordsDelegate GetPointCoordsMethod, GetPointCodesDelegate GetPointCodesMethod, double side = 1.0)
         {
             // Adapts the old coordinate and codes callbacks by routing through the subassembly's
             // own GetPoint. The two callback arguments are not used.

@@ -26,9 +26,9 @@ namespace BelviRen.Utilities
             return items != null && items.Any();
         }
 
-        public static bool IsNullOrEmpty<T>(this IEnumerable<T> items)
+        public static bool IsNullOrEmpty(this System.Collections.IEnumerable items)
         {
-            return !items.HasItems();
+            return items == null || !items.GetEnumerator().MoveNext();
         }
 
         /// <summary>True for an empty sequence; a null one throws, as Any does.</summary>
@@ -82,9 +82,9 @@ namespace BelviRen.Utilities
             return typeof(TInterface).IsAssignableFrom(type) && type != typeof(TInterface);
         }
 
-        public static bool FuzzyEquals(this double a, double b, double tolerance = SybeTraAppUtils.Math.MathUtils.DefaultTolerance)
+        public static bool FuzzyEquals(this double a, double b, double tolerance = MathUtils.DefaultTolerance)
         {
-            return SybeTraAppUtils.Math.MathUtils.FuzzyEquals(a, b, tolerance);
+            return MathUtils.FuzzyEquals(a, b, tolerance);
         }
 
         /// <summary>-1, 0 or 1.</summary>
@@ -95,17 +95,17 @@ namespace BelviRen.Utilities
 
         public static double ClosestHigherFactor(this double value, double gridWidth)
         {
-            return SybeTraAppUtils.Math.MathUtils.ClosestHigherFactor(value, gridWidth);
+            return MathUtils.ClosestHigherFactor(value, gridWidth);
         }
 
         public static double ClosestHigherMultiple(this double value, double multiple)
         {
-            return SybeTraAppUtils.Math.MathUtils.ClosestHigherMultiple(value, multiple);
+            return MathUtils.ClosestHigherMultiple(value, multiple);
         }
 
         public static double ClosestLowerMultiple(this double value, double multiple)
         {
-            return SybeTraAppUtils.Math.MathUtils.ClosestLowerMultiple(value, multiple);
+            return MathUtils.ClosestLowerMultiple(value, multiple);
         }
     }
 }

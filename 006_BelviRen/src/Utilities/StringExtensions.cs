@@ -1,7 +1,5 @@
 using System.Collections.Generic;
 using System.Text;
-using System.Text.RegularExpressions;
-using SybeTraAppUtils.Conversion;
 
 namespace BelviRen.Utilities
 {
@@ -20,11 +18,6 @@ namespace BelviRen.Utilities
             return string.IsNullOrEmpty(s);
         }
 
-        /// <summary>False (value NaN) when the text is not a number.</summary>
-        public static bool TryParseDouble(this string s, out double value)
-        {
-            return ConversionUtils.TryParseDouble(s, out value);
-        }
 
         /// <summary>The integer in the text, or defaultValue when it is not one.</summary>
         public static int TryParseToInt(this string s, int defaultValue)
@@ -36,7 +29,7 @@ namespace BelviRen.Utilities
         /// <summary>Splits at every occurrence of the separator, taken literally: "a||b" on "||" gives a, b.</summary>
         public static string[] SplitByRegex(this string s, string separator)
         {
-            return Regex.Split(s, Regex.Escape(separator));
+            return SybeTraAppUtils.Strings.StringUtilities.SplitByRegex(s, separator);
         }
 
         /// <summary>

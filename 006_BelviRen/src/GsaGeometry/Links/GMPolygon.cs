@@ -72,7 +72,7 @@ namespace BelviRen.GsaGeometry.Links
             double area = 0;
             GMPoint2d centroid = GMPoint2d.NullPoint;
             // Any nonzero result (fewer than 3 points, or zero area) is reported as area 0.
-            int computationResult = Utils.AreaAndCentroidByPoints(Points.ToArray(), out area, out centroid);
+            int computationResult = BelviRen.Utilities.BaseGeometry.Utils.AreaAndCentroidByPoints(Points.ToArray(), out area, out centroid);
             if(computationResult != 0)
             {
                 return 0;

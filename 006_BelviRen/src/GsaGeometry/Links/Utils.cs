@@ -7,9 +7,9 @@ using GMVector2d = BelviRen.Utilities.BaseGeometry.GMVector2d;
 using GMVector3d = BelviRen.Utilities.BaseGeometry.GMVector3d;
 using BelviRen.Utilities;
 
-namespace BelviRen.GsaGeometry.Links
+namespace BelviRen.Utilities.BaseGeometry
 {
-    public static class Utils
+    public static partial class Utils
     {
         /// <summary>
         /// Computes an approximation of the angle defined by points p1-p2, in degrees
@@ -168,7 +168,7 @@ namespace BelviRen.GsaGeometry.Links
         /// <param name="ptOnLine"></param>
         /// <param name="linePts"></param>
         /// <returns></returns>
-        public static double ComputePointOnLineParameter(GMPoint2d ptOnLine, IEnumerable<GMPoint2d> linePts)
+        public static double ComputePointOnLineParameter(this GMPoint2d ptOnLine, IEnumerable<GMPoint2d> linePts)
         {
             var dirX = linePts.ElementAt(1).X - linePts.ElementAt(0).X;
             var dirY = linePts.ElementAt(1).Y - linePts.ElementAt(0).Y;

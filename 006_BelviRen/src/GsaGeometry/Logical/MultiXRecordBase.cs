@@ -7,7 +7,6 @@ using System.Windows;
 using System.Xml.Serialization;
 
 using SybeTraAppUtils.Conversion;
-using SybeTraAppUtils.Math;
 
 using BelviRen.Autodesk.Civil.Runtime;
 using BelviRen.Enumerations;

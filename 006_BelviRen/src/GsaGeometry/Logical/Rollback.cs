@@ -6,7 +6,6 @@ using System.Xml.Serialization;
 using System.Windows;
 
 using SybeTraAppUtils.Conversion;
-using SybeTraAppUtils.Math;
 
 using BelviRen.Properties;
 using BelviRen.Autodesk.Civil.Runtime;

@@ -313,7 +313,7 @@ namespace BelviRen.GsaGeometry.Shapes
 									if ((pt2 - pt1).Length > 0.00001)
 									{
 										turnOffset = 0;
-										shapeLinks.Add(BelviRen.Utilities.Geometry.Polygons.SectionLinkDataUtilites.ToSaLink(pt1, pt2, -999, this.GeometryId, thepts, string.Empty));
+										shapeLinks.Add(BelviRen.GsaGeometry.Shapes.SectionLinkDataUtilites.ToSaLink(pt1, pt2, -999, this.GeometryId, thepts, string.Empty));
 									}
 									else
 									{

@@ -21,6 +21,11 @@ namespace BelviRen.Utilities.BaseGeometry
             Y = y;
         }
 
+        public GMPoint2d(GMPoint2d other)
+            : this(other.X, other.Y)
+        {
+        }
+
         public double X { get; set; }
 
         public double Y { get; set; }
@@ -90,6 +95,18 @@ namespace BelviRen.Utilities.BaseGeometry
         public static GMPoint2d operator -(GMPoint2d p, GMVector2d v)
         {
             return new GMPoint2d(p.X - v.I, p.Y - v.J);
+        }
+
+        /// <summary>Coordinate by coordinate, as scale factors combine.</summary>
+        public static GMPoint2d operator *(GMPoint2d p1, GMPoint2d p2)
+        {
+            return new GMPoint2d(p1.X * p2.X, p1.Y * p2.Y);
+        }
+
+        /// <summary>Coordinate by coordinate, as translations combine.</summary>
+        public static GMPoint2d operator +(GMPoint2d p1, GMPoint2d p2)
+        {
+            return new GMPoint2d(p1.X + p2.X, p1.Y + p2.Y);
         }
 
         public static GMVector2d operator -(GMPoint2d p1, GMPoint2d p2)

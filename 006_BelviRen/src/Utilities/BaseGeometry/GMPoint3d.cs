@@ -32,6 +32,11 @@ namespace BelviRen.Utilities.BaseGeometry
             return Math.Abs(X - other.X) <= tolerance && Math.Abs(Y - other.Y) <= tolerance && Math.Abs(Z - other.Z) <= tolerance;
         }
 
+        public static GMPoint3d operator +(GMPoint3d p, GMVector3d v)
+        {
+            return new GMPoint3d(p.X + v.I, p.Y + v.J, p.Z + v.K);
+        }
+
         public override string ToString()
         {
             return string.Format("({0}, {1}, {2})", X, Y, Z);

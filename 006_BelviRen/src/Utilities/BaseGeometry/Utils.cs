@@ -7,7 +7,7 @@ namespace BelviRen.Utilities.BaseGeometry
 {
     #region Utils
 
-    public static class Utils
+    public static partial class Utils
     {
         /// <summary>
         /// Cross product of p0→p1 and p0→p2. Its length is twice the triangle area, it is zero for
@@ -155,6 +155,52 @@ namespace BelviRen.Utilities.BaseGeometry
             {
                 return d.GetHashCode();
             }
+        }
+
+        /// <summary>
+        /// A point strictly inside the polygon: the middle of the widest inside stretch of a
+        /// horizontal line halfway between two vertex levels near the middle. NullPoint for a
+        /// polygon with no height. The orientation does not change the point.
+        /// </summary>
+        public static GMPoint2d CalculatePolygonInsidePoint(GMPoint2d[] points, bool isCounterClockwise)
+        {
+            var levels = points.Select(p => p.Y).Distinct().OrderBy(y => y).ToList();
+            if (levels.Count < 2)
+                return GMPoint2d.NullPoint;
+            int k = (levels.Count - 1) / 2;
+            double y = (levels[k] + levels[k + 1]) / 2.0;
+
+            var crossings = new List<double>();
+            for (int i = 0, j = points.Length - 1; i < points.Length; j = i++)
+            {
+                GMPoint2d a = points[j], b = points[i];
+                if ((a.Y < y) != (b.Y < y))
+                    crossings.Add(a.X + (y - a.Y) * (b.X - a.X) / (b.Y - a.Y));
+            }
+            crossings.Sort();
+            GMPoint2d best = GMPoint2d.NullPoint;
+            double widest = 0;
+            for (int i = 0; i + 1 < crossings.Count; i += 2)
+            {
+                if (crossings[i + 1] - crossings[i] > widest)
+                {
+                    widest = crossings[i + 1] - crossings[i];
+                    best = new GMPoint2d((crossings[i] + crossings[i + 1]) / 2.0, y);
+                }
+            }
+            return best;
+        }
+
+        /// <summary>
+        /// The polygon grown by distance (shrunk when it is negative), whatever its orientation;
+        /// where the result splits, the largest piece. Empty when nothing is left.
+        /// </summary>
+        public static IEnumerable<GMPoint2d> CalculatePolygonOffset(IEnumerable<GMPoint2d> points, double distance)
+        {
+            var pieces = new BelviRen.GsaGeometry.Links.GMPolygon(points).Offset(distance).ToList();
+            if (pieces.Count == 0)
+                return new List<GMPoint2d>();
+            return pieces.OrderByDescending(p => Math.Abs(p.Area)).First().Points;
         }
     }
 

@@ -50,6 +50,12 @@ namespace BelviRen.Utilities.Geometry.Polygons
             get { return Enumerable.Range(0, points.Count); }
         }
 
+        /// <summary>The coordinates of the point with this id.</summary>
+        public GMPoint2d this[int id]
+        {
+            get { return points[id].Point; }
+        }
+
         public GridPoint GetPoint(int id)
         {
             return points[id];

@@ -1,6 +1,8 @@
-// Stand-in for SybeTraAppUtils (outside library, not served by any registry): tolerance comparisons and grid snapping.
-namespace SybeTraAppUtils.Math
+namespace BelviRen.Utilities
 {
+    /// <summary>
+    /// Comparisons within a tolerance, and snapping of values to a grid.
+    /// </summary>
     public static class MathUtils
     {
         public const double DefaultTolerance = 1e-8;
