@@ -121,11 +121,14 @@ namespace BelviRen.Properties {
             }
         }
 
-        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Configuration.UserScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("0")]
         public int DefaultCatalogUnits {
             get {
                 return ((int)(this["DefaultCatalogUnits"]));
+            }
+            set {
+                this["DefaultCatalogUnits"] = value;
             }
         }
 

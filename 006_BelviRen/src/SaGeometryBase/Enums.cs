@@ -62,5 +62,19 @@ namespace BelviRen.SaGeometryBase
                             //we allow the existing links to be moved, then the dependee point created fresh
                             //and properly linked to the moved parent links.
         IntellassemblyPreProcessLoopPoint,
+        // Kinds the components give their points that the list above did not name.
+        Conditional_BranchPath,    // Points: a branch point of a conditional's path.
+        Conditional_FalsePath,     // Points: the point a conditional's false path starts from.
+        EndOfSurface,              // Points: the end of a surface, looking in the positive direction.
+        EndOfSurface_Neg,          // Points: the end of a surface, looking in the negative direction.
+        ExtrapolationPoint,        // Points: a point extrapolated beyond the data it comes from.
+        InterpolationPoint,        // Points: a point interpolated between data points.
+        Flow_ModifyXRecord,        // Points: the flow point of a step that changes a drawing record.
+        Flow_ModifyAssemblyParameter, // Points: the flow point of a step that changes an assembly parameter.
+        OffsetSensor2D_At,         // Points: an offset sensor at a target.
+        OffsetSensor2D_Default,    // Points: an offset sensor at its default place, with no target.
+        Phantom,                   // Points: a point that stands in for geometry that is not made.
+        PhantomBottom,             // Points: the bottom counterpart of a phantom point.
+        WireframePoint,            // Points: a point drawn only as part of a wireframe.
     }
 }

@@ -110,6 +110,17 @@ namespace BelviRen.SaGeometryBase
                 return new Vector(0.0, 0.0);
         }
 
+        /// <summary>
+        /// The steps along the link, point to point: from P0 to P1, or from P1 back to P0 when
+        /// fromP1.
+        /// </summary>
+        public List<Vector> ToVector2Ds(bool fromP1)
+        {
+            List<Point> pts = GetAllPoints().Select(p => p.ToPoint()).ToList();
+            if (fromP1) pts.Reverse();
+            return Enumerable.Range(1, Math.Max(pts.Count - 1, 0)).Select(i => pts[i] - pts[i - 1]).ToList();
+        }
+
         public List<ISaPointBase> GetMidPoints()
         {
             return MidPoints;

@@ -57,6 +57,11 @@ namespace BelviRen.Utilities
             return items.ElementAt(1);
         }
 
+        public static T SecondOrDefault<T>(this IEnumerable<T> items)
+        {
+            return items.Skip(1).FirstOrDefault();
+        }
+
         public static T SecondToLast<T>(this IEnumerable<T> items)
         {
             return items.ElementAt(items.Count() - 2);
@@ -83,6 +88,11 @@ namespace BelviRen.Utilities
         }
 
         public static bool FuzzyEquals(this double a, double b, double tolerance = MathUtils.DefaultTolerance)
+        {
+            return MathUtils.FuzzyEquals(a, b, tolerance);
+        }
+
+        public static bool FuzzyEquals(this System.Windows.Vector a, System.Windows.Vector b, double tolerance = MathUtils.DefaultTolerance)
         {
             return MathUtils.FuzzyEquals(a, b, tolerance);
         }

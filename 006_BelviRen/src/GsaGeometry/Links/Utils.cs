@@ -6,6 +6,7 @@ using GMPoint3d = BelviRen.Utilities.BaseGeometry.GMPoint3d;
 using GMVector2d = BelviRen.Utilities.BaseGeometry.GMVector2d;
 using GMVector3d = BelviRen.Utilities.BaseGeometry.GMVector3d;
 using BelviRen.Utilities;
+using BelviRen.GsaGeometry.Links;
 
 namespace BelviRen.Utilities.BaseGeometry
 {

@@ -253,7 +253,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 // gives NaN, the literal Slope parameter is kept.
                 if (Mode != SaMode.Normal)
                 {
-                    Double tmp = SaRtUtils.ResolveSuper()(SaRtUtils.GetParamValue()(this.Superelevation, this.GetParentSubassembly(), SaRtUtils.GetPoint(), Int32.Parse(this.RefPoint), SaS_side), SaRtUtils.GetParentSubassembly().GetSubassemblyRuntimeUtilities().GetCurrentStation()(), this.GetParentSubassembly());
+                    Double tmp = SaRtUtils.ResolveSuper()(SaRtUtils.GetParamValue()(this.Superelevation, this.GetParentSubassembly(), SaRtUtils.GetPoint(), Int32.Parse(this.RefPoint), SaS_side), this.GetParentSubassembly().GetSubassemblyRuntimeUtilities().GetCurrentStation()(), this.GetParentSubassembly());
                     if (!Double.IsNaN(tmp))
                     {
                         superelevation = tmp;

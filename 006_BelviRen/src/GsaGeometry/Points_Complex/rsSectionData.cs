@@ -42,7 +42,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 // Against TOP, SURFACE, BOTTOM: below top, below surface, above bottom.
                 _matTable.AppendMaterial(
                     m1,
-                    Area_Above_Above_Below_Below:new AreaClassificationType[]{ AreaClassificationType.Below, AreaClassificationType.Below, AreaClassificationType.Above }
+                    ClassCodes:new AreaClassificationType[]{ AreaClassificationType.Below, AreaClassificationType.Below, AreaClassificationType.Above }
                     );
 
                 var m2 = new SectionMaterial();
@@ -52,7 +52,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
 
                 // Below top and above bottom, with the surface ignored.
                 _matTable.AppendMaterial(m2,
-                              Area_Above_Above_Below_Below: new AreaClassificationType[] { AreaClassificationType.Below, AreaClassificationType.None, AreaClassificationType.Above }
+                              ClassCodes: new AreaClassificationType[] { AreaClassificationType.Below, AreaClassificationType.None, AreaClassificationType.Above }
                               );
 
                 var m3 = new SectionMaterial();
@@ -62,7 +62,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
 
                 // Below the surface and above bottom, with top ignored.
                 _matTable.AppendMaterial(m3,
-                              Area_Above_Above_Below_Below: new AreaClassificationType[] { AreaClassificationType.None, AreaClassificationType.Below, AreaClassificationType.Above }
+                              ClassCodes: new AreaClassificationType[] { AreaClassificationType.None, AreaClassificationType.Below, AreaClassificationType.Above }
                               );
             }
 

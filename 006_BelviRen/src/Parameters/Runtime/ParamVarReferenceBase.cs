@@ -17,7 +17,7 @@ namespace BelviRen.Parameters.Runtime {
 			IConvertible ret = string.Empty;
 			if (_ParamObject == null) {
 				// SetParentSubassembly must have been called first. A null parent throws here.
-				var PlCollection = IsInternal() ? _ParentSubassy.InternalParameters : _ParentSubassy.ExternalParameters;
+				var PlCollection = IsInternal() ? (ParameterList)_ParentSubassy.InternalParameters : _ParentSubassy.ExternalParameters;
 				_ParamObject = PlCollection.GetParameter(ParamName);
 			}
 

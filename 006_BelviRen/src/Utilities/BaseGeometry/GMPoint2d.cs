@@ -21,6 +21,11 @@ namespace BelviRen.Utilities.BaseGeometry
             Y = y;
         }
 
+        public GMPoint2d(System.Windows.Point other)
+            : this(other.X, other.Y)
+        {
+        }
+
         public GMPoint2d(GMPoint2d other)
             : this(other.X, other.Y)
         {
@@ -72,14 +77,24 @@ namespace BelviRen.Utilities.BaseGeometry
             return dist > 0 ? PointLineRelationship.LeftOf : PointLineRelationship.RightOf;
         }
 
-        public bool LeftOf(GMPoint2d a, GMPoint2d b)
+        /// <summary>
+        /// True when the point lies further left (smaller X) than other; at the same X (within
+        /// PointEqualTol), when lowerBreaksTie, the lower point counts as further left.
+        /// </summary>
+        public bool LeftOf(GMPoint2d other, bool lowerBreaksTie)
         {
-            return GetOrientaionWRTLine(new[] { a, b }) == PointLineRelationship.LeftOf;
+            if (Math.Abs(X - other.X) > PointEqualTol) return X < other.X;
+            return lowerBreaksTie && Y < other.Y - PointEqualTol;
         }
 
-        public bool RightOf(GMPoint2d a, GMPoint2d b)
+        /// <summary>
+        /// True when the point lies further right (larger X) than other; at the same X, when
+        /// lowerBreaksTie, the lower point counts as further right.
+        /// </summary>
+        public bool RightOf(GMPoint2d other, bool lowerBreaksTie)
         {
-            return GetOrientaionWRTLine(new[] { a, b }) == PointLineRelationship.RightOf;
+            if (Math.Abs(X - other.X) > PointEqualTol) return X > other.X;
+            return lowerBreaksTie && Y < other.Y - PointEqualTol;
         }
 
         public GMPoint2d ApplyTransform(GMTransform2d transform)

@@ -81,7 +81,7 @@ namespace BelviRen.Utilities.Geometry.Polygons
       Grid.Build();
 
       // (1) Create the planar graph
-      PlanarGraph.Build();
+      PlanarGraph.Build(true);
 
       return GetEndAreaPolygons();
     }
