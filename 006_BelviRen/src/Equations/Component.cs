@@ -8,6 +8,31 @@ namespace BelviRen.Equations
 {
     public class ComponentTypeHelper
     {
+        /// <summary>
+        /// Makes the component for one piece of an equation's text, kept as written, typed by its
+        /// form: an operator symbol (+ - * / % ^), a number, a point (\\PT), parameter (\\XP)
+        /// or variable (\\UV) reference, or else a function name.
+        /// </summary>
+        public static Component GetComponent(string text)
+        {
+            string t = (text ?? string.Empty).Trim();
+            double number;
+            ComponentTypeEnum type;
+            if (typeof(OperatorTypeEnum).GetFields().Any(f => f.GetCustomAttributes(typeof(EnumDisplayValueOverrideAttribute), false)
+                    .Cast<EnumDisplayValueOverrideAttribute>().Any(a => a.GetOverrideText().Contains(t))))
+                type = ComponentTypeEnum.Operator;
+            else if (SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(t, out number))
+                type = ComponentTypeEnum.Value;
+            else if (t.StartsWith(@"\\PT", StringComparison.OrdinalIgnoreCase))
+                type = ComponentTypeEnum.PointRef;
+            else if (t.StartsWith(@"\\XP", StringComparison.OrdinalIgnoreCase))
+                type = ComponentTypeEnum.ParamRef;
+            else if (t.StartsWith(@"\\UV", StringComparison.OrdinalIgnoreCase))
+                type = ComponentTypeEnum.VarRef;
+            else
+                type = ComponentTypeEnum.Function;
+            return new Component { Text = text, ComponentType = type };
+        }
     }
 
     /// <summary>
