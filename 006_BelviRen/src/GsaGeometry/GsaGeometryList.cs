@@ -257,6 +257,7 @@ namespace BelviRen.GsaGeometry
         [XmlElement(typeof(GetMarkedPointCoordinates))]
         [XmlElement(typeof(CompareVirtualPointToSurface))]
         [XmlElement(typeof(MultiTargetCount))]
+        [XmlElement(typeof(ComplexLinkExtremaByProjectionToSlope))]
         public virtual GsaGeometryBase[] Items
         {
             get

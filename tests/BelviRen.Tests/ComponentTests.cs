@@ -1,0 +1,51 @@
+using System;
+using BelviRen.GsaGeometry.Points_Complex;
+using BelviRen.SaGeometryBase;
+using Xunit;
+
+public class ComponentTests
+{
+    [Fact]
+    public void SlopeDistanceRunsAlongTheSlope()
+    {
+        // distance 5 at slope 0.75 gives 4 across and 3 up
+        Host host = new Host();
+        host.AddPoint(0, 10, 100);
+        ISaPointBase p = host.Run(new SlopeDistance { PointId = "1", RefPoint = "0", Distance = "5", Slope = "0.75" });
+        Assert.Equal(14, p.Offset, 9);
+        Assert.Equal(103, p.Elevation, 9);
+    }
+
+    [Fact]
+    public void ComponentsMirrorOnTheLeftSide()
+    {
+        Host host = new Host { Side = -1 };
+        host.AddPoint(0, 0, 0);
+        ISaPointBase p = host.Run(new SlopeDistance { PointId = "1", RefPoint = "0", Distance = "5", Slope = "0.75" });
+        Assert.Equal(-4, p.Offset, 9);
+        Assert.Equal(3, p.Elevation, 9);
+    }
+
+    [Fact]
+    public void InterpolatedPointLiesAlongTheTwoReferencePoints()
+    {
+        // (0,0) -> (10,2) at 0.25 gives (2.5, 0.5)
+        Host host = new Host();
+        host.AddPoint(0, 0, 0);
+        host.AddPoint(1, 10, 2);
+        ISaPointBase p = host.Run(new InterpolatedPoint { PointId = "2", RefPoint = "0", RefPoint2 = "1", PercentDist = "0.25" });
+        Assert.Equal(2.5, p.Offset, 9);
+        Assert.Equal(0.5, p.Elevation, 9);
+    }
+
+    [Fact]
+    public void AngleDistanceMeasuresTheAngleFromHorizontal()
+    {
+        // 30 degrees at distance 2 gives 1.732 across and 1 up
+        Host host = new Host();
+        host.AddPoint(0, 0, 0);
+        ISaPointBase p = host.Run(new AngleDistance { PointId = "1", RefPoint = "0", Angle = "30", Distance = "2" });
+        Assert.Equal(Math.Sqrt(3), p.Offset, 9);
+        Assert.Equal(1, p.Elevation, 9);
+    }
+}

@@ -1,0 +1,31 @@
+using System.IO;
+using System.Linq;
+using System.Xml.Serialization;
+using BelviRen;
+using BelviRen.GsaGeometry;
+using BelviRen.GsaGeometry.Points_Complex;
+using Xunit;
+
+public class ModelTests
+{
+    [Fact]
+    public void SubassemblySurvivesXmlRoundTrip()
+    {
+        Subassembly sa = new Subassembly { Name = "Ditch" };
+        sa.AddGeometry(new SlopeDistance { GeometryId = 1, PointId = "1", RefPoint = "0", Distance = "5", Slope = "-0.5" });
+        sa.AddGeometry(new ComplexLinkExtremaByProjectionToSlope { GeometryId = 2, PointId = "2", RefPoint = "1" });
+
+        XmlSerializer serializer = new XmlSerializer(typeof(Subassembly));
+        StringWriter writer = new StringWriter();
+        serializer.Serialize(writer, sa);
+        Subassembly back = (Subassembly)serializer.Deserialize(new StringReader(writer.ToString()));
+
+        GsaGeometryBase[] items = back.GeometryList.Items;
+        Assert.Equal("Ditch", back.Name);
+        Assert.IsType<Origin>(items[0]);
+        SlopeDistance sd = Assert.IsType<SlopeDistance>(items[1]);
+        Assert.Equal("-0.5", sd.Slope);
+        Assert.IsType<ComplexLinkExtremaByProjectionToSlope>(items[2]);
+        Assert.Same(back, sd.GetParentSubassembly());
+    }
+}
