@@ -1,6 +1,5 @@
 // Stand-in for fastJSON (not served by any registry): object <-> JSON text, handed on to Newtonsoft.Json.
 using System;
-using System.Linq;
 using System.Reflection;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Serialization;

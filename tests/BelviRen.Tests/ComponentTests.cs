@@ -14,16 +14,12 @@ public class ComponentTests
         ISaPointBase p = host.Run(new SlopeDistance { PointId = "1", RefPoint = "0", Distance = "5", Slope = "0.75" });
         Assert.Equal(14, p.Offset, 9);
         Assert.Equal(103, p.Elevation, 9);
-    }
 
-    [Fact]
-    public void ComponentsMirrorOnTheLeftSide()
-    {
-        Host host = new Host { Side = -1 };
-        host.AddPoint(0, 0, 0);
-        ISaPointBase p = host.Run(new SlopeDistance { PointId = "1", RefPoint = "0", Distance = "5", Slope = "0.75" });
-        Assert.Equal(-4, p.Offset, 9);
-        Assert.Equal(3, p.Elevation, 9);
+        // on the left side the offset is mirrored
+        host.Side = -1;
+        p = host.Run(new SlopeDistance { PointId = "2", RefPoint = "0", Distance = "5", Slope = "0.75" });
+        Assert.Equal(6, p.Offset, 9);
+        Assert.Equal(103, p.Elevation, 9);
     }
 
     [Fact]

@@ -3,7 +3,9 @@ using System.Linq;
 using System.Xml.Serialization;
 using BelviRen;
 using BelviRen.GsaGeometry;
+using BelviRen.Enumerations;
 using BelviRen.GsaGeometry.Points_Complex;
+using BelviRen.GsaGeometry.Strings;
 using Xunit;
 
 public class ModelTests
@@ -27,5 +29,15 @@ public class ModelTests
         Assert.Equal("-0.5", sd.Slope);
         Assert.IsType<ComplexLinkExtremaByProjectionToSlope>(items[2]);
         Assert.Same(back, sd.GetParentSubassembly());
+    }
+
+    [Fact]
+    public void EditionsGateTheComponents()
+    {
+        Assert.Equal(new[] { typeof(Origin) }, GeometryTypeCodeHelper.GetAllTypes(FeatureSetEnum.Unlicensed));   // only the origin
+        var basic = GeometryTypeCodeHelper.GetAllTypes(FeatureSetEnum.BasicEdition);
+        Assert.Contains(typeof(SlopeDistance), basic);
+        Assert.DoesNotContain(typeof(CombineMultipleStrings), basic);
+        Assert.Contains(typeof(CombineMultipleStrings), GeometryTypeCodeHelper.GetAllTypes(FeatureSetEnum.ProfessionalEdition));
     }
 }

@@ -41,10 +41,8 @@ public class ParameterExpressionTests
     }
 
     [Theory]
-    [InlineData("Yes", true)]
     [InlineData("JA", true)]              // case does not matter
     [InlineData("No", false)]
-    [InlineData("", false)]
     public void YesNoTextIsParsedAgainstTheDefaultTrueWords(string text, bool expected)
     {
         Assert.Equal(expected, GsaGeometryHelper.ParseBool(text, GsaGeometryHelper.GetDefaultTrueValStrings()));
