@@ -3,8 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using BelviRen.SaGeometryBase;
-using SybeTraAppUtils.Objects;
-using SybeTraAppUtils.Objects.Results;
 using SybeTraAppUtils.Conversion;
 using BelviRen.SaUtils;
 using System.Windows;
@@ -163,7 +161,7 @@ namespace BelviRen.GsaGeometry.Logical
     }
 
     [Serializable]
-    [GsaGeometry.GeometrySubcategory("Misc")]
+    [GeometrySubcategory("Misc")]
     [GsaGeometry.MinimumFeatureSet(Enumerations.FeatureSetEnum.ProfessionalEdition)]
     [GsaGeometry.GeometryTypeCode(Enumerations.GeometryTypeCodeEnum.GetDwgName)]
     public class GetDwgName : SingleVirtualPointFlowBase
@@ -299,7 +297,7 @@ namespace BelviRen.GsaGeometry.Logical
     }
 
     [Serializable]
-    [GsaGeometry.GeometrySubcategory("Misc")]
+    [GeometrySubcategory("Misc")]
     [GsaGeometry.GeometryTypeCode(Enumerations.GeometryTypeCodeEnum.InsertMidpointOnLink)]
     [GsaGeometry.MinimumFeatureSet(Enumerations.FeatureSetEnum.ProfessionalEdition)]
     public class InsertMidpointOnLink : SingleVirtualPointFlowBase
@@ -440,7 +438,7 @@ namespace BelviRen.GsaGeometry.Logical
     }
 
     [Serializable]
-    [GsaGeometry.GeometrySubcategory("Misc")]
+    [GeometrySubcategory("Misc")]
     [GsaGeometry.MinimumFeatureSet(Enumerations.FeatureSetEnum.ProfessionalEdition)]
     [GsaGeometry.GeometryTypeCode(Enumerations.GeometryTypeCodeEnum.LinkToText)]
     public class LinkToText : SingleVirtualPointFlowBase

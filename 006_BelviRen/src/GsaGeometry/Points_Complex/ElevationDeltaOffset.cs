@@ -10,8 +10,7 @@ using System.Collections;
 using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
 using System.Diagnostics.Contracts;
-using GsaGeometryHelper;
-using BelviRen.Utils.CodingUtils;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
     /// <summary>
     /// Point at an absolute elevation, offset by a delta from the reference point; targets can

@@ -7,10 +7,9 @@ using System.Windows;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using SybeTraAppUtils.Conversion;
-using SybeTraAppUtils.Math;
 using SybeTraAppUtils;
 using SybeTraAppUtils.Extensions;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 #endregion
 
