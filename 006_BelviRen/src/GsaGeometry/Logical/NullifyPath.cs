@@ -1,9 +1,6 @@
-using BelviRen.AssemblyInfo.PropertyAttributes;
 using BelviRen.Enumerations;
-using BelviRen.GsaGeometry.Logical.ReferenceParameter;
-using BelviRen.GsaGeometry.Parameter;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Xml.Serialization;

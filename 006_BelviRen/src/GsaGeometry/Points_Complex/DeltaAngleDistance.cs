@@ -5,8 +5,7 @@ using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
-using BelviRen.TxtHlpr;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 using System.Collections.Generic;
 

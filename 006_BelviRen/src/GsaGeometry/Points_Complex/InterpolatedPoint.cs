@@ -9,8 +9,7 @@ using BelviRen;
 using System.Collections;
 using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
-using GsaGeometryHelper;
-using BelviRen.Utils.CodingUtils;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
     /// <summary>
     /// Point at a fraction of the way from RefPoint to RefPoint2; 0.5 is the midpoint and values

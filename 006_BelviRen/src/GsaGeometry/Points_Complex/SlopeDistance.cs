@@ -1,10 +1,9 @@
 using System;
 using System.Collections.Generic;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper.Geometry;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Properties;
-using BelviRen.Geometry.Extensions;
 using BelviRen.Enumerations;
 
 namespace BelviRen.GsaGeometry.Points_Complex
