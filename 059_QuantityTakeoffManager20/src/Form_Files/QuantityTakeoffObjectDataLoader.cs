@@ -84,7 +84,8 @@ namespace QuantityTakeoffManager20.Form_Files
 
         /// <summary>
         /// The lowest and highest station (as "10+25.00") and offset of the object's points along the alignment; the
-        /// lowest station also orders the rows. Nothing is set when there is no alignment or no point.
+        /// lowest station also orders the rows. Points beyond the alignment's ends are left out; nothing is set when there
+        /// is no alignment or no point along it.
         /// </summary>
         internal static void LoadMinMaxStationAndOffset(Alignment alignment, QuantityTakeoffObjectData quantityTakeoffObjectData)
         {
@@ -94,10 +95,18 @@ namespace QuantityTakeoffManager20.Form_Files
             foreach (Point3d point in quantityTakeoffObjectData.DataPoints)
             {
                 double station = 0, offset = 0;
-                alignment.StationOffset(point.X, point.Y, ref station, ref offset);
+                try
+                {
+                    alignment.StationOffset(point.X, point.Y, ref station, ref offset);
+                }
+                catch (Autodesk.AutoCAD.Runtime.Exception)
+                {
+                    continue; // beyond the alignment's ends
+                }
                 stations.Add(station);
                 offsets.Add(offset);
             }
+            if (stations.Count == 0) return;
             quantityTakeoffObjectData.StartStation = FormatStation(stations.Min());
             quantityTakeoffObjectData.EndStation = FormatStation(stations.Max());
             quantityTakeoffObjectData.SortStation = stations.Min();

@@ -23,8 +23,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
         public bool IsFromExternalReference => false;
 
-        /// <summary>The stand-in has no external references: no record has a database of its own.</summary>
-        public Database GetXrefDatabase(bool includeUnresolved) => null;
+        /// <summary>The stand-in holds no external references: there is no database to give.</summary>
+        public Database GetXrefDatabase(bool incrementalXrefs) => null;
         public bool HasAttributeDefinitions => entities.Any(e => e is AttributeDefinition && !e.IsErased);
 
         public ObjectId AppendEntity(Entity entity)

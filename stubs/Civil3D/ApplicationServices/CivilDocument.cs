@@ -1,34 +1,37 @@
-// Stand-in for Civil 3D's Autodesk.Civil.ApplicationServices.CivilDocument (see stubs/Civil3D): the Civil 3D objects of one
-// drawing.
+// Stand-in for Civil 3D's Autodesk.Civil.ApplicationServices.CivilDocument (see stubs/Civil3D): the Civil 3D side of one
+// drawing: its alignments and surfaces, and the state of the corridor being built.
 using System.Linq;
 using Autodesk.AutoCAD.DatabaseServices;
-using Autodesk.Civil.DatabaseServices;
+using Autodesk.Civil.Runtime;
 
 namespace Autodesk.Civil.ApplicationServices
 {
-    public sealed class CivilDocument
+    public class CivilDocument
     {
-        private readonly Database database;
-
         internal CivilDocument(Database database)
         {
-            this.database = database;
+            Database = database;
         }
 
-        /// <summary>The alignments (surfaces) of the drawing's model space, in drawing order.</summary>
-        public ObjectIdCollection GetAlignmentIds() => Ids<Alignment>();
+        internal Database Database { get; }
 
-        public ObjectIdCollection GetSurfaceIds() => Ids<Surface>();
+        public CorridorState CorridorState { get; internal set; } = new CorridorState();
 
-        private ObjectIdCollection Ids<T>()
+        public ObjectIdCollection GetAlignmentIds() => IdsOf<Autodesk.Civil.DatabaseServices.Alignment>();
+
+        public ObjectIdCollection GetSurfaceIds() => IdsOf<Autodesk.Civil.DatabaseServices.Surface>();
+
+        private ObjectIdCollection IdsOf<T>()
         {
-            using (Transaction tr = database.TransactionManager.StartTransaction())
+            var ids = new ObjectIdCollection();
+            using (Transaction tr = Database.TransactionManager.StartTransaction())
             {
-                var space = (BlockTableRecord)tr.GetObject(database.CurrentSpaceId, OpenMode.ForRead);
-                var ids = new ObjectIdCollection(space.Cast<ObjectId>().Where(id => tr.GetObject(id, OpenMode.ForRead) is T).ToArray());
+                var space = (BlockTableRecord)tr.GetObject(((BlockTable)tr.GetObject(Database.BlockTableId, OpenMode.ForRead))[BlockTableRecord.ModelSpace], OpenMode.ForRead);
+                foreach (ObjectId id in space)
+                    if (tr.GetObject(id, OpenMode.ForRead) is T) ids.Add(id);
                 tr.Commit();
-                return ids;
             }
+            return ids;
         }
     }
 }

@@ -5,9 +5,8 @@ using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 
 using SybeTraAppUtils.Conversion;
-using SybeTraAppUtils.Collection;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

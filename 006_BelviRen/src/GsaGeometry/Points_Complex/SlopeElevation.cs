@@ -5,12 +5,11 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows;
 using SybeTraAppUtils.Conversion;
-using SybeTraAppUtils.Math;
 using SybeTraAppUtils;
 using SybeTraAppUtils.Extensions;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 #endregion
 

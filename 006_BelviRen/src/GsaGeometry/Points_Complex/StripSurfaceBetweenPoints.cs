@@ -6,10 +6,9 @@ using System.Windows;
 
 using CdRtAppUtils.Conversion;
 using BelviRen.Enumerations;
-using BelviRen.Geometry;
 using BelviRen.SaGeometryBase;
 using BelviRen.Utilities;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {
