@@ -144,7 +144,7 @@ namespace Host
             }
         }
 
-        private static void Append(Entity entity)
+        internal static void Append(Entity entity)
         {
             using (Transaction tr = Doc.TransactionManager.StartTransaction())
             {

@@ -292,23 +292,14 @@ namespace Host
             Append(new BlockReference(at, block) { Rotation = rotation.Value * Math.PI / 180 });
         }
 
+        private static void Append(Entity entity) => BuiltInCommands.Append(entity);
+
         private static Polyline Closed(IEnumerable<Point3d> points)
         {
             var pline = new Polyline { Closed = true };
             foreach (Point3d p in points) pline.AddVertexAt(pline.NumberOfVertices, new Point2d(p.X, p.Y), 0, 0, 0);
             pline.Elevation = points.First().Z;
             return pline;
-        }
-
-        private static void Append(Entity entity)
-        {
-            using (Transaction tr = Doc.TransactionManager.StartTransaction())
-            {
-                var space = (BlockTableRecord)tr.GetObject(Doc.Database.CurrentSpaceId, OpenMode.ForWrite);
-                space.AppendEntity(entity);
-                tr.AddNewlyCreatedDBObject(entity, true);
-                tr.Commit();
-            }
         }
     }
 }
