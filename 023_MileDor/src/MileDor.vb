@@ -168,7 +168,7 @@ Public Class MileDor
 
         ' Try-Catch block for reading parameters
         Try
-            pointCodeFlowLine = drawStringParameters.Value("PointCodeFlowline")
+            pointCodeFlowLine = drawStringParameters.Value("PointCodeFlowLine")
         Catch ex As Exception
             pointCodeFlowLine = PointCodeFlowLineDefault
         End Try
@@ -289,9 +289,9 @@ Public Class MileDor
         Dim points(4) As Autodesk.Civil.DatabaseServices.Point
         Dim links(4) As Autodesk.Civil.DatabaseServices.Link
 
-        ' The curb uses all five slots as a closed ring of links. The base fills only four.
+        ' The curb uses all five slots as a closed ring of links. The base ring has four.
         Dim basePoints(4) As Autodesk.Civil.DatabaseServices.Point
-        Dim baseLinks(4) As Autodesk.Civil.DatabaseServices.Link
+        Dim baseLinks(3) As Autodesk.Civil.DatabaseServices.Link
 
         ' Starting point of the curb
         If Not insertionPoint = 1 Then
