@@ -440,6 +440,7 @@ Public Class DallaVikTypeRA
         ' Registers the inputs with their defaults. Side is always registered as 0 and
         ' AdjLaneSlope as 0.0.
         ParamsLong.Add("Side", 0)
+        ParamsLong.Add("InsertionPoint", InsertionPointDefault)
         ' Reads through the property, so the currently stored value is used, or 0 when none can be
         ' read.
         ParamsLong.Add("SuperElevationType", SuperElevationType)

@@ -182,7 +182,8 @@ namespace Autodesk.Civil.DatabaseServices
 
         private static IEnumerable<IParam> Outputs(CorridorState state) =>
             state.ParamsLong.Cast<IParam>().Concat(state.ParamsDouble).Concat(state.ParamsString).Concat(state.ParamsBool)
-                .Where(p => p.Access == ParamAccessType.Output || p.Access == ParamAccessType.InputAndOutput || p.Access == ParamAccessType.DisplayOnly);
+                .Where(p => p.Access == ParamAccessType.Output || p.Access == ParamAccessType.InputAndOutput || p.Access == ParamAccessType.DisplayOnly ||
+                            p.Access == ParamAccessType.ReadOnly);
 
         protected override void WriteTo(DrawingFiler filer)
         {
