@@ -14,9 +14,9 @@ Public Class SybeRel
     Const IncludeCapDefault As Integer = 0
     Const IncludeSheetWallDefault As Integer = 0
     ''' <summary>
-    ''' Lengths are in feet, so 5/12 is 5 inches.
+    ''' Lengths are in feet: the wall stands 5 feet, above the 8/3 of the barrier.
     ''' </summary>
-    Const WallHeightDefault As Double = 5 / 12 ' default wall height
+    Const WallHeightDefault As Double = 5 ' default wall height
     Const WallTopThicknessDefault As Double = 31.0 / 48 ' default distance from wall face to top edge of cap
     Const FootingDepthDefault As Double = 1.5
     Const CapTopThicknessDefault As Double = 5 / 12 ' default top thickness of cap (5")
@@ -422,12 +422,11 @@ Public Class SybeRel
                 pilePoints(2) = corridorPoints.Add(pilePoints(1).Offset, points(1).Elevation - attachedWallPenetration, FormatCodes(attachedWallPointCode, ","))
                 pilePoints(3) = corridorPoints.Add(pilePoints(0).Offset, pilePoints(2).Elevation, FormatCodes(attachedWallPointCode, ","))
 
-                ' These codes go in without FormatCodes. The default attached wall link code is an
-                ' empty string.
+                ' The default attached wall link code is an empty string, which adds no code.
                 pileLinks(0) = corridorLinks.Add(pilePoints(0), pilePoints(1), attachedWallLinkCode)
                 pileLinks(1) = corridorLinks.Add(pilePoints(1), pilePoints(2), attachedWallLinkCode)
                 ' Only the lowest pile link gets the bottom code.
-                pileLinks(2) = corridorLinks.Add(pilePoints(2), pilePoints(3), attachedWallLinkCode & "," & bottomLinkCode)
+                pileLinks(2) = corridorLinks.Add(pilePoints(2), pilePoints(3), FormatCodes(attachedWallLinkCode & "," & bottomLinkCode, ","))
                 pileLinks(3) = corridorLinks.Add(pilePoints(3), pilePoints(0), attachedWallLinkCode)
 
                 corridorShapes.Add(pileLinks, attachedWallShapeCode)
