@@ -432,8 +432,8 @@ Public Class ZalbeTra
 
                     FLinks(0) = curLinks.Add(FPts(0), FPts(1), FDOTSAUtilities.FormatCodes(FootingLinkCode, ","))
                     FLinks(1) = curLinks.Add(FPts(1), FPts(2), FDOTSAUtilities.FormatCodes(FootingLinkCode, ","))
-                    FLinks(2) = curLinks.Add(FPts(2), FPts(3), FDOTSAUtilities.FormatCodes(FootingLinkCode & "," & CodesSpecific.Codes.Datum.Code, ","))
-                    FLinks(3) = curLinks.Add(FPts(3), FPts(4), FDOTSAUtilities.FormatCodes(FootingLinkCode, ","))
+                    FLinks(2) = curLinks.Add(FPts(2), FPts(3), FDOTSAUtilities.FormatCodes(FootingLinkCode, ","))
+                    FLinks(3) = curLinks.Add(FPts(3), FPts(4), FDOTSAUtilities.FormatCodes(FootingLinkCode & "," & CodesSpecific.Codes.Datum.Code, ","))
                     FLinks(4) = curLinks.Add(FPts(4), FPts(5), FDOTSAUtilities.FormatCodes(FootingLinkCode, ","))
                     FLinks(5) = curLinks.Add(FPts(5), FPts(6), FDOTSAUtilities.FormatCodes(FootingLinkCode, ","))
                     FLinks(6) = curLinks.Add(FPts(6), FPts(7), FDOTSAUtilities.FormatCodes(FootingLinkCode, ","))
