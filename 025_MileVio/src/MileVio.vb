@@ -572,7 +572,7 @@ Public Class MileVio
                     'EndFSlope BOffBWidth
                     'Removed because FSlope/FWidth is not see afterwards
                     ITWOff = BSWKOffset - SidewalkWidth * sideNormalizer
-                    ITWEle = InsideSlope * Math.Abs(BSWKOffset - SidewalkWidth)
+                    ITWEle = InsideSlope * Math.Abs(BSWKOffset - SidewalkWidth * sideNormalizer)
                     SWOff = BSWKOffset - (BSWKOffset - sideNormalizer * SidewalkWidth)
                     SWEle = SidewalkSlope * Math.Abs(SidewalkWidth)
                 End If
