@@ -66,6 +66,40 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return segments;
         }
 
+        /// <summary>An open polyline of one piece extends like its line or arc; longer ones are not extended.</summary>
+        internal override bool Extendable => !Closed && Segments().Count == 1;
+
+        /// <summary>
+        /// The polyline moved sideways by the distance: positive to the right of its direction (first vertex to last),
+        /// negative to the left. Each piece is moved square to itself (arcs keep their centre and bulge); two straight
+        /// pieces meet again where their moved lines cross. One new polyline, in no database.
+        /// </summary>
+        public DBObjectCollection GetOffsetCurves(double offsetDist)
+        {
+            IList<Segment> segments = Segments();
+            var result = new Polyline { Elevation = Elevation, Closed = Closed };
+            for (int i = 0; i < vertices.Count; i++)
+            {
+                int before = i > 0 ? i - 1 : Closed ? segments.Count - 1 : -1, after = i < segments.Count ? i : -1;
+                Point3d at = after >= 0 ? Shifted(segments[after], 0, offsetDist) : Shifted(segments[before], 1, offsetDist);
+                if (before >= 0 && after >= 0 && segments[before] is LineSegment && segments[after] is LineSegment)
+                {
+                    List<Point3d> corner = Segment.Intersections(
+                        new LineSegment(Shifted(segments[before], 0, offsetDist), Shifted(segments[before], 1, offsetDist)), true,
+                        new LineSegment(at, Shifted(segments[after], 1, offsetDist)), true);
+                    if (corner.Count == 1) at = corner[0];
+                }
+                result.AddVertexAt(i, new Point2d(at.X, at.Y), vertices[i].Bulge, vertices[i].StartWidth, vertices[i].EndWidth);
+            }
+            return new DBObjectCollection { result };
+        }
+
+        private static Point3d Shifted(Segment segment, double t, double distance)
+        {
+            Vector3d d = segment.DerivativeAt(t);
+            return d.Length == 0 ? segment.PointAt(t) : segment.PointAt(t) + new Vector3d(d.Y, -d.X, 0) / d.Length * distance;
+        }
+
         private Segment SegmentFrom(Vertex from, Vertex to) =>
             Segment.FromBulge(new Point3d(from.Point.X, from.Point.Y, Elevation), new Point3d(to.Point.X, to.Point.Y, Elevation), from.Bulge);
 
