@@ -44,7 +44,7 @@ namespace Host
             int count = 0;
             foreach (Type type in commandClasses.Length > 0 ? commandClasses : types)
                 foreach (MethodInfo method in type.GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static | BindingFlags.Instance | BindingFlags.DeclaredOnly))
-                    foreach (CommandMethodAttribute command in method.GetCustomAttributes<CommandMethodAttribute>())
+                    foreach (CommandMethodAttribute command in CommandsOf(method))
                     {
                         MethodInfo m = method;
                         Utils.AddCommand(command.GroupName, command.GlobalName, command.LocalizedNameId ?? command.GlobalName, command.Flags, () => Invoke(m));
@@ -55,6 +55,19 @@ namespace Host
             Type appType = assembly.GetCustomAttribute<ExtensionApplicationAttribute>()?.Type ??
                            types.FirstOrDefault(t => typeof(IExtensionApplication).IsAssignableFrom(t) && !t.IsAbstract && !t.IsInterface);
             if (appType != null) ((IExtensionApplication)Activator.CreateInstance(appType, true)).Initialize();
+        }
+
+        /// <summary>A method whose signature names a type Mono lacks (WPF's) can't be read here; it is no command.</summary>
+        private static CommandMethodAttribute[] CommandsOf(MethodInfo method)
+        {
+            try
+            {
+                return method.GetCustomAttributes<CommandMethodAttribute>().ToArray();
+            }
+            catch (FileNotFoundException)
+            {
+                return new CommandMethodAttribute[0];
+            }
         }
 
         private static void Invoke(MethodInfo method)

@@ -31,9 +31,9 @@ public static class Active
     /// <summary>
     /// Returns the current document
     /// </summary>
-    public static Document Document => Application.DocumentManager.MdiActiveDocument;
+    public static Document Document => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
 
-    public static DocumentCollection DocumentManager => Application.DocumentManager;
+    public static DocumentCollection DocumentManager => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager;
 
     /// <summary>
     /// Returns the current database

@@ -365,7 +365,7 @@ namespace Common
                         alignment.Highlight();
                         tr.Commit();
 #if DEBUG
-                        Active.WriteMessage("PromptUserForAlignment: " +
+                        Active.InfoMessage("PromptUserForAlignment: " +
                                             alignment.Name +
                                             " was found in database and selected by user.");
 #endif

@@ -191,7 +191,7 @@ public class Block
     /// </summary>
     private bool SetXData(ResultBuffer rb)
     {
-        ArgumentNullException.ThrowIfNull(rb);
+        if (rb == null) throw new ArgumentNullException(nameof(rb));
         // Throws rather than returning false so a block without attributes is never placed
         // untagged.
         if (payitem?.attributes == null)

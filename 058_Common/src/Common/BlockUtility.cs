@@ -490,17 +490,19 @@ namespace Common
             return block;
         }
 
-        public static bool IsBlockDrawable(Block block, bool isEnabled)
+        public static bool IsBlockDrawable(Block block, bool isEnabled = true, bool verbose = false)
         {
             // Tell view model if we should enable place button for this block
-            if (block == null) return false;
-            if (!isEnabled) return false;
-            if (string.IsNullOrWhiteSpace(block.Name)) return false;
+            string reason = null;
+            if (block == null) reason = "no block";
+            else if (!isEnabled) reason = "disabled";
+            else if (string.IsNullOrWhiteSpace(block.Name)) reason = "block has no name";
             // This reads payitem itself without a null check, so a Block must always carry a pay
             // item.
-            if (block.payitem.attributes == null) return false;
+            else if (block.payitem.attributes == null) reason = "block has no pay item attributes";
 
-            return true;
+            if (reason != null && verbose) LoggerUtility.Log("IsBlockDrawable: " + reason);
+            return reason == null;
         }
 
         /// <summary>

@@ -4,7 +4,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using System.ComponentModel;
-using PlaceBlockGroupCore.Common;
+using Common;
 using System.Linq;
 
 namespace PlaceBlockGroupCore

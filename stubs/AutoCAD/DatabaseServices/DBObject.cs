@@ -20,6 +20,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(this);
         public Handle Handle => new Handle(HandleValue);
+        public ObjectId Id => ObjectId;
         public ObjectId OwnerId { get; internal set; }
         public ObjectId ExtensionDictionary { get; internal set; }
         public bool IsErased { get; internal set; }

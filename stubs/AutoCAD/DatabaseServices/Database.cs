@@ -37,6 +37,50 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId RegAppTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
+        /// <summary>The ACAD_GROUP dictionary of the named objects (made when first asked for).</summary>
+        public ObjectId GroupDictionaryId => NamedDictionary("ACAD_GROUP");
+
+        /// <summary>The ACAD_MLEADERSTYLE dictionary of the named objects (made when first asked for).</summary>
+        public ObjectId MLeaderStyleDictionaryId => NamedDictionary("ACAD_MLEADERSTYLE");
+
+        private ObjectId NamedDictionary(string key)
+        {
+            var named = (DBDictionary)NamedObjectsDictionaryId.Target;
+            return named.Contains(key) ? named.GetAt(key) : named.SetAt(key, new DBDictionary());
+        }
+
+        /// <summary>Copies block definitions (with their entities) from this drawing into the block table owner of
+        /// another; a name already there is replaced in place (its references stay) or, with Ignore, kept.</summary>
+        public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
+        {
+            var table = (BlockTable)id.Target;
+            foreach (ObjectId sourceId in identifiers)
+            {
+                var source = (BlockTableRecord)sourceId.Target;
+                BlockTableRecord target;
+                if (table.Has(source.Name))
+                {
+                    target = (BlockTableRecord)table[source.Name].Target;
+                    mapping.Add(sourceId, target.ObjectId);
+                    if (cloning == DuplicateRecordCloning.Ignore) continue;
+                    foreach (ObjectId old in target) old.Target.IsErased = true;
+                }
+                else
+                {
+                    target = new BlockTableRecord { Name = source.Name };
+                    table.Add(target);
+                    mapping.Add(sourceId, target.ObjectId);
+                }
+                target.Origin = source.Origin;
+                target.Comments = source.Comments;
+                foreach (ObjectId entityId in source)
+                {
+                    var copy = (Entity)entityId.Target.Clone();
+                    mapping.Add(entityId, target.AppendEntity(copy));
+                }
+            }
+        }
+
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
 
         public ObjectId Clayer

@@ -92,7 +92,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>The straight and circular pieces of a curve (none for other entities).</summary>
-        internal virtual IList<Segment> Segments() => new Segment[0];
+        internal virtual IList<Segment> Segments() => PathCurve?.Segments() ?? new Segment[0];
+
+        /// <summary>For kinds outside this assembly (Civil 3D's alignments): a curve whose pieces this entity has.</summary>
+        protected virtual Curve PathCurve => null;
 
         /// <summary>May the segments be extended (a line to an infinite line, an arc to its circle)?</summary>
         internal virtual bool Extendable => false;
@@ -109,6 +112,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public void IntersectWith(Entity entityPointer, Intersect intersectType, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
             IntersectWith(entityPointer, intersectType, points, IntPtr.Zero, IntPtr.Zero);
+
+        /// <summary>The stand-in has no screen to highlight on; the state is kept.</summary>
+        public bool IsHighlighted { get; private set; }
+
+        public void Highlight() => IsHighlighted = true;
+
+        public void Unhighlight() => IsHighlighted = false;
 
         internal override short TraitColor(short inherited) => Color.IsByColor ? inherited : Color.ColorIndex;
 

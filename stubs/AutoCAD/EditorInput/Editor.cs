@@ -33,6 +33,9 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public void UpdateScreen() { }
 
+        /// <summary>Raised while the cursor moves in a point prompt; the stand-in has no cursor and never raises it.</summary>
+        public event PointMonitorEventHandler PointMonitor;
+
         /// <summary>Runs a command now: the name, then its inputs (points, numbers, ids, text; "" is Enter).</summary>
         public void Command(params object[] parameter)
         {
@@ -240,8 +243,13 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptSelectionResult SelectAll(SelectionFilter filter) =>
             Selected(SpaceEntities().Where(e => filter == null || filter.Matches(e)));
 
-        /// <summary>No entities are picked ahead of a command in a script.</summary>
-        public PromptSelectionResult SelectImplied() => new PromptSelectionResult(PromptStatus.Error, null, null);
+        private ObjectId[] implied = new ObjectId[0];
+
+        /// <summary>What SetImpliedSelection left picked (a script picks nothing ahead of a command).</summary>
+        public PromptSelectionResult SelectImplied() =>
+            implied.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null, null) : new PromptSelectionResult(PromptStatus.OK, null, new SelectionSet(implied.ToList()));
+
+        public void SetImpliedSelection(ObjectId[] selectedObjects) => implied = selectedObjects.Where(id => !id.IsNull && !id.IsErased).ToArray();
 
         private static PromptSelectionResult Selected(IEnumerable<Entity> entities)
         {

@@ -15,6 +15,8 @@ namespace Autodesk.Civil.ApplicationServices
 
         internal Database Database { get; }
 
+        public Autodesk.Civil.DatabaseServices.Styles.StylesRoot Styles { get; } = new Autodesk.Civil.DatabaseServices.Styles.StylesRoot();
+
         public CorridorState CorridorState { get; internal set; } = new CorridorState();
 
         public ObjectIdCollection GetAlignmentIds() => IdsOf<Autodesk.Civil.DatabaseServices.Alignment>();

@@ -244,9 +244,9 @@ namespace PlaceBlockGroupCore.Forms
         {
             string raw = namespaceId.ToString("N") + ":" + (value ?? string.Empty);
 
-            byte[] hash = SHA256.HashData(Encoding.UTF8.GetBytes(raw));
-            Span<byte> bytes = stackalloc byte[16];
-            hash.AsSpan(0, 16).CopyTo(bytes);
+            byte[] hash = SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(raw));
+            byte[] bytes = new byte[16];
+            Array.Copy(hash, bytes, 16);
 
             // RFC 4122 version 5-style GUID
             bytes[7] = (byte)((bytes[7] & 0x0F) | (5 << 4));

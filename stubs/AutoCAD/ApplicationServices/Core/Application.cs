@@ -11,10 +11,16 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         private static readonly Dictionary<string, object> sessionVariables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
         {
             ["CMDECHO"] = (short)1,
-            ["FILEDIA"] = (short)1
+            ["FILEDIA"] = (short)1,
+            ["COLORTHEME"] = (short)1
         };
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
+
+        public static event SystemVariableChangedEventHandler SystemVariableChanged;
+
+        /// <summary>Shows a WPF window modally (Mono has no WPF: only on Windows).</summary>
+        public static bool? ShowModalWindow(System.Windows.Window formToShow) => formToShow.ShowDialog();
 
         public static object GetSystemVariable(string name)
         {
@@ -27,7 +33,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             Dictionary<string, object> variables = Owner(name);
             if (variables == null) throw new Runtime.Exception(ErrorStatus.InvalidInput, "unknown system variable " + name);
-            variables[name] = Convert.ChangeType(value, variables[name].GetType(), System.Globalization.CultureInfo.InvariantCulture);
+            object old = variables[name];
+            variables[name] = Convert.ChangeType(value, old.GetType(), System.Globalization.CultureInfo.InvariantCulture);
+            SystemVariableChanged?.Invoke(null, new SystemVariableChangedEventArgs(name, !Equals(old, variables[name])));
         }
 
         private static Dictionary<string, object> Owner(string name)

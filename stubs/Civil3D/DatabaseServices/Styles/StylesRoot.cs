@@ -1,0 +1,8 @@
+// Stand-in for Civil 3D's Autodesk.Civil.DatabaseServices.Styles.StylesRoot (see stubs/Civil3D): a drawing's styles.
+namespace Autodesk.Civil.DatabaseServices.Styles
+{
+    public class StylesRoot
+    {
+        public LabelStylesRoot LabelStyles { get; } = new LabelStylesRoot();
+    }
+}
