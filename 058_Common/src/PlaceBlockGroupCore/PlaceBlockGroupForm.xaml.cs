@@ -2288,7 +2288,7 @@ namespace PlaceBlockGroupCore
 					return;
 				}	
                 // Store begin point from station
-                BeginPointC3D.Tag = selAlignment.GetPointAtDist(parsedStation);
+                BeginPointC3D.Tag = selAlignment.GetPointAtDist(parsedStation - selAlignment.StartingStation);
                 // The Tag holds the point DrawPattern uses; the text is rewritten in the station
                 // format.
                 PlaceBlockGroupCore.Properties.Settings.Default.userBeginPoint = Common.AlignmentUtility.FormatStationPoint(selAlignment, parsedStation);
@@ -2327,7 +2327,7 @@ namespace PlaceBlockGroupCore
 					return;
 				}
                 // Store end point from station
-				EndPointC3D.Tag = selAlignment.GetPointAtDist(parsedStation);
+				EndPointC3D.Tag = selAlignment.GetPointAtDist(parsedStation - selAlignment.StartingStation);
                 // The Tag holds the point DrawPattern uses; the text is rewritten in the station
                 // format.
                 PlaceBlockGroupCore.Properties.Settings.Default.userEndPoint = Common.AlignmentUtility.FormatStationPoint(selAlignment, parsedStation);                
