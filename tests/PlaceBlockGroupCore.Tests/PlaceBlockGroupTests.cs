@@ -95,5 +95,24 @@ namespace PlaceBlockGroupCore.Tests
             Assert.Contains("xdata app=AeccUiQTOEntityPayItemData", list);
             Assert.Contains("STOP", list);
         }
+    
+        // Path 0,0 -> 60,0 -> 60,40 (100 long), spacing 30, begin buffer 10, angle 30 degrees, side picked to the right.
+        [Theory]
+        [InlineData("Even", "Perpendicular", "SIGNPOST@5,0 r-180 | SIGNPOST@35,0 r-180 | SIGNPOST@60,5 r-90 | SIGNPOST@60,35 r-90")]
+        [InlineData("Max Spacing", "Perpendicular", "SIGNPOST@10,0 r-180 | SIGNPOST@40,0 r-180 | SIGNPOST@60,10 r-90")]
+        [InlineData("Once", "Perpendicular", "SIGNPOST@30,0 r-180")]
+        [InlineData("End Points", "Perpendicular", "SIGNPOST@0,0 r-180 | SIGNPOST@60,40 r-90")]
+        [InlineData("Each Vertex", "Perpendicular", "SIGNPOST@0,0 r-180 | SIGNPOST@60,0 r-180 | SIGNPOST@60,40 r-90")]
+        [InlineData("End Points", "Absolute", "SIGNPOST@0,0 r30 | SIGNPOST@60,40 r30")]
+        [InlineData("End Points", "Relative", "SIGNPOST@0,0 r-60 | SIGNPOST@60,40 r30")]
+        public void EachSpacingStyleAndAngleTypePlacesWhereItShould(string style, string angle, string expected)
+        {
+            Session session = Start();
+            Settings.Default.userSpacing = 30;
+            Settings.Default.userAngle = 30;
+            Settings.Default.userBeginBuffer = 10;
+            string list = Place(session, style, angle);
+            Assert.Equal(expected, string.Join(" | ", Positions(list)));
+        }
     }
 }

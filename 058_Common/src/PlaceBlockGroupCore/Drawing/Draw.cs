@@ -708,12 +708,11 @@ namespace PlaceBlockGroupCore.Drawing
 
                 Autodesk.AutoCAD.Geometry.Point3d wp = vars.curve.GetPointAtDist(vars.distance);
 
-                context.SpacingAmount = GetEvenSpaceBetweenBlocks(vars.curve.GetDistAtPoint(vars.ep));
+                context.SpacingAmount = GetEvenSpaceBetweenBlocks(vars.curve.GetDistAtPoint(vars.ep) - vars.curve.GetDistAtPoint(vars.sp));
 
-                // In reverse the length is measured to the start point, and the step is negated so
-                // the distance decreases.
+                // In reverse the step is negated so the distance decreases.
                 if (Direction.Equals("-"))
-                    context.SpacingAmount = -1.0 * GetEvenSpaceBetweenBlocks(vars.curve.GetDistAtPoint(vars.sp));
+                    context.SpacingAmount = -1.0 * GetEvenSpaceBetweenBlocks(vars.curve.GetDistAtPoint(vars.sp) - vars.curve.GetDistAtPoint(vars.ep));
 
                 double prevDistance = 0;
                 bool flag = true;
