@@ -47,7 +47,18 @@ public class Block
     /// </summary>
     public string LibraryFilePath { get; set; }
 
+    [System.Xml.Serialization.XmlIgnore]
     public Scale3d Scale { get; set; }
+
+    /// <summary>
+    /// Scale in the pattern XML: Scale3d's parts are read-only, so XmlSerializer can't read it back.
+    /// </summary>
+    [System.Xml.Serialization.XmlElement("Scale")]
+    public double[] ScaleXYZ
+    {
+        get => new[] { Scale.X, Scale.Y, Scale.Z };
+        set => Scale = value != null && value.Length == 3 ? new Scale3d(value[0], value[1], value[2]) : new Scale3d(1.0);
+    }
 
     public bool IsStandardBlock { get; set; }
 

@@ -61,8 +61,8 @@ namespace PlaceBlockGroupCore
         public bool DownstreamCellEnableState { get; set; }
 
         /// <summary>
-        /// Written as an attribute; a file that carries no version value at all is still read as
-        /// the current format.
+        /// Written as an attribute; a file that carries no version value at all is read as a
+        /// legacy (PatternOld) file.
         /// </summary>
         [XmlAttribute]
         public int FileFormatVersion { get; set; } = 1;
@@ -81,7 +81,7 @@ namespace PlaceBlockGroupCore
 
             // Only an enabled standard upstream block takes the settings values; custom or
             // disabled blocks keep the Offset and Spacing they already had.
-            if (UpstreamBlock.IsStandardBlock && UpstreamCellEnableState)
+            if (UpstreamBlock != null && UpstreamBlock.IsStandardBlock && UpstreamCellEnableState)
             {
                 // "F4" gives four decimal places, for example 2.5 becomes "2.5000", formatted with
                 // the current culture.
@@ -101,7 +101,7 @@ namespace PlaceBlockGroupCore
             this.DownstreamBlock = context.DownstreamBlock;
             this.DownstreamCellEnableState = context.DownstreamEnableState;
 
-            if (DownstreamBlock.IsStandardBlock && DownstreamCellEnableState)
+            if (DownstreamBlock != null && DownstreamBlock.IsStandardBlock && DownstreamCellEnableState)
             {
                 this.DownstreamBlock.Offset = DownstreamOffset.ToString("F4");
                 this.DownstreamBlock.Spacing = DownstreamSpacing.ToString("F4");
@@ -160,8 +160,8 @@ namespace PlaceBlockGroupCore
 
                 using (TextReader Reader = new StreamReader(path))
                 {
-                    // Versions 1 and up, including an absent or unparsable version, read as
-                    // Pattern; only -1 (root not named Pattern) takes the legacy path.
+                    // Versions 1 and up, including an unparsable version, read as Pattern; -1 (root
+                    // not named Pattern, or no version at all) takes the legacy path.
                     if (version > 0)
                     {
                         var x = new XmlSerializer(typeof(Pattern));
@@ -187,8 +187,8 @@ namespace PlaceBlockGroupCore
         }
 
         /// <summary>
-        /// Returns -1 when the root element is not named "Pattern", the version from the attribute
-        /// or else a child element, and 1 when neither holds an integer.
+        /// Returns -1 when the root element is not named "Pattern" or carries no version (legacy files share
+        /// the root name), the version from the attribute or else a child element, and 1 when it is not an integer.
         /// </summary>
         private static int GetPatternFileVersion(string path)
         {
@@ -201,6 +201,9 @@ namespace PlaceBlockGroupCore
 
             string? rawVersion = patternElement.Attribute(nameof(FileFormatVersion))?.Value
                 ?? patternElement.Element(nameof(FileFormatVersion))?.Value;
+
+            if (rawVersion == null)
+                return -1;
 
             return int.TryParse(rawVersion, out int version) ? version : 1;
         }
