@@ -1,6 +1,6 @@
 // Test helper: the palette is WPF, which Mono lacks, so these commands do what its buttons do, through the same plain
 // classes and in the same order (PlaceBlockGroupForm: Browse*Cell, ButtonSelectEntityDWG, alignment and station boxes,
-// ButtonPlacePattern -> DrawPattern). NETLOAD this DLL in the host to try the placement from a script.
+// ButtonPlacePattern -> DrawPattern, Save/Load Pattern, Edit, Update). NETLOAD this DLL in the host to try them from a script.
 using System;
 using System.Collections.Generic;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -19,6 +19,8 @@ namespace PlaceBlockGroupCore.Tests
         public static Curve Path;
         public static Point3d? Begin, End;
         public static Alignment SelectedAlignment;
+        public static Point3d? UpdatePoint;
+        public static string MatchedGroupNumber = "";
 
         /// <summary>PBGSET: a setting by name, then its value (what the palette's boxes write).</summary>
         [CommandMethod("PBGSET")]
@@ -82,15 +84,22 @@ namespace PlaceBlockGroupCore.Tests
 
         /// <summary>PBGPLACE: Place Pattern.</summary>
         [CommandMethod("PBGPLACE")]
-        public static void Place()
+        public static void PlacePattern() => Place(false);
+
+        public static void Place(bool fromUpdate)
         {
             if (!DrawPatternUtility.TryValidateDrawableCurve(Path, out string _, out string error))
             {
                 Active.InfoMessage(error);
                 return;
             }
-            PromptPointResult side = Active.Editor.GetPoint("\n Specify point on side to offset.");
-            if (side.Status != PromptStatus.OK) return;
+            Point3d sidePoint = UpdatePoint ?? Point3d.Origin;
+            if (!fromUpdate || Settings.Default.userSelectSide)
+            {
+                PromptPointResult side = Active.Editor.GetPoint("\n Specify point on side to offset.");
+                if (side.Status != PromptStatus.OK) return;
+                sidePoint = side.Value;
+            }
 
             string groupNumber = "G" + Guid.NewGuid().ToString("N").Substring(0, 8);
             Common.Block Prepare(string position, double offset, double spacing, string field, bool enabled)
@@ -119,12 +128,103 @@ namespace PlaceBlockGroupCore.Tests
                 DownstreamBlock = downstream,
                 BeginPoint = Begin ?? Path.StartPoint,
                 EndPoint = End ?? Path.EndPoint,
-                SideOfCurveSelectedPoint = side.Value,
+                SideOfCurveSelectedPoint = sidePoint,
+                UpstreamStateEnabled = s.userEnableUpstreamCell,
+                DownstreamStateEnabled = s.userEnableDownstreamCell,
                 IsCenterDrawable = Common.BlockUtility.IsBlockDrawable(center, verbose: true),
                 IsUpstreamDrawable = Common.BlockUtility.IsBlockDrawable(upstream, verbose: true),
                 IsDownstreamDrawable = Common.BlockUtility.IsBlockDrawable(downstream, verbose: true)
             };
             new Draw(context).Execute();
+        }
+
+        /// <summary>PBGSAVE: Save Pattern (a file dialog asks where).</summary>
+        [CommandMethod("PBGSAVE")]
+        public static void SavePattern()
+        {
+            Settings s = Settings.Default;
+            Cells.TryGetValue("Upstream", out Common.Block upstream);
+            Cells.TryGetValue("Downstream", out Common.Block downstream);
+            var pattern = new Pattern(new PatternContext
+            {
+                UpstreamBlock = s.userEnableUpstreamCell ? upstream : null,
+                UpstreamEnableState = s.userEnableUpstreamCell,
+                CenterBlock = Cells["Center"],
+                DownstreamBlock = s.userEnableDownstreamCell ? downstream : null,
+                DownstreamEnableState = s.userEnableDownstreamCell
+            });
+            Active.InfoMessage("Save Pattern: " + pattern.Save());
+        }
+
+        /// <summary>PBGOPEN: Load Pattern (a file dialog asks which), filling the cells and their settings.</summary>
+        [CommandMethod("PBGOPEN")]
+        public static void OpenPattern()
+        {
+            UIUtility.Status status = Pattern.Open(out Pattern pattern);
+            Active.InfoMessage("Load Pattern: " + status);
+            if (pattern?.CenterBlock == null) return;
+            Settings.Default.userEnableUpstreamCell = pattern.UpstreamCellEnableState;
+            Settings.Default.userEnableDownstreamCell = pattern.DownstreamCellEnableState;
+            Load("Center", pattern.CenterBlock);
+            if (pattern.UpstreamCellEnableState) Load("Upstream", pattern.UpstreamBlock);
+            if (pattern.DownstreamCellEnableState) Load("Downstream", pattern.DownstreamBlock);
+        }
+
+        /// <summary>What the standard block loaders keep of a block from a pattern or a placed group.</summary>
+        private static void Load(string position, Common.Block block)
+        {
+            if (block == null) return;
+            Cells[position] = block;
+            Settings.Default[position + "BlockType"] = "Standard";
+            Settings.Default["user" + position + "Offset"] = double.TryParse(block.Offset, out double offset) ? offset : 0;
+            if (position != "Center") Settings.Default["user" + position + "Spacing"] = double.TryParse(block.Spacing, out double spacing) ? spacing : 0;
+            Settings.Default["user" + position + "Field"] = block.Field ?? "";
+        }
+
+        /// <summary>PBGEDIT: Edit: pick one placed block; its group's blocks fill the cells.</summary>
+        [CommandMethod("PBGEDIT")]
+        public static void Edit()
+        {
+            var options = new PromptEntityOptions("\nSelect one block to edit: ");
+            options.SetRejectMessage("\nSelected object must be a block.");
+            options.AddAllowedClass(typeof(BlockReference), true);
+            PromptEntityResult picked = Active.Editor.GetEntity(options);
+            if (picked.Status != PromptStatus.OK) return;
+
+            UpdatePoint = Common.BlockUtility.GetInsertionPoint(picked.ObjectId, out Point3d insertion) ? insertion : (Point3d?)null;
+            MatchedGroupNumber = Common.BlockUtility.GetXData(picked.ObjectId).TryGetValue("GroupNumber", out string group) ? group : "";
+            Path = null;
+            var loaded = new HashSet<string>();
+            foreach (Common.Block block in Common.BlockUtility.FindAllBlocksInDrawing(MatchedGroupNumber))
+                if (loaded.Add(block.Position)) Load(block.Position, block);
+            Active.InfoMessage("Edit: group " + MatchedGroupNumber);
+        }
+
+        /// <summary>PBGUPDATE: Update: the source curve back from the block's XData, the group erased and placed again.</summary>
+        [CommandMethod("PBGUPDATE")]
+        public static void Update()
+        {
+            if (Path == null)
+            {
+                Common.Block source = Cells["Center"];
+                using (Transaction tr = Active.StartTransaction)
+                {
+                    ObjectId id = Active.Database.GetObjectId(false, new Handle(Convert.ToInt64(source.SourceEntityHandle, 16)), 0);
+                    Path = tr.GetObject(id, OpenMode.ForRead) as Curve;
+                    tr.Commit();
+                }
+            }
+            if (string.IsNullOrWhiteSpace(MatchedGroupNumber)) { Active.InfoMessage("No valid group number found."); return; }
+            using (Transaction tr = Active.StartTransaction)
+            {
+                PromptSelectionResult all = Active.Editor.SelectAll(new SelectionFilter(new[] { new TypedValue((int)DxfCode.ExtendedDataRegAppName, Common.BlockUtility.PeltelinEMX) }));
+                foreach (ObjectId id in all.Value.GetObjectIds())
+                    if (Common.BlockUtility.GetXData(id).TryGetValue("GroupNumber", out string group) && group.Equals(MatchedGroupNumber, StringComparison.OrdinalIgnoreCase))
+                        tr.GetObject(id, OpenMode.ForWrite).Erase();
+                tr.Commit();
+            }
+            Place(UpdatePoint != null);
+            MatchedGroupNumber = "";
         }
     }
 }

@@ -1,9 +1,11 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Text.RegularExpressions;
 using Host;
 using PlaceBlockGroupCore.Properties;
+using System.Windows.Forms;
 using Xunit;
 
 namespace PlaceBlockGroupCore.Tests
@@ -113,6 +115,93 @@ namespace PlaceBlockGroupCore.Tests
             Settings.Default.userBeginBuffer = 10;
             string list = Place(session, style, angle);
             Assert.Equal(expected, string.Join(" | ", Positions(list)));
+        }
+
+        // Answers the file dialog that the commands open with path, as its Save/Open button would (Mono's dialog keeps
+        // the chosen names in fileNames; pressing the button itself needs the main thread, which tests don't run on).
+        private static string WithFileDialog(string path, Func<string> action)
+        {
+            const BindingFlags Private = BindingFlags.NonPublic | BindingFlags.Instance;
+            using (var timer = new Timer { Interval = 100 })
+            {
+                timer.Tick += (o, e) =>
+                {
+                    foreach (Form form in Application.OpenForms.Cast<Form>().ToList())
+                    {
+                        FileDialog dialog = form.GetType().GetFields(Private).Select(f => f.GetValue(form)).OfType<FileDialog>().FirstOrDefault();
+                        if (dialog == null) continue;
+                        typeof(FileDialog).GetField("fileNames", Private).SetValue(dialog, new[] { path });
+                        typeof(FileDialog).GetField("disable_form_closed_event", Private).SetValue(dialog, true);
+                        form.DialogResult = DialogResult.OK;
+                    }
+                };
+                timer.Start();
+                return action();
+            }
+        }
+
+        private static string TempFile() => Path.Combine(Path.GetTempPath(), "pbg-" + Guid.NewGuid().ToString("N") + ".xml");
+
+        [Fact]
+        public void SavedPatternWithADisabledSideOpensAndPlacesTheSameBlocks()
+        {
+            Session session = Start();
+            Settings.Default.userSpacing = 50;
+            Settings.Default.userEnableDownstreamCell = true;
+            Settings.Default.userDownstreamSpacing = 4;
+            session.Run("PBGCELL", "Center", "0700-1-11", "SINGLE POST SIGN", "PBGCELL", "Downstream", "0705-10-1", "DELINEATOR");
+            string file = TempFile();
+
+            string saved = WithFileDialog(file, () => session.Run("PBGSAVE"));
+            PaletteButtons.Cells.Clear();
+            Settings.Default.userDownstreamSpacing = 0;
+            Settings.Default.userEnableDownstreamCell = false;
+            string opened = WithFileDialog(file, () => session.Run("PBGOPEN"));
+            string list = Place(session, "Increment");
+            File.Delete(file);
+
+            Assert.Contains("Save Pattern: Success", saved);
+            Assert.Contains("Load Pattern: Success", opened);
+            Assert.Equal(4, Settings.Default.userDownstreamSpacing);
+            Assert.Equal(new[] { "SIGNPOST@0,0 r-180", "DELINEATOR@4,0 r-180", "SIGNPOST@50,0 r-180", "DELINEATOR@54,0 r-180", "SIGNPOST@60,40 r-90" },
+                Positions(list).Where(p => !p.StartsWith("DELINEATOR@60,44")).ToArray());
+            Assert.Contains("block=SIGNPOST position=0,0,0 rotation=-3.1415926535897931 scale=2,2,2", list);
+        }
+
+        [Fact]
+        public void LegacyPatternFileGoesThroughTheLegacyReader()
+        {
+            Session session = Start();
+            string file = TempFile();
+            File.WriteAllText(file, "<Pattern><CenterBlock><Id>0700-1-11</Id><Name>SIGNPOST</Name><Level>SIGNS</Level></CenterBlock>" +
+                "<CenterOffset>3</CenterOffset><CenterCellLibrary>Signs.dwg</CenterCellLibrary><UpstreamChecked>false</UpstreamChecked></Pattern>");
+
+            string opened = WithFileDialog(file, () => session.Run("PBGOPEN"));
+            File.Delete(file);
+
+            Assert.Contains("Load Pattern: Success", opened);
+            Assert.Equal("SIGNS", PaletteButtons.Cells["Center"].Layer);
+            Assert.Equal(3, Settings.Default.userCenterOffset);
+        }
+
+        [Fact]
+        public void EditAndUpdateReplaceTheWholeGroupWithTheNewSettings()
+        {
+            Session session = Start();
+            Settings.Default.userSpacing = 25;
+            string placed = Place(session, "Increment");
+            string group = Regex.Match(placed, "GroupNumber=(G[0-9a-f]{8})").Groups[1].Value;
+            string handle = Regex.Match(placed, @"BlockReference handle=(\w+)").Groups[1].Value;
+
+            string edited = session.Run("PBGEDIT", handle);
+            Settings.Default.userSpacing = 50;
+            session.Run("PBGUPDATE");
+            string list = session.Run("LIST", "ALL", "");
+
+            Assert.Contains("Edit: group " + group, edited);
+            Assert.Equal(new[] { "SIGNPOST@0,0 r-180", "SIGNPOST@50,0 r-180", "SIGNPOST@60,40 r-90" }, Positions(list));
+            Assert.DoesNotContain(group, list);
+            Assert.Contains("SourceEntityHandle=1F", list);
         }
     }
 }

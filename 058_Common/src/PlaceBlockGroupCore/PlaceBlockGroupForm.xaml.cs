@@ -2061,6 +2061,8 @@ namespace PlaceBlockGroupCore
                     // Point to identify which side of the curve to draw on.
                     SideOfCurveSelectedPoint = sidePoint, 
                     
+                    UpstreamStateEnabled = UpstreamCellEnableState,
+                    DownstreamStateEnabled = DownstreamCellEnableState,
                     IsCenterDrawable = Common.BlockUtility.IsBlockDrawable(centerBlock, verbose: true),
                     IsUpstreamDrawable = Common.BlockUtility.IsBlockDrawable(upstreamBlock, verbose: true),
                     IsDownstreamDrawable = Common.BlockUtility.IsBlockDrawable(downstreamBlock, verbose: true)
@@ -2271,7 +2273,7 @@ namespace PlaceBlockGroupCore
 
 			// Reached only in alignment mode; with an entity curve the begin point changes only
 			// through the pick button.
-			if (selAlignment == null) { Active.InfoMessage("Alignment not found. Unable to change point. Select an alignment and try again."); }
+			if (selAlignment == null) { Active.InfoMessage("Alignment not found. Unable to change point. Select an alignment and try again."); return; }
 			
             TextBox? beginTextBox = sender as TextBox;
 			if (beginTextBox == null) { return; }
@@ -2310,7 +2312,7 @@ namespace PlaceBlockGroupCore
 			// Guard - Nothing to do if using selected entity and not alignment
 			if (!PlaceBlockGroupCore.Properties.Settings.Default.userEnableAlignment) { return; }
 
-			if (selAlignment == null) { Active.InfoMessage("Alignment not found. Unable to change point. Select an alignment and try again."); }
+			if (selAlignment == null) { Active.InfoMessage("Alignment not found. Unable to change point. Select an alignment and try again."); return; }
 			
 
             TextBox? endTextBox = sender as TextBox;

@@ -12,11 +12,10 @@ namespace PlaceBlockGroupCore.Drawing;
 internal sealed class DrawContext
 {
     /// <summary>
-    /// Both stay false unless an initializer sets them, so by default the upstream and downstream
-    /// checks in Validate never fire.
+    /// The palette's enable states; Validate refuses an enabled side whose block is not drawable.
     /// </summary>
-    private bool UpstreamStateEnabled { get; init; }
-    private bool DownstreamStateEnabled { get; init; }
+    public bool UpstreamStateEnabled { get; init; }
+    public bool DownstreamStateEnabled { get; init; }
 
     // inputs
     public Curve? CurveEntity { get; init; }
