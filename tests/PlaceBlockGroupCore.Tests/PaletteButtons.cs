@@ -48,6 +48,35 @@ namespace PlaceBlockGroupCore.Tests
             Settings.Default[position + "BlockType"] = "Standard";
         }
 
+        /// <summary>PBGCUSTOM: Upstream, Center or Downstream, then a library drawing, a block in it, a pay item number,
+        /// description and unit (Custom block: cell selector and custom boxes).</summary>
+        [CommandMethod("PBGCUSTOM")]
+        public static void ChooseCustomCell()
+        {
+            string position = Active.Editor.GetString("\nPosition: ").StringResult;
+            string library = Active.Editor.GetString(new PromptStringOptions("\nLibrary: ") { AllowSpaces = true }).StringResult;
+            string name = Active.Editor.GetString("\nBlock: ").StringResult;
+            string id = Active.Editor.GetString("\nPay item: ").StringResult;
+            string description = Active.Editor.GetString(new PromptStringOptions("\nDescription: ") { AllowSpaces = true }).StringResult;
+            string unit = Active.Editor.GetString("\nUnit: ").StringResult;
+            if (PayItemDBUtility.PID == null) PayItemDBUtility.PID = new Common.PayitemDatabase();
+
+            Common.Block block = Common.BlockUtility.CreateCustomBlock(library, name, "Custom " + position);
+            block.Id = block.payitem.attributes.Id = id;
+            block.Description = block.payitem.attributes.Description = description;
+            block.UnitOfMeasure = unit;
+            block.IsStandardBlock = false;
+            block.Offset = Settings.Default["custom" + position + "Offset"].ToString();
+            block.Spacing = position == "Center" ? string.Empty : Settings.Default["custom" + position + "Spacing"].ToString();
+            block.Field = (string)Settings.Default["Custom" + position + "Field"];
+            block.payitem.attributes.Block = name;
+            block.payitem.attributes.BlockScale = "1.0";
+            block.payitem.attributes.BlockLibrary = block.LibraryFileName;
+            block.TryFillMissingBlockAttributes();
+            Cells[position] = block;
+            Settings.Default[position + "BlockType"] = "Custom";
+        }
+
         /// <summary>PBGPATH: the curve to follow (Select Entity), or with userEnableAlignment an alignment.</summary>
         [CommandMethod("PBGPATH")]
         public static void ChoosePath()
@@ -105,14 +134,17 @@ namespace PlaceBlockGroupCore.Tests
             Common.Block Prepare(string position, double offset, double spacing, string field, bool enabled)
             {
                 if (!enabled || !Cells.TryGetValue(position, out Common.Block block)) return null;
-                block.Offset = offset.ToString();
-                block.Spacing = spacing.ToString();
-                block.Position = position;
+                if (block.IsStandardBlock)
+                {
+                    block.Offset = offset.ToString();
+                    block.Spacing = spacing.ToString();
+                    block.Position = position;
+                    block.AlignmentForXData = Common.BlockUtility.AlignmentNameFromUI;
+                    block.Field = field;
+                }
                 block.GroupNameForXData = groupNumber;
-                block.AlignmentForXData = Common.BlockUtility.AlignmentNameFromUI;
                 block.UseAlignment = Settings.Default.userEnableAlignment;
                 block.SourceEntityHandle = Path.Handle.ToString();
-                block.Field = field;
                 return block;
             }
             Settings s = Settings.Default;

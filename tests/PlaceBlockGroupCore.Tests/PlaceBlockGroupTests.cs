@@ -203,5 +203,36 @@ namespace PlaceBlockGroupCore.Tests
             Assert.DoesNotContain(group, list);
             Assert.Contains("SourceEntityHandle=1F", list);
         }
+
+        [Fact]
+        public void CustomBlockFromALibraryIsPlacedWithItsOwnPayItem()
+        {
+            Session session = Start();
+            Settings.Default.customCenterOffset = 3;
+            Settings.Default.userSpacingStyle = "Once";
+            session.Run("PBGCUSTOM", "Center", Path.Combine(Folder, "statekit", "Data", "Blocks", "Signs.dwg"), "DELINEATOR", "9999-1", "CUSTOM POST", "EA",
+                "PBGPATH", "1F", "PBGPLACE", "30,-5");
+            string list = session.Run("LIST", "ALL", "");
+
+            Assert.Equal(new[] { "DELINEATOR@30,-3 r-180" }, Positions(list));
+            Assert.Contains("value code=1000 PayItem=9999-1", list);
+            Assert.Contains("value code=1000 Position=Custom Center", list);
+            Assert.Contains("value code=1000 BlockType=custom", list);
+        }
+
+        [Fact]
+        public void AlignmentPathRunsBetweenTheTypedStations()
+        {
+            Session session = Start();
+            Settings.Default.userEnableAlignment = true;
+            Settings.Default.userSpacing = 20;
+            Settings.Default.userSpacingStyle = "Increment";
+            session.Run("PBGCELL", "Center", "0705-10-1", "DELINEATOR", "PBGPATH", "2A", "PBGSTATIONS", "10+10", "10+60", "PBGPLACE", "30,90");
+            string list = session.Run("LIST", "ALL", "");
+
+            Assert.Equal(new[] { "DELINEATOR@10,100 r-180", "DELINEATOR@30,100 r-180", "DELINEATOR@50,100 r-180" }, Positions(list));
+            Assert.Contains("value code=1000 AlignmentName=CL", list);
+            Assert.Contains("value code=1000 UseAlignment=True", list);
+        }
     }
 }
