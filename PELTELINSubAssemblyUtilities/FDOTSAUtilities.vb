@@ -7,8 +7,11 @@ Imports Autodesk.Civil.Runtime
 ''' <summary>
 ''' Helpers the subassemblies share: codes, errors, the origin and the baseline, targets, surfaces, marked points,
 ''' superelevation and measures of links and shapes. Alignments and surfaces are opened in the corridor's transaction.
+''' Scan (drawing linework crossing the section) and the signed offset to a target come from PELTELINUtilities, the file of
+''' 051 built here.
 ''' </summary>
 Public Class FDOTSAUtilities
+    Inherits PELTELINUtilities
 
     ''' <summary>
     ''' Splits a list of codes on the separator, trims each, and drops empty ones and repeats (the first stays):
@@ -46,12 +49,7 @@ Public Class FDOTSAUtilities
     ''' </summary>
     Public Shared Function CalcAlignmentOffsetToThisAlignment(alignmentId As ObjectId, station As Double, target As WidthOffsetTarget,
                                                               side As AlignmentSide, ByRef offset As Double, ByRef x As Double, ByRef y As Double) As Boolean
-        Try
-            offset = target.GetDistanceToAlignment(alignmentId, station, side, x, y)
-            Return True
-        Catch ex As System.Exception
-            Return False
-        End Try
+        Return CalcSignedAlignmentOffsetToThisAlignment(alignmentId, station, target, side, offset, x, y)
     End Function
 
     ''' <summary>As above, on either side: the nearest crossing.</summary>
@@ -78,7 +76,7 @@ Public Class FDOTSAUtilities
     ''' </summary>
     Public Shared Function GetMarkedPoint(name As String, corridorState As CorridorState) As ParamPoint
         Dim x, y, z As Double
-        If Not corridorState.GetMarkedPoint(name, x, y, z) Then Throw New ArgumentException("no marked point named " & name)
+        If Not corridorState.GetMarkedPoint(name, x, y, z) Then Throw New Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.KeyNotFound, "no marked point named " & name)
         Return New ParamPoint(x, y, z)
     End Function
 
@@ -110,7 +108,7 @@ Public Class FDOTSAUtilities
         Dim lane As Boolean = superElevationType \ 10 = 1
         Dim inside As Boolean = superElevationType Mod 10 = 1
         If superElevationType \ 10 < 1 OrElse superElevationType \ 10 > 2 OrElse superElevationType Mod 10 < 1 OrElse superElevationType Mod 10 > 2 Then
-            Throw New ArgumentException("unknown superelevation type " & superElevationType)
+            Throw New Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput, "unknown superelevation type " & superElevationType)
         End If
         Dim segment As SuperelevationCrossSegmentType
         If side = 1 Then
@@ -126,6 +124,16 @@ Public Class FDOTSAUtilities
     ''' <summary>An offset measured from the subassembly's origin, as an offset from the baseline.</summary>
     Public Shared Function AdjustOffset(corridorState As CorridorState, offset As Double) As Double
         Return corridorState.CurrentOffset + offset
+    End Function
+
+    ''' <summary>The Civil 3D release the corridor runs in, as "R" and its year.</summary>
+    Public Shared Function GetVersion(corridorState As CorridorState) As String
+        Return "R" & GetVersionInt(corridorState)
+    End Function
+
+    ''' <summary>The year of the Civil 3D release the corridor runs in.</summary>
+    Public Shared Function GetVersionInt(corridorState As CorridorState) As Integer
+        Return corridorState.GetType().Assembly.GetName().Version.Major
     End Function
 
     ''' <summary>Length of a link along its points.</summary>

@@ -29,6 +29,8 @@ namespace Host
             Add("PLINE", Pline);
             Add("POLYLINE", Pline);
             Add("REBUILDCORRIDOR", RebuildCorridor);
+            DrawingCommands.Register();
+            WindowCommands.Register();
         }
 
         private static void Add(string name, CommandCallback command) => Utils.AddCommand("HOST", name, name, CommandFlags.Modal, command);
@@ -43,6 +45,7 @@ namespace Host
                 {
                     var entity = (Entity)tr.GetObject(id, OpenMode.ForRead);
                     Print(DrawingFile.ToXml(entity, null), 1);
+                    if (Display.Highlighted.Contains(entity)) CommandLine.Write("\n    highlighted");
                     foreach (string primitive in Display.Draw(entity)) CommandLine.Write("\n    drawn: " + primitive);
                 }
                 tr.Commit();
@@ -141,7 +144,7 @@ namespace Host
             }
         }
 
-        private static void Append(Entity entity)
+        internal static void Append(Entity entity)
         {
             using (Transaction tr = Doc.TransactionManager.StartTransaction())
             {

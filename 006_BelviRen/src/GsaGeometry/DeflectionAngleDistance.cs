@@ -6,11 +6,10 @@ using System.Windows;
 
 using SybeTraAppUtils.Conversion;
 
-using BelviRen.TxtHlpr;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 #endregion // Using
 

@@ -11,6 +11,7 @@ using BelviRen.GsaGeometry.Logical;
 using BelviRen.GsaGeometry.Logical.Intellassembly;
 using BelviRen.GsaGeometry.Points_Complex;
 using BelviRen.GsaGeometry.Shapes;
+using BelviRen.GsaGeometry.Strings;
 using BelviRen.Properties;
 
 namespace BelviRen.GsaGeometry
@@ -256,6 +257,7 @@ namespace BelviRen.GsaGeometry
         [XmlElement(typeof(GetMarkedPointCoordinates))]
         [XmlElement(typeof(CompareVirtualPointToSurface))]
         [XmlElement(typeof(MultiTargetCount))]
+        [XmlElement(typeof(ComplexLinkExtremaByProjectionToSlope))]
         public virtual GsaGeometryBase[] Items
         {
             get

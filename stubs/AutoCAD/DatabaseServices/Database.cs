@@ -35,6 +35,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId LinetypeTableId { get; internal set; }
         public ObjectId TextStyleTableId { get; internal set; }
         public ObjectId RegAppTableId { get; internal set; }
+        public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
         /// <summary>The ACAD_GROUP dictionary of the named objects (made when first asked for).</summary>
@@ -47,38 +48,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             var named = (DBDictionary)NamedObjectsDictionaryId.Target;
             return named.Contains(key) ? named.GetAt(key) : named.SetAt(key, new DBDictionary());
-        }
-
-        /// <summary>Copies block definitions (with their entities) from this drawing into the block table owner of
-        /// another; a name already there is replaced in place (its references stay) or, with Ignore, kept.</summary>
-        public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
-        {
-            var table = (BlockTable)id.Target;
-            foreach (ObjectId sourceId in identifiers)
-            {
-                var source = (BlockTableRecord)sourceId.Target;
-                BlockTableRecord target;
-                if (table.Has(source.Name))
-                {
-                    target = (BlockTableRecord)table[source.Name].Target;
-                    mapping.Add(sourceId, target.ObjectId);
-                    if (cloning == DuplicateRecordCloning.Ignore) continue;
-                    foreach (ObjectId old in target) old.Target.IsErased = true;
-                }
-                else
-                {
-                    target = new BlockTableRecord { Name = source.Name };
-                    table.Add(target);
-                    mapping.Add(sourceId, target.ObjectId);
-                }
-                target.Origin = source.Origin;
-                target.Comments = source.Comments;
-                foreach (ObjectId entityId in source)
-                {
-                    var copy = (Entity)entityId.Target.Clone();
-                    mapping.Add(entityId, target.AppendEntity(copy));
-                }
-            }
         }
 
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
@@ -115,7 +84,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (!File.Exists(fileName)) throw new Runtime.Exception(ErrorStatus.FileNotFound, fileName);
             Objects.Clear();
             handSeed = 1;
-            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = NamedObjectsDictionaryId = ObjectId.Null;
+            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = ViewTableId = NamedObjectsDictionaryId = ObjectId.Null;
             DrawingFile.Read(this, fileName);
             Filename = Path.GetFullPath(fileName);
         }
@@ -127,6 +96,33 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             DrawingFile.Write(this, fileName);
             Filename = Path.GetFullPath(fileName);
+        }
+
+        /// <summary>
+        /// Copies the block definitions (with their entities) of another drawing into the block table of this one;
+        /// a name already here is kept as it is with Ignore, replaced with Replace.
+        /// </summary>
+        public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
+        {
+            var blocks = (BlockTable)id.Target;
+            foreach (ObjectId sourceId in identifiers)
+            {
+                if (!(sourceId.Target is BlockTableRecord source))
+                    throw new Runtime.Exception(ErrorStatus.NotApplicable, "the stand-in clones block definitions only");
+                if (blocks.Has(source.Name))
+                {
+                    if (cloning != DuplicateRecordCloning.Replace)
+                    {
+                        mapping.Add(new IdPair(sourceId, blocks[source.Name], false));
+                        continue;
+                    }
+                    blocks[source.Name].Target.Erase();
+                }
+                var copy = new BlockTableRecord { Name = source.Name, Origin = source.Origin, Comments = source.Comments };
+                blocks.Add(copy);
+                foreach (ObjectId entityId in source) copy.AppendEntity((Entity)entityId.Target.Clone());
+                mapping.Add(new IdPair(sourceId, copy.ObjectId, true));
+            }
         }
 
         internal T Table<T>(ObjectId id) where T : DBObject => (T)id.Target;
@@ -168,6 +164,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             LinetypeTableId = Ensure(LinetypeTableId, () => new LinetypeTable());
             TextStyleTableId = Ensure(TextStyleTableId, () => new TextStyleTable());
             RegAppTableId = Ensure(RegAppTableId, () => new RegAppTable());
+            ViewTableId = Ensure(ViewTableId, () => new ViewTable());
             NamedObjectsDictionaryId = Ensure(NamedObjectsDictionaryId, () => new DBDictionary());
             EnsureRecord(LinetypeTableId, "ByBlock", () => new LinetypeTableRecord());
             EnsureRecord(LinetypeTableId, "ByLayer", () => new LinetypeTableRecord());

@@ -1,10 +1,12 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.DuplicateRecordCloning (see stubs/AutoCAD): what a clone does
-// with a record whose name the destination already has.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.DuplicateRecordCloning (see stubs/AutoCAD).
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum DuplicateRecordCloning
     {
-        Ignore = 1,
-        Replace = 2,
+        NotApplicable,
+        Ignore,
+        Replace,
+        XrefMangleName,
+        MangleName
     }
 }

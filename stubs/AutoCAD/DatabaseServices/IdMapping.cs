@@ -1,17 +1,17 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.IdMapping (see stubs/AutoCAD): after a clone, each source id and
-// the id of its copy.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.IdMapping (see stubs/AutoCAD): which object each cloned one became.
+using System.Collections;
 using System.Collections.Generic;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class IdMapping
+    public class IdMapping : IEnumerable<IdPair>
     {
-        private readonly Dictionary<ObjectId, ObjectId> pairs = new Dictionary<ObjectId, ObjectId>();
+        private readonly List<IdPair> pairs = new List<IdPair>();
 
-        internal void Add(ObjectId key, ObjectId value) => pairs[key] = value;
+        internal void Add(IdPair pair) => pairs.Add(pair);
 
-        public bool Contains(ObjectId key) => pairs.ContainsKey(key);
+        public IEnumerator<IdPair> GetEnumerator() => pairs.GetEnumerator();
 
-        public ObjectId this[ObjectId key] => pairs[key];
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 }

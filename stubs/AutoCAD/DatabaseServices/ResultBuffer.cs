@@ -21,6 +21,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public TypedValue[] AsArray() => values.ToArray();
 
+        /// <summary>foreach (var v in buffer) gives TypedValues.</summary>
         public ResultBufferEnumerator GetEnumerator() => new ResultBufferEnumerator(values);
 
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();

@@ -1,5 +1,5 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.ResultBufferEnumerator (see stubs/AutoCAD): walks a
-// ResultBuffer's values in order.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.ResultBufferEnumerator (see stubs/AutoCAD): walks a ResultBuffer's
+// TypedValues.
 using System.Collections;
 using System.Collections.Generic;
 

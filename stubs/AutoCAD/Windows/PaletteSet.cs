@@ -1,44 +1,60 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.Windows.PaletteSet (see stubs/AutoCAD): a dockable window of palettes. The host
-// has no window frame to dock into; the set keeps its palettes, size and visibility, and says on the command line when it
-// is shown.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.Windows.PaletteSet (see stubs/AutoCAD): a floating window with one tab a palette;
+// it opens for real (under a script, on Xvfb).
 using System;
-using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
-using StandIn;
 
 namespace Autodesk.AutoCAD.Windows
 {
     public class PaletteSet
     {
-        private bool visible;
+        private readonly Form window = new Form();
+        private readonly TabControl tabs = new TabControl { Dock = DockStyle.Fill };
 
-        public PaletteSet(string name, Guid toolId)
+        public PaletteSet(string name, string cmd, Guid toolID)
         {
             Name = name;
-            Id = toolId;
+            window.Text = name;
+            window.Controls.Add(tabs);
         }
 
+        public PaletteSet(string name, Guid toolID) : this(name, null, toolID) { }
+
         public string Name { get; set; }
-        public Guid Id { get; }
-        public Size MinimumSize { get; set; }
-        public Size Size { get; set; }
-        public Point Location { get; set; }
+
         public PaletteSetStyles Style { get; set; }
 
-        /// <summary>The palettes added, by name, each a WinForms control.</summary>
-        public List<KeyValuePair<string, Control>> Palettes { get; } = new List<KeyValuePair<string, Control>>();
+        public Size MinimumSize
+        {
+            get => window.MinimumSize;
+            set => window.MinimumSize = value;
+        }
+
+        public Point Location
+        {
+            get => window.Location;
+            set => window.Location = value;
+        }
+
+        public Size Size
+        {
+            get => window.Size;
+            set => window.Size = value;
+        }
 
         public bool Visible
         {
-            get => visible;
-            set
-            {
-                if (value && !visible) CommandLine.Write("\nPalette set \"" + Name + "\" shown (" + Palettes.Count + " palette(s)).");
-                visible = value;
-            }
+            get => window.Visible;
+            set => window.Visible = value;
         }
 
-        public void Add(string name, Control control) => Palettes.Add(new KeyValuePair<string, Control>(name, control));
+        /// <summary>Adds the control as a new tab (palette) named name.</summary>
+        public void Add(string name, Control control)
+        {
+            var page = new TabPage(name);
+            control.Dock = DockStyle.Fill;
+            page.Controls.Add(control);
+            tabs.TabPages.Add(page);
+        }
     }
 }

@@ -11,9 +11,8 @@ using System.Collections;
 using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
 using System.Windows;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Diagnostics.Contracts;
-using BelviRen.Utils.CodingUtils;
 
     /// <summary>
     /// Finds the last point of a target surface in the search direction and writes its offset and

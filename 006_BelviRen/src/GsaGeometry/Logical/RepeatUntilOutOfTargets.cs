@@ -5,12 +5,11 @@ namespace BelviRen.GsaGeometry.Logical {
 	using BelviRen.Autodesk.Civil.Runtime;
 	using BelviRen.Enumerations;
 	using BelviRen.GsaGeometry.Logical;
-	using BelviRen.GsaGeometry.Points_Math;
 	using BelviRen.SaGeometryBase;
 
 	using SybeTraAppUtils.Conversion;
 
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 	[Serializable]
 	[MinimumFeatureSet( FeatureSetEnum.ProfessionalEdition )]
