@@ -43,9 +43,11 @@ namespace PlaceBlockGroupCore.Tests
         }
 
         [Fact]
-        public void BothCommandsRunUpToThePaletteWhichNeedsWpf()
+        public void StartUpLogsAndBothCommandsRunUpToThePaletteWhichNeedsWpf()
         {
             Session session = Start();
+            using (var log = new StreamReader(new FileStream(Program.GetLogFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
+                Assert.Contains("INITIALIZED CIVIL 3D PLACE BLOCK GROUP", log.ReadToEnd());
             Assert.Contains("WindowsFormsIntegration", session.Run("PlaceBlockGroup"));
             Assert.Contains("WindowsFormsIntegration", session.Run("PBGRECOVER"));
         }

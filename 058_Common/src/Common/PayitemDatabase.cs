@@ -48,6 +48,7 @@ namespace Common
                             Active.InfoMessage("Pay item database unavailable or not selected. \nUse entity manager to create a new pay item database.");
                             return null;
                         }
+                        PlaceBlockGroupCore.Properties.Settings.Default.userPayItemDatabaseLocation = plDatabasePath;
                     }
 
                     // A missing file or malformed XML throws here and leaves the instance null, so
