@@ -236,5 +236,21 @@ namespace PlaceBlockGroupCore.Tests
             Assert.Contains("value code=1000 AlignmentName=CL", list);
             Assert.Contains("value code=1000 UseAlignment=True", list);
         }
+
+        [Fact]
+        public void GroupingPutsThePlacedBlocksInANamedGroup()
+        {
+            Session session = Start();
+            Settings.Default.userEnableGrouping = true;
+            Settings.Default.userSpacing = 50;
+            string placed = Place(session, "Increment");
+
+            using (var tr = session.Document.Database.TransactionManager.StartTransaction())
+            {
+                var groups = (Autodesk.AutoCAD.DatabaseServices.DBDictionary)tr.GetObject(session.Document.Database.GroupDictionaryId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead);
+                var group = (Autodesk.AutoCAD.DatabaseServices.Group)tr.GetObject(groups.GetAt("UnnamedBlockGroup"), Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead);
+                Assert.Equal(Positions(placed).Length, group.NumEntities);
+            }
+        }
     }
 }
