@@ -38,6 +38,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
+        /// <summary>The ACAD_GROUP dictionary of the named objects (made when first asked for).</summary>
+        public ObjectId GroupDictionaryId => NamedDictionary("ACAD_GROUP");
+
+        /// <summary>The ACAD_MLEADERSTYLE dictionary of the named objects (made when first asked for).</summary>
+        public ObjectId MLeaderStyleDictionaryId => NamedDictionary("ACAD_MLEADERSTYLE");
+
+        private ObjectId NamedDictionary(string key)
+        {
+            var named = (DBDictionary)NamedObjectsDictionaryId.Target;
+            return named.Contains(key) ? named.GetAt(key) : named.SetAt(key, new DBDictionary());
+        }
+
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
 
         public ObjectId Clayer
