@@ -7,6 +7,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.AutoCAD.Geometry;
+using Exception = System.Exception;
 
 namespace Autodesk.Consulting.PELTELIN.CompBooksManager
 {

@@ -334,7 +334,7 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
                 else
                 {
                     Worksheet lastSheet = workBook.Sheets[workBook.Sheets.Count] as Worksheet;
-                    string formula = "=SUM({0},{1})";
+                    string formula = "=SUM({0}:{1})";
                     foreach (string cell in ri.FirstPageTotalCells)
                     {
                         string[] splittedOne = cell.Split(",".ToCharArray());
@@ -343,14 +343,12 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
                             int row = int.Parse(splittedOne[0]);
                             int column = int.Parse(splittedOne[1]);
                             char alpha = GetColumnAlpha(column);
-                            // The formula sums only the first and last data rows, because SUM with
-                            // a comma separator adds two single cells rather than covering a
-                            // range.
+                            // The formula sums the range of data rows from the first to the last.
                             string expression = string.Format(formula, alpha.ToString() + ri.FirstPageStartingRow, alpha.ToString() + ri.FirstPageEndingRow);
                             sheet.Cells[row, column].Value2 = expression;
                         }
                     }
-                    formula = "=SUM({0},{1})";
+                    formula = "=SUM({0}:{1})";
                     foreach (string cell in ri.ProjectGrandTotalCells)
                     {
                         string[] splittedOne = cell.Split(",".ToCharArray());

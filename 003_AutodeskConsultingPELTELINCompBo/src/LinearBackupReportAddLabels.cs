@@ -13,6 +13,7 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
     using Autodesk.Civil.ApplicationServices;
     using Autodesk.Civil.DatabaseServices;
     using DBTransactionManager = Autodesk.AutoCAD.DatabaseServices.TransactionManager;
+    using Point = System.Drawing.Point;
 
     /// <summary>
     /// Dialog that collects area-label settings for a backup report. The combo boxes map display

@@ -12,6 +12,7 @@ using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.ApplicationServices;
 
 using Database = Autodesk.AutoCAD.DatabaseServices.Database;
+using Point = System.Drawing.Point;
 
 
 namespace Autodesk.Consulting.PELTELIN.CompBooksManager

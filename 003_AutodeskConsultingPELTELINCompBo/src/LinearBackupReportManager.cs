@@ -80,7 +80,6 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
 
                             string path = RuntimeSettings.GetXLSFilePath();
                             path += @"\PELTELINLinearBackupReport.xls";
-                            System.Windows.Forms.MessageBox.Show(path);
                             System.IO.FileInfo info = new System.IO.FileInfo(path);
                             // The template must exist under the settings folder; without it the
                             // report cannot be built and the user is told the install root was not

@@ -56,17 +56,17 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
                     break;
 
                 case "Florida700-050-04_Volume_Measure.xls":
-                    unitOfMeasure = "AREA";
+                    unitOfMeasure = "VOLUME";
                     payItemSpreadSheet = new VolumeMeasuresReport();
                     break;
 
                 case "Florida700-050-05_LumpSum.xls":
-                    unitOfMeasure = "AREA";
+                    unitOfMeasure = "LUMPSUM";
                     payItemSpreadSheet = new LumpSumReport();
                     break;
 
                 case "Florida700-050-06_Weight_Measure_or_Liquid Volume.xls":
-                    unitOfMeasure = "AREA";
+                    unitOfMeasure = "WEIGHT";
                     payItemSpreadSheet = new WeigthMeasureReport();
                     break;
 
@@ -375,7 +375,6 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
                 // targetFile equals targetFileName.
                 string targetFile = System.IO.Path.Combine(targetDirectory, targetFileName);
 
-                System.Windows.Forms.MessageBox.Show("WritePayItemSummary");
                 CopyTemplateFile(sourceFile, targetFileName);
                 excelObject = new ExcelWrapper();
                 excelObject.StartExcel();

@@ -22,6 +22,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsResident => IsValid;
         public Handle Handle => Target == null ? new Handle(0) : Target.Handle;
         public Database Database => Target?.Database;
+        /// <summary>A number for the object, fixed for the session (there are no native objects here: its handle).</summary>
+        public IntPtr OldIdPtr => new IntPtr(Handle.Value);
         public RXClass ObjectClass => Target == null ? null : RXObject.GetClass(Target.GetType());
 
         /// <summary>Opens the object in the database's top transaction.</summary>

@@ -239,6 +239,7 @@ namespace Autodesk.AutoCAD.EditorInput
                 else CommandLine.Write("\nNothing selected.");
                 if (options.SingleOnly && chosen.Count > 0) break;
             }
+            if (options.RejectObjectsOnLockedLayers) chosen.RemoveAll(e => e.LayerId.Target is LayerTableRecord layer && layer.IsLocked);
             return Selected(chosen.Distinct().Where(e => filter == null || filter.Matches(e)));
         }
 

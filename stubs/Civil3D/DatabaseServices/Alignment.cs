@@ -31,6 +31,16 @@ namespace Autodesk.Civil.DatabaseServices
         public double Length => Pieces().Sum(p => p[3]);
         public double EndingStation => StartingStation + Length;
 
+        /// <summary>The station as text, hundreds before the '+' (1050.5 gives "10+50.50"); the stand-in's alignments hold
+        /// no station equations, so the station is the distance along from StartingStation.</summary>
+        public string GetStationStringWithEquations(double rawStation)
+        {
+            double rounded = Math.Round(Math.Abs(rawStation), 2);
+            double hundreds = Math.Floor(rounded / 100);
+            return (rawStation < 0 ? "-" : "") + hundreds.ToString("0", CultureInfo.InvariantCulture) + "+" +
+                   (rounded - hundreds * 100).ToString("00.00", CultureInfo.InvariantCulture);
+        }
+
         /// <summary>Each tangent or curve: start point, start heading (radians), length, and signed curvature (1/radius,
         /// positive turning left).</summary>
         private List<double[]> Pieces()
