@@ -56,7 +56,7 @@ static class Templates
             {
                 ISheet sheet = book.CreateSheet("Sheet " + s);
                 Put(sheet, 1, 1, title);
-                int headingRow = (s == 1 ? report.FirstPageStartingRow : report.PageStartingRow) - 1;
+                int headingRow = (s == 1 ? report.FirstPageStartingRow : report.PageStartingRow) - (summary ? 1 : 2);   // units below
                 for (int i = 0; i < titles.Length; i++) Put(sheet, headingRow, columns[i], titles[i]);
                 if (!summary)
                 {
