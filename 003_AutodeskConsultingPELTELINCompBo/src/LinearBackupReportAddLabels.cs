@@ -637,7 +637,7 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
             this.textHeightButton.Name = "textHeightButton";
             this.textHeightButton.Size = new System.Drawing.Size(22, 23);
             this.textHeightButton.TabIndex = 18;
-            this.toolTip1.SetToolTip(this.textHeightButton, Resources.LinearBackupReportAddLabels_TextRoation_Tooltip_Text);
+            this.toolTip1.SetToolTip(this.textHeightButton, Resources.LinearBackupReportAddLabels_TextHeight_Tooltip_Text);
             this.textHeightButton.UseVisualStyleBackColor = true;
             this.textHeightButton.Click += new System.EventHandler(this.textHeightButton_Click);
             // 

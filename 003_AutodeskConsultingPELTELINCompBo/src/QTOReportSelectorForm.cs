@@ -166,6 +166,8 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
 
             AcceptButton = generateButton;
             CancelButton = closeButton;
+            AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
+            AutoScaleMode = AutoScaleMode.Font;
             ClientSize = new System.Drawing.Size(480, 167);
             Controls.AddRange(new Control[] { reportLabel, reportComboBox, sourceFileLabel, sourceFileTextBox, sourceFileButton,
                                               targetFolderLabel, targetFolderTextBox, targetFolderButton, progressBar,
