@@ -19,6 +19,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal long HandleValue { get; set; }
 
         public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(this);
+        public ObjectId Id => ObjectId;
         public Handle Handle => new Handle(HandleValue);
         public ObjectId OwnerId { get; internal set; }
         public ObjectId ExtensionDictionary { get; internal set; }
@@ -38,12 +39,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
             IsErased = erasing;
         }
 
-        /// <summary>All XData; setting it replaces the data of each application it names (a lone 1001 removes that application's).</summary>
+        /// <summary>All XData; setting it replaces the data of each application it names (a lone 1001 removes that application's; null changes nothing).</summary>
         public ResultBuffer XData
         {
             get => xdata.Count == 0 ? null : new ResultBuffer(xdata.ToArray());
             set
             {
+                if (value == null) return;
                 foreach (List<TypedValue> group in Groups(value.AsArray()))
                 {
                     string app = (string)group[0].Value;

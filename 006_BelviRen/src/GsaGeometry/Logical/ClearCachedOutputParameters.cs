@@ -3,13 +3,12 @@ using System.Collections.Generic;
 
 
 using BelviRen.Enumerations;
-using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 using BelviRen.SaUtils;
 using BelviRen.Parameters;
 using SybeTraUiAttributes;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

@@ -9,8 +9,6 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Collections;
-using SybeTraAppUtils.MemoryUtils;
-using SybeTraAppUtils.IOUtils;
 namespace BelviRen.GsaGeometry.Points_Complex {
 	/// <summary>
 	/// Base for geometries built from two reference points. It adds the second reference and
@@ -29,7 +27,7 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 
 		#region Serializable Properties
 
-		[SybeTraUiAttributes.Param("Reference Point 2 Id", ParamAttribute.ParamTypeEnum.PointId, Category = "_References")]
+		[BelviRen.Param("Reference Point 2 Id", ParamAttribute.ParamTypeEnum.PointId, Category = "_References")]
 		public string RefPoint2 { get; set; }
 
 		#endregion

@@ -10,8 +10,7 @@ using System.Xml.Serialization;
 using BelviRen.Autodesk.Civil.Runtime;
 using System.Windows;
 using System.Diagnostics.Contracts;
-using GsaGeometryHelper;
-using BelviRen.Utils.CodingUtils;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 
     /// <summary>

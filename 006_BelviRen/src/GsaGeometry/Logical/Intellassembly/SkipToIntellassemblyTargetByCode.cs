@@ -2,10 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper.Geometry;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Properties;
-using BelviRen.Geometry.Extensions;
 using BelviRen.Enumerations;
 using TordaVel;    
 
@@ -57,7 +56,7 @@ namespace BelviRen.GsaGeometry.Logical.Intellassembly
                     // order.
                     if (target != string.Empty)
                     {
-                        SaRtUtils.SetIntellassemblySpecialInstruction()(new SpecialInstruction(SpecialInstruction.SpecialInstructionEnum.SkipToTarget, new IConvertible[] { target })); 
+                        SaRtUtils.SetIntellassemblySpecialInstruction()(new SpecialInstruction(SpecialInstruction.SpecialInstructionEnum.skipToCode, new IConvertible[] { target })); 
                     }
                 }
             }
