@@ -50,17 +50,19 @@ namespace CompBooksManager.Tests
     {
         private static readonly string PayItems = Path.Combine(Plugin.Here, "payitems.xml");
 
-        /// <summary>Runs Peltelin_CompBooksReport, choosing the template, source and target in its dialog.</summary>
-        private static System.Collections.Generic.List<string> Report(string template, string source, string target,
-                                                                      Func<string, DialogResult> answerMessage = null)
+        /// <summary>Runs Peltelin_CompBooksReport, choosing the template, source and target in its dialog; returns what it printed
+        /// (message boxes included: the host closes them, which answers No to a question).</summary>
+        private static string Report(string template, string source, string target)
         {
-            return Dialogs.Run(() => Plugin.Session.Run("Peltelin_CompBooksReport"), form =>
+            string printed = null;
+            Dialogs.Run(() => printed = Plugin.Session.Run("Peltelin_CompBooksReport"), form =>
             {
                 Dialogs.Find<ComboBox>(form, "reportComboBox").SelectedItem = template;
                 Dialogs.Find<TextBox>(form, "sourceFileTextBox").Text = source;
                 Dialogs.Find<TextBox>(form, "targetFolderTextBox").Text = target;
                 Dialogs.Click(form, "generateButton");
-            }, answerMessage);
+            });
+            return printed;
         }
 
         [Fact]
@@ -75,10 +77,10 @@ namespace CompBooksManager.Tests
         {
             string target = Plugin.NewFolder();
 
-            var messages = Report("Florida700-050-01_Area_Computations.xls", PayItems, target);
+            string printed = Report("Florida700-050-01_Area_Computations.xls", PayItems, target);
 
             Assert.Equal(new[] { "0285-706.xls" }, Directory.GetFiles(target).Select(Path.GetFileName));
-            Assert.Contains("0285-706.xls", messages.Single());
+            Assert.Contains("[Reports Complete] Files written to " + target + ":\n0285-706.xls", printed);
             HSSFWorkbook book = Plugin.Read(Path.Combine(target, "0285-706.xls"));
             Assert.Equal(1, book.NumberOfSheets);
             Assert.Equal("0285 706", Plugin.Cell(book, "Sheet 1", 7, 18).StringCellValue);
@@ -149,14 +151,15 @@ namespace CompBooksManager.Tests
         }
 
         [Fact]
-        public void AnsweringNoToReplaceLeavesExistingFilesAlone()
+        public void NotAnsweringYesToReplaceLeavesExistingFilesAlone()
         {
             string target = Plugin.NewFolder();
             File.WriteAllText(Path.Combine(target, "0520-1-10.xls"), "mine");
 
-            var messages = Report("Florida700-050-02_Curb_and_Gutter_Computations.xls", PayItems, target, text => DialogResult.No);
+            string printed = Report("Florida700-050-02_Curb_and_Gutter_Computations.xls", PayItems, target);
 
-            Assert.Contains("0520-1-10.xls", messages.Single());
+            Assert.Contains("[Replace Files] These files already exist and will be replaced:\n0520-1-10.xls", printed);
+            Assert.DoesNotContain("Files written", printed);
             Assert.Equal("mine", File.ReadAllText(Path.Combine(target, "0520-1-10.xls")));
         }
 
@@ -164,7 +167,8 @@ namespace CompBooksManager.Tests
         public void SelectorRefusesAMissingSourceFile()
         {
             string target = Plugin.NewFolder();
-            var messages = Dialogs.Run(() => Plugin.Session.Run("Peltelin_CompBooksReport"), form =>
+            string printed = null;
+            Dialogs.Run(() => printed = Plugin.Session.Run("Peltelin_CompBooksReport"), form =>
             {
                 Dialogs.Find<TextBox>(form, "sourceFileTextBox").Text = Path.Combine(target, "none.xml");
                 Dialogs.Find<TextBox>(form, "targetFolderTextBox").Text = target;
@@ -172,7 +176,7 @@ namespace CompBooksManager.Tests
                 Dialogs.Click(form, "closeButton");
             });
 
-            Assert.Equal(new[] { "The pay item file does not exist." }, messages);
+            Assert.Contains("[Computation Books] The pay item file does not exist.", printed);
             Assert.Empty(Directory.GetFiles(target));
         }
     }

@@ -113,13 +113,13 @@ namespace CompBooksManager.Tests
             string report = Path.Combine(Plugin.NewFolder(), "backup.xls");
 
             string printed = null;
-            var messages = Dialogs.Run(() => printed = Plugin.Session.Run("Peltelin_LinearBackupReport"), form =>
+            Dialogs.Run(() => printed = Plugin.Session.Run("Peltelin_LinearBackupReport"), form =>
             {
                 Dialogs.Find<TextBox>(form, "databaseFileNameTextBox").Text = Path.Combine(Plugin.Here, "payitems.xml");
                 Dialogs.Click(form, "okButton");
             });
 
-            Assert.Equal("These hatches refer to alignments that are not in the drawing:\nArea Id5c\nArea Id6b\nArea Id7a\n", messages.Single());
+            Assert.Contains("[PELTELIN Computation Books] These hatches refer to alignments that are not in the drawing:\nArea Id5c\nArea Id6b\nArea Id7a\n", printed);
             Assert.False(File.Exists(report));
             Assert.DoesNotContain("saved", printed);
         }
