@@ -143,16 +143,6 @@ namespace Autodesk.Civil.DatabaseServices
         /// <summary>The curve measures (GetPointAtDist, GetDistAtPoint, ...) run along the path.</summary>
         protected override Curve PathCurve => ToPolyline();
 
-        /// <summary>A station as "12+34.50" (hundreds, then the rest to two places); the stand-in's alignments have no
-        /// station equations.</summary>
-        public string GetStationStringWithEquations(double station)
-        {
-            double rounded = Math.Round(station, 2);
-            double hundreds = Math.Floor(Math.Abs(rounded) / 100);
-            return (rounded < 0 ? "-" : "") + hundreds.ToString(CultureInfo.InvariantCulture) + "+" +
-                (Math.Abs(rounded) - hundreds * 100).ToString("00.00", CultureInfo.InvariantCulture);
-        }
-
         /// <summary>The same path as a polyline (tangents and arcs), for crossings with other curves.</summary>
         internal Polyline ToPolyline()
         {
