@@ -178,7 +178,7 @@ Public Class BrineRia
         End Try
 
         Try
-            ShapeCodeString = daStrings.Value("BarrierShapeCode") + "," + BarrierShapeCodeDefault
+            ShapeCodeString = daStrings.Value("ShapeCode") + "," + BarrierShapeCodeDefault
         Catch
             ShapeCodeString = BarrierShapeCodeDefault
         End Try
