@@ -145,7 +145,7 @@ Inherits SATemplate
 
         'Draw 
         Dim DrivewayPoints(4) As Point
-        Dim DrivewayLinks(4) As Link
+        Dim DrivewayLinks(3) As Link
         Dim SlabPavement As Autodesk.Civil.DatabaseServices.Shape
 
         If corridorState.Mode = CorridorMode.CorridorModeComputeDefaultTargets Then

@@ -330,7 +330,7 @@ Public Class BelteVexSlab1
                 slope2 = 0.079
         End Select
         Dim pts(4) As Autodesk.Civil.DatabaseServices.Point
-        Dim lnk(4) As Autodesk.Civil.DatabaseServices.Link
+        Dim lnk(3) As Autodesk.Civil.DatabaseServices.Link
         Dim shp As Autodesk.Civil.DatabaseServices.Shape
         ' Layout mode has no alignment or station to work from, so only the table values are
         ' drawn, mirrored by CivilSide.
@@ -505,7 +505,7 @@ Public Class BelteVexSlab2
         End Try
 
         Dim pts(4) As Autodesk.Civil.DatabaseServices.Point
-        Dim lnk(4) As Autodesk.Civil.DatabaseServices.Link
+        Dim lnk(3) As Autodesk.Civil.DatabaseServices.Link
         Dim shp As Autodesk.Civil.DatabaseServices.Shape
 
         If corridorState.Mode = Autodesk.Civil.Runtime.CorridorMode.Layout Then
