@@ -314,6 +314,7 @@ Public Class Type1Option1
 				ls(9) = links.Add(pts(3), pts(4), TrafficSeparator.LinkCodeEmpty)
 				ls(10) = links.Add(pts(4), pts(5), PELTELINSubAssemblyUtilities.FDOTSAUtilities.FormatCodes(linkCodesDatum, ","))
 				ls(11) = links.Add(pts(5), pts(0), TrafficSeparator.LinkCodeEmpty)
+				ReDim Preserve ls(11)
 
 				ls2(0) = ls(7)
 				ls2(1) = ls(8)

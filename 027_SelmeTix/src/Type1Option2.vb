@@ -367,6 +367,7 @@ Public Class Type1Option2
                     lTemplateTraffic_Barrier_Top(6) = lks.Add(pTemplateTraffic_Barrier_Top(7), pTemplateTraffic_Barrier_Top(3), TrafficSeparator.LinkCodeEmpty)
                 End If
                 lTemplateTraffic_Barrier_Top(7) = lks.Add(pTemplateTraffic_Barrier_Top(3), pTemplateTraffic_Barrier_Top(0), TrafficSeparator.LinkCodeEmpty)
+                ReDim Preserve lTemplateTraffic_Barrier_Top(7)
 
                 shps.Add(lTemplateTraffic_Barrier_Top, PELTELINSubAssemblyUtilities.FDOTSAUtilities.FormatCodes(ShapeCodeTrafficSeparator, ",")) 'shape for the top portion of traffic separator
 

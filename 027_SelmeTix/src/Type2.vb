@@ -273,6 +273,7 @@ Public Class Type2
                 links(6) = _links.Add(points(7), points(8), FDOTSAUtilities.FormatCodes(linkCodeDatum, ","))
                 links(7) = _links.Add(points(8), points(3), FDOTSAUtilities.FormatCodes(linkCodeDatum, ","))
                 links(8) = _links.Add(points(3), points(0), TrafficSeparator.LinkCodeEmpty)
+                ReDim Preserve links(8)
 
             End If
 

@@ -251,6 +251,7 @@ Public Class Type4Option1
                 links(7) = linkCollection_Template.Add(points(2), points(3), LinkCodeEmpty)                                          'Pt3-Pt4
                 links(8) = linkCollection_Template.Add(points(3), points(4), FDOTSAUtilities.FormatCodes(linkCodeDatum, ","))             'Pt4-Pt5
                 links(9) = linkCollection_Template.Add(points(4), points(0), LinkCodeEmpty)                                          'Pt5-Pt1
+                ReDim Preserve links(9)
 
                 'Shape code subgrade
                 links_shape(0) = links(5)

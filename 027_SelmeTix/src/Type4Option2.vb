@@ -151,7 +151,7 @@ Public Class Type4Option2
 
 		' Pavement carried into legs
 		Dim pointsPavement(0 To 3) As Point
-		Dim linksPavement(0 To 8) As Link
+		Dim linksPavement(0 To 7) As Link
 		Dim shapeCodePavement As String = TrafficSeparator.ShapeCodePavement
 
 		' Base carried into legs
@@ -363,6 +363,7 @@ Public Class Type4Option2
 				End If
 
 				links(9) = contextLink.Add(points(2), points(0), TrafficSeparator.LinkCodeEmpty)
+				ReDim Preserve links(9)
 
 				' Shape
 				Dim shapeSeparator As Autodesk.Civil.DatabaseServices.Shape

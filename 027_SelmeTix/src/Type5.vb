@@ -292,6 +292,7 @@ Public Class Type5
                 Links(6) = CCLinks.Add(Points(6), Points(2), FormatCodes(LinkCodeDatum, ","))
                 REM CURB LEFT SIDE
                 Links(7) = CCLinks.Add(Points(2), Points(0), TrafficSeparator.LinkCodeEmpty)
+                Links = New Link() {Links(0), Links(1), Links(3), Links(4), Links(5), Links(6), Links(7)}
 
             End If
 
