@@ -19,8 +19,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal long HandleValue { get; set; }
 
         public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(this);
-        public ObjectId Id => ObjectId;
         public Handle Handle => new Handle(HandleValue);
+        public ObjectId Id => ObjectId;
         public ObjectId OwnerId { get; internal set; }
         public ObjectId ExtensionDictionary { get; internal set; }
         public bool IsErased { get; internal set; }
