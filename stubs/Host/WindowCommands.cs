@@ -25,7 +25,8 @@ namespace Host
         public static void Register()
         {
             MessageBoxCloser.Tick += (sender, e) => CloseMessageBoxes();
-            MessageBoxCloser.Start();
+            // Without a display no window can open, and WinForms' timer can't start: the host runs without it.
+            if (!string.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY"))) MessageBoxCloser.Start();
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UICLICK", "UICLICK", 0, Click);
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UISELECT", "UISELECT", 0, Select);
             CommandLine.WindowActions.UnionWith(new[] { "UICLICK", "UISELECT" });
