@@ -11,7 +11,7 @@ Imports PELTELINSubAssemblyUtilities
 ''' from the finish grade target. Side 1 mirrors every offset.
 ''' </summary>
 Public Class BrineRia
-    Inherits Autodesk.Civil.DatabaseServices.Templates.SATemplate
+    Inherits PELTELINSubAssemblyUtilities.SATemplate
 
 #Region "Geometry and Code Parameters"
 
@@ -178,7 +178,7 @@ Public Class BrineRia
         End Try
 
         Try
-            ShapeCodeString = daStrings.Value("BarrierShapeCode") + "," + BarrierShapeCodeDefault
+            ShapeCodeString = daStrings.Value("ShapeCode") + "," + BarrierShapeCodeDefault
         Catch
             ShapeCodeString = BarrierShapeCodeDefault
         End Try

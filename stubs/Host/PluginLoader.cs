@@ -44,7 +44,7 @@ namespace Host
             int count = 0;
             foreach (Type type in commandClasses.Length > 0 ? commandClasses : types)
                 foreach (MethodInfo method in type.GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static | BindingFlags.Instance | BindingFlags.DeclaredOnly))
-                    foreach (CommandMethodAttribute command in method.GetCustomAttributes<CommandMethodAttribute>())
+                    foreach (CommandMethodAttribute command in CommandsOf(method))
                     {
                         MethodInfo m = method;
                         Utils.AddCommand(command.GroupName, command.GlobalName, command.LocalizedNameId ?? command.GlobalName, command.Flags, () => Invoke(m));
@@ -64,6 +64,19 @@ namespace Host
                 // AutoCAD reports a failing Initialize and goes on loading
                 System.Exception inner = e is TargetInvocationException && e.InnerException != null ? e.InnerException : e;
                 CommandLine.Write("\n" + assembly.GetName().Name + ": Initialize failed: " + inner.GetType().Name + ": " + inner.Message);
+            }
+        }
+
+        /// <summary>A method whose signature names a type Mono lacks (WPF's) can't be read here; it is no command.</summary>
+        private static CommandMethodAttribute[] CommandsOf(MethodInfo method)
+        {
+            try
+            {
+                return method.GetCustomAttributes<CommandMethodAttribute>().ToArray();
+            }
+            catch (FileNotFoundException)
+            {
+                return new CommandMethodAttribute[0];
             }
         }
 

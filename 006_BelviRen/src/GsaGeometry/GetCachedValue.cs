@@ -2,15 +2,13 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using BelviRen.Enumerations;
-using SybeTraAppUtils.ObjectSystemUtils.Attributes;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using BelviRen.GsaGeometry.Logical;
 using BelviRen.Autodesk.Civil.Runtime;
 using BelviRen.Properties;
 using SybeTraAppUtils.Conversion;
 using BelviRen.SaUtils;
-using BelviRen.Classes.ElementsProperties;
 
 namespace BelviRen.GsaGeometry
 {

@@ -35,17 +35,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId LinetypeTableId { get; internal set; }
         public ObjectId TextStyleTableId { get; internal set; }
         public ObjectId RegAppTableId { get; internal set; }
+        public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
-        /// <summary>The layout dictionary (ACAD_LAYOUT in the named-objects dictionary), added when the drawing has none.</summary>
-        public ObjectId LayoutDictionaryId
+        /// <summary>The layout dictionary (ACAD_LAYOUT in the named-objects dictionary, made when first asked for).</summary>
+        public ObjectId LayoutDictionaryId => NamedDictionary("ACAD_LAYOUT");
+
+        /// <summary>The ACAD_GROUP dictionary of the named objects (made when first asked for).</summary>
+        public ObjectId GroupDictionaryId => NamedDictionary("ACAD_GROUP");
+
+        /// <summary>The ACAD_MLEADERSTYLE dictionary of the named objects (made when first asked for).</summary>
+        public ObjectId MLeaderStyleDictionaryId => NamedDictionary("ACAD_MLEADERSTYLE");
+
+        private ObjectId NamedDictionary(string key)
         {
-            get
-            {
-                var named = Table<DBDictionary>(NamedObjectsDictionaryId);
-                if (!named.Contains("ACAD_LAYOUT")) named.SetAt("ACAD_LAYOUT", new DBDictionary());
-                return named.GetAt("ACAD_LAYOUT");
-            }
+            var named = (DBDictionary)NamedObjectsDictionaryId.Target;
+            return named.Contains(key) ? named.GetAt(key) : named.SetAt(key, new DBDictionary());
         }
 
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
@@ -82,7 +87,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (!File.Exists(fileName)) throw new Runtime.Exception(ErrorStatus.FileNotFound, fileName);
             Objects.Clear();
             handSeed = 1;
-            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = NamedObjectsDictionaryId = ObjectId.Null;
+            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = ViewTableId = NamedObjectsDictionaryId = ObjectId.Null;
             DrawingFile.Read(this, fileName);
             Filename = Path.GetFullPath(fileName);
         }
@@ -94,6 +99,33 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             DrawingFile.Write(this, fileName);
             Filename = Path.GetFullPath(fileName);
+        }
+
+        /// <summary>
+        /// Copies the block definitions (with their entities) of another drawing into the block table of this one;
+        /// a name already here is kept as it is with Ignore, replaced with Replace.
+        /// </summary>
+        public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
+        {
+            var blocks = (BlockTable)id.Target;
+            foreach (ObjectId sourceId in identifiers)
+            {
+                if (!(sourceId.Target is BlockTableRecord source))
+                    throw new Runtime.Exception(ErrorStatus.NotApplicable, "the stand-in clones block definitions only");
+                if (blocks.Has(source.Name))
+                {
+                    if (cloning != DuplicateRecordCloning.Replace)
+                    {
+                        mapping.Add(new IdPair(sourceId, blocks[source.Name], false));
+                        continue;
+                    }
+                    blocks[source.Name].Target.Erase();
+                }
+                var copy = new BlockTableRecord { Name = source.Name, Origin = source.Origin, Comments = source.Comments };
+                blocks.Add(copy);
+                foreach (ObjectId entityId in source) copy.AppendEntity((Entity)entityId.Target.Clone());
+                mapping.Add(new IdPair(sourceId, copy.ObjectId, true));
+            }
         }
 
         internal T Table<T>(ObjectId id) where T : DBObject => (T)id.Target;
@@ -135,6 +167,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             LinetypeTableId = Ensure(LinetypeTableId, () => new LinetypeTable());
             TextStyleTableId = Ensure(TextStyleTableId, () => new TextStyleTable());
             RegAppTableId = Ensure(RegAppTableId, () => new RegAppTable());
+            ViewTableId = Ensure(ViewTableId, () => new ViewTable());
             NamedObjectsDictionaryId = Ensure(NamedObjectsDictionaryId, () => new DBDictionary());
             EnsureRecord(LinetypeTableId, "ByBlock", () => new LinetypeTableRecord());
             EnsureRecord(LinetypeTableId, "ByLayer", () => new LinetypeTableRecord());

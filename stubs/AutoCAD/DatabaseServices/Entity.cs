@@ -40,7 +40,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public ObjectId BlockId => OwnerId;
+        public ObjectId Id => ObjectId;
         public string BlockName => (OwnerId.Target as BlockTableRecord)?.Name;
+
+        /// <summary>Shows the entity highlighted (display only: not saved; LIST says so).</summary>
+        public void Highlight() => Display.Highlighted.Add(this);
+
+        public void Unhighlight() => Display.Highlighted.Remove(this);
 
         public void SetDatabaseDefaults() => SetDatabaseDefaults(HostApplicationServices.WorkingDatabase);
 
@@ -86,6 +92,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public virtual void TransformBy(Matrix3d transform) =>
             throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be transformed in the stand-in yet");
 
+        /// <summary>The simpler entities this one is made of, not in a database (an insert: its block's entities, placed).</summary>
+        public void Explode(DBObjectCollection entitySet)
+        {
+            foreach (Entity part in ExplodedParts()) entitySet.Add(part);
+        }
+
+        internal virtual IEnumerable<Entity> ExplodedParts() =>
+            throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be exploded in the stand-in yet");
+
         public Entity GetTransformedCopy(Matrix3d transform)
         {
             var copy = (Entity)Clone();
@@ -94,7 +109,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>The straight and circular pieces of a curve (none for other entities).</summary>
-        internal virtual IList<Segment> Segments() => new Segment[0];
+        internal virtual IList<Segment> Segments() => PathCurve?.Segments() ?? new Segment[0];
+
+        /// <summary>For kinds outside this assembly (Civil 3D's alignments): a curve whose pieces this entity has.</summary>
+        protected virtual Curve PathCurve => null;
 
         /// <summary>May the segments be extended (a line to an infinite line, an arc to its circle)?</summary>
         internal virtual bool Extendable => false;
@@ -108,6 +126,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     foreach (Point3d p in Segment.Intersections(a, extendThis, b, extendOther))
                         if (!points.Any(q => q.IsEqualTo(p))) points.Add(p);
         }
+
+        /// <summary>Crossings seen in a plane: the stand-in's curves lie in planes parallel to XY, so this is the plain
+        /// intersection in plan.</summary>
+        public void IntersectWith(Entity entityPointer, Intersect intersectType, Plane projectionPlane, Point3dCollection points, IntPtr thisGraphicSystemMarker, IntPtr otherGraphicSystemMarker) =>
+            IntersectWith(entityPointer, intersectType, points, thisGraphicSystemMarker, otherGraphicSystemMarker);
 
         public void IntersectWith(Entity entityPointer, Intersect intersectType, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
             IntersectWith(entityPointer, intersectType, points, IntPtr.Zero, IntPtr.Zero);

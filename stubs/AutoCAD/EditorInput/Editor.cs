@@ -33,6 +33,16 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public void UpdateScreen() { }
 
+        /// <summary>Raised while the cursor moves in a point prompt; the stand-in has no cursor and never raises it.</summary>
+        public event PointMonitorEventHandler PointMonitor;
+
+        private ViewTableRecord currentView = new ViewTableRecord();
+
+        /// <summary>A copy of the current view (the stand-in has no screen: the view is only kept).</summary>
+        public ViewTableRecord GetCurrentView() => currentView.Copy();
+
+        public void SetCurrentView(ViewTableRecord value) => currentView = value.Copy();
+
         /// <summary>Runs a command now: the name, then its inputs (points, numbers, ids, text; "" is Enter).</summary>
         public void Command(params object[] parameter)
         {
@@ -232,6 +242,7 @@ namespace Autodesk.AutoCAD.EditorInput
                 else CommandLine.Write("\nNothing selected.");
                 if (options.SingleOnly && chosen.Count > 0) break;
             }
+            if (options.RejectObjectsOnLockedLayers) chosen.RemoveAll(e => e.LayerId.Target is LayerTableRecord layer && layer.IsLocked);
             return Selected(chosen.Distinct().Where(e => filter == null || filter.Matches(e)));
         }
 
@@ -240,8 +251,13 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptSelectionResult SelectAll(SelectionFilter filter) =>
             Selected(SpaceEntities().Where(e => filter == null || filter.Matches(e)));
 
-        /// <summary>No entities are picked ahead of a command in a script.</summary>
-        public PromptSelectionResult SelectImplied() => new PromptSelectionResult(PromptStatus.Error, null, null);
+        private ObjectId[] implied = new ObjectId[0];
+
+        /// <summary>What SetImpliedSelection left picked (a script picks nothing ahead of a command).</summary>
+        public PromptSelectionResult SelectImplied() =>
+            implied.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null, null) : new PromptSelectionResult(PromptStatus.OK, null, new SelectionSet(implied.ToList()));
+
+        public void SetImpliedSelection(ObjectId[] selectedObjects) => implied = selectedObjects.Where(id => !id.IsNull && !id.IsErased).ToArray();
 
         private static PromptSelectionResult Selected(IEnumerable<Entity> entities)
         {

@@ -1,8 +1,7 @@
 using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper;
-using LayoutGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -6,13 +6,11 @@ using System.Linq;
 
 using System.Windows;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using BelviRen.Properties;
-using BelviRen.TxtHlpr;
-using BelviRen.UiUtilities;
 
 using SybeTraAppUtils.Conversion;
 

@@ -1,10 +1,9 @@
 using System;
 using System.Collections.Generic;
 using BelviRen.Enumerations;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using System.Linq;
-using BelviRen.Aecos;
 using BelviRen.Parameters;
 using BelviRen.Utilities;
 using SybeTraAppUtils.Conversion;

@@ -8,8 +8,6 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Collections;
-using SybeTraAppUtils.MemoryUtils;
-using SybeTraAppUtils.IOUtils;
 namespace BelviRen.GsaGeometry.Points_Complex {
 	/// <summary>
 	/// Adds the two slopes that run from the two reference points toward their intersection.
@@ -30,10 +28,10 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 
 		#region Serializable Properties
 
-		[SybeTraUiAttributes.Param("Slope1", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
+		[BelviRen.Param("Slope1", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
 		public virtual string Slope1 { get; set; }
 
-		[SybeTraUiAttributes.Param("Slope2", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
+		[BelviRen.Param("Slope2", ParamAttribute.ParamTypeEnum.Slope, false, Category = "Geometry")]
 		public virtual string Slope2 { get; set; }
 
 		#endregion
