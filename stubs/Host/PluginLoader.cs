@@ -74,8 +74,9 @@ namespace Host
             {
                 return method.GetCustomAttributes<CommandMethodAttribute>().ToArray();
             }
-            catch (FileNotFoundException)
+            catch (System.Exception e) when (e is FileNotFoundException || e is TypeLoadException)
             {
+                // a signature naming a type Mono lacks (WPF; or one the WPF stand-ins don't hold)
                 return new CommandMethodAttribute[0];
             }
         }

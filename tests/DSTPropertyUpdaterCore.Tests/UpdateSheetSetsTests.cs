@@ -2,8 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
-using System.Windows.Forms;
 using System.Xml.Linq;
 using DSTPropertyUpdaterCore;
 using Host;
@@ -16,33 +14,20 @@ namespace DSTPropertyUpdaterCore.Tests
         private static readonly string Data = Path.Combine(Session.RepositoryRoot, "tests", "DSTPropertyUpdaterCore.Tests", "Project");
 
         // The command reads the fixed C:\Projects\NewProjectLocationInfo.xml: under MONO_IOMAP it lies under the current folder.
-        private static (string printed, string[] boxes) RunIn(string folder)
+        // The host prints and closes the message box.
+        private static string RunIn(string folder)
         {
             string before = Environment.CurrentDirectory;
-            var boxes = new List<string>();
-            FieldInfo text = typeof(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic).GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-            using (var timer = new Timer { Interval = 50 })
+            try
             {
-                timer.Tick += (s, e) =>
-                {
-                    foreach (Form f in System.Windows.Forms.Application.OpenForms.Cast<Form>().ToList())
-                    {
-                        boxes.Add((string)text.GetValue(f));
-                        f.Close();
-                    }
-                };
-                timer.Start();
-                try
-                {
-                    Environment.CurrentDirectory = folder;
-                    var session = new Session();
-                    session.Load(typeof(UpdateDefaultSheetSets).Assembly);
-                    return (session.Run("UpdateSheetSets"), boxes.ToArray());
-                }
-                finally
-                {
-                    Environment.CurrentDirectory = before;
-                }
+                Environment.CurrentDirectory = folder;
+                var session = new Session();
+                session.Load(typeof(UpdateDefaultSheetSets).Assembly);
+                return session.Run("UpdateSheetSets");
+            }
+            finally
+            {
+                Environment.CurrentDirectory = before;
             }
         }
 
@@ -67,7 +52,7 @@ namespace DSTPropertyUpdaterCore.Tests
             string folder = NewProject();
             string data = Path.Combine(folder, "C:", "Projects", "P1", "Data");
 
-            var (_, boxes) = RunIn(folder);
+            string printed = RunIn(folder);
 
             XElement set = XElement.Load(Path.Combine(data, "PELTELIN GEOLOGIST.dst"));
             Dictionary<string, string> values = Properties(set);
@@ -83,7 +68,7 @@ namespace DSTPropertyUpdaterCore.Tests
             // new sheets go to the project's Data folder
             Assert.Equal(Path.Combine(folder, "C:", "Projects", "P1") + "\\Data", (string)set.Attribute("NewSheetLocation"));
             Assert.Equal("", Properties(XElement.Load(Path.Combine(data, "OTHER.dst")))["FPID1"]);
-            Assert.Contains("Project DST files Successfully Updated.\n\nPlease Close Civil3D to complete the Create Project Process.", boxes);
+            Assert.Contains("[Update Project Default DST Files] Project DST files Successfully Updated.", printed);
         }
     
         [Fact]
@@ -94,12 +79,12 @@ namespace DSTPropertyUpdaterCore.Tests
             File.WriteAllText(Path.Combine(data, "PELTELIN ARCHTECTURAL.dst"), "<NotASheetSet />");
             File.Copy(Path.Combine(data, "PELTELIN GEOLOGIST.dst"), Path.Combine(data, "PELTELIN SURVEYING.dst"));
 
-            var (_, boxes) = RunIn(folder);
+            string printed = RunIn(folder);
 
             Assert.Equal("<NotASheetSet />", File.ReadAllText(Path.Combine(data, "PELTELIN ARCHTECTURAL.dst")));
             Assert.Equal("123456-7-52-01", Properties(XElement.Load(Path.Combine(data, "PELTELIN SURVEYING.dst")))["FPID1"]);
             Assert.Equal("123456-7-52-01", Properties(XElement.Load(Path.Combine(data, "PELTELIN GEOLOGIST.dst")))["FPID1"]);
-            Assert.Single(boxes);
+            Assert.Single(printed.Split('\n'), l => l.StartsWith("[Update Project Default DST Files]"));
         }
     }
 }

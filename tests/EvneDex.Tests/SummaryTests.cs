@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using ACSMCOMPONENTS25Lib;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -44,23 +43,12 @@ namespace EvneDex.Tests
             }
         }
 
-        // The command shows the form modally: one timer fills it in, presses Load Summary and closes it, another closes the
-        // message boxes (a timer does not tick again while its own handler runs).
-        private static List<string> RunForm(Session session, string sheetNumber)
+        // The command shows the form modally: a timer fills it in, presses Load Summary and closes it; the host prints and
+        // closes the message boxes.
+        private static string RunForm(Session session, string sheetNumber)
         {
-            var boxes = new List<string>();
-            FieldInfo text = typeof(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic).GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-            using (var closer = new Timer { Interval = 50 })
             using (var user = new Timer { Interval = 50 })
             {
-                closer.Tick += (s, e) =>
-                {
-                    foreach (Form box in System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => !(f is MainForm)).ToList())
-                    {
-                        boxes.Add((string)text.GetValue(box));
-                        box.Close();
-                    }
-                };
                 user.Tick += (s, e) =>
                 {
                     MainForm form = System.Windows.Forms.Application.OpenForms.OfType<MainForm>().FirstOrDefault();
@@ -76,11 +64,9 @@ namespace EvneDex.Tests
                     Find<Button>(form, "btnLoadSummary").PerformClick();
                     form.Close();
                 };
-                closer.Start();
                 user.Start();
-                session.Run("EvneDex");
+                return session.Run("EvneDex");
             }
-            return boxes;
         }
 
         [Fact]
@@ -88,10 +74,11 @@ namespace EvneDex.Tests
         {
             Session session = Open(out string drawing);
 
-            List<string> boxes = RunForm(session, "C-7");
+            string printed = RunForm(session, "C-7");
             string listed = session.Run("LIST", "ALL", "");
 
-            Assert.Equal(new[] { "Finished loading Pay Items" }, boxes);
+            Assert.Single(printed.Split('\n'), l => l.StartsWith("[PELTELIN TRNS*port]"));
+            Assert.Contains("[PELTELIN TRNS*port] Finished loading Pay Items", printed);
             List<string> texts = Texts(listed);
             Assert.Contains("SUMMARY OF PAY ITEMS at 3.75,-0.15", texts);
             Assert.Contains("COUNTY: LEON at 1.875,-0.45", texts);
