@@ -170,7 +170,7 @@ Public Class PELTELINLinkOffsetAndSlope
         Dim AdjustedOffset As Double = PELTELINSubAssemblyUtilities.FDOTSAUtilities.AdjustOffset(corridorState, BaseOffset)
         Dim Version2 As Integer = PELTELINSubAssemblyUtilities.FDOTSAUtilities.GetVersionInt(corridorState)
         Dim Alignment As Alignment = Nothing
-        If Version2 >= CDbl("2009" & CStr(corridorState.Mode)) <> "1" & CStr(UseSuperelevationSlope) <> 4 Then
+        If Version2 >= 2009 AndAlso corridorState.Mode <> CorridorMode.Layout AndAlso UseSuperelevationSlope <> 4 Then
             Try
                 Alignment = tm.GetObject(AlignID, OpenMode.ForRead, False)
                 ' A negative offset selects the left superelevation segments. Zero counts as the

@@ -25,4 +25,12 @@ Public Module Corridor
         Dim m As Match = Regex.Match(corridorText, "\n  \S")
         Return String.Join(vbLf, corridorText.Substring(0, If(m.Success, m.Index, corridorText.Length)).Split(ChrW(10)).Where(Function(l) l.Trim().StartsWith("error ")))
     End Function
+
+    ''' <summary>The errors listed at one station of one corridor.</summary>
+    Public Function Errors(corridorName As String, station As String) As String
+        Dim corridorText As String = Listing.Value.Substring(Listing.Value.IndexOf("name=" & corridorName & " baseline"))
+        Dim sectionText As String = corridorText.Substring(corridorText.IndexOf("section station=" & station & vbLf) + 1)
+        Dim m As Match = Regex.Match(sectionText, "\n    \S|\n  \S")
+        Return String.Join(vbLf, sectionText.Substring(0, If(m.Success, m.Index, sectionText.Length)).Split(ChrW(10)).Where(Function(l) l.Trim().StartsWith("error ")))
+    End Function
 End Module

@@ -98,9 +98,10 @@ namespace Autodesk.Civil.DatabaseServices
                     try
                     {
                         Call(item.sa, "GetLogicalNames", state);
+                        var logicalNames = new HashSet<string>(state.ParamsLong.Select(p => p.Name));
                         Call(item.sa, "GetInputParameters", state);
                         Call(item.sa, "GetOutputParameters", state);
-                        SetInputs(item.e, state);
+                        SetInputs(item.e, state, logicalNames);
                         Call(item.sa, "Draw", state);
                     }
                     catch (Exception e)
@@ -137,16 +138,18 @@ namespace Autodesk.Civil.DatabaseServices
             subassembly.GetType().GetMethod(entryPoint, new[] { typeof(CorridorState) }).Invoke(subassembly, new object[] { state });
 
         /// <summary>The drawing's parameter values, each into the collection its name was registered in; logical names get
-        /// their targets (offset, elevation or surface as the registered kind says).</summary>
-        private void SetInputs(XElement subassembly, CorridorState state)
+        /// their targets (offset, elevation or surface as the registered kind says). A logical name that is also a parameter
+        /// of another kind (042's "Offset" and "Slope") leaves the value to that parameter, as Civil 3D keeps the two apart.</summary>
+        private void SetInputs(XElement subassembly, CorridorState state, HashSet<string> logicalNames)
         {
             foreach (XElement param in subassembly.Elements("param"))
             {
                 string name = (string)param.Attribute("name"), value = (string)param.Attribute("value");
-                if (state.ParamsLong.Contains(name)) state.ParamsLong.Add(name, int.Parse(value, CultureInfo.InvariantCulture));
+                if (state.ParamsLong.Contains(name) && !logicalNames.Contains(name)) state.ParamsLong.Add(name, int.Parse(value, CultureInfo.InvariantCulture));
                 else if (state.ParamsDouble.Contains(name)) state.ParamsDouble.Add(name, double.Parse(value, CultureInfo.InvariantCulture));
                 else if (state.ParamsString.Contains(name)) state.ParamsString.Add(name, value);
                 else if (state.ParamsBool.Contains(name)) state.ParamsBool.Add(name, bool.Parse(value));
+                else if (state.ParamsLong.Contains(name)) state.ParamsLong.Add(name, int.Parse(value, CultureInfo.InvariantCulture));
                 else state.Errors.Add("Warning ParameterNotFound: " + name + " (" + state.CurrentSubassemblyName + ")");
             }
             foreach (XElement target in subassembly.Elements("target"))
