@@ -106,7 +106,7 @@ Public Class FenteRen
         paramDoubles.Add("MinOverlayThickness", MinOverlayThicknessDefault)
         paramDoubles.Add("FrictionCourseThickness", FrictionCourseThicknessDefault)
         paramLongs.Add("HoldOverlayAtAnchorPointElevation", 0)
-        paramStrings.Add("GeometryLogFilename", "@corr\@sa_GeometryLog.csv")
+        paramStrings.Add("GeometryLogFilename", GeometryLogFilenameDefault)
         paramLongs.Add("ShowLogFile", ShowLogFileDefault)
         paramStrings.Add("MillLinkCode", MillLinkCodeDefault)
         paramStrings.Add("MillShapeCode", MillShapeCodeDefault)

@@ -26,6 +26,9 @@ namespace Autodesk.AutoCAD.Internal
             return last?.ObjectId ?? ObjectId.Null;
         }
 
+        /// <summary>Nothing to flush: the stand-in draws nothing on screen.</summary>
+        public static void FlushGraphics() { }
+
         public static bool IsCommandDefined(string cmdName) => CommandLine.Commands.ContainsKey(cmdName.TrimStart('_', '.'));
     }
 }

@@ -3,7 +3,7 @@
 // the point of an earlier subassembly it hangs from) and marked points; Rebuild runs each subassembly at each station through
 // its public entry points (GetLogicalNames, GetInputParameters, GetOutputParameters, Draw) as Civil 3D does, and keeps the
 // points, links and shapes made (offsets from the baseline, absolute elevations), the output parameters and the errors.
-//   <Corridor name="Road" baseline="1A" profile="1B" start="0" end="100" frequency="50" mode="Design">
+//   <Corridor name="Road" baseline="1A" profile="1B" start="0" end="100" frequency="50" mode="Design" assembly="3C">
 //     <subassembly name="Lane" dll="043_ZaldaVan/src/bin/Debug/ZaldaVan.dll" class="ZaldaVan.PELTELINLane" parent="" point="0">
 //       <param name="Side" value="0" />  <target name="TargetWidth" object="2A" />
 //     </subassembly>
@@ -54,6 +54,7 @@ namespace Autodesk.Civil.DatabaseServices
                 CurrentProfileId = profileId,
                 CurrentCorridorId = ObjectId,
                 CurrentCorridorName = Name,
+                CurrentAssemblyId = Refs.Find(Database, Text("assembly")),
                 CurrentRegionStartStation = start,
                 CurrentRegionEndStation = end
             };
@@ -202,7 +203,7 @@ namespace Autodesk.Civil.DatabaseServices
             base.ReadFrom(filer);
             Name = filer.ReadString("name", "");
             definition = new XElement("definition",
-                filer.Element.Attributes().Where(a => new[] { "baseline", "profile", "start", "end", "frequency", "mode" }.Contains(a.Name.LocalName)).Select(a => new XAttribute(a)),
+                filer.Element.Attributes().Where(a => new[] { "baseline", "profile", "start", "end", "frequency", "mode", "assembly" }.Contains(a.Name.LocalName)).Select(a => new XAttribute(a)),
                 filer.Element.Elements().Where(e => e.Name == "subassembly" || e.Name == "markedPoint").Select(e => new XElement(e)));
             sections = filer.Element.Elements("section").Select(e => new XElement(e)).ToList();
         }

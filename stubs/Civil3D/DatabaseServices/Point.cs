@@ -19,6 +19,8 @@ namespace Autodesk.Civil.DatabaseServices
         public double Offset { get; set; }
         public double Elevation { get; set; }
         public bool IsHidden { get; set; }
+        /// <summary>Marks the point that closes a shape's loop; kept only.</summary>
+        public bool IsLoopPoint { get; set; }
         public CodeCollection Codes { get; } = new CodeCollection();
 
         public void Dispose() { }

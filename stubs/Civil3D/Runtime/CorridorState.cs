@@ -75,6 +75,11 @@ namespace Autodesk.Civil.Runtime
             return new SampledSectionLinkCollection(links);
         }
 
+        /// <summary>The same between two points the subassembly added (their offsets from its origin), at this station.</summary>
+        public SampledSectionLinkCollection SampleSection(ObjectId surfaceId, ObjectId alignmentId, IPoint from, IPoint to) =>
+            SampleSection(surfaceId, alignmentId, new PointInMem { Station = CurrentStation, Offset = CurrentOffset + from.Offset },
+                          new PointInMem { Station = CurrentStation, Offset = CurrentOffset + to.Offset });
+
         /// <summary>Where a line from the start point (station, offset, elevation) at the slope (rise over run, outward) meets
         /// the surface, looking right (greater offsets) or left, within 1000; throws when it doesn't.</summary>
         public IPoint IntersectSurface(ObjectId surfaceId, ObjectId alignmentId, PointInMem start, bool lookRight, double slope)

@@ -1,0 +1,57 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>049's mill and resurface run by the host's corridor on road.xml (REBUILDCORRIDOR, then LIST), and its log.</summary>
+Public Class FenteRenTests
+
+    <Fact>
+    Public Sub SurfaceWithinToleranceIsMilledAtConstantDepthAndOverlaid()
+        ' EG falls 0.24 over 12 (-0.02, within -0.07 to 0.03): the mill bottom runs 0.33 under it, the overlay refills it.
+        Dim listed As String = Section("Mill", "0", "Right")
+        Assert.Contains("point n=1 offset=12 elevation=99.76 codes=", listed)
+        Assert.Contains("point n=2 offset=12 elevation=99.43 codes=", listed)
+        Assert.Contains("point n=3 offset=0 elevation=99.67 codes=", listed)
+        Assert.Contains("link n=9 points=5 7 codes=Overlay,Top,SlopeLabel", listed)
+        Assert.Contains("shape n=0 links=4 5 6 7 codes=Mill", listed)
+        Assert.Contains("shape n=1 links=8 9 10 11 codes=Overlay", listed)
+    End Sub
+
+    <Fact>
+    Public Sub SurfaceOutOfToleranceIsMilledBetweenTheDepthsAndOverbuilt()
+        ' STEEP rises 0.05: only scenario 4 fits, the bottom from 0.001 under the inside to 0.67 under the outside
+        ' (100.6 - 0.67 = 99.93), an overbuild 0.04 thick outside rising at -0.02 inward, the overlay on it.
+        Dim listed As String = Section("Overbuild", "0", "Right")
+        Assert.Contains("point n=2 offset=12 elevation=99.93 codes=", listed)
+        Assert.Contains("point n=3 offset=0 elevation=99.999 codes=", listed)
+        Assert.Contains("point n=5 offset=12 elevation=99.97 codes=", listed)
+        Assert.Contains("point n=6 offset=0 elevation=100.21 codes=", listed)
+        Assert.Contains("shape n=1 links=8 9 10 11 codes=Overbuild", listed)
+        Assert.Contains("output name=DesiredSlope value=0.04999999", listed) ' the sampled slope, reported
+    End Sub
+
+    <Fact>
+    Public Sub MillDepthOverTheMaximumDrawsOnlyTheErrorLink()
+        Assert.Contains("link n=0 points=0 1 codes=Mill and Overlay Error", Section("TooDeep", "0", "Right"))
+        Assert.Contains("Mill Depth > Maximum Mill Depth (FenteRen)", Errors("TooDeep"))
+    End Sub
+
+    <Fact>
+    Public Sub LayoutModeDrawsThePlaceholderMirroredToTheLeft()
+        ' Width 12 at -0.02: point 1 0.24 down at -12; the friction course 0.05 on the overlay's top.
+        Dim listed As String = Section("Preview", "0", "Left")
+        Assert.Contains("point n=1 offset=-12 elevation=99.76 codes=Overlay", listed)
+        Assert.Contains("point n=10 offset=-12 elevation=99.81 codes=FrictionCourse", listed)
+        Assert.Contains("shape n=2 links=8 9 10 11 codes=FrictionCourse", listed)
+    End Sub
+
+    <Fact>
+    Public Sub RegionLogIsWrittenBesideTheDrawingInTheCorridorsFolder()
+        Section("Mill", "0", "Right")
+        Dim log As String() = File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Mill", "FenteRen_GeometryLog-0-100.csv"))
+        Assert.Equal("Corridor Name: Mill", log(0))
+        Assert.Equal("Assembly Name: Resurface", log(2))
+        Assert.Equal(9, log.Length)
+        Assert.StartsWith("Right-Right,50,0,100,+ 0,100,- 0,12,99.76,", log(7))
+    End Sub
+
+End Class
