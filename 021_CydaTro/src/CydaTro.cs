@@ -78,7 +78,7 @@ namespace CydaTro;
             paramsString.Add("OuterStructureLayer", "PavtAsphalt_ep, PavtConcrete_ep");
             paramsString.Add("LaneLineLayer", "LaneLine_ep");
             paramsString.Add("LinkCode", LinkCodeDefault);
-            paramsString.Add("GeometryLogFilename", "@corr\\@sa_GeometryLog.csv");
+            paramsString.Add("GeometryLogFilename", GeometryLogFilenameDefault);
         }
 
         protected override void DrawImplement(CorridorState corridorState)
@@ -172,7 +172,7 @@ namespace CydaTro;
 
             try
             {
-                targetXrefs = paramsLong.Value("TargetXrefs");
+                targetXrefs = paramsLong.Value("TargetXRefEntities");
             }
             catch (Exception ex)
             {
@@ -562,10 +562,9 @@ namespace CydaTro;
                         {
                             // A pavement edge is kept as a break point only when it is farther
                             // than the tolerance from the nearest lane line, so an edge with a
-                            // lane line painted on it is not counted twice. This compares raw X,
-                            // not offset, so it only approximates the across-road distance when
-                            // the baseline runs roughly along Y.
-                            if (Math.Abs(ExistingPavementPoints[0].X - pFilteredLaneLinePts[0].X) > pavementToLaneLineTolerance)
+                            // lane line painted on it is not counted twice. Both lie on the section
+                            // line, so their distance is the across-road distance.
+                            if (ExistingPavementPoints[0].DistanceTo(pFilteredLaneLinePts[0]) > pavementToLaneLineTolerance)
                                 pTrimmedLaneLinePts.Add(ExistingPavementPoints[0]);
 
                             foreach (Point3d item2 in pFilteredLaneLinePts)
@@ -573,8 +572,8 @@ namespace CydaTro;
                                 pTrimmedLaneLinePts.Add(item2);
                             }
 
-                            if (Math.Abs(ExistingPavementPoints[1].X -
-                                         pFilteredLaneLinePts[checked(pFilteredLaneLinePts.Count - 1)].X) >
+                            if (ExistingPavementPoints[1].DistanceTo(
+                                         pFilteredLaneLinePts[checked(pFilteredLaneLinePts.Count - 1)]) >
                                 pavementToLaneLineTolerance)
                                 pTrimmedLaneLinePts.Add(ExistingPavementPoints[1]);
                         }
@@ -751,6 +750,7 @@ namespace CydaTro;
             }
 
             //  Now ensure that the directory exists before writing to the log file
+            folder = fileinfo.DirectoryName;
             var dirinfo = new DirectoryInfo(folder);
             if (!dirinfo.Exists)
             {

@@ -47,7 +47,9 @@ Public Class FenteRenTests
     <Fact>
     Public Sub RegionLogIsWrittenBesideTheDrawingInTheCorridorsFolder()
         Section("Mill", "0", "Right")
-        Dim log As String() = File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Mill", "FenteRen_GeometryLog-0-100.csv"))
+        Dim file As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Mill", "FenteRen_GeometryLog-0-100.csv")
+        Assert.True(IO.File.GetLastWriteTime(file) >= Process.GetCurrentProcess().StartTime) ' not an earlier run's
+        Dim log As String() = IO.File.ReadAllLines(file)
         Assert.Equal("Corridor Name: Mill", log(0))
         Assert.Equal("Assembly Name: Resurface", log(2))
         Assert.Equal(9, log.Length)
