@@ -15,6 +15,9 @@ Imports System.Collections
 Imports System.Reflection
 
 Imports PELTELINSubAssemblyUtilities.FDOTSAUtilities
+Imports Exception = System.Exception
+Imports OpenMode = Autodesk.AutoCAD.DatabaseServices.OpenMode
+Imports Assembly = System.Reflection.Assembly
 
 ''' <summary>
 ''' Corridor subassembly that draws existing features at each section. Inputs are registered in
@@ -277,8 +280,8 @@ Public Class PELTELINExistingFeatures
             If SearchLimitLayer.Length > 0 Then
                 If SearchLimitLayer <> "" Then
                     SearchLimits = SearchLimitLayer.Split(New [Char]() {","c})
-                    For Each s As String In SearchLimits
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To SearchLimits.Length - 1
+                        SearchLimits(k) = SearchLimits(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -340,6 +343,9 @@ Public Class PELTELINExistingFeatures
             If ExistPavementLayer.Length > 0 Then
                 If (ExistPavementLayer.ToLower <> "none") Then
                     pavementArray = ExistPavementLayer.Split(New [Char]() {","c})
+                    For k As Integer = 0 To pavementArray.Length - 1
+                        pavementArray(k) = pavementArray(k).Trim(New [Char]() {" "c})
+                    Next
                 End If
             End If
 
@@ -368,8 +374,8 @@ Public Class PELTELINExistingFeatures
             If MiscPavementLayer.Length > 0 Then
                 If (MiscPavementLayer.ToLower <> "none") Then
                     miscArray = MiscPavementLayer.Split(New [Char]() {","c})
-                    For Each s As String In miscArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To miscArray.Length - 1
+                        miscArray(k) = miscArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -384,8 +390,8 @@ Public Class PELTELINExistingFeatures
             If ExistingFenceLayer.Length > 0 Then
                 If (New String(ExistingFenceLayer.ToCharArray) <> "none") Then
                     fenceArray = ExistingFenceLayer.Split(New [Char]() {","c})
-                    For Each s As String In fenceArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To fenceArray.Length - 1
+                        fenceArray(k) = fenceArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -415,8 +421,8 @@ Public Class PELTELINExistingFeatures
             If ShoulderLayer.Length > 0 Then
                 If (ShoulderLayer.ToLower <> "none") Then
                     ShoulderArray = ShoulderLayer.Split(New [Char]() {","c})
-                    For Each s As String In ShoulderArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To ShoulderArray.Length - 1
+                        ShoulderArray(k) = ShoulderArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -432,8 +438,8 @@ Public Class PELTELINExistingFeatures
             If SidewalkFrontLayer.Length > 0 Then
                 If (SidewalkFrontLayer.ToLower <> "none") Then
                     SidewalkFrontArray = SidewalkFrontLayer.Split(New [Char]() {","c})
-                    For Each s As String In SidewalkFrontArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To SidewalkFrontArray.Length - 1
+                        SidewalkFrontArray(k) = SidewalkFrontArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -449,8 +455,8 @@ Public Class PELTELINExistingFeatures
             If SidewalkBackLayer.Length > 0 Then
                 If (SidewalkBackLayer.ToLower <> "none") Then
                     SidewalkBackArray = SidewalkBackLayer.Split(New [Char]() {","c})
-                    For Each s As String In SidewalkBackArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To SidewalkBackArray.Length - 1
+                        SidewalkBackArray(k) = SidewalkBackArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -464,8 +470,8 @@ Public Class PELTELINExistingFeatures
             Dim connectorArray As String() = New String() {}
             If SidewalkConnectorLayer.Length > 0 Then
                 connectorArray = SidewalkConnectorLayer.Split(New [Char]() {","c})
-                For Each s As String In connectorArray
-                    Dim t As String = s.Trim(New [Char]() {" "c})
+                For k As Integer = 0 To connectorArray.Length - 1
+                    connectorArray(k) = connectorArray(k).Trim(New [Char]() {" "c})
                 Next
             End If
 
@@ -499,8 +505,8 @@ Public Class PELTELINExistingFeatures
             If CGBackLayer.Length > 0 Then
                 If (CGBackLayer.ToLower <> "none") Then
                     cgArray = CGBackLayer.Split(New [Char]() {","c})
-                    For Each s As String In cgArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To cgArray.Length - 1
+                        cgArray(k) = cgArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -516,8 +522,8 @@ Public Class PELTELINExistingFeatures
             If CurbConnectorLayer.Length > 0 Then
                 If (CurbConnectorLayer.ToLower <> "none") Then
                     curbArray = CurbConnectorLayer.Split(New [Char]() {","c})
-                    For Each s As String In curbArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To curbArray.Length - 1
+                        curbArray(k) = curbArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -546,8 +552,8 @@ Public Class PELTELINExistingFeatures
             If GuardrailLayer.Length > 0 Then
                 If (GuardrailLayer.ToLower <> "none") Then
                     guardrails = GuardrailLayer.Split(New [Char]() {","c})
-                    For Each s As String In guardrails
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To guardrails.Length - 1
+                        guardrails(k) = guardrails(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -570,8 +576,8 @@ Public Class PELTELINExistingFeatures
             If TrafficSeparatorLayer.Length > 0 Then
                 If (TrafficSeparatorLayer.ToLower <> "none") Then
                     separatorArray = TrafficSeparatorLayer.Split(New [Char]() {","c})
-                    For Each s As String In separatorArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To separatorArray.Length - 1
+                        separatorArray(k) = separatorArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -608,8 +614,8 @@ Public Class PELTELINExistingFeatures
             If baselineSurveys.Length > 0 Then
                 If (baselineSurveys.ToLower <> "none") Then
                     baselineSurveyArray = baselineSurveys.Split(New [Char]() {","c})
-                    For Each s As String In baselineSurveyArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To baselineSurveyArray.Length - 1
+                        baselineSurveyArray(k) = baselineSurveyArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -624,8 +630,8 @@ Public Class PELTELINExistingFeatures
             If centerlines.Length > 0 Then
                 If (centerlines.ToLower <> "none") Then
                     centerlineArray = centerlines.Split(New [Char]() {","c})
-                    For Each s As String In centerlineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To centerlineArray.Length - 1
+                        centerlineArray(k) = centerlineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -640,8 +646,8 @@ Public Class PELTELINExistingFeatures
             If easementLines.Length > 0 Then
                 If (easementLines.ToLower <> "none") Then
                     easementLineArray = easementLines.Split(New [Char]() {","c})
-                    For Each s As String In easementLineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To easementLineArray.Length - 1
+                        easementLineArray(k) = easementLineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -656,8 +662,8 @@ Public Class PELTELINExistingFeatures
             If propertyLines.Length > 0 Then
                 If (propertyLines.ToLower <> "none") Then
                     propertyLineArray = propertyLines.Split(New [Char]() {","c})
-                    For Each s As String In propertyLineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To propertyLineArray.Length - 1
+                        propertyLineArray(k) = propertyLineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -672,8 +678,8 @@ Public Class PELTELINExistingFeatures
             If ROWLines.Length > 0 Then
                 If (ROWLines.ToLower <> "none") Then
                     ROWLineArray = ROWLines.Split(New [Char]() {","c})
-                    For Each s As String In ROWLineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To ROWLineArray.Length - 1
+                        ROWLineArray(k) = ROWLineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -688,8 +694,8 @@ Public Class PELTELINExistingFeatures
             If ROWLALines.Length > 0 Then
                 If (ROWLALines.ToLower <> "none") Then
                     ROWLALineArray = ROWLALines.Split(New [Char]() {","c})
-                    For Each s As String In ROWLALineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To ROWLALineArray.Length - 1
+                        ROWLALineArray(k) = ROWLALineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -704,8 +710,8 @@ Public Class PELTELINExistingFeatures
             If wetlandsLines.Length > 0 Then
                 If (wetlandsLines.ToLower <> "none") Then
                     wetlandsLineArray = wetlandsLines.Split(New [Char]() {","c})
-                    For Each s As String In wetlandsLineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To wetlandsLineArray.Length - 1
+                        wetlandsLineArray(k) = wetlandsLineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -720,8 +726,8 @@ Public Class PELTELINExistingFeatures
             If proposedTempEaseLines.Length > 0 Then
                 If (proposedTempEaseLines.ToLower <> "none") Then
                     proposedTempEaseLineArray = proposedTempEaseLines.Split(New [Char]() {","c})
-                    For Each s As String In proposedTempEaseLineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To proposedTempEaseLineArray.Length - 1
+                        proposedTempEaseLineArray(k) = proposedTempEaseLineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -736,8 +742,8 @@ Public Class PELTELINExistingFeatures
             If proposedPerpEaseLines.Length > 0 Then
                 If (proposedPerpEaseLines.ToLower <> "none") Then
                     proposedPerpEaseLineArray = proposedPerpEaseLines.Split(New [Char]() {","c})
-                    For Each s As String In proposedPerpEaseLineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To proposedPerpEaseLineArray.Length - 1
+                        proposedPerpEaseLineArray(k) = proposedPerpEaseLineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -752,8 +758,8 @@ Public Class PELTELINExistingFeatures
             If proposedFenceLines.Length > 0 Then
                 If (proposedFenceLines.ToLower <> "none") Then
                     proposedFenceLineArray = proposedFenceLines.Split(New [Char]() {","c})
-                    For Each s As String In proposedFenceLineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To proposedFenceLineArray.Length - 1
+                        proposedFenceLineArray(k) = proposedFenceLineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -768,8 +774,8 @@ Public Class PELTELINExistingFeatures
             If proposedROWLines.Length > 0 Then
                 If (proposedROWLines.ToLower <> "none") Then
                     proposedROWLineArray = proposedROWLines.Split(New [Char]() {","c})
-                    For Each s As String In proposedROWLineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To proposedROWLineArray.Length - 1
+                        proposedROWLineArray(k) = proposedROWLineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -784,8 +790,8 @@ Public Class PELTELINExistingFeatures
             If proposedROWLALines.Length > 0 Then
                 If (proposedROWLALines.ToLower <> "none") Then
                     proposedROWLAArray = proposedROWLALines.Split(New [Char]() {","c})
-                    For Each s As String In proposedROWLAArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To proposedROWLAArray.Length - 1
+                        proposedROWLAArray(k) = proposedROWLAArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -800,8 +806,8 @@ Public Class PELTELINExistingFeatures
             If licenseLines.Length > 0 Then
                 If (licenseLines.ToLower <> "none") Then
                     licenseLineArray = licenseLines.Split(New [Char]() {","c})
-                    For Each s As String In licenseLineArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To licenseLineArray.Length - 1
+                        licenseLineArray(k) = licenseLineArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -816,8 +822,8 @@ Public Class PELTELINExistingFeatures
             If pglLeftLines.Length > 0 Then
                 If (pglLeftLines.ToLower <> "none") Then
                     pglLeftArray = pglLeftLines.Split(New [Char]() {","c})
-                    For Each s As String In pglLeftArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To pglLeftArray.Length - 1
+                        pglLeftArray(k) = pglLeftArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -832,8 +838,8 @@ Public Class PELTELINExistingFeatures
             If pglRightLines.Length > 0 Then
                 If (pglRightLines.ToLower <> "none") Then
                     pglRightArray = pglRightLines.Split(New [Char]() {","c})
-                    For Each s As String In pglRightArray
-                        Dim t As String = s.Trim(New [Char]() {" "c})
+                    For k As Integer = 0 To pglRightArray.Length - 1
+                        pglRightArray(k) = pglRightArray(k).Trim(New [Char]() {" "c})
                     Next
                 End If
             End If
@@ -918,7 +924,7 @@ Public Class PELTELINExistingFeatures
                     BackCurbCode = sUtil.GetString("Codes", "BackCurbCode", "Back of Curb")
                     GuardRailCode = sUtil.GetString("Codes", "GuardRailCode", "Guardrail")
                     TrafficSeparatorCode = sUtil.GetString("Codes", "TrafficSeparatorCode", "Traffic Separator")
-                    ExistingFenceCode = sUtil.GetString("Code", "ExistingFenceCode", "Existing Fence")
+                    ExistingFenceCode = sUtil.GetString("Codes", "ExistingFenceCode", "Existing Fence")
                     'Feature Line Codes
                     ExistingCurbAndGutterLinkCode = sUtil.GetString("Codes", "ExistingCurbAndGutterLinkCode", "Existing Curb And Gutter")
                     ExistingMiscPavementLinkCode = sUtil.GetString("Codes", "ExistingMiscPavementLinkCode", "Existing Misc Pavement")
@@ -1198,7 +1204,7 @@ Public Class PELTELINExistingFeatures
                 If fencePts.Count > 0 Then
                     DrawROWObjects(corridorState, corridorState.CurrentAlignmentId, _
                                    sTargetSurfaceID, fenceObjs, _
-                                   fencePts, ExistingLAROWCode, _
+                                   fencePts, ExistingFenceCode, _
                                    XSectionLineHeight, XSectionLineOffset)
                 End If
 

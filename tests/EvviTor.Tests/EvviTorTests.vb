@@ -73,4 +73,70 @@ Public Class EvviTorTests
         Assert.Contains("point n=1 offset=-12 elevation=88 codes=", Section("Preview", "0", "Check"))
     End Sub
 
+    <Fact>
+    Public Sub ExistingPavementFollowsTheSurfaceBetweenEachPairOfEdges()
+        ' Asphalt -24/-12 and concrete 12/24 (the second name of "PavtAsph_ep, PavtConc_ep"): tops on EG at 100.5,
+        ' bottoms 2/3 below; the separator lines at -4 and 4 fill the gap between the pavements, -12 to 12.
+        Dim listed As String = Section("Existing", "0", "Features")
+        Assert.Contains("point n=0 offset=-24 elevation=100.5 codes=Existing Edge of Pavement", listed)
+        Assert.Contains("point n=1 offset=-24 elevation=99.833333 codes=", listed)
+        Assert.Contains("point n=10 offset=24 elevation=100.5 codes=Existing Edge of Pavement", listed)
+        Assert.Contains("link n=4 points=8 9 codes=Existing Pavement", listed)
+        Assert.Contains("point n=12 offset=-12 elevation=100.5 codes=Traffic Separator", listed)
+        Assert.Contains("point n=17 offset=12 elevation=100.5 codes=Traffic Separator", listed)
+        Assert.Contains("link n=7 points=14 15 codes=Existing Traffic Separator", listed)
+    End Sub
+
+    <Fact>
+    Public Sub GuardrailIsDrawnAsRailAndPostWhereItsLineCrosses()
+        ' GuardrailRt_ep at 28: the rail 0.75 wide and 2.25 high, the post 0.667 behind it (to the left).
+        Dim listed As String = Section("Existing", "0", "Features")
+        Assert.Contains("point n=19 offset=27.625 elevation=100.5 codes=Guardrail", listed)
+        Assert.Contains("point n=21 offset=28.375 elevation=102.75 codes=", listed)
+        Assert.Contains("point n=23 offset=26.958 elevation=102.75 codes=", listed)
+        Assert.Contains("link n=20 points=27 24 codes=Existing Guardrail", listed)
+    End Sub
+
+    <Fact>
+    Public Sub CurbSidewalkAndShoulderTakeTheirCodesFromTheIniFile()
+        ' The curb from its back (40) to its connector (42), its bottom 0.5 under the connector; the sidewalk from 45 to
+        ' 50, 1/3 thick, its edges coded as the .ini beside the DLL says; the shoulder from its line (-32) to the pavement.
+        Dim listed As String = Section("Existing", "0", "Features")
+        Assert.Contains("point n=32 offset=40 elevation=100.5 codes=Back of Curb", listed)
+        Assert.Contains("point n=35 offset=42 elevation=100 codes=", listed)
+        Assert.Contains("link n=23 points=34 35 codes=Existing Curb And Gutter", listed)
+        Assert.Contains("point n=38 offset=50 elevation=100.5 codes=Back of Sidewalk", listed)
+        Assert.Contains("point n=42 offset=45 elevation=100.5 codes=Front of Sidewalk", listed)
+        Assert.Contains("point n=41 offset=45 elevation=100.166667 codes=", listed)
+        Assert.Contains("point n=44 offset=-32 elevation=100.5 codes=Existing Shoulder", listed)
+        Assert.Contains("point n=48 offset=-24 elevation=100.5 codes=Existing Shoulder", listed)
+    End Sub
+
+    <Fact>
+    Public Sub FenceAndRightOfWayLinesAreMarkedWithAShortUpright()
+        ' A coded point on the surface and a link 1 long centred on it, whatever the profile (101 at station 50).
+        Dim listed As String = Section("Existing", "50", "Features")
+        Assert.Contains("point n=29 offset=60 elevation=100.5 codes=Existing Fence", listed)
+        Assert.Contains("link n=21 points=30 31 codes=Existing Fence", listed)
+        Assert.Contains("point n=31 offset=60 elevation=101 codes=", listed)
+        Assert.Contains("point n=50 offset=-70 elevation=100.5 codes=Existing ROW", listed)
+        Assert.Contains("point n=53 offset=70 elevation=100.5 codes=Existing ROW", listed)
+        Assert.Contains("point n=56 offset=0 elevation=100.5 codes=Centerline", listed)
+    End Sub
+
+    <Fact>
+    Public Sub SearchLimitCutsTheScanShortOfThePavementBeyondIt()
+        ' The limit line at -20 leaves three pavement edges (-12, 12, 24): an odd number, so no pavement.
+        Assert.Contains("Odd number of pavement lines detected (3)", Errors("Limited", "0"))
+        Assert.DoesNotContain("Existing Edge of Pavement", Section("Limited", "0", "Features"))
+    End Sub
+
+    <Fact>
+    Public Sub ExistingFeaturesDrawOnlyAPlaceholderInLayoutMode()
+        Dim listed As String = Section("Preview", "0", "Features")
+        Assert.Contains("point n=0 offset=5 elevation=100 codes=", listed)
+        Assert.Contains("link n=0 points=0 1 codes=", listed)
+        Assert.DoesNotContain("point n=2", listed)
+    End Sub
+
 End Class

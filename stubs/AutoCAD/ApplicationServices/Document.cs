@@ -16,7 +16,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public Database Database { get; }
         public Editor Editor { get; }
-        public TransactionManager TransactionManager => Database.TransactionManager;
+        public TransactionManager TransactionManager => (TransactionManager)Database.TransactionManager;
         public bool IsReadOnly => false;
         public Hashtable UserData { get; } = new Hashtable();
 

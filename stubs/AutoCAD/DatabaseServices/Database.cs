@@ -23,7 +23,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Database(bool buildDefaultDrawing, bool noDocument)
         {
-            TransactionManager = new TransactionManager(this);
+            TransactionManager = new ApplicationServices.TransactionManager(this);
             if (buildDefaultDrawing) AddDefaults();
         }
 
