@@ -107,7 +107,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>The straight and circular pieces of a curve (none for other entities).</summary>
-        internal virtual IList<Segment> Segments() => new Segment[0];
+        internal virtual IList<Segment> Segments() => PathCurve?.Segments() ?? new Segment[0];
+
+        /// <summary>For kinds outside this assembly (Civil 3D's alignments): a curve whose pieces this entity has.</summary>
+        protected virtual Curve PathCurve => null;
 
         /// <summary>May the segments be extended (a line to an infinite line, an arc to its circle)?</summary>
         internal virtual bool Extendable => false;

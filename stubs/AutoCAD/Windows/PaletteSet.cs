@@ -18,7 +18,23 @@ namespace Autodesk.AutoCAD.Windows
             window.Controls.Add(tabs);
         }
 
+        public PaletteSet(string name, Guid toolID) : this(name, null, toolID) { }
+
         public string Name { get; set; }
+
+        public PaletteSetStyles Style { get; set; }
+
+        public Size MinimumSize
+        {
+            get => window.MinimumSize;
+            set => window.MinimumSize = value;
+        }
+
+        public Point Location
+        {
+            get => window.Location;
+            set => window.Location = value;
+        }
 
         public Size Size
         {
