@@ -3,7 +3,7 @@
 // the point of an earlier subassembly it hangs from) and marked points; Rebuild runs each subassembly at each station through
 // its public entry points (GetLogicalNames, GetInputParameters, GetOutputParameters, Draw) as Civil 3D does, and keeps the
 // points, links and shapes made (offsets from the baseline, absolute elevations), the output parameters and the errors.
-//   <Corridor name="Road" baseline="1A" profile="1B" start="0" end="100" frequency="50" mode="Design">
+//   <Corridor name="Road" baseline="1A" profile="1B" start="0" end="100" frequency="50" mode="Design" assembly="3C">
 //     <subassembly name="Lane" dll="043_ZaldaVan/src/bin/Debug/ZaldaVan.dll" class="ZaldaVan.PELTELINLane" parent="" point="0">
 //       <param name="Side" value="0" />  <target name="TargetWidth" object="2A" />
 //     </subassembly>
@@ -54,6 +54,7 @@ namespace Autodesk.Civil.DatabaseServices
                 CurrentProfileId = profileId,
                 CurrentCorridorId = ObjectId,
                 CurrentCorridorName = Name,
+                CurrentAssemblyId = Refs.Find(Database, Text("assembly")),
                 CurrentRegionStartStation = start,
                 CurrentRegionEndStation = end
             };
@@ -98,9 +99,10 @@ namespace Autodesk.Civil.DatabaseServices
                     try
                     {
                         Call(item.sa, "GetLogicalNames", state);
+                        var logicalNames = new HashSet<string>(state.ParamsLong.Select(p => p.Name));
                         Call(item.sa, "GetInputParameters", state);
                         Call(item.sa, "GetOutputParameters", state);
-                        SetInputs(item.e, state);
+                        SetInputs(item.e, state, logicalNames);
                         Call(item.sa, "Draw", state);
                     }
                     catch (Exception e)
@@ -137,16 +139,18 @@ namespace Autodesk.Civil.DatabaseServices
             subassembly.GetType().GetMethod(entryPoint, new[] { typeof(CorridorState) }).Invoke(subassembly, new object[] { state });
 
         /// <summary>The drawing's parameter values, each into the collection its name was registered in; logical names get
-        /// their targets (offset, elevation or surface as the registered kind says).</summary>
-        private void SetInputs(XElement subassembly, CorridorState state)
+        /// their targets (offset, elevation or surface as the registered kind says). A logical name that is also a parameter
+        /// of another kind (042's "Offset" and "Slope") leaves the value to that parameter, as Civil 3D keeps the two apart.</summary>
+        private void SetInputs(XElement subassembly, CorridorState state, HashSet<string> logicalNames)
         {
             foreach (XElement param in subassembly.Elements("param"))
             {
                 string name = (string)param.Attribute("name"), value = (string)param.Attribute("value");
-                if (state.ParamsLong.Contains(name)) state.ParamsLong.Add(name, int.Parse(value, CultureInfo.InvariantCulture));
+                if (state.ParamsLong.Contains(name) && !logicalNames.Contains(name)) state.ParamsLong.Add(name, int.Parse(value, CultureInfo.InvariantCulture));
                 else if (state.ParamsDouble.Contains(name)) state.ParamsDouble.Add(name, double.Parse(value, CultureInfo.InvariantCulture));
                 else if (state.ParamsString.Contains(name)) state.ParamsString.Add(name, value);
                 else if (state.ParamsBool.Contains(name)) state.ParamsBool.Add(name, bool.Parse(value));
+                else if (state.ParamsLong.Contains(name)) state.ParamsLong.Add(name, int.Parse(value, CultureInfo.InvariantCulture));
                 else state.Errors.Add("Warning ParameterNotFound: " + name + " (" + state.CurrentSubassemblyName + ")");
             }
             foreach (XElement target in subassembly.Elements("target"))
@@ -199,7 +203,7 @@ namespace Autodesk.Civil.DatabaseServices
             base.ReadFrom(filer);
             Name = filer.ReadString("name", "");
             definition = new XElement("definition",
-                filer.Element.Attributes().Where(a => new[] { "baseline", "profile", "start", "end", "frequency", "mode" }.Contains(a.Name.LocalName)).Select(a => new XAttribute(a)),
+                filer.Element.Attributes().Where(a => new[] { "baseline", "profile", "start", "end", "frequency", "mode", "assembly" }.Contains(a.Name.LocalName)).Select(a => new XAttribute(a)),
                 filer.Element.Elements().Where(e => e.Name == "subassembly" || e.Name == "markedPoint").Select(e => new XElement(e)));
             sections = filer.Element.Elements("section").Select(e => new XElement(e)).ToList();
         }
