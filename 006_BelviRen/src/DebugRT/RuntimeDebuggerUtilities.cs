@@ -1,5 +1,7 @@
+using SybeTraAppUtils.Utilities;
 using BelviRen.GsaGeometry;
 using BelviRen.GsaGeometry.Points_Complex;
+using BelviRen.Modeler;
 using BelviRen.Utilities;
 using System;
 using System.Linq;

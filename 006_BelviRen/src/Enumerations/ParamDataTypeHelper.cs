@@ -1,4 +1,5 @@
 using System.Linq;
+using BelviRen.Attributes.ParamElementParameters;
 
 namespace BelviRen.Enumerations
 {

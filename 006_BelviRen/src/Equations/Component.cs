@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using BelviRen.Interfaces;
 using BelviRen.Parameters;
 using BelviRen.GsaGeometry;
 

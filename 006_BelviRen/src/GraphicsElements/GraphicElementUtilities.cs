@@ -1,4 +1,6 @@
 using BelviRen.GsaGeometry;
+using BelviRen.Interfaces;
+using TordaVel.ParamDatabase;
 
 namespace BelviRen.GraphicsElements
 {

@@ -6,6 +6,7 @@ using System.Windows;
 
 using SybeTraAppUtils.Conversion;
 
+using BelviRen.TxtHlpr;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 

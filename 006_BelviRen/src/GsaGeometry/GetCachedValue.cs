@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using BelviRen.Enumerations;
+using SybeTraAppUtils.ObjectSystemUtils.Attributes;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using BelviRen.GsaGeometry.Logical;
@@ -9,6 +10,7 @@ using BelviRen.Autodesk.Civil.Runtime;
 using BelviRen.Properties;
 using SybeTraAppUtils.Conversion;
 using BelviRen.SaUtils;
+using BelviRen.Classes.ElementsProperties;
 
 namespace BelviRen.GsaGeometry
 {

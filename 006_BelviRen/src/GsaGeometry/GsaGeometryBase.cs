@@ -1,6 +1,9 @@
 using System;
+using SybeTraAppUtils.Objects;
+using SybeTraAppUtils.Objects.Results;
 using SybeTraAppUtils.Conversion;
 using System.Windows;
+using SybeTraAppUtils.Utility;
 using BelviRen.SaGeometryBase;
 using System.Collections.Generic;
 using System.ComponentModel;

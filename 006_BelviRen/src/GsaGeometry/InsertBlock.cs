@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using SybeTraAppUtils.ObjectSystemUtils.Attributes;
 using BelviRen.Enumerations;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;

@@ -7,13 +7,18 @@ using System.Xml.Serialization;
 using System.ComponentModel;
 using System.Windows;
 
+using BelviRen.Utilities.SaModelSupport;
+using BelviRen.GsaGeometry.Links_Simple;
 using BelviRen.GsaGeometry.Points_Complex;
+using BelviRen.Runtime;
 using BelviRen.Enumerations;
 
 using SybeTraAppUtils;
 using SybeTraAppUtils.Collections;
 using SybeTraAppUtils.Conversion;
 using BelviRen.SaGeometryBase;
+using BelviRen.CrossSections.Codes;
+using BelviRen.CrossSections.Processing;
 using BelviRen.Utilities;
 
 namespace BelviRen.GsaGeometry

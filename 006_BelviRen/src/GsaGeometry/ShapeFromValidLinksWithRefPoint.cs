@@ -6,6 +6,7 @@ using System.Linq;
 using System.Text;
 using System.Windows;
 using BelviRen.GsaGeometry;
+using BelviRen.SaGeometry;
 using BelviRen.SaGeometryBase;
 
 #endregion

@@ -3,9 +3,11 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
 using BelviRen;
+using SybeTraAppUtils.CommonDialogs;
 using SybeTraAppUtils.Conversion;
 using BelviRen.GsaGeometry;
 using Helper = BelviRen.GsaGeometry.GsaGeometryHelper;
+using SybeTraAppUtils.IntelliassemblyUtilities;
 using BelviRen.RpnCalc.Operations;
 using Microsoft.Win32;
 

@@ -3,6 +3,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows; 
 using TordaVel;
+using BelviRen.CdRtC3DM;
 using BelviRen.SybeTraC3DM;
 using BelviRen.Parameters;
 using MideLia;

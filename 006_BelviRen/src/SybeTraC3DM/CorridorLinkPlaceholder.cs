@@ -1,3 +1,4 @@
+using MideLia.Models;
 using System.Windows;
 
 namespace BelviRen.SybeTraC3DM

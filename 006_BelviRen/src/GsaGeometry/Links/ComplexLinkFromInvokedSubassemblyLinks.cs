@@ -4,9 +4,11 @@ using System.Linq;
 using System.Windows;
 
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.MathUtils;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
+using LayoutGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Links
 {

@@ -2,6 +2,7 @@ using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
+using LayoutGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Linq;

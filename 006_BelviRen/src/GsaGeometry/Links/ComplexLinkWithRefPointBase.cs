@@ -5,7 +5,9 @@ namespace BelviRen.GsaGeometry.Links
     using System.Linq;
     using System.Text;
     using System.Windows;
+    using SybeTraAppUtils.Attributes;
     using SybeTraAppUtils.Conversion;
+    using BelviRen.EditRows;
     using BelviRen.Enumerations;
     using BelviRen.SaGeometryBase;
 

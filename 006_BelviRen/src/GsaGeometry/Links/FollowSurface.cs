@@ -11,6 +11,7 @@ using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using BelviRen.Properties;
+using BelviRen.TxtHlpr;
 
 using SybeTraAppUtils.Conversion;
 

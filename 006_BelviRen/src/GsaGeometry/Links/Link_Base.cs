@@ -4,6 +4,7 @@ using System.Linq;
 using System.Text;
 using SybeTraAppUtils;
 using System.Xml.Serialization;
+using SybeTraAppUtils.Objects;
 using System.Windows;
 using BelviRen.SaGeometryBase;
 using BelviRen.Utilities;

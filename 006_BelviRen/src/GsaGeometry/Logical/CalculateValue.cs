@@ -1,3 +1,4 @@
+using BelviRen.DataAccess.Provider;
 using BelviRen.Equations;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
@@ -6,8 +7,11 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
+using BelviRen.Helpers;
+using ReadableNameAttribute = BelviRen.Enumerations.ReadableNameAttribute;
 using System.Windows;
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.DynamicMethods;
 
 namespace BelviRen.GsaGeometry.Logical
 {

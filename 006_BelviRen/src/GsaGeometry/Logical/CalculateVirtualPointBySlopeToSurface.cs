@@ -7,6 +7,7 @@ using SybeTraAppUtils.Collections;
 using SybeTraAppUtils.Conversion;
 
 using BelviRen.Enumerations;
+using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 

@@ -5,6 +5,7 @@ using System.Windows;
 using BelviRen.Enumerations;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
+using BelviRen.Subassemblies;
 using SybeTraAppUtils.Conversion;
 using SybeTraUiAttributes.PropertyGrid;
 

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 
 
 using BelviRen.Enumerations;
+using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 using BelviRen.SaUtils;

@@ -1,11 +1,15 @@
+using BelviRen.DataAccess.Provider;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using BelviRen.Helpers;
+using ReadableNameAttribute = BelviRen.Enumerations.ReadableNameAttribute;
 using System.Windows;
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.DynamicMethods;
 
 namespace BelviRen.GsaGeometry.Logical
 {

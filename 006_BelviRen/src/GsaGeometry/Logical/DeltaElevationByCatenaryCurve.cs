@@ -9,6 +9,7 @@ using BelviRen.Enumerations;
 
 using SybeTraAppUtils.Collections;
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.Envelopes;
 
 namespace BelviRen.GsaGeometry.Logical
 {

@@ -4,6 +4,7 @@ using System.Linq;
 
 
 using BelviRen.Enumerations;
+using BelviRen.Misc;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 using SybeTraUiAttributes;

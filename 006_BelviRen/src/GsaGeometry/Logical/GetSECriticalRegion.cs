@@ -1,12 +1,14 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using SybeTraAppUtils.ObjectSystemUtils.Attributes;
 using BelviRen.Enumerations;
 using BelviRen.GsaGeometry;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.Autodesk.Civil.Runtime;
 using BelviRen.Properties;
+using TordaVel.Enumerations;
 
 namespace BelviRen.GsaGeometry.Logical
 {

@@ -7,8 +7,10 @@ using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using BelviRen.Utilities.BaseGeometry;
 using BelviRen.Utilities.Geometry.Polygons;
+using BelviRen.Utilities.Geometry.Points;
 using BelviRen.Properties;
 using BelviRen.Utilities;
+using BelviRen.Utilities.Geometry.Links;
 
 
 namespace BelviRen.GsaGeometry.Logical

@@ -5,7 +5,9 @@ using System.Linq;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using BelviRen.Utilities.BaseGeometry;
+using BelviRen.Utilities.Geometry.Points;
 using BelviRen.Properties;
+using BelviRen.Utilities.Geometry.Links;
 
 namespace BelviRen.GsaGeometry.Logical
 {

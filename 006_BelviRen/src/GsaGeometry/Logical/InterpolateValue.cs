@@ -18,10 +18,13 @@ using BelviRen;
 using BelviRen.SaGeometryBase;
 using BelviRen.GsaGeometry.Logical;
 using BelviRen.Enumerations;
+using BelviRen.Dialogs;
 
 //AppUtils
 using SybeTraAppUtils;
+using SybeTraAppUtils.Runtime;
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.Reflection;
 
 //UiAttributes
 using SybeTraUiAttributes;

@@ -17,10 +17,13 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Autodesk.Civil.Runtime;
 using BelviRen.GsaGeometry.Logical;
 using BelviRen.Enumerations;
+using BelviRen.Dialogs;
 
 //AppUtils
 using SybeTraAppUtils;
+using SybeTraAppUtils.Runtime;
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.Reflection;
 
 //UiAttributes
 using SybeTraUiAttributes;

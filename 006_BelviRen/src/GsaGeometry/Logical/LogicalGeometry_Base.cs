@@ -3,6 +3,8 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using BelviRen.SaGeometryBase;
+using SybeTraAppUtils.Objects;
+using SybeTraAppUtils.Objects.Results;
 using SybeTraAppUtils.Conversion;
 using BelviRen.SaUtils;
 using System.Windows;

@@ -5,6 +5,7 @@ using BelviRen.Enumerations;
 using System.Windows;
 using BelviRen.SaGeometryBase;
 using BelviRen.Properties;
+using SybeTraAppUtils.ErrorHandling;
 
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 namespace BelviRen.GsaGeometry.Logical

@@ -5,6 +5,7 @@ using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.Collection;
 
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 

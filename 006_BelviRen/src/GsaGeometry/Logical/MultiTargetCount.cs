@@ -5,6 +5,7 @@ using System.Windows;
 using SybeTraAppUtils.Conversion;
 using BelviRen.Autodesk.Civil.Runtime;
 using BelviRen.Enumerations;
+using BelviRen.Helpers;
 using BelviRen.Parameters;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;

@@ -7,13 +7,21 @@ using System.Windows;
 using System.Xml.Serialization;
 
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.Math;
+using SybeTraAppUtils.MiscCode;
 
 using BelviRen.Autodesk.Civil.Runtime;
+using BelviRen.CustomSerializers;
+using BelviRen.DataStorage;
 using BelviRen.Enumerations;
+using BelviRen.Generic;
+using BelviRen.Helpers;
 using BelviRen.Parameters;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
+using BelviRen.SaGeometryBase.GeometricEntities;
 
+using GsaCorridor;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical

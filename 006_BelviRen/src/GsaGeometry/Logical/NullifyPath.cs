@@ -1,4 +1,7 @@
+using BelviRen.AssemblyInfo.PropertyAttributes;
 using BelviRen.Enumerations;
+using BelviRen.GsaGeometry.Logical.ReferenceParameter;
+using BelviRen.GsaGeometry.Parameter;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;

@@ -5,6 +5,8 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.Math;
+using SybeTraAppUtils.Xml;
 using SybeTraAppUtils;
 using SybeTraAppUtils.Extensions;
 using BelviRen.Enumerations;

@@ -3,6 +3,8 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
 using BelviRen.Enumerations;
+using BelviRen.GsaGeometry.Points_Simple;
+using BelviRen.GsaGeometry.Sections;
 using BelviRen.SaGeometryBase;
 using BelviRen.Utilities;
 using SybeTraAppUtils.Conversion;

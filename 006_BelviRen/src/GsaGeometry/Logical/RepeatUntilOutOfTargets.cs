@@ -5,6 +5,7 @@ namespace BelviRen.GsaGeometry.Logical {
 	using BelviRen.Autodesk.Civil.Runtime;
 	using BelviRen.Enumerations;
 	using BelviRen.GsaGeometry.Logical;
+	using BelviRen.GsaGeometry.Points_Math;
 	using BelviRen.SaGeometryBase;
 
 	using SybeTraAppUtils.Conversion;

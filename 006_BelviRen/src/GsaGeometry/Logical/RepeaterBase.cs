@@ -9,6 +9,7 @@ using BelviRen.Parameters;
 using BelviRen.Enumerations;
 using BelviRen.GraphicsElements;
 using BelviRen.SaGeometryBase;
+using BelviRen.GsaGeometry.Data;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Cloning;
 using SybeTraAppUtils.Strings;

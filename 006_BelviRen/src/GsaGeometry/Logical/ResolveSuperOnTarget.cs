@@ -4,6 +4,7 @@ using BelviRen.Enumerations;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using BelviRen.SaGeometryBase;
 using System.Linq;
+using BelviRen.Aecos;
 using BelviRen.Parameters;
 using BelviRen.Utilities;
 using SybeTraAppUtils.Conversion;

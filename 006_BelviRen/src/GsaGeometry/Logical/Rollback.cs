@@ -5,13 +5,19 @@ using System.Linq;
 using System.Xml.Serialization;
 using System.Windows;
 
+using SybeTraAppUtils.MiscCode;
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.Math;
 
 using BelviRen.Properties;
 using BelviRen.Autodesk.Civil.Runtime;
+using BelviRen.CustomSerializers;
+using BelviRen.DataStorage;
 using BelviRen.Enumerations;
+using BelviRen.Generic;
 using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;
+using BelviRen.SaGeometryBase.GeometricEntities;
 
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 

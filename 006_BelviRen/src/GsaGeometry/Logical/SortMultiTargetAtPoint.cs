@@ -6,6 +6,7 @@ using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Properties;
 using BelviRen.Parameters;
+using BelviRen.Geometry.Extensions;
 using BelviRen.Enumerations;
 using MoreLinq;
 

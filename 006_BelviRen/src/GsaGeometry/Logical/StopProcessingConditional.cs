@@ -4,6 +4,7 @@ using System.Linq;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
+using BelviRen.Geometry.Extensions;
 using BelviRen.Enumerations;
 using BelviRen.Properties;
 

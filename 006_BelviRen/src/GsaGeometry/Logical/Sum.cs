@@ -8,12 +8,22 @@ using System.Windows;
 
 using MoreLinq;
 
+using BelviRen.Controls.TypeEditors;
+using BelviRen.Controls.Views;
+using BelviRen.Discovery;
 using BelviRen.Enumerations;
+using BelviRen.Extensions.LinqExtensions;
+using BelviRen.GsaGeometry.Logical.BaseClasses;
+using BelviRen.Interfaces;
+using BelviRen.Models;
 using BelviRen.SaGeometryBase;
+using BelviRen.Serialization;
 using BelviRen.Utilities;
+using BelviRen.Validation;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using CdRtAppUtils.Conversion;
 
+using BelviRen.Extensions.PropertyGridExtensions;
 
 namespace BelviRen.GsaGeometry.Logical
 {

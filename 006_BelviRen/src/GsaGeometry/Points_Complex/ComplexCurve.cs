@@ -4,11 +4,15 @@ namespace BelviRen.GsaGeometry.Points_Complex
     using System.Collections.Generic;
     using System.Linq;
     using System.Text;
+    using SybeTraAppUtils.Attributes;
     using SybeTraAppUtils.Cloning;
     using SybeTraAppUtils.Conversion;
+    using BelviRen.EditRows;
     using BelviRen.Enumerations;
+    using BelviRen.GsaGeometry.Points_Control;
     using BelviRen.GsaGeometry.Shapes;
     using BelviRen.Parameters;
+    using BelviRen.Runtime;
     using BelviRen.RpnCalc;
     using BelviRen.SaGeometryBase;
 

@@ -1,11 +1,14 @@
 using System.Collections.Generic;
 using System.Linq;
+using SybeTraAppUtils.Loggers;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using System;
 using SybeTraUiAttributes;
 using SybeTraAppUtils;
+using SybeTraAppUtils.Diagnostics;
 using SybeTraAppUtils.Conversion;
+using SybeTraUiAttributes.Xml;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

@@ -1,6 +1,7 @@
 using SybeTraAppUtils.Collections;
 using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
+using BelviRen.MicroCad;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;

@@ -5,6 +5,7 @@ using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
+using BelviRen.TxtHlpr;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 using System.Collections.Generic;

@@ -10,6 +10,8 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Collections;
+using SybeTraAppUtils.MemoryUtils;
+using SybeTraAppUtils.IOUtils;
 namespace BelviRen.GsaGeometry.Points_Complex {
 	/// <summary>
 	/// Dike shape with a sloped front face that rises to a rounded top, then falls straight back to

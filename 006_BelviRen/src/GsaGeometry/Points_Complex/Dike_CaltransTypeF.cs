@@ -7,6 +7,8 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Collections;
+using SybeTraAppUtils.MemoryUtils;
+using SybeTraAppUtils.IOUtils;
 namespace BelviRen.GsaGeometry.Points_Complex {
 	/// <summary>
 	/// Type F keeps the geometry of its base type with symmetric faces (2" by 4" front and back)

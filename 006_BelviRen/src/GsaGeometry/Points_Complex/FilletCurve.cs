@@ -12,7 +12,9 @@ using BelviRen.SaGeometryBase;
 using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
 
+using SybeTraAppUtils.IOUtils;
 using SybeTraAppUtils.Collections;
+using SybeTraAppUtils.MemoryUtils;
 namespace BelviRen.GsaGeometry.Points_Complex {
 	[Serializable]
 	[MinimumFeatureSet(FeatureSetEnum.StandardEdition)]

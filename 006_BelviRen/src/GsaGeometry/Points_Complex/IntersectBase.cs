@@ -9,6 +9,8 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Collections;
+using SybeTraAppUtils.MemoryUtils;
+using SybeTraAppUtils.IOUtils;
 namespace BelviRen.GsaGeometry.Points_Complex {
 	/// <summary>
 	/// Base for geometries built from two reference points. It adds the second reference and

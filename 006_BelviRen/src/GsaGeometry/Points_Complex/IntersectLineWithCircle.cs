@@ -4,6 +4,7 @@ using System.Linq;
 using System.Windows;
 using SybeTraAppUtils.Conversion;
 using BelviRen.Enumerations;
+using BelviRen.GsaSubassemblies;
 using BelviRen.SaGeometryBase;
 
 namespace BelviRen.GsaGeometry.Points_Complex

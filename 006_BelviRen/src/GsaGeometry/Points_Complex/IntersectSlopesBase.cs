@@ -8,6 +8,8 @@ using BelviRen.SaGeometryBase;
 using BelviRen.Enumerations;
 using SybeTraAppUtils.Conversion;
 using SybeTraAppUtils.Collections;
+using SybeTraAppUtils.MemoryUtils;
+using SybeTraAppUtils.IOUtils;
 namespace BelviRen.GsaGeometry.Points_Complex {
 	/// <summary>
 	/// Adds the two slopes that run from the two reference points toward their intersection.

@@ -1,7 +1,9 @@
 using System;
 using System.Linq;
+using MideLia.InfraUtils;
 using System.Collections.Concurrent;
 
+using SybeTraAppUtils.GeometryUtils;
 
 namespace BelviRen.GsaGeometry.Points_Complex {
     static class MillOverlayUtils {

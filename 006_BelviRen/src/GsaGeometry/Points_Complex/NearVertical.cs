@@ -7,6 +7,7 @@ using System.Windows;
 using BelviRen.Enumerations;
 using BelviRen.SaGeometryBase;
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.Math;
 using SybeTraAppUtils;
 using SybeTraAppUtils.Extensions;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;

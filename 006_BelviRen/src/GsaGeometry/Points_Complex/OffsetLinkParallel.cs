@@ -1,4 +1,6 @@
+using BelviRen.AssemblyInfo.PropertyAttributes;
 using BelviRen.GsaGeometry.Links;
+using BelviRen.GsaGeometry.Parameter;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System;
@@ -13,6 +15,7 @@ using BelviRen.Utilities;
 using fastJSON;
 using MoreLinq;
 using StringExtensions = BelviRen.Utilities.StringExtensions;
+using BelviRen.GsaGeometry.Logical.ReferenceParameter;
 using SybeTraAppUtils.Conversion;
 
 namespace BelviRen.GsaGeometry.Points_Complex

@@ -5,6 +5,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows;
 using SybeTraAppUtils.Conversion;
+using SybeTraAppUtils.Math;
 using SybeTraAppUtils;
 using SybeTraAppUtils.Extensions;
 using BelviRen.Enumerations;

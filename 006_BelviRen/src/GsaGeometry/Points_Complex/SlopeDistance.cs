@@ -4,6 +4,7 @@ using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Properties;
+using BelviRen.Geometry.Extensions;
 using BelviRen.Enumerations;
 
 namespace BelviRen.GsaGeometry.Points_Complex

@@ -6,6 +6,7 @@ using System.Windows;
 
 using CdRtAppUtils.Conversion;
 using BelviRen.Enumerations;
+using BelviRen.Geometry;
 using BelviRen.SaGeometryBase;
 using BelviRen.Utilities;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;

@@ -12,6 +12,7 @@ using BelviRen;
 using BelviRen.Utilities;
 using BelviRen.GsaGeometry.Links;
 using BelviRen.SaGeometryBase;
+using SybeTraAppUtils.ErrorHandling.GseInformation;
 
 namespace BelviRen.GsaGeometry.Points_Complex
 {

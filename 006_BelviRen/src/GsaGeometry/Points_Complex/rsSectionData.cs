@@ -1,5 +1,6 @@
 using SybeTraAppUtils;
 using BelviRen.Utilities;
+using BelviRen.Utilities.Geometry.SectionSurfaces;
 using BelviRen.Utilities.Geometry.Polygons;
 
 namespace BelviRen.GsaGeometry.Points_Complex

@@ -5,9 +5,12 @@ namespace BelviRen.GsaGeometry.Shapes
     using System.Linq;
     using System.Windows;
 
+    using MideLia.Enumerations;
 
     using BelviRen.Enumerations;
+    using BelviRen.GsaGeometry.Distributions;
     using BelviRen.GsaGeometry.Links;
+    using BelviRen.GsaGeometry.Sections;
     using BelviRen.SaGeometryBase;
     using BelviRen.Utilities;
     using BelviRen.Utilities.BaseGeometry;

@@ -1,5 +1,7 @@
 using System;
 using System.Linq;
+using BelviRen.Components.summaryDataHandlers;
+using BelviRen.CorridorParameters;
 using BelviRen.Parameters.Modifiers;
 
 

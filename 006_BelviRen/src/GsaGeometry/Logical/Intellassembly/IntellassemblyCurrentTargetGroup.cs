@@ -4,8 +4,13 @@ using System.Linq;
 using System.Windows;
 
 using BelviRen.GsaGeometry.Logical;
+using BelviRen.GeomParams;
 using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
+using SybeTraAppUtils.OSUtils;
+using SybeTraAppUtils.Messaging;
+using SybeTraAppUtils.DbAccessUtils;
+using SybeTraAppUtils.StringUtils;
 using SybeTraAppUtils.Conversion;
 using TordaVel;
 

@@ -5,6 +5,7 @@ using BelviRen.SaGeometryBase;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Properties;
+using BelviRen.Geometry.Extensions;
 using BelviRen.Enumerations;
 using TordaVel;    
 

@@ -1,6 +1,9 @@
+using SybeTraAppUtils.Objects;
+using SybeTraAppUtils.Utility;
 using SybeTraAppUtils.Conversion;
 using System.Windows;
 using BelviRen.SaGeometryBase;
+using SybeTraAppUtils.Objects.Results;
 using BelviRen.SaUtils;
 using BelviRen.Utilities;
 

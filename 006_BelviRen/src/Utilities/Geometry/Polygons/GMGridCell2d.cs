@@ -1,3 +1,4 @@
+using SybeTraAppUtils.BaseMathProcessing;
 using BelviRen.Utilities.BaseGeometry;
 using System;
 using System.Collections.Generic;

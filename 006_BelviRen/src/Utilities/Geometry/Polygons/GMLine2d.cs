@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using BelviRen.Utilities.BaseGeometry;
+using BelviRen.Utilities.BaseGeometry.Builders;
+using SybeTraAppUtils.BaseMathProcessing;
 
 namespace BelviRen.Utilities.Geometry.Polygons
 {

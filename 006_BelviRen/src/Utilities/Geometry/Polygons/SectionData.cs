@@ -2,10 +2,13 @@ using System.Linq;
 
 using SybeTraAppUtils.Collections;
 using BelviRen.Utilities.BaseGeometry;
+using BelviRen.Utilities.BaseTin.SurfaceProcessing;
 using Bounds = BelviRen.Utilities.BaseGeometry.Bounds;
 
+using BelviRen.Utilities.Geometry.Lines;
 
 using BelviRen.Utilities.Geometry.Polygons;
+using BelviRen.Utilities.Geometry.SectionSurfaces;
 
 namespace BelviRen.Utilities.Geometry.Polygons
 {

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
 
+using BelviRen.Extensions;
 
 namespace BelviRen.Utilities.Geometry.Polygons
 {

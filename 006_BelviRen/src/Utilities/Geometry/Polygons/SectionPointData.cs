@@ -4,6 +4,7 @@ using System.Windows;
 
 using fastJSON;
 
+using BelviRen.Extensions;
 using BelviRen.Utilities.BaseGeometry;
 
 namespace BelviRen.Utilities.Geometry.Polygons

@@ -4,6 +4,7 @@ using System.Linq;
 using System.Data;
 using System.Windows;
 
+using BelviRen.Extensions;
 using BelviRen.Utilities.BaseGeometry;
 
 namespace BelviRen.Utilities.Geometry.Polygons

@@ -1,0 +1,30 @@
+// Stand-in for SybeTraAppUtils (outside library, not served by any registry): namespaces that 006 and 008 import and
+// whose members they no longer use. A namespace reaches another assembly only through a type, so each holds an empty one.
+namespace SybeTraAppUtils.Attributes { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.AutoCad.Base { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.BaseMathProcessing { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Collection { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.CommonDialogs { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.DbAccessUtils { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Diagnostics { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.DynamicMethods { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Envelopes { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.ErrorHandling.GseInformation { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.GeometryUtils { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.IOUtils { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.IntelliassemblyUtilities { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Loggers { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Math { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.MathUtils { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.MemoryUtils { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Messaging { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.MiscCode { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.OSUtils { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.ObjectSystemUtils.Attributes { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Objects.Results { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Reflection { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Runtime { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.StringUtils { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Utilities { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Utility { internal static class NamespaceMarker { } }
+namespace SybeTraAppUtils.Xml { internal static class NamespaceMarker { } }
