@@ -2165,18 +2165,15 @@ namespace BelviRen
         {
             ClearExcludedPaths();
 
-            List<int> CompletedPointIds = new List<int>();
-
             foreach (var geom in GeometryList.GetItemsSource().Where(
                 g => ((g.GeometryId == 1) || ((g as IHasConditionalBranches) != null))))
             {
                 foreach (var ptid in geom.GetMyPointIds().Select(pid => int.Parse(pid)))
                 {
-                    CompletedPointIds.Add(ptid);
-
-                    // Add throws if the same point id appears twice.
+                    // Add throws if the same point id appears twice. Each point is traced on its own,
+                    // so a branch point reached from geometry 1's trace still gets its own path.
                     _DependentPaths.Add(ptid, null);
-                    _DependentPaths[ptid] = TraceGeomIdsForward(CompletedPointIds, ptid, geom.GeometryId).ToArray();
+                    _DependentPaths[ptid] = TraceGeomIdsForward(null, ptid, geom.GeometryId).ToArray();
                 }
             }
         }

@@ -1,0 +1,80 @@
+using System.Linq;
+using BelviRen;
+using BelviRen.Enumerations;
+using BelviRen.GsaGeometry;
+using BelviRen.GsaGeometry.Links;
+using BelviRen.GsaGeometry.Logical;
+using BelviRen.GsaGeometry.Points_Complex;
+using BelviRen.Parameters;
+using BelviRen.SaGeometryBase;
+using BelviRen.SaUtils;
+using Xunit;
+
+public class RunnerTests
+{
+    // the origin is point 1; 1: point 2 five along slope 0.75 from it (4 across, 3 up); 2: link 1-2;
+    // 3: is point 2's offset more than the threshold? true path point 3, false path point 4;
+    // 4 (true path): point 5 five across from point 3; 5 (false path): point 6 from point 4;
+    // 6: the variable Width gets point 5's offset. The paths sit on point 2 (collapsed) and the test is applied.
+    static Subassembly MakeSubassembly(string threshold)
+    {
+        Subassembly sa = new Subassembly { Name = "Branch", CollapseConditionals = true };
+        sa.InternalParameters.AddParameter(new InputParameter { Name = "Width", Value = "0" });
+        sa.AddGeometry(new SlopeDistance { GeometryId = 1, PointId = "2", RefPoint = "1", Distance = "5", Slope = "0.75", PointCodes = "Top" });
+        sa.AddGeometry(new Link { GeometryId = 2, LinkId = "1", StartPointId = "1", EndPointId = "2", LinkCodes = "Top" });
+        Conditional test = new Conditional { GeometryId = 3, RefPoint = "2", TrueConditionPointId = "3", FalseConditionPointId = "4", ApplyInLayoutMode = "Yes" };
+        test.TestCase.GetConditionsSource()[0].Value0 = @"\\PT(2).OFFSET";
+        test.TestCase.GetConditionsSource()[0].Comparator = ConditionalComparatorEnum.GreaterThan;
+        test.TestCase.GetConditionsSource()[0].Value1 = threshold;
+        sa.AddGeometry(test);
+        sa.AddGeometry(new SlopeDistance { GeometryId = 4, PointId = "5", RefPoint = "3", Distance = "5", Slope = "0" });
+        sa.AddGeometry(new SlopeDistance { GeometryId = 5, PointId = "6", RefPoint = "4", Distance = "5", Slope = "-1" });
+        sa.AddGeometry(new ModifyVariable { GeometryId = 6, RefPoint = "5", VariableName = "Width", NewValue = @"\\PT(5).OFFSET" });
+        return sa;
+    }
+
+    static ISaPointBase Point(Subassembly sa, int id) => sa.GetPointsCollection().Last(p => p.Id == id);
+
+    [Fact]
+    public void RunnerFollowsTheTruePathAndPostsBack()
+    {
+        Subassembly sa = MakeSubassembly("3");
+        Assert.True(new SubassemblyRunner(sa, null).Run(SaMode.Runtime, 1.0));
+
+        Assert.Equal(4, Point(sa, 2).Offset, 9);
+        Assert.Equal(3, Point(sa, 2).Elevation, 9);
+        ISaLinkBase link = sa.GetLinksCollection().Single(l => l.Id == 1);
+        Assert.Equal("Top", link.Codes);
+        Assert.True(Point(sa, 5).Exists);
+        Assert.Equal(9, Point(sa, 5).Offset, 9);
+        Assert.False(Point(sa, 6).Exists);
+        Assert.Equal("9", sa.InternalParameters.GetParameter("Width").GetValue().ToString());
+        // the components on each path of the conditional, as the nullify-path bookkeeping holds them
+        Assert.Equal(new[] { 4 }, sa.GetDependentPathGeometryIds(3));
+        Assert.Equal(new[] { 5 }, sa.GetDependentPathGeometryIds(4));
+    }
+
+    [Fact]
+    public void RunnerTakesTheFalsePathOnTheLeftSide()
+    {
+        // on the left the offset of point 2 is -4, and the condition reads it mirrored (4 > 5 fails)
+        Subassembly sa = MakeSubassembly("5");
+        Assert.True(new SubassemblyRunner(sa, null).Run(SaMode.Runtime, -1.0));
+        Assert.Equal(-4, Point(sa, 2).Offset, 9);
+        Assert.False(Point(sa, 5).Exists);
+        Assert.True(Point(sa, 6).Exists);
+        Assert.Equal("0", sa.InternalParameters.GetParameter("Width").GetValue().ToString());
+    }
+
+    [Fact]
+    public void NullifyPathTakesBackWhatThePathMade()
+    {
+        // 7: once point 5 is made, the path of the true branch (point 3) is nullified
+        Subassembly sa = MakeSubassembly("3");
+        sa.AddGeometry(new NullifyPath { GeometryId = 7, PointId = "7", RefPoint = "5", TargetPointId = "3" });
+        Assert.True(new SubassemblyRunner(sa, null).Run(SaMode.Runtime, 1.0));
+        Assert.True(sa.IsNullifiedPathPoint("3"));
+        Assert.False(Point(sa, 5).Exists);
+        Assert.True(Point(sa, 2).Exists);
+    }
+}
