@@ -1,0 +1,284 @@
+// Stand-in for the program that loads 006's subassemblies inside Civil 3D (not part of the project; see README
+// "Stand-ins"): it runs a subassembly at a station of a baseline (an alignment and its profile in a drawing of the Civil 3D
+// stand-in) and answers the host callbacks of SubassemblyRuntimeUtilities: station, baseline and region, TIN surfaces,
+// superelevation, marked points, XRecords (kept per drawing in this host), messages. The licence check always refuses.
+// The subassembly's origin sits on the baseline at the profile's elevation: offsets are from the baseline, elevations
+// from the profile at the station.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using Point = System.Windows.Point;
+using Vector = System.Windows.Vector;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.Civil;
+using Autodesk.Civil.DatabaseServices;
+using BelviRen;
+using BelviRen.Enumerations;
+using BelviRen.SaUtils;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
+
+namespace SubassemblyHost
+{
+    public class CorridorHost
+    {
+        private readonly Alignment MyAlignment;
+        private readonly Profile MyProfile;
+        private readonly Dictionary<string, TinSurface> MySurfaces = new Dictionary<string, TinSurface>(StringComparer.OrdinalIgnoreCase);
+        private readonly Dictionary<string, Point> MyMarkedPoints = new Dictionary<string, Point>();
+        private readonly Dictionary<string, Dictionary<string, string>> MyXRecords = new Dictionary<string, Dictionary<string, string>>(StringComparer.OrdinalIgnoreCase);
+        private Subassembly MyActive;
+
+        /// <summary>Reads the drawing (the Civil 3D stand-in's format) and takes the named alignment and profile as the baseline.</summary>
+        public CorridorHost(string drawingFile, string alignmentName, string profileName)
+        {
+            StandIn.ObjectTypes.Add(typeof(Alignment).Assembly);
+            Database db = new Database(false, true);
+            db.ReadDwgFile(drawingFile, FileShare.Read, true, "");
+            using (Transaction tr = db.TransactionManager.StartTransaction())
+            {
+                BlockTable bt = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead);
+                BlockTableRecord ms = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForRead);
+                foreach (ObjectId id in ms)
+                {
+                    DBObject obj = tr.GetObject(id, OpenMode.ForRead);
+                    if (obj is Alignment a && a.Name == alignmentName) MyAlignment = a;
+                    if (obj is Profile p && p.Name == profileName) MyProfile = p;
+                    if (obj is TinSurface s) MySurfaces[s.Name] = s;
+                }
+                tr.Commit();
+            }
+            if (MyAlignment == null || MyProfile == null)
+                throw new ArgumentException("no alignment " + alignmentName + " with profile " + profileName + " in " + drawingFile);
+            CorridorName = "Corridor";
+            CorridorDescription = string.Empty;
+            RegionStartStation = MyAlignment.StartingStation;
+            RegionEndStation = MyAlignment.EndingStation;
+        }
+
+        public double Station { get; set; }
+        public string CorridorName { get; set; }
+        public string CorridorDescription { get; set; }
+        public double RegionStartStation { get; set; }
+        public double RegionEndStation { get; set; }
+
+        /// <summary>What the subassemblies posted: warnings, errors, command-line messages.</summary>
+        public List<string> Messages { get; } = new List<string>();
+
+        /// <summary>The profile's elevation at the current station, where the subassembly's origin sits.</summary>
+        public double OriginElevation => MyProfile.ElevationAt(Station);
+
+        /// <summary>Runs the subassembly at the station on the side (1 right, -1 left), as Civil 3D's corridor does.</summary>
+        public SubassemblyRunner Run(Subassembly subassembly, double station, double side)
+        {
+            Station = station;
+            MyActive = subassembly;
+            SubassemblyRunner runner = new SubassemblyRunner(subassembly, MakeHostUtilities());
+            runner.Run(SaMode.Runtime, side);
+            return runner;
+        }
+
+        /// <summary>
+        /// A surface target is the surface's name, or a parameter (\\XP name, \\UV name) that holds it.
+        /// </summary>
+        private TinSurface FindSurface(string TargetSurfaceRef)
+        {
+            string name = TargetSurfaceRef ?? string.Empty;
+            if (name.StartsWith(@"\\XP")) name = GetExternalParameterValue(name.Substring(4), MyActive);
+            else if (name.StartsWith(@"\\UV")) name = GetInternalParameterValue(name.Substring(4), MyActive);
+            TinSurface surface;
+            return MySurfaces.TryGetValue(name.Trim(), out surface) ? surface : null;
+        }
+
+        /// <summary>The surface's elevation at an offset, relative to the origin; NaN off the surface.</summary>
+        private double SurfaceElevation(TinSurface surface, double offset)
+        {
+            double x = 0, y = 0;
+            try
+            {
+                MyAlignment.PointLocation(Station, offset, ref x, ref y);
+                return surface.FindElevationAtXY(x, y) - OriginElevation;
+            }
+            catch (Autodesk.AutoCAD.Runtime.Exception)
+            {
+                return double.NaN;
+            }
+        }
+
+        private double GetElevationOnSurface(string SurfaceTargetRef, double ActualOffset)
+        {
+            TinSurface surface = FindSurface(SurfaceTargetRef);
+            return surface == null ? double.NaN : SurfaceElevation(surface, ActualOffset);
+        }
+
+        /// <summary>The surface between two offsets, sampled every unit of length and at both ends.</summary>
+        private IEnumerable<Point> GetSurfacePoints(string TargetSurfaceRef, Subassembly ActiveSubassembly, double StartOffset, double EndOffset)
+        {
+            TinSurface surface = FindSurface(TargetSurfaceRef);
+            List<Point> points = new List<Point>();
+            if (surface == null) return points;
+            int n = Math.Max(1, (int)Math.Ceiling(Math.Abs(EndOffset - StartOffset)));
+            for (int i = 0; i <= n; i++)
+            {
+                double offset = StartOffset + (EndOffset - StartOffset) * i / n;
+                double z = SurfaceElevation(surface, offset);
+                if (!double.IsNaN(z)) points.Add(new Point(offset, z));
+            }
+            return points;
+        }
+
+        /// <summary>
+        /// Where a line from SlopeStart, rising SignedSlope per unit of offset travelled right (LookRight) or left, meets
+        /// the surface for the IntersectionIndex-th time (from 1); searched in steps of 0.05 out to 1000 units, then
+        /// narrowed by halving.
+        /// </summary>
+        private bool IntersectSurface(string TargetSurfaceRef, Subassembly ActiveSubassembly, Point SlopeStart, double SignedSlope,
+            bool LookRight, int IntersectionIndex, out Point IntersectionPt)
+        {
+            IntersectionPt = SlopeStart;
+            TinSurface surface = FindSurface(TargetSurfaceRef);
+            if (surface == null) return false;
+            double dir = LookRight ? 1.0 : -1.0;
+            Func<double, double> gap = d => SlopeStart.Y + SignedSlope * d - SurfaceElevation(surface, SlopeStart.X + dir * d);
+            const double step = 0.05;
+            int found = 0;
+            double d0 = 0.0, g0 = gap(0.0);
+            for (double d1 = step; d1 <= 1000.0; d1 += step)
+            {
+                double g1 = gap(d1);
+                if (double.IsNaN(g0) || double.IsNaN(g1) || Math.Sign(g0) == Math.Sign(g1) && g1 != 0.0)
+                {
+                    d0 = d1;
+                    g0 = g1;
+                    continue;
+                }
+                if (++found == Math.Max(1, IntersectionIndex))
+                {
+                    double lo = d0, hi = d1;
+                    for (int i = 0; i < 60; i++)
+                    {
+                        double mid = (lo + hi) / 2;
+                        if (Math.Sign(gap(mid)) == Math.Sign(g0)) lo = mid; else hi = mid;
+                    }
+                    double d = (lo + hi) / 2;
+                    IntersectionPt = new Point(SlopeStart.X + dir * d, SlopeStart.Y + SignedSlope * d);
+                    return true;
+                }
+                d0 = d1;
+                g0 = g1;
+            }
+            return false;
+        }
+
+        /// <summary>A superelevation segment's name (e.g. RightOutLaneCrossSlope) gives the alignment's cross slope; else NaN.</summary>
+        private double ResolveSuper(string val, double station, Subassembly ActiveSubassembly)
+        {
+            SuperelevationCrossSegmentType segment;
+            if (!Enum.TryParse((val ?? string.Empty).Trim(), true, out segment)) return double.NaN;
+            try
+            {
+                return MyAlignment.GetCrossSlopeAtStation(station, segment, true);
+            }
+            catch (Autodesk.AutoCAD.Runtime.Exception)
+            {
+                return double.NaN;
+            }
+        }
+
+        private static string MarkedPointKey(string name, double station) => name + "@" + station.ToString("R");
+
+        private bool GetMarkedPoint(string name, double station, out Point LocalPointCoords) =>
+            MyMarkedPoints.TryGetValue(MarkedPointKey(name, station), out LocalPointCoords);
+
+        private void SetMarkedPoint(string name, double station, Point LocalPointCoords) =>
+            MyMarkedPoints[MarkedPointKey(name, station)] = LocalPointCoords;
+
+        /// <summary>The values of the keys kept under the record path; keys never set are left out.</summary>
+        private Dictionary<string, string> GetXRecord(string Path, IEnumerable<string> Keys, double station)
+        {
+            Dictionary<string, string> record;
+            if (!MyXRecords.TryGetValue(Path, out record)) return null;
+            Dictionary<string, string> values = Keys.Where(record.ContainsKey).ToDictionary(k => k, k => record[k]);
+            return values.Count > 0 ? values : null;
+        }
+
+        private void SetXRecord(string Path, Dictionary<string, string> KeysAndVals, double station)
+        {
+            Dictionary<string, string> record;
+            if (!MyXRecords.TryGetValue(Path, out record)) MyXRecords[Path] = record = new Dictionary<string, string>();
+            foreach (KeyValuePair<string, string> kv in KeysAndVals) record[kv.Key] = kv.Value;
+        }
+
+        private void RemoveXRecord(string Path, IEnumerable<string> Keys, double station)
+        {
+            Dictionary<string, string> record;
+            if (MyXRecords.TryGetValue(Path, out record))
+                foreach (string key in Keys) record.Remove(key);
+        }
+
+        private bool GetBaselineProperties(ref string AlignmentName, ref double AlignmentStartStation, ref double AlignmentEndStation,
+            ref string ProfileName, ref double ProfileStartStation, ref double ProfileEndStation,
+            ref double ProfileMinElevation, ref double ProfileMaxElevation,
+            ref string RegionDescription, ref double RegionStartStation, ref double RegionEndStation)
+        {
+            AlignmentName = MyAlignment.Name;
+            AlignmentStartStation = MyAlignment.StartingStation;
+            AlignmentEndStation = MyAlignment.EndingStation;
+            ProfileName = MyProfile.Name;
+            RegionStartStation = this.RegionStartStation;
+            RegionEndStation = this.RegionEndStation;
+            return true;
+        }
+
+        private bool GetCorridorProperties(ref string CorridorNameValue, ref string CorridorDescriptionValue)
+        {
+            CorridorNameValue = CorridorName;
+            CorridorDescriptionValue = CorridorDescription;
+            return true;
+        }
+
+        private SubassemblyRuntimeUtilities MakeHostUtilities()
+        {
+            return new SubassemblyRuntimeUtilities(
+                GetPoint: null, GetRefPoint: null, GetLink: null, GetParamRuntimeValue: null, SetParamValue: null,
+                SetVariableValue: null, EvalConditional: null, GetSide: null,
+                PostWarning: msg => Messages.Add("warning: " + msg),
+                PostError: msg => Messages.Add("error: " + msg),
+                AbortSubassembly: msg => Messages.Add("aborted: " + msg),
+                PostMessageToCommandHistory: msg => Messages.Add(msg),
+                GetSurfacePoints: GetSurfacePoints,
+                IntersectSurface: IntersectSurface,
+                GetElevationOnSurface: GetElevationOnSurface,
+                GetPipeRadius: null,
+                ResolveSuper: ResolveSuper,
+                PostStopConditionalError: msg => Messages.Add("stopped: " + msg),
+                GetOriginRelativeToBaseline: () => new Vector(0, 0),
+                GetCurrentStation: () => Station,
+                GetCurrentBaselineRadius: null, InvokeSubassembly: null,
+                GetMarkedPoint: GetMarkedPoint,
+                SetMarkedPoint: SetMarkedPoint,
+                GetXRecord: GetXRecord,
+                SetXRecord: SetXRecord,
+                GetParamValue2: null, GetCurrentMode: null, GetHostIsSaS: null, GetAllLinks: null,
+                RemoveXRecord: RemoveXRecord,
+                GetLinksCollection: null,
+                // the licence server is not here: every check is refused
+                CheckLicense: (string AssyName, string CatalogName, ref string Handshake) => string.Empty,
+                SimpleEncrypt: null, SimpleDecrypt: null, SetIntellassemblySpecialInstruction: null,
+                GetCurrentProfileGrade: () => (MyProfile.ElevationAt(Math.Min(Station + 0.001, RegionEndStation)) - MyProfile.ElevationAt(Math.Max(Station - 0.001, RegionStartStation)))
+                                              / (Math.Min(Station + 0.001, RegionEndStation) - Math.Max(Station - 0.001, RegionStartStation)),
+                GetCurrentAligmentAzimuth: null, GetCurrentAligmentDeltaAzimuth: null, CountIntellassemblyTargets: null,
+                GetSuperelevationCriticalStationData: null, InsertBlock: null, ParseBool: null, GetWorldCoordinates: null,
+                GetSubassemblyName: null, ResolveSuperOnTarge: null,
+                GetBaselineProperties: GetBaselineProperties,
+                GetRailCantData: null,
+                GetCorridorProperties: GetCorridorProperties,
+                GetAllShapes: null,
+                IsFirstStationOnRegion: () => Math.Abs(Station - RegionStartStation) < 1e-6,
+                IsLastStationOnRegion: () => Math.Abs(Station - RegionEndStation) < 1e-6,
+                IsOnFirstRegion: () => true,
+                IsOnLastRegion: () => true,
+                GetAllPoints: null);
+        }
+    }
+}
