@@ -9,6 +9,7 @@ using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;
 using BelviRen.SaUtils;
 using Xunit;
+using Condition = BelviRen.GsaGeometry.Condition;
 
 public class RunnerTests
 {
@@ -76,5 +77,50 @@ public class RunnerTests
         Assert.True(sa.IsNullifiedPathPoint("3"));
         Assert.False(Point(sa, 5).Exists);
         Assert.True(Point(sa, 2).Exists);
+    }
+
+    [Theory]
+    [InlineData(ConditionalComparatorEnum.IsMultipleOf, "7.5", "2.5", true)]
+    [InlineData(ConditionalComparatorEnum.IsMultipleOf, "7", "2.5", false)]
+    [InlineData(ConditionalComparatorEnum.In, "b", "a, B ,c", true)]
+    [InlineData(ConditionalComparatorEnum.NotIn, "2", "1,2.0", false)]
+    [InlineData(ConditionalComparatorEnum.Like, "Curb_A1", "Curb*", true)]
+    [InlineData(ConditionalComparatorEnum.IsNull, "", "", true)]
+    [InlineData(ConditionalComparatorEnum.GreaterThan, "abc", "1", false)]
+    public void ConditionsCompareByTheirComparator(ConditionalComparatorEnum comparator, string value0, string value1, bool taken)
+    {
+        Subassembly sa = MakeSubassembly("3");
+        Condition c = ((Conditional)sa.GeometryList.GetItem(3)).TestCase.GetConditionsSource()[0];
+        c.Value0 = value0;
+        c.Comparator = comparator;
+        c.Value1 = value1;
+        new SubassemblyRunner(sa, null).Run(SaMode.Runtime, 1.0);
+        Assert.Equal(taken, Point(sa, 5).Exists);
+        Assert.Equal(!taken, Point(sa, 6).Exists);
+    }
+
+    [Fact]
+    public void ConditionsJoinByTheOperatorOfEachLaterCondition()
+    {
+        // (4 > 3) XOR (1 = 1) is false; then OR (2 < 1) stays false: the false path is taken
+        Subassembly sa = MakeSubassembly("3");
+        var conditions = ((Conditional)sa.GeometryList.GetItem(3)).TestCase.GetConditionsSource();
+        conditions.Add(new Condition { Value0 = "1", Value1 = "1", Operator = Condition.OperatorEnum.Xor });
+        conditions.Add(new Condition { Value0 = "2", Value1 = "1", Comparator = ConditionalComparatorEnum.LessThan, Operator = Condition.OperatorEnum.Or });
+        new SubassemblyRunner(sa, null).Run(SaMode.Runtime, 1.0);
+        Assert.False(Point(sa, 5).Exists);
+        Assert.True(Point(sa, 6).Exists);
+    }
+
+    [Fact]
+    public void AbortEndsTheRun()
+    {
+        Subassembly sa = MakeSubassembly("3");
+        sa.AddGeometry(new Abort { GeometryId = 7, RefPoint = "3", Message = "no lane here" });
+        sa.AddGeometry(new SlopeDistance { GeometryId = 8, PointId = "9", RefPoint = "1", Distance = "1", Slope = "0" });
+        SubassemblyRunner runner = new SubassemblyRunner(sa, null);
+        Assert.False(runner.Run(SaMode.Runtime, 1.0));
+        Assert.Equal("no lane here", runner.AbortMessage);
+        Assert.DoesNotContain(sa.GetPointsCollection(), p => p.Id == 9);
     }
 }
