@@ -821,7 +821,7 @@ namespace NorbeNex
                         }
                     }
 
-                    CriticalStationData csd1 = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.POLYLINE, bulge == 0.0 ? SubTypeCodeEnum.START : SubTypeCodeEnum.CURVE, SegmentOverrideFreq);
+                    CriticalStationData csd1 = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Polyline, bulge == 0.0 ? SubTypeCodeEnum.Line : SubTypeCodeEnum.Arc, SegmentOverrideFreq);
 
                     retval.AddStation(csd1);
 
@@ -838,7 +838,7 @@ namespace NorbeNex
                         {
                             if (GetStationOnAlignment(p3d1, BlAlign, out Station, out Offset))
                             {
-                                CriticalStationData csd2 = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.POLYLINE, SubTypeCodeEnum.SEGMENTPT, SegmentOverrideFreq);
+                                CriticalStationData csd2 = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.Polyline, SubTypeCodeEnum.TessCrv, SegmentOverrideFreq);
                                 retval.AddStation(csd2);
                             }
                         }
@@ -890,7 +890,7 @@ namespace NorbeNex
                     // Bulged vertices start with a frequency of 0. The tessellation guard below
                     // then skips them, so the angular recalculation inside that block is reached
                     // only when the bulge is 0.
-                    CriticalStationData csd1 = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.POLYLINE2D, bulge == 0.0 ? SubTypeCodeEnum.START : SubTypeCodeEnum.CURVE, bulge == 0.0 ? FrequencyOverride : 0.0);
+                    CriticalStationData csd1 = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Polyline2D, bulge == 0.0 ? SubTypeCodeEnum.Line : SubTypeCodeEnum.Arc, bulge == 0.0 ? FrequencyOverride : 0.0);
 
                     retval.AddStation(csd1);
 
@@ -928,7 +928,7 @@ namespace NorbeNex
                         {
                             if (GetStationOnAlignment(p3d1, BlAlign, out Station, out Offset))
                             {
-                                CriticalStationData csd2 = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.POLYLINE2D, SubTypeCodeEnum.SEGMENTPT, SegmentOverrideFreq);
+                                CriticalStationData csd2 = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.Polyline2D, SubTypeCodeEnum.TessCrv, SegmentOverrideFreq);
                                 retval.AddStation(csd2);
                             }
                         }
@@ -980,7 +980,7 @@ namespace NorbeNex
 
                     if (retval == null) retval = new GeometryRecord();
 
-                    CriticalStationData csd1 = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.POLYLINE3D, bulge == 0.0 ? SubTypeCodeEnum.START : SubTypeCodeEnum.CURVE, bulge == 0.0 ? FrequencyOverride : 0.0);
+                    CriticalStationData csd1 = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Polyline3D, bulge == 0.0 ? SubTypeCodeEnum.Line : SubTypeCodeEnum.Arc, bulge == 0.0 ? FrequencyOverride : 0.0);
 
                     retval.AddStation(csd1);
 
@@ -1015,7 +1015,7 @@ namespace NorbeNex
                         {
                             if (GetStationOnAlignment(p3d1, BlAlign, out Station, out Offset))
                             {
-                                CriticalStationData csd2 = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.POLYLINE3D, SubTypeCodeEnum.SEGMENTPT, SegmentOverrideFreq);
+                                CriticalStationData csd2 = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.Polyline3D, SubTypeCodeEnum.TessCrv, SegmentOverrideFreq);
                                 retval.AddStation(csd2);
                             }
                         }
@@ -1055,7 +1055,7 @@ namespace NorbeNex
             {
                 if (retval == null) retval = new GeometryRecord();
 
-                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.LINE, SubTypeCodeEnum.START, SegmentOverrideFreq);
+                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Line, SubTypeCodeEnum.Line, SegmentOverrideFreq);
 
                 retval.AddStation(csd);
 
@@ -1073,7 +1073,7 @@ namespace NorbeNex
                     {
                         if (retval == null) retval = new GeometryRecord();
 
-                        CriticalStationData csd = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.LINE, SubTypeCodeEnum.SEGMENTPT, SegmentOverrideFreq);
+                        CriticalStationData csd = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.Line, SubTypeCodeEnum.TessCrv, SegmentOverrideFreq);
                         retval.AddStation(csd);
                     }
                 }
@@ -1084,7 +1084,7 @@ namespace NorbeNex
             {
                 if (retval == null) retval = new GeometryRecord();
 
-                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.LINE, SubTypeCodeEnum.START, FrequencyOverride);
+                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Line, SubTypeCodeEnum.Line, FrequencyOverride);
 
                 retval.AddStation(csd);
             }
@@ -1129,7 +1129,7 @@ namespace NorbeNex
 
                 if (retval == null) retval = new GeometryRecord();
 
-                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.ARC, SubTypeCodeEnum.CURVE, SegmentOverrideFreq);
+                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Arc, SubTypeCodeEnum.Arc, SegmentOverrideFreq);
                 retval.AddStation(csd);
             }
 
@@ -1148,7 +1148,7 @@ namespace NorbeNex
                     {
                         if (retval == null) retval = new GeometryRecord();
 
-                        CriticalStationData csd = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.ARC, SubTypeCodeEnum.SEGMENTPT, SegmentOverrideFreq);
+                        CriticalStationData csd = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.Arc, SubTypeCodeEnum.TessCrv, SegmentOverrideFreq);
                         retval.AddStation(csd);
                     }
                 }
@@ -1159,7 +1159,7 @@ namespace NorbeNex
             {
                 if (retval == null) retval = new GeometryRecord();
 
-                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.ARC, SubTypeCodeEnum.CURVE, SegmentOverrideFreq);
+                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Arc, SubTypeCodeEnum.Arc, SegmentOverrideFreq);
 
                 retval.AddStation(csd);
             }
@@ -1210,7 +1210,7 @@ namespace NorbeNex
 
                 if (retval == null) retval = new GeometryRecord();
 
-                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.ELLIPSE, SubTypeCodeEnum.ELLIPSE, SegmentOverrideFreq);
+                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Ellipse, SubTypeCodeEnum.Ellipse, SegmentOverrideFreq);
                 retval.AddStation(csd);
             }
 
@@ -1226,7 +1226,7 @@ namespace NorbeNex
                     {
                         if (retval == null) retval = new GeometryRecord();
 
-                        CriticalStationData csd = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.ELLIPSE, SubTypeCodeEnum.SEGMENTPT, SegmentOverrideFreq);
+                        CriticalStationData csd = new CriticalStationData(Station, Offset, p3d1.Z, bulge, TypeCodeEnum.Ellipse, SubTypeCodeEnum.TessCrv, SegmentOverrideFreq);
                         retval.AddStation(csd);
                     }
                 }
@@ -1237,7 +1237,7 @@ namespace NorbeNex
             {
                 if (retval == null) retval = new GeometryRecord();
 
-                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.ELLIPSE, SubTypeCodeEnum.ELLIPSE, SegmentOverrideFreq);
+                CriticalStationData csd = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Ellipse, SubTypeCodeEnum.Ellipse, SegmentOverrideFreq);
 
                 retval.AddStation(csd);
             }
@@ -1426,7 +1426,7 @@ namespace NorbeNex
                             // holds the point's signed offset from the alignment and the target's
                             // elevation at that point. When there are no intersections, or on
                             // failure, the method returns null, not an empty list.
-                            retval = p3cl.Cast<Point3d>().Select(p => new CriticalStationData(CurrentStation, DistanceToAlignment(p, align), ZOnCurveAtPoint(p, TargetDbo as Acdb.Curve), 0.0)).ToList();
+                            retval = p3cl.Cast<Point3d>().Select(p => new CriticalStationData(CurrentStation, DistanceToAlignment(p, align), ZOnCurveAtPoint(p, TargetDbo as Acdb.Curve), 0.0, TypeCodeEnum.Unspecified, SubTypeCodeEnum.Unspecified, 0.0)).ToList();
                         }
                     }
                 }

@@ -1,7 +1,8 @@
 // Stand-in for the program that loads 006's subassemblies inside Civil 3D (not part of the project; see README
 // "Stand-ins"): it runs a subassembly at a station of a baseline (an alignment and its profile in a drawing of the Civil 3D
 // stand-in) and answers the host callbacks of SubassemblyRuntimeUtilities: station, baseline and region, TIN surfaces,
-// superelevation, marked points, XRecords (kept per drawing in this host), messages. The licence check always refuses.
+// superelevation, marked points, XRecords (in the drawing's named-objects dictionary, through 007's GenericXRecordUtilities),
+// messages. The licence check always refuses.
 // The subassembly's origin sits on the baseline at the profile's elevation: offsets are from the baseline, elevations
 // from the profile at the station.
 using System;
@@ -16,6 +17,7 @@ using Autodesk.Civil.DatabaseServices;
 using BelviRen;
 using BelviRen.Enumerations;
 using BelviRen.SaUtils;
+using NorbeNex;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace SubassemblyHost
@@ -26,14 +28,14 @@ namespace SubassemblyHost
         private readonly Profile MyProfile;
         private readonly Dictionary<string, TinSurface> MySurfaces = new Dictionary<string, TinSurface>(StringComparer.OrdinalIgnoreCase);
         private readonly Dictionary<string, Point> MyMarkedPoints = new Dictionary<string, Point>();
-        private readonly Dictionary<string, Dictionary<string, string>> MyXRecords = new Dictionary<string, Dictionary<string, string>>(StringComparer.OrdinalIgnoreCase);
+        private readonly Database MyDatabase;
         private Subassembly MyActive;
 
         /// <summary>Reads the drawing (the Civil 3D stand-in's format) and takes the named alignment and profile as the baseline.</summary>
         public CorridorHost(string drawingFile, string alignmentName, string profileName)
         {
             StandIn.ObjectTypes.Add(typeof(Alignment).Assembly);
-            Database db = new Database(false, true);
+            Database db = MyDatabase = new Database(false, true);
             db.ReadDwgFile(drawingFile, FileShare.Read, true, "");
             using (Transaction tr = db.TransactionManager.StartTransaction())
             {
@@ -73,6 +75,7 @@ namespace SubassemblyHost
         {
             Station = station;
             MyActive = subassembly;
+            HostApplicationServices.WorkingDatabase = MyDatabase;
             SubassemblyRunner runner = new SubassemblyRunner(subassembly, MakeHostUtilities());
             runner.Run(SaMode.Runtime, side);
             return runner;
@@ -193,29 +196,6 @@ namespace SubassemblyHost
         private void SetMarkedPoint(string name, double station, Point LocalPointCoords) =>
             MyMarkedPoints[MarkedPointKey(name, station)] = LocalPointCoords;
 
-        /// <summary>The values of the keys kept under the record path; keys never set are left out.</summary>
-        private Dictionary<string, string> GetXRecord(string Path, IEnumerable<string> Keys, double station)
-        {
-            Dictionary<string, string> record;
-            if (!MyXRecords.TryGetValue(Path, out record)) return null;
-            Dictionary<string, string> values = Keys.Where(record.ContainsKey).ToDictionary(k => k, k => record[k]);
-            return values.Count > 0 ? values : null;
-        }
-
-        private void SetXRecord(string Path, Dictionary<string, string> KeysAndVals, double station)
-        {
-            Dictionary<string, string> record;
-            if (!MyXRecords.TryGetValue(Path, out record)) MyXRecords[Path] = record = new Dictionary<string, string>();
-            foreach (KeyValuePair<string, string> kv in KeysAndVals) record[kv.Key] = kv.Value;
-        }
-
-        private void RemoveXRecord(string Path, IEnumerable<string> Keys, double station)
-        {
-            Dictionary<string, string> record;
-            if (MyXRecords.TryGetValue(Path, out record))
-                foreach (string key in Keys) record.Remove(key);
-        }
-
         private bool GetBaselineProperties(ref string AlignmentName, ref double AlignmentStartStation, ref double AlignmentEndStation,
             ref string ProfileName, ref double ProfileStartStation, ref double ProfileEndStation,
             ref double ProfileMinElevation, ref double ProfileMaxElevation,
@@ -257,10 +237,10 @@ namespace SubassemblyHost
                 GetCurrentBaselineRadius: null, InvokeSubassembly: null,
                 GetMarkedPoint: GetMarkedPoint,
                 SetMarkedPoint: SetMarkedPoint,
-                GetXRecord: GetXRecord,
-                SetXRecord: SetXRecord,
+                GetXRecord: (path, keys, station) => GenericXRecordUtilities.GetXRecords(path, keys, null, station),
+                SetXRecord: (path, keysAndVals, station) => GenericXRecordUtilities.SetXRecords(path, keysAndVals, null, station),
                 GetParamValue2: null, GetCurrentMode: null, GetHostIsSaS: null, GetAllLinks: null,
-                RemoveXRecord: RemoveXRecord,
+                RemoveXRecord: (path, keys, station) => GenericXRecordUtilities.EraseXRecords(path, keys, null, station),
                 GetLinksCollection: null,
                 // the licence server is not here: every check is refused
                 CheckLicense: (string AssyName, string CatalogName, ref string Handshake) => string.Empty,

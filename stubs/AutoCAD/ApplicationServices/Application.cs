@@ -8,6 +8,20 @@ namespace Autodesk.AutoCAD.ApplicationServices
     {
         public static DocumentCollection DocumentManager => Core.Application.DocumentManager;
 
+        public static event System.EventHandler Idle
+        {
+            add => Core.Application.Idle += value;
+            remove => Core.Application.Idle -= value;
+        }
+
+        public static event System.EventHandler BeginQuit
+        {
+            add => Core.Application.BeginQuit += value;
+            remove => Core.Application.BeginQuit -= value;
+        }
+
+        public static Windows.StatusBar StatusBar => Core.Application.StatusBar;
+
         public static object GetSystemVariable(string name) => Core.Application.GetSystemVariable(name);
 
         public static void SetSystemVariable(string name, object value) => Core.Application.SetSystemVariable(name, value);

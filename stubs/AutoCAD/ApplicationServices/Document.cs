@@ -28,6 +28,19 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public event CommandEventHandler CommandFailed;
         public event CommandEventHandler CommandCancelled;
 
+        /// <summary>Raised before the document closes; a handler may veto the close, which then raises CloseAborted.</summary>
+        public event DocumentBeginCloseEventHandler BeginDocumentClose;
+        public event System.EventHandler CloseAborted;
+
+        /// <summary>Whether the close may go ahead (no handler vetoed it).</summary>
+        internal bool OnBeginClose()
+        {
+            var args = new DocumentBeginCloseEventArgs();
+            BeginDocumentClose?.Invoke(this, args);
+            if (args.Vetoed) CloseAborted?.Invoke(this, System.EventArgs.Empty);
+            return !args.Vetoed;
+        }
+
         public DocumentLock LockDocument() => new DocumentLock();
 
         public DocumentLock LockDocument(DocumentLockMode lockMode, string globalCommandName, string localCommandName, bool promptIfFails) => new DocumentLock();

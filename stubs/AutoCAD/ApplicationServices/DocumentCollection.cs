@@ -37,6 +37,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         internal void Close(Document document)
         {
+            if (!document.OnBeginClose()) return;
             DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(document));
             documents.Remove(document);
             if (MdiActiveDocument == document) Activate(documents.Count == 0 ? null : documents[documents.Count - 1]);
@@ -45,7 +46,22 @@ namespace Autodesk.AutoCAD.ApplicationServices
         private Document Added(Document document)
         {
             documents.Add(document);
-            DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(document));
+            // the new drawing is current (active, working database) while DocumentCreated runs, then activation is told
+            MdiActiveDocument = document;
+            HostApplicationServices.WorkingDatabase = document.Database;
+            // a handler that throws is reported and the others still run, as AutoCAD's unhandled-exception box lets the
+            // session go on
+            foreach (DocumentCollectionEventHandler handler in DocumentCreated?.GetInvocationList() ?? new System.Delegate[0])
+            {
+                try
+                {
+                    handler(this, new DocumentCollectionEventArgs(document));
+                }
+                catch (System.Exception e)
+                {
+                    StandIn.CommandLine.Write("\n[Unhandled exception in a DocumentCreated handler] " + e.GetType().Name + ": " + e.Message);
+                }
+            }
             Activate(document);
             return document;
         }

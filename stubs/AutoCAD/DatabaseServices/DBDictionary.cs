@@ -8,7 +8,7 @@ using Autodesk.AutoCAD.Runtime;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class DBDictionary : DBObject, IEnumerable<DBDictionaryEntry>
+    public class DBDictionary : DBObject, IEnumerable<DBDictionaryEntry>, IDictionary
     {
         private readonly List<KeyValuePair<string, DBObject>> entries = new List<KeyValuePair<string, DBObject>>();
 
@@ -59,6 +59,26 @@ namespace Autodesk.AutoCAD.DatabaseServices
             entries.Where(e => !e.Value.IsErased).Select(e => new DBDictionaryEntry(e.Key, e.Value.ObjectId)).ToList().GetEnumerator();
 
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+
+        /// <summary>The id of the object under key.</summary>
+        public ObjectId this[string key] => GetAt(key);
+
+        // IDictionary: the keys and ids of the entries (read only)
+        ICollection IDictionary.Keys => entries.Where(e => !e.Value.IsErased).Select(e => e.Key).ToList();
+        ICollection IDictionary.Values => entries.Where(e => !e.Value.IsErased).Select(e => e.Value.ObjectId).ToList();
+        object IDictionary.this[object key] { get => GetAt((string)key); set => throw new NotSupportedException(); }
+        bool IDictionary.IsReadOnly => true;
+        bool IDictionary.IsFixedSize => false;
+        bool IDictionary.Contains(object key) => key is string k && Contains(k);
+        void IDictionary.Add(object key, object value) => throw new NotSupportedException();
+        void IDictionary.Clear() => throw new NotSupportedException();
+        void IDictionary.Remove(object key) => Remove((string)key);
+        IDictionaryEnumerator IDictionary.GetEnumerator() =>
+            entries.Where(e => !e.Value.IsErased).ToDictionary(e => (object)e.Key, e => (object)e.Value.ObjectId).GetEnumerator();
+        int ICollection.Count => Count;
+        bool ICollection.IsSynchronized => false;
+        object ICollection.SyncRoot => this;
+        void ICollection.CopyTo(Array array, int index) => ((ICollection)((IDictionary)this).Values).CopyTo(array, index);
 
         internal override IEnumerable<KeyValuePair<string, DBObject>> Owned() => entries.Where(e => !e.Value.IsErased);
 

@@ -35,8 +35,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void Erase(bool erasing)
         {
             if (Database == null) throw new Runtime.Exception(ErrorStatus.NotInDatabase);
+            bool changed = IsErased != erasing;
             IsErased = erasing;
+            if (changed) Erased?.Invoke(this, new ObjectErasedEventArgs(this, erasing));
         }
+
+        /// <summary>Raised when a transaction that changed the object is committed.</summary>
+        public event EventHandler Modified;
+
+        public event ObjectErasedEventHandler Erased;
+
+        /// <summary>Raised when a transaction that changed the object is aborted (its changes undone).</summary>
+        public event EventHandler ModifyUndone;
+
+        internal void OnModified() => Modified?.Invoke(this, EventArgs.Empty);
+
+        internal void OnModifyUndone() => ModifyUndone?.Invoke(this, EventArgs.Empty);
 
         /// <summary>All XData; setting it replaces the data of each application it names (a lone 1001 removes that application's).</summary>
         public ResultBuffer XData

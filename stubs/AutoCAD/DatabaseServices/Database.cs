@@ -80,8 +80,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void ReadDwgFile(string fileName, FileOpenMode mode, bool allowCPConversion, string password) =>
             ReadDwgFile(fileName, FileShare.Read, allowCPConversion, password);
 
+        /// <summary>Raised when an object is added to the database.</summary>
+        public event ObjectEventHandler ObjectAppended;
+
+        /// <summary>Raised before the database is written to a file.</summary>
+        public event DatabaseIOEventHandler BeginSave;
+
         public void SaveAs(string fileName, DwgVersion version)
         {
+            BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
             DrawingFile.Write(this, fileName);
             Filename = Path.GetFullPath(fileName);
         }
@@ -103,6 +110,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             TransactionManager.TopTransaction?.Created(obj);
             foreach (KeyValuePair<string, DBObject> owned in obj.Owned())
                 if (owned.Value.Database == null) AddObject(owned.Value, obj);
+            ObjectAppended?.Invoke(this, new ObjectEventArgs(obj));
             return obj.ObjectId;
         }
 

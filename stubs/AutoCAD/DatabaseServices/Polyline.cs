@@ -49,6 +49,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d GetPoint3dAt(int index) => new Point3d(GetPoint2dAt(index).X, GetPoint2dAt(index).Y, Elevation);
         public void SetPointAt(int index, Point2d point) => vertices[Check(index)].Point = point;
         public double GetBulgeAt(int index) => vertices[Check(index)].Bulge;
+
+        /// <summary>The arc segment that starts at the vertex (counter-clockwise from start to end angle).</summary>
+        public CircularArc2d GetArcSegment2dAt(int index)
+        {
+            Vertex from = vertices[Check(index)], to = vertices[(index + 1) % vertices.Count];
+            if (from.Bulge == 0) throw new Runtime.Exception(ErrorStatus.InvalidInput, "segment " + index + " is straight");
+            var arc = (ArcSegment)SegmentFrom(from, to);
+            double start = arc.Sweep > 0 ? arc.StartAngle : arc.StartAngle + arc.Sweep;
+            return new CircularArc2d(new Point2d(arc.Center.X, arc.Center.Y), arc.Radius, start, start + System.Math.Abs(arc.Sweep));
+        }
         public void SetBulgeAt(int index, double bulge) => vertices[Check(index)].Bulge = bulge;
         public double GetStartWidthAt(int index) => vertices[Check(index)].StartWidth;
         public double GetEndWidthAt(int index) => vertices[Check(index)].EndWidth;

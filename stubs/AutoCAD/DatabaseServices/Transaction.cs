@@ -49,7 +49,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             End();
             Transaction outer = TransactionManager.TopTransaction;
-            if (outer == null) return;
+            if (outer == null)
+            {
+                foreach (KeyValuePair<DBObject, Snapshot> entry in opened)
+                    if (entry.Key.Database != null && entry.Value.Changed(entry.Key)) entry.Key.OnModified();
+                return;
+            }
             foreach (KeyValuePair<DBObject, Snapshot> entry in opened)
                 if (!outer.opened.ContainsKey(entry.Key) && !outer.created.Contains(entry.Key)) outer.opened[entry.Key] = entry.Value;
             foreach (DBObject obj in created) outer.Created(obj);
@@ -58,7 +63,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void Abort()
         {
             End();
-            foreach (KeyValuePair<DBObject, Snapshot> entry in opened) entry.Value.Restore(entry.Key);
+            foreach (KeyValuePair<DBObject, Snapshot> entry in opened)
+                if (entry.Value.Changed(entry.Key))
+                {
+                    entry.Value.Restore(entry.Key);
+                    entry.Key.OnModifyUndone();
+                }
             for (int i = created.Count - 1; i >= 0; i--)
                 if (created[i].Database != null) created[i].Database.RemoveObject(created[i]);
         }
@@ -87,6 +97,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 obj.WriteTo(new DrawingFiler(fields));
                 erased = obj.IsErased;
                 extensionDictionary = obj.ExtensionDictionary;
+            }
+
+            /// <summary>Whether the object's fields, erased state or extension dictionary differ from the snapshot.</summary>
+            public bool Changed(DBObject obj)
+            {
+                var now = new XElement("snapshot");
+                obj.WriteTo(new DrawingFiler(now));
+                return obj.IsErased != erased || obj.ExtensionDictionary != extensionDictionary || !XNode.DeepEquals(now, fields);
             }
 
             public void Restore(DBObject obj)

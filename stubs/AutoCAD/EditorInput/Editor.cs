@@ -247,8 +247,18 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptSelectionResult SelectAll(SelectionFilter filter) =>
             Selected(SpaceEntities().Where(e => filter == null || filter.Matches(e)));
 
-        /// <summary>No entities are picked ahead of a command in a script.</summary>
-        public PromptSelectionResult SelectImplied() => new PromptSelectionResult(PromptStatus.Error, null, null);
+        private ObjectId[] implied;
+
+        /// <summary>The objects set by SetImpliedSelection (a script picks nothing ahead of a command); taking them clears them.</summary>
+        public PromptSelectionResult SelectImplied()
+        {
+            if (implied == null || implied.Length == 0) return new PromptSelectionResult(PromptStatus.Error, null, null);
+            var result = new PromptSelectionResult(PromptStatus.OK, null, new SelectionSet(implied));
+            implied = null;
+            return result;
+        }
+
+        public void SetImpliedSelection(ObjectId[] selectedObjects) => implied = selectedObjects?.ToArray();
 
         private static PromptSelectionResult Selected(IEnumerable<Entity> entities)
         {

@@ -27,7 +27,11 @@ namespace StandIn
             while (input.Count > 0)
             {
                 string line = Read().Trim();
-                if (line.Length > 0) Execute(line);
+                if (line.Length > 0)
+                {
+                    Execute(line);
+                    Autodesk.AutoCAD.ApplicationServices.Core.Application.OnIdle();
+                }
             }
         }
 

@@ -19,6 +19,9 @@ namespace Autodesk.Civil.ApplicationServices
 
         public ObjectIdCollection GetAlignmentIds() => IdsOf<Autodesk.Civil.DatabaseServices.Alignment>();
 
+        /// <summary>The alignments in no site: every alignment here.</summary>
+        public ObjectIdCollection GetSitelessAlignmentIds() => GetAlignmentIds();
+
         public ObjectIdCollection GetSurfaceIds() => IdsOf<Autodesk.Civil.DatabaseServices.Surface>();
 
         private ObjectIdCollection IdsOf<T>()

@@ -24,7 +24,6 @@ namespace Autodesk.Civil.DatabaseServices
         private readonly List<KeyValuePair<double, Dictionary<SuperelevationCrossSegmentType, double>>> superelevation =
             new List<KeyValuePair<double, Dictionary<SuperelevationCrossSegmentType, double>>>();
 
-        public string Name { get; set; } = "";
         public Point3d Start { get; set; }
         public double Direction { get; set; }
         public double StartingStation { get; set; }
@@ -126,6 +125,17 @@ namespace Autodesk.Civil.DatabaseServices
 
         public void StationOffset(double easting, double northing, double tolerance, ref double station, ref double offset) =>
             StationOffset(easting, northing, ref station, ref offset);
+
+        /// <summary>A polyline of the alignment's path added to the drawing's current space; its id.</summary>
+        public ObjectId GetPolyline()
+        {
+            Polyline pline = ToPolyline();
+            pline.Layer = Layer;
+            return ((BlockTableRecord)Database.CurrentSpaceId.GetObject(OpenMode.ForWrite)).AppendEntity(pline);
+        }
+
+        /// <summary>The plane of the plan alignment (z 0).</summary>
+        public Plane GetPlane() => new Plane(Point3d.Origin, Vector3d.ZAxis);
 
         /// <summary>The same path as a polyline (tangents and arcs), for crossings with other curves.</summary>
         internal Polyline ToPolyline()

@@ -8,7 +8,10 @@
 //       <param name="Side" value="0" />  <target name="TargetWidth" object="2A" />
 //     </subassembly>
 //     <markedPoint name="Edge" offset="8" rise="0.4" />   (offset from the baseline; rise above the profile)
+//     <station at="112.5" description="..." />   (a station added to the region, also built)
 //   </Corridor>
+// Its one baseline (the alignment and profile) has one region, from start to end, of the frequency's stations and the
+// added ones; rebuildAutomatic="true" marks a corridor that rebuilds when changed.
 // DLL paths are relative to the folder holding All.slnx (or absolute).
 using System;
 using System.Collections.Generic;
@@ -29,7 +32,43 @@ namespace Autodesk.Civil.DatabaseServices
         private XElement definition = new XElement("definition");
         private List<XElement> sections = new List<XElement>();
 
-        public string Name { get; set; } = "";
+        private List<Baseline> baselines;
+
+        /// <summary>The corridor's baseline (one, with one region).</summary>
+        public List<Baseline> Baselines => baselines ?? (baselines = new List<Baseline> { new Baseline(this) });
+
+        public bool RebuildAutomatic
+        {
+            get => Text("rebuildAutomatic") == "true";
+            set => definition.SetAttributeValue("rebuildAutomatic", value ? "true" : "false");
+        }
+
+        internal ObjectId AlignmentId => Refs.Find(Database, Text("baseline"));
+        internal ObjectId ProfileId => Refs.Find(Database, Text("profile"));
+
+        internal double StartStation => Number("start", ((Alignment)AlignmentId.GetObject(OpenMode.ForRead)).StartingStation);
+        internal double EndStation => Number("end", ((Alignment)AlignmentId.GetObject(OpenMode.ForRead)).EndingStation);
+
+        /// <summary>The stations built: the frequency's from the start (up to the end), and the added ones, in order.</summary>
+        internal double[] SortedStations()
+        {
+            double start = StartStation, end = EndStation, frequency = Number("frequency", end - start);
+            var stations = new List<double>();
+            for (int i = 0; start + i * frequency <= end + 1e-9 && (i == 0 || frequency > 0); i++) stations.Add(Math.Min(start + i * frequency, end));
+            return stations.Concat(AdditionalStations()).Distinct().OrderBy(s => s).ToArray();
+        }
+
+        internal double[] AdditionalStations() =>
+            definition.Elements("station").Select(e => double.Parse((string)e.Attribute("at"), CultureInfo.InvariantCulture)).ToArray();
+
+        internal void AddStation(double station, string description)
+        {
+            if (AdditionalStations().Any(s => Math.Abs(s - station) < 1e-6)) return;
+            definition.Add(new XElement("station", new XAttribute("at", F(station)), new XAttribute("description", description ?? "")));
+        }
+
+        internal void DeleteStation(double station) =>
+            definition.Elements("station").Where(e => Math.Abs(double.Parse((string)e.Attribute("at"), CultureInfo.InvariantCulture) - station) < 1e-6).Remove();
 
         private string Text(string name, string fallback = "") => (string)definition.Attribute(name) ?? fallback;
         private double Number(string name, double fallback) =>
@@ -44,7 +83,6 @@ namespace Autodesk.Civil.DatabaseServices
             var baseline = (Alignment)baselineId.GetObject(OpenMode.ForRead);
             var profile = profileId.IsNull ? null : (Profile)profileId.GetObject(OpenMode.ForRead);
             double start = Number("start", baseline.StartingStation), end = Number("end", baseline.EndingStation);
-            double frequency = Number("frequency", end - start);
             var subassemblies = definition.Elements("subassembly").Select(e => new { e, sa = Create(e) }).ToList();
             CivilDocument document = CivilApplication.GetCivilDocument(Database);
             var state = new CorridorState
@@ -59,9 +97,8 @@ namespace Autodesk.Civil.DatabaseServices
             };
             document.CorridorState = state;
             sections = new List<XElement>();
-            for (int i = 0; start + i * frequency <= end + 1e-9 && (i == 0 || frequency > 0); i++)
+            foreach (double station in SortedStations())
             {
-                double station = Math.Min(start + i * frequency, end);
                 var section = new XElement("section", new XAttribute("station", F(station)));
                 sections.Add(section);
                 state.CurrentStation = station;
@@ -198,8 +235,8 @@ namespace Autodesk.Civil.DatabaseServices
             base.ReadFrom(filer);
             Name = filer.ReadString("name", "");
             definition = new XElement("definition",
-                filer.Element.Attributes().Where(a => new[] { "baseline", "profile", "start", "end", "frequency", "mode" }.Contains(a.Name.LocalName)).Select(a => new XAttribute(a)),
-                filer.Element.Elements().Where(e => e.Name == "subassembly" || e.Name == "markedPoint").Select(e => new XElement(e)));
+                filer.Element.Attributes().Where(a => new[] { "baseline", "profile", "start", "end", "frequency", "mode", "rebuildAutomatic" }.Contains(a.Name.LocalName)).Select(a => new XAttribute(a)),
+                filer.Element.Elements().Where(e => e.Name == "subassembly" || e.Name == "markedPoint" || e.Name == "station").Select(e => new XElement(e)));
             sections = filer.Element.Elements("section").Select(e => new XElement(e)).ToList();
         }
     }

@@ -16,6 +16,19 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
 
+        /// <summary>Raised when the command line waits for the next command (after each command of a script).</summary>
+        public static event EventHandler Idle;
+
+        /// <summary>Raised when the session ends.</summary>
+        public static event EventHandler BeginQuit;
+
+        internal static void OnIdle() => Idle?.Invoke(null, EventArgs.Empty);
+
+        internal static void OnBeginQuit() => BeginQuit?.Invoke(null, EventArgs.Empty);
+
+        /// <summary>The status bar of the application window: its tray items.</summary>
+        public static Windows.StatusBar StatusBar { get; } = new Windows.StatusBar();
+
         public static object GetSystemVariable(string name)
         {
             Dictionary<string, object> variables = Owner(name);

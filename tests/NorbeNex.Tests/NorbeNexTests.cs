@@ -1,0 +1,65 @@
+using System.IO;
+using Host;
+using Xunit;
+
+namespace NorbeNex.Tests
+{
+    // The plug-in's start registers application-wide handlers, so it is loaded once; each test opens its own copy of the
+    // drawing (the records are cached per drawing name).
+    public class NorbeNexTests
+    {
+        private static readonly Session session = Load();
+
+        private static Session Load()
+        {
+            var s = new Session();
+            s.Load(typeof(Global).Assembly);
+            return s;
+        }
+
+        private static string CopyOfDrawing()
+        {
+            string copy = Path.Combine(Path.GetTempPath(), "targets-" + Path.GetRandomFileName() + ".xml");
+            File.Copy(Path.Combine(Session.RepositoryRoot, "tests", "NorbeNex.Tests", "targets.xml"), copy);
+            return copy;
+        }
+
+        [Fact]
+        public void TargetIsProjectedOntoTheBaselineAndRecorded()
+        {
+            session.Open(CopyOfDrawing());
+            // the line runs from station 30, 20 left (offsets are positive to the right), to station 130, 20 right
+            string added = session.Run("EditIntellassemblyTargets", "Add", "2A", "Curb", "", "DumpIassyXRecToEditor");
+            Assert.Contains("Target added to the Intellassembly record.", added);
+            Assert.Contains("<BaselineHandle>26</BaselineHandle>", added);
+            Assert.Contains("<Station>30</Station>\n              <OffsetToBaseline>-20</OffsetToBaseline>", added.Replace("\r", ""));
+            Assert.Contains("<Station>130</Station>\n              <OffsetToBaseline>20</OffsetToBaseline>", added.Replace("\r", ""));
+
+            string removed = session.Run("EditIntellassemblyTargets", "Remove", "2A", "DumpIassyXRecToEditor");
+            Assert.DoesNotContain("<Station>30</Station>", removed);
+        }
+
+        [Fact]
+        public void RegionateAddsTheCriticalStationsToTheCorridorAndRebuildsIt()
+        {
+            string drawing = CopyOfDrawing();
+            session.Open(drawing);
+            session.Run("EditIntellassemblyTargets", "Add", "2A", "Curb", "");
+            string run = session.Run("Regionate", "5A", "", "DumpIassyXRecToEditor", "LIST", "5A", "");
+
+            Assert.Contains("station at=30 description=Intellassembly Inserted Station", run);
+            Assert.Contains("station at=130 description=Intellassembly Inserted Station", run);
+            Assert.Contains("section station=30", run);
+            Assert.Contains("section station=130", run);
+            // the record now names the corridor and keeps its special stations
+            Assert.Contains("<CorridorHandle>90</CorridorHandle>", run);
+
+            // saving writes the record into the drawing; opened again, the drawing's record is read back
+            session.Run("SAVE");
+            string again = Path.ChangeExtension(drawing, ".again.xml");
+            File.Copy(drawing, again);
+            session.Open(again);
+            Assert.Contains("<Station>130</Station>", session.Run("DumpIassyXRecToEditor"));
+        }
+    }
+}
