@@ -1,79 +1,101 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Ellipse (see stubs/AutoCAD): an elliptical arc in a plane parallel
-// to XY, from its start angle to its end angle (radians from the major axis), measured along 64 straight pieces a turn.
-// In the drawing file:
-//   <Ellipse center="0,0,0" majorAxis="10,0,0" radiusRatio="0.5" startAngle="0" endAngle="3.14159" />
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Ellipse (see stubs/AutoCAD): in a plane parallel to XY, from
+// StartAngle to EndAngle (parametric angles from the major axis, counter-clockwise); its parameter is that angle. Lengths,
+// points and closest points come from 128 chords per turn (relative error about 1e-4); Area is exact for a whole ellipse.
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
 using StandIn;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public class Ellipse : Curve
     {
-        private Point3d center;
-        private Vector3d majorAxis = new Vector3d(1, 0, 0);
-        private double radiusRatio = 1, startAngle, endAngle = 2 * Math.PI;
+        private const int ChordsPerTurn = 128;
 
         public Ellipse() { }
 
         public Ellipse(Point3d center, Vector3d unitNormal, Vector3d majorAxis, double radiusRatio, double startAngle, double endAngle)
         {
-            this.center = center;
-            this.majorAxis = majorAxis;
-            this.radiusRatio = radiusRatio;
-            this.startAngle = startAngle;
-            this.endAngle = endAngle;
+            Center = center;
+            MajorAxis = majorAxis;
+            RadiusRatio = radiusRatio;
+            StartAngle = startAngle;
+            EndAngle = endAngle;
         }
 
-        public Point3d Center => center;
-        public Vector3d MajorAxis => majorAxis;
-        public double RadiusRatio => radiusRatio;
-        public double StartAngle => startAngle;
-        public double EndAngle => endAngle;
+        public Point3d Center { get; set; }
+        public Vector3d MajorAxis { get; set; } = Vector3d.XAxis;
+        public double RadiusRatio { get; set; } = 1;
+        public double StartAngle { get; set; }
+        public double EndAngle { get; set; } = 2 * Math.PI;
+        public Vector3d Normal => Vector3d.ZAxis;
+        public Vector3d MinorAxis => new Vector3d(-MajorAxis.Y, MajorAxis.X, 0) * RadiusRatio;
+        public double MajorRadius => MajorAxis.Length;
+        public double MinorRadius => MajorAxis.Length * RadiusRatio;
+        public override bool Closed => Math.Abs(Sweep - 2 * Math.PI) < 1e-9;
 
-        private Point3d PointAtAngle(double angle)
+        private double Sweep
         {
-            var minor = new Vector3d(-majorAxis.Y, majorAxis.X, 0) * radiusRatio;
-            return center + majorAxis * Math.Cos(angle) + minor * Math.Sin(angle);
+            get
+            {
+                double sweep = EndAngle - StartAngle;
+                while (sweep <= 0) sweep += 2 * Math.PI;
+                return Math.Min(sweep, 2 * Math.PI);
+            }
         }
+
+        /// <summary>Whole: π a b; an arc: the region between it and its chord.</summary>
+        public double Area => Closed ? Math.PI * MajorRadius * MinorRadius : Math.Abs(Segment.Area(Segments().Concat(new[] { new LineSegment(EndPoint, StartPoint) })));
+
+        private Point3d At(double angle) => Center + MajorAxis * Math.Cos(angle) + MinorAxis * Math.Sin(angle);
+
+        private int Chords => Math.Max(1, (int)Math.Ceiling(ChordsPerTurn * Sweep / (2 * Math.PI)));
 
         internal override IList<Segment> Segments()
         {
-            double sweep = endAngle - startAngle;
-            if (sweep <= 0) sweep += 2 * Math.PI;
-            int n = Math.Max(1, (int)Math.Ceiling(64 * sweep / (2 * Math.PI)));
-            var segments = new List<Segment>();
-            for (int i = 0; i < n; i++)
-                segments.Add(new LineSegment(PointAtAngle(startAngle + sweep * i / n), PointAtAngle(startAngle + sweep * (i + 1) / n)));
-            return segments;
+            int n = Chords;
+            return Enumerable.Range(0, n).Select(i => (Segment)new LineSegment(At(StartAngle + Sweep * i / n), At(StartAngle + Sweep * (i + 1) / n))).ToList();
         }
+
+        internal override double ParamOf(int i, double t) => StartAngle + Sweep * (i + t) / Chords;
 
         public override void TransformBy(Matrix3d transform)
         {
-            Point3d tip = transform * (center + majorAxis);
-            center = transform * center;
-            majorAxis = tip - center;
+            Point3d end = transform * (Center + MajorAxis);
+            Center = transform * Center;
+            MajorAxis = end - Center;
+        }
+
+        protected internal override bool SubWorldDraw(WorldDraw wd)
+        {
+            wd.Geometry.Record("ellipse center " + Center + " major axis " + new Point3d(MajorAxis.X, MajorAxis.Y, MajorAxis.Z) +
+                               " ratio " + DrawingFiler.Format(RadiusRatio) + (Closed ? "" : " from " + StartPoint + " to " + EndPoint));
+            return true;
         }
 
         protected internal override void WriteTo(DrawingFiler filer)
         {
             base.WriteTo(filer);
-            filer.Write("center", center);
-            filer.Write("majorAxis", majorAxis);
-            filer.Write("radiusRatio", radiusRatio);
-            filer.Write("startAngle", startAngle);
-            filer.Write("endAngle", endAngle);
+            filer.Write("center", Center);
+            filer.Write("majorAxis", MajorAxis);
+            filer.Write("ratio", RadiusRatio);
+            if (!Closed)
+            {
+                filer.Write("startAngle", StartAngle);
+                filer.Write("endAngle", EndAngle);
+            }
         }
 
         protected internal override void ReadFrom(DrawingFiler filer)
         {
             base.ReadFrom(filer);
-            center = filer.ReadPoint3d("center");
-            majorAxis = filer.ReadVector3d("majorAxis", new Vector3d(1, 0, 0));
-            radiusRatio = filer.ReadDouble("radiusRatio", 1);
-            startAngle = filer.ReadDouble("startAngle", 0);
-            endAngle = filer.ReadDouble("endAngle", 2 * Math.PI);
+            Center = filer.ReadPoint3d("center");
+            MajorAxis = filer.ReadVector3d("majorAxis", Vector3d.XAxis);
+            RadiusRatio = filer.ReadDouble("ratio", 1);
+            StartAngle = filer.ReadDouble("startAngle");
+            EndAngle = filer.ReadDouble("endAngle", 2 * Math.PI);
         }
     }
 }
