@@ -33,6 +33,9 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public void UpdateScreen() { }
 
+        /// <summary>Raised while the cursor moves in a point prompt; the stand-in has no cursor and never raises it.</summary>
+        public event PointMonitorEventHandler PointMonitor;
+
         private ViewTableRecord currentView = new ViewTableRecord();
 
         /// <summary>A copy of the current view (the stand-in has no screen: the view is only kept).</summary>
@@ -247,18 +250,13 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptSelectionResult SelectAll(SelectionFilter filter) =>
             Selected(SpaceEntities().Where(e => filter == null || filter.Matches(e)));
 
-        private ObjectId[] implied;
+        private ObjectId[] implied = new ObjectId[0];
 
-        /// <summary>The objects set by SetImpliedSelection (a script picks nothing ahead of a command); taking them clears them.</summary>
-        public PromptSelectionResult SelectImplied()
-        {
-            if (implied == null || implied.Length == 0) return new PromptSelectionResult(PromptStatus.Error, null, null);
-            var result = new PromptSelectionResult(PromptStatus.OK, null, new SelectionSet(implied));
-            implied = null;
-            return result;
-        }
+        /// <summary>What SetImpliedSelection left picked (a script picks nothing ahead of a command).</summary>
+        public PromptSelectionResult SelectImplied() =>
+            implied.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null, null) : new PromptSelectionResult(PromptStatus.OK, null, new SelectionSet(implied.ToList()));
 
-        public void SetImpliedSelection(ObjectId[] selectedObjects) => implied = selectedObjects?.ToArray();
+        public void SetImpliedSelection(ObjectId[] selectedObjects) => implied = selectedObjects.Where(id => !id.IsNull && !id.IsErased).ToArray();
 
         private static PromptSelectionResult Selected(IEnumerable<Entity> entities)
         {

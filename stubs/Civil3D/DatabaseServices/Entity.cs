@@ -1,10 +1,11 @@
 // Stand-in for Civil 3D's Autodesk.Civil.DatabaseServices.Entity (see stubs/Civil3D): the base of Civil 3D's drawing objects,
-// with their name (each kind writes it) and style (style="..." in the drawing file).
+// which are curves (an alignment measures along its path; the others have no segments), with their name (each kind writes
+// it) and style (style="..." in the drawing file).
 using StandIn;
 
 namespace Autodesk.Civil.DatabaseServices
 {
-    public abstract class Entity : Autodesk.AutoCAD.DatabaseServices.Entity
+    public abstract class Entity : Autodesk.AutoCAD.DatabaseServices.Curve
     {
         public string Name { get; set; } = "";
         public string StyleName { get; set; } = "";

@@ -11,7 +11,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         private static readonly Dictionary<string, object> sessionVariables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
         {
             ["CMDECHO"] = (short)1,
-            ["FILEDIA"] = (short)1
+            ["FILEDIA"] = (short)1,
+            ["COLORTHEME"] = (short)1
         };
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
@@ -29,6 +30,11 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         /// <summary>The status bar of the application window: its tray items.</summary>
         public static Windows.StatusBar StatusBar { get; } = new Windows.StatusBar();
 
+        public static event SystemVariableChangedEventHandler SystemVariableChanged;
+
+        /// <summary>Shows a WPF window modally (Mono has no WPF: only on Windows).</summary>
+        public static bool? ShowModalWindow(System.Windows.Window formToShow) => formToShow.ShowDialog();
+
         public static object GetSystemVariable(string name)
         {
             Dictionary<string, object> variables = Owner(name);
@@ -40,7 +46,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             Dictionary<string, object> variables = Owner(name);
             if (variables == null) throw new Runtime.Exception(ErrorStatus.InvalidInput, "unknown system variable " + name);
-            variables[name] = Convert.ChangeType(value, variables[name].GetType(), System.Globalization.CultureInfo.InvariantCulture);
+            object old = variables[name];
+            variables[name] = Convert.ChangeType(value, old.GetType(), System.Globalization.CultureInfo.InvariantCulture);
+            SystemVariableChanged?.Invoke(null, new SystemVariableChangedEventArgs(name, !Equals(old, variables[name])));
         }
 
         private static Dictionary<string, object> Owner(string name)
