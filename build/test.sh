@@ -5,6 +5,8 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 export XDG_CONFIG_HOME="$(mktemp -d)" XDG_DATA_HOME="$(mktemp -d)"
+# the registry keys that tests write go to a registry of their own, not the machine's
+export MONO_REGISTRY_PATH="$(mktemp -d)"
 dotnet build All.slnx -nologo -v:q -clp:ErrorsOnly
 XUNIT=$(ls "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 OUT=TestResults; rm -rf "$OUT"; mkdir -p "$OUT"
