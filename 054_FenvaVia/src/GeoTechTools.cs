@@ -653,14 +653,14 @@ namespace FenvaVia
                 borePoint3d = new Point3d(Convert.ToDouble(bore.Location.Easting), Convert.ToDouble(bore.Location.Northing), borePointElevation);
 
                 solidIds = CreateNewCylinder(bore, borePoint3d, bore, surfaceUsed);
-                if (bore.Description.TwentyFourWaterDepth != "")
+                if (double.TryParse(bore.Description.TwentyFourWaterDepth, out double twentyFourWaterDepth))
                 {                    
-                    borePointIds.Add(CreateNewWater(bore, borePoint3d, Convert.ToDouble(bore.Description.TwentyFourWaterDepth), surfaceUsed, 
+                    borePointIds.Add(CreateNewWater(bore, borePoint3d, twentyFourWaterDepth, surfaceUsed, 
                         borePointElevation, "24hr-Elevation"));
                 }
-                if (bore.Description.ZeroHourWaterDepth != "")
+                if (double.TryParse(bore.Description.ZeroHourWaterDepth, out double zeroHourWaterDepth))
                 {
-                    borePointIds.Add(CreateNewWater(bore, borePoint3d, Convert.ToDouble(bore.Description.ZeroHourWaterDepth), surfaceUsed, 
+                    borePointIds.Add(CreateNewWater(bore, borePoint3d, zeroHourWaterDepth, surfaceUsed, 
                         borePointElevation, "0hr-Elevation"));
                 }
                 foreach (ObjectId objectId in solidIds) 
@@ -826,7 +826,7 @@ namespace FenvaVia
             Editor editor = doc.Editor;
             double elevation = point.Z;
             ObjectId blockId = new ObjectId();
-            double waterElevation = (depth / 2) * -1;
+            double waterElevation = depth * -1;
             Autodesk.AutoCAD.Geometry.Point3d waterPoint = new Autodesk.AutoCAD.Geometry.Point3d(point.X, point.Y, (elevation + waterElevation));
             using (Autodesk.AutoCAD.DatabaseServices.Transaction acTrans = doc.TransactionManager.StartTransaction())
             {
@@ -1041,14 +1041,14 @@ namespace FenvaVia
                 }
                 else if (waterType == "24hr-Elevation")
                 {
-                    propDefCol[0].DefaultData = "24hr - Elevation";
+                    propDefCol[0].DefaultData = borehole.BoreholeId;
                     propDefCol[1].DefaultData = borehole.Description.TwentyFourWaterDepth;
-                    propDefCol[2].DefaultData = borehole.BoreholeId;
+                    propDefCol[2].DefaultData = borehole.Description.TwentyFourWaterDate;
                     // Water elevation is the ground elevation minus the depth. Example: 100 − 4.5
                     // gives 95.5. Elevation must already hold a number, which Place3DBorehole
                     // ensures.
                     propDefCol[3].DefaultData = (double.Parse(borehole.Location.Elevation) - double.Parse(borehole.Description.TwentyFourWaterDepth)).ToString();
-                    propDefCol[4].DefaultData = borehole.Description.TwentyFourWaterDate;
+                    propDefCol[4].DefaultData = "24hr - Elevation";
                 }
                 else if (waterType == "0hr-Elevation")
                 {

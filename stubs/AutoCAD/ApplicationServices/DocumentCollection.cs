@@ -14,6 +14,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
         internal DocumentCollection() { }
 
         public Document MdiActiveDocument { get; set; }
+
+        /// <summary>The document that has the focus: the active one.</summary>
+        public Document CurrentDocument => MdiActiveDocument;
         public int Count => documents.Count;
 
         public event DocumentCollectionEventHandler DocumentCreated;

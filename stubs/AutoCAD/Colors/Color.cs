@@ -6,6 +6,9 @@ namespace Autodesk.AutoCAD.Colors
 {
     public sealed class Color
     {
+        /// <summary>ByLayer.</summary>
+        public Color() : this(ColorMethod.ByLayer, 256, 0, 0, 0) { }
+
         private Color(ColorMethod method, short index, byte red, byte green, byte blue)
         {
             ColorMethod = method;

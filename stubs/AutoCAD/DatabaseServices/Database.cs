@@ -53,6 +53,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return named.Contains(key) ? named.GetAt(key) : named.SetAt(key, new DBDictionary());
         }
 
+        /// <summary>The drawing's geographic location (ACAD_GEOGRAPHICDATA in the named objects); eNotInDatabase when it has none.</summary>
+        public ObjectId GeoDataObject
+        {
+            get
+            {
+                var named = (DBDictionary)NamedObjectsDictionaryId.Target;
+                return named.Contains("ACAD_GEOGRAPHICDATA") ? named.GetAt("ACAD_GEOGRAPHICDATA")
+                    : throw new Runtime.Exception(ErrorStatus.NotInDatabase, "the drawing has no geographic location");
+            }
+        }
+
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
 
         public ObjectId Clayer
@@ -65,6 +76,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             get => (UnitsValue)(short)Variables["INSUNITS"];
             set => Variables["INSUNITS"] = (short)value;
+        }
+
+        public short Pdmode
+        {
+            get => Variables.TryGetValue("PDMODE", out object v) ? Convert.ToInt16(v, System.Globalization.CultureInfo.InvariantCulture) : (short)0;
+            set => Variables["PDMODE"] = value;
+        }
+
+        public double Pdsize
+        {
+            get => Variables.TryGetValue("PDSIZE", out object v) ? Convert.ToDouble(v, System.Globalization.CultureInfo.InvariantCulture) : 0;
+            set => Variables["PDSIZE"] = value;
         }
 
         public Handle Handseed => new Handle(handSeed);
@@ -126,6 +149,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 foreach (ObjectId entityId in source) copy.AppendEntity((Entity)entityId.Target.Clone());
                 mapping.Add(new IdPair(sourceId, copy.ObjectId, true));
             }
+        }
+
+        /// <summary>A new block definition of that name holding copies of the other drawing's model-space entities.</summary>
+        public ObjectId Insert(string blockName, Database dataBase, bool preserveSourceDatabase)
+        {
+            var block = new BlockTableRecord { Name = blockName };
+            Table<BlockTable>(BlockTableId).Add(block);
+            foreach (ObjectId entityId in (BlockTableRecord)dataBase.CurrentSpaceId.Target) block.AppendEntity((Entity)entityId.Target.Clone());
+            return block.ObjectId;
         }
 
         internal T Table<T>(ObjectId id) where T : DBObject => (T)id.Target;

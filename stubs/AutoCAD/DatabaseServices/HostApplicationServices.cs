@@ -11,12 +11,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>The host's services (FindFile).</summary>
         public static HostApplicationServices Current { get; } = new Services();
 
-        /// <summary>The full path of the file: as given, else beside the database's drawing; eFileNotFound when absent.</summary>
+        /// <summary>The full path of the file: as given, else beside the database's drawing, else beside the working
+        /// drawing (the support path); eFileNotFound when absent.</summary>
         public virtual string FindFile(string fileName, Database database, FindFileHint hint)
         {
             if (File.Exists(fileName)) return Path.GetFullPath(fileName);
-            string folder = database == null || database.Filename == "" ? null : Path.GetDirectoryName(database.Filename);
-            if (folder != null && File.Exists(Path.Combine(folder, Path.GetFileName(fileName)))) return Path.Combine(folder, Path.GetFileName(fileName));
+            foreach (Database db in new[] { database, WorkingDatabase })
+            {
+                string folder = db == null || db.Filename == "" ? null : Path.GetDirectoryName(db.Filename);
+                if (folder != null && File.Exists(Path.Combine(folder, Path.GetFileName(fileName)))) return Path.Combine(folder, Path.GetFileName(fileName));
+            }
             throw new Runtime.Exception(Runtime.ErrorStatus.FileNotFound, fileName);
         }
 

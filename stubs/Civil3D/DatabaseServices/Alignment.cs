@@ -134,6 +134,10 @@ namespace Autodesk.Civil.DatabaseServices
             if (!found) throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.InvalidInput, "point " + easting + "," + northing + " is beyond alignment " + Name);
         }
 
+        /// <summary>The sample line groups on this alignment.</summary>
+        public ObjectIdCollection GetSampleLineGroupIds() =>
+            new ObjectIdCollection(Refs.ModelSpace<SampleLineGroup>(Database).Where(g => g.AlignmentId == ObjectId).Select(g => g.ObjectId).ToArray());
+
         public void StationOffset(double easting, double northing, double tolerance, ref double station, ref double offset) =>
             StationOffset(easting, northing, ref station, ref offset);
 

@@ -25,7 +25,7 @@ namespace Autodesk.Civil.DatabaseServices
                 double v = ((c.Y - a.Y) * (x - c.X) + (a.X - c.X) * (y - c.Y)) / den;
                 if (u >= -1e-9 && v >= -1e-9 && u + v <= 1 + 1e-9) return u * a.Z + v * b.Z + (1 - u - v) * c.Z;
             }
-            throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.InvalidInput, "point " + x + "," + y + " is outside surface " + Name);
+            throw new PointNotOnEntityException("point " + x + "," + y + " is outside surface " + Name);
         }
 
         /// <summary>The surface along a plan line from a to b: at each end on the surface and where the line crosses a triangle

@@ -4,5 +4,7 @@ namespace Autodesk.Civil.DatabaseServices.Styles
     public class LabelStylesRoot
     {
         public LabelStyleCollection GeneralNoteLabelStyles { get; } = new LabelStyleCollection();
+
+        public LabelStylesSampleLineRoot SampleLineLabelStyles { get; } = new LabelStylesSampleLineRoot();
     }
 }

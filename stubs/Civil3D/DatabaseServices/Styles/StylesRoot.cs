@@ -4,5 +4,9 @@ namespace Autodesk.Civil.DatabaseServices.Styles
     public class StylesRoot
     {
         public LabelStylesRoot LabelStyles { get; } = new LabelStylesRoot();
+
+        public SampleLineStyleCollection SampleLineStyles { get; } = new SampleLineStyleCollection();
+
+        public SectionStyleCollection SectionStyles { get; } = new SectionStyleCollection();
     }
 }

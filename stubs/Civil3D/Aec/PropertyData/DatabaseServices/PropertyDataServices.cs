@@ -9,7 +9,7 @@ namespace Autodesk.Aec.PropertyData.DatabaseServices
 {
     public static class PropertyDataServices
     {
-        /// <summary>Attaches a set of the definition (if not attached yet); eNotApplicable when the definition does not apply to the object's kind.</summary>
+        /// <summary>Attaches a set of the definition (if not attached yet) holding its default values; eNotApplicable when the definition does not apply to the object's kind.</summary>
         public static void AddPropertySet(DBObject dbObject, ObjectId propertySetDefinitionId) => AecDictionary.Use(dbObject.Database, tr =>
         {
             var definition = (PropertySetDefinition)tr.GetObject(propertySetDefinitionId, OpenMode.ForRead);
@@ -18,7 +18,11 @@ namespace Autodesk.Aec.PropertyData.DatabaseServices
                 throw new Exception(ErrorStatus.NotApplicable, name + " does not apply to " + dbObject.GetRXClass().DxfName);
             if (dbObject.ExtensionDictionary.IsNull) dbObject.CreateExtensionDictionary();
             var sets = (DBDictionary)tr.GetObject(dbObject.ExtensionDictionary, OpenMode.ForWrite);
-            if (!sets.Contains(name)) sets.SetAt(name, new PropertySet { PropertySetDefinitionName = name });
+            if (sets.Contains(name)) return 0;
+            // the new set takes the definition's default values as they are now
+            var set = new PropertySet { PropertySetDefinitionName = name };
+            foreach (PropertyDefinition d in definition.Definitions) set.SetAt(d.Id, d.DefaultData);
+            sets.SetAt(name, set);
             return 0;
         });
 

@@ -11,6 +11,8 @@ namespace Autodesk.Aec.PropertyData.DatabaseServices
 
         public int Count => items.Count;
 
+        public PropertyDefinition this[int index] => items[index];
+
         public int Add(PropertyDefinition definition)
         {
             definition.Id = items.Count + 1;
