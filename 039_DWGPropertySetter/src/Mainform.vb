@@ -99,5 +99,8 @@ Public Class Mainform
             ' even when no folder was chosen.
             DialogResult = System.Windows.Forms.DialogResult.None
         End If
+        ' A typed folder or a sub-folder choice made after Browse counts too.
+        filelist.Clear()
+        listFiles()
     End Sub
  End Class

@@ -41,3 +41,14 @@ Namespace My
         End Property
     End Class
 End Namespace
+
+Namespace My
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.DWGPropertySetter.My.MySettings
+            Get
+                Return Global.DWGPropertySetter.My.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace

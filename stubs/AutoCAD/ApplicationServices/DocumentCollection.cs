@@ -22,6 +22,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public IEnumerator GetEnumerator() => documents.GetEnumerator();
 
+        /// <summary>The open document whose database this is, or null.</summary>
+        public Document GetDocument(Database database) => documents.Find(d => d.Database == database);
+
         /// <summary>A new drawing (the template is not read: the stand-in's default drawing is used).</summary>
         internal Document New()
         {

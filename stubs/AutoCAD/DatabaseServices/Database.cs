@@ -53,6 +53,33 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Handle Handseed => new Handle(handSeed);
 
+        /// <summary>The file properties, kept as header variables (TITLE, AUTHOR, ...; saved with the drawing).</summary>
+        public DatabaseSummaryInfo SummaryInfo
+        {
+            get => new DatabaseSummaryInfoBuilder
+            {
+                Title = Summary("TITLE"), Author = Summary("AUTHOR"), Comments = Summary("COMMENTS"), Subject = Summary("SUBJECT"),
+                Keywords = Summary("KEYWORDS"), HyperlinkBase = Summary("HYPERLINKBASE"), LastSavedBy = Summary("LASTSAVEDBY"),
+                RevisionNumber = Summary("REVISIONNUMBER")
+            }.ToDatabaseSummaryInfo();
+            set
+            {
+                Variables["TITLE"] = value.Title ?? "";
+                Variables["AUTHOR"] = value.Author ?? "";
+                Variables["COMMENTS"] = value.Comments ?? "";
+                Variables["SUBJECT"] = value.Subject ?? "";
+                Variables["KEYWORDS"] = value.Keywords ?? "";
+                Variables["HYPERLINKBASE"] = value.HyperlinkBase ?? "";
+                Variables["LASTSAVEDBY"] = value.LastSavedBy ?? "";
+                Variables["REVISIONNUMBER"] = value.RevisionNumber ?? "";
+            }
+        }
+
+        private string Summary(string name) => Variables.TryGetValue(name, out object value) ? value as string ?? "" : "";
+
+        /// <summary>The stand-in reads the whole file at once, so the input is always closed.</summary>
+        public void CloseInput(bool closeFile) { }
+
         public ObjectId GetObjectId(bool createIfNotFound, Handle objHandle, int identifier)
         {
             if (TryGetObjectId(objHandle, out ObjectId id)) return id;
@@ -72,7 +99,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Objects.Clear();
             handSeed = 1;
             BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = NamedObjectsDictionaryId = ObjectId.Null;
-            DrawingFile.Read(this, fileName);
+            try
+            {
+                DrawingFile.Read(this, fileName);
+            }
+            catch (System.Xml.XmlException e)
+            {
+                throw new Runtime.Exception(ErrorStatus.BadDwgHeader, fileName + ": " + e.Message);
+            }
             Filename = Path.GetFullPath(fileName);
         }
 

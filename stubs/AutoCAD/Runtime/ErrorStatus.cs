@@ -16,6 +16,7 @@ namespace Autodesk.AutoCAD.Runtime
         DuplicateRecordName = 167,
         BadDxfSequence = 286,
         FileNotFound = 330,
+        BadDwgHeader = 420,
         NoDocument = 434,
         NotInDatabase = 98
     }
