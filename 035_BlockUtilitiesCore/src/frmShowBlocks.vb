@@ -55,7 +55,7 @@ Public Class frmShowBlocks
             Dim cfgSetting As Configuration = ConfigurationManager.OpenMappedExeConfiguration(map, ConfigurationUserLevel.None)
             ' The section name must match the settings namespace in that file. Otherwise
             ' GetSection returns Nothing and the reads below land in the empty Catch.
-            Dim sectCfgInfo As ClientSettingsSection = CType(cfgSetting.GetSection("userSettings/BlockUtilities.My.MySettings"), ClientSettingsSection)
+            Dim sectCfgInfo As ClientSettingsSection = CType(cfgSetting.GetSection("userSettings/BlockUtilitiesCore.My.MySettings"), ClientSettingsSection)
             My.Settings.BlockPath = GetXMLValue(sectCfgInfo, emSettings.BlockPath.ToString)
             My.Settings.TemplatePath = GetXMLValue(sectCfgInfo, emSettings.TemplatePath.ToString)
             My.Settings.BaseTemplate = GetXMLValue(sectCfgInfo, emSettings.BaseTemplate.ToString)
@@ -532,15 +532,18 @@ Public Class frmShowBlocks
                 Dim acBlkTbl As BlockTable = lock.GetObject(db.BlockTableId,
                                                            OpenMode.ForRead)
 
-                Dim bti As ObjectId = acBlkTbl.Item(BlockName)
+                ' The callers pass a comma-joined batch of names; each is looked up on its own.
+                For Each name As String In BlockName.Split(","c)
+                    Dim bti As ObjectId = acBlkTbl.Item(name)
 
-                Dim btr As BlockTableRecord = lock.GetObject(bti, OpenMode.ForRead)
-                If btr.PreviewIcon Is Nothing Then
-                    If sLastName <> BlockName Then
-                        InvokeCommand("_.BLOCKICON " & btr.Name & vbLf)
+                    Dim btr As BlockTableRecord = lock.GetObject(bti, OpenMode.ForRead)
+                    If btr.PreviewIcon Is Nothing Then
+                        If sLastName <> BlockName Then
+                            InvokeCommand("_.BLOCKICON " & btr.Name & vbLf)
+                        End If
                     End If
-                End If
-                bm = btr.PreviewIcon
+                    bm = btr.PreviewIcon
+                Next
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Catch ex As System.Exception
             Finally
@@ -864,12 +867,14 @@ Public Class frmShowBlocks
     Private Sub SelectAllToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SelectAllToolStripMenuItem.Click
         For Each lvi As ListViewItem In ListViewBlockLibrary.Items
             lvi.Selected = True
+            lvi.Checked = True
         Next
     End Sub
 
     Private Sub InverseSelectionToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles InverseSelectionToolStripMenuItem.Click
         For Each lvi As ListViewItem In ListViewBlockLibrary.Items
             lvi.Selected = Not lvi.Selected
+            lvi.Checked = Not lvi.Checked
         Next
     End Sub
 

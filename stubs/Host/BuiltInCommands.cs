@@ -28,6 +28,8 @@ namespace Host
             Add("LINE", Line);
             Add("PLINE", Pline);
             Add("POLYLINE", Pline);
+            Add("BLOCKICON", BlockIcon);
+            Add("ZOOM", Zoom);
         }
 
         private static void Add(string name, CommandCallback command) => Utils.AddCommand("HOST", name, name, CommandFlags.Modal, command);
@@ -123,6 +125,68 @@ namespace Host
                     return;
                 }
             }
+        }
+
+        /// <summary>Makes a 32x32 preview icon for each block whose name matches one of the comma-separated patterns (* and ?).</summary>
+        private static void BlockIcon()
+        {
+            PromptResult names = Doc.Editor.GetString("Enter block names <*>:");
+            if (names.Status != PromptStatus.OK) return;
+            string[] patterns = (names.StringResult.Length == 0 ? "*" : names.StringResult).Split(',')
+                .Select(n => "^" + System.Text.RegularExpressions.Regex.Escape(n.Trim()).Replace("\\*", ".*").Replace("\\?", ".") + "$").ToArray();
+            foreach (ObjectId id in (BlockTable)Doc.Database.BlockTableId.Target)
+            {
+                var block = (BlockTableRecord)id.Target;
+                if (block.IsLayout || block.IsAnonymous ||
+                    !patterns.Any(p => System.Text.RegularExpressions.Regex.IsMatch(block.Name, p, System.Text.RegularExpressions.RegexOptions.IgnoreCase))) continue;
+                block.PreviewIcon = Icon(block);
+                CommandLine.Write("\nIcon made for block " + block.Name + ".");
+            }
+        }
+
+        /// <summary>The block's curves as an insert at the origin draws them, scaled into 32x32 pixels, black on white.</summary>
+        private static System.Drawing.Bitmap Icon(BlockTableRecord block)
+        {
+            var curves = new System.Collections.Generic.List<Point3d[]>();
+            var pieces = new DBObjectCollection();
+            new BlockReference(Point3d.Origin, block.ObjectId).Explode(pieces);
+            for (int i = 0; i < pieces.Count; i++)
+            {
+                if (pieces[i] is BlockReference nested) nested.Explode(pieces);
+                else foreach (Segment s in ((Entity)pieces[i]).Segments())
+                        curves.Add(Enumerable.Range(0, 17).Select(k => s.PointAt(k / 16.0)).ToArray());
+            }
+            var bitmap = new System.Drawing.Bitmap(32, 32);
+            using (var g = System.Drawing.Graphics.FromImage(bitmap))
+            {
+                g.Clear(System.Drawing.Color.White);
+                if (curves.Count == 0) return bitmap;
+                double minX = curves.SelectMany(c => c).Min(p => p.X), maxX = curves.SelectMany(c => c).Max(p => p.X);
+                double minY = curves.SelectMany(c => c).Min(p => p.Y), maxY = curves.SelectMany(c => c).Max(p => p.Y);
+                double scale = 30 / System.Math.Max(System.Math.Max(maxX - minX, maxY - minY), 1e-9);
+                foreach (Point3d[] c in curves)
+                    g.DrawLines(System.Drawing.Pens.Black, c.Select(p => new System.Drawing.PointF((float)(1 + (p.X - minX) * scale), (float)(31 - (p.Y - minY) * scale))).ToArray());
+            }
+            return bitmap;
+        }
+
+        /// <summary>ZOOM Extents: the view takes the current space's extents.</summary>
+        private static void Zoom()
+        {
+            var options = new PromptKeywordOptions("Specify corner of window or");
+            options.Keywords.Add("All");
+            options.Keywords.Add("Extents");
+            if (Doc.Editor.GetKeywords(options).Status != PromptStatus.OK) return;
+            var space = (BlockTableRecord)Doc.Database.CurrentSpaceId.Target;
+            System.Collections.Generic.List<Extents3d> all = space.Cast<ObjectId>().Select(i => ((Entity)i.Target).Bounds)
+                .Where(b => b.HasValue).Select(b => b.Value).ToList();
+            if (all.Count == 0) return;
+            double minX = all.Min(e => e.MinPoint.X), minY = all.Min(e => e.MinPoint.Y);
+            double maxX = all.Max(e => e.MaxPoint.X), maxY = all.Max(e => e.MaxPoint.Y);
+            Doc.Editor.SetCurrentView(new ViewTableRecord
+            {
+                CenterPoint = new Point2d((minX + maxX) / 2, (minY + maxY) / 2), Width = maxX - minX, Height = maxY - minY
+            });
         }
 
         private static void Append(Entity entity)

@@ -12,6 +12,20 @@ namespace Host
         [STAThread]
         public static int Main(string[] args)
         {
+            if (!AppDomain.CurrentDomain.IsDefaultAppDomain()) return Run(args);
+            // AutoCAD has no managed entry assembly, so Assembly.GetEntryAssembly() (and VB's My.Application.Info) describe
+            // the plug-in there; in a domain of its own this program has none either.
+            AppDomain domain = AppDomain.CreateDomain("Host", null, AppDomain.CurrentDomain.SetupInformation);
+            domain.SetData("args", args);
+            domain.DoCallBack(RunInDomain);
+            return (int)domain.GetData("exitCode");
+        }
+
+        private static void RunInDomain() =>
+            AppDomain.CurrentDomain.SetData("exitCode", Run((string[])AppDomain.CurrentDomain.GetData("args")));
+
+        private static int Run(string[] args)
+        {
             string drawing = null, script = null, plugins = null;
             for (int i = 0; i + 1 < args.Length; i += 2)
             {
@@ -26,6 +40,7 @@ namespace Host
                 }
             }
             var session = new Session(Console.Out);
+            StandIn.CommandLine.WaitForWindows = true;
             session.LoadPluginList(plugins ?? Path.Combine(Session.RepositoryRoot, "stubs", "Host", "plugins.txt"));
             session.Open(drawing);
             session.Run(script == null ? ReadAll(Console.In).ToArray() : File.ReadAllLines(script));

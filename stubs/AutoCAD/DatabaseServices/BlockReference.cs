@@ -63,6 +63,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override IEnumerable<Point3d> ExtentPoints() =>
             PlacedEntities().Concat(AttributeCollection.Items.Where(a => !a.IsErased)).SelectMany(e => e.ExtentPoints());
 
+        /// <summary>The block's entities as placed by this reference (not in any database).</summary>
+        public override void Explode(DBObjectCollection entitySet)
+        {
+            foreach (Entity e in PlacedEntities()) entitySet.Add(e);
+        }
+
         public override void TransformBy(Matrix3d transform)
         {
             Vector3d x = transform * Vector3d.XAxis.RotateBy(Rotation, Vector3d.ZAxis);

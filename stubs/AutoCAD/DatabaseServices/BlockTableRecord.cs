@@ -18,6 +18,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Point3d Origin { get; set; }
         public string Comments { get; set; } = "";
+        public AnnotativeStates Annotative { get; set; }
+        public BlockScaling BlockScaling { get; set; }
+        public bool IsDynamicBlock => false;
+
+        /// <summary>The icon BLOCKICON makes (kept in memory, not saved).</summary>
+        public System.Drawing.Bitmap PreviewIcon { get; set; }
 
         public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
@@ -55,6 +61,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.WriteTo(filer);
             if (Origin != Point3d.Origin) filer.Write("origin", Origin);
             if (Comments != "") filer.Write("comments", Comments);
+            if (Annotative == AnnotativeStates.True) filer.Write("annotative", true);
+            if (BlockScaling != BlockScaling.Any) filer.Write("scaling", BlockScaling.ToString());
         }
 
         protected internal override void ReadFrom(DrawingFiler filer)
@@ -62,6 +70,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.ReadFrom(filer);
             Origin = filer.ReadPoint3d("origin");
             Comments = filer.ReadString("comments", "");
+            Annotative = filer.ReadBool("annotative", false) ? AnnotativeStates.True : AnnotativeStates.False;
+            BlockScaling = filer.ReadString("scaling", "Any") == "Uniform" ? BlockScaling.Uniform : BlockScaling.Any;
         }
     }
 }

@@ -119,6 +119,48 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Filename = Path.GetFullPath(fileName);
         }
 
+        /// <summary>
+        /// Copies block definitions (with their entities, the blocks these insert and the layers they use) from this drawing
+        /// into the block table ownerId; a definition of the same name there is replaced (its entities swapped) or kept.
+        /// </summary>
+        public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
+        {
+            foreach (ObjectId source in identifiers) CloneBlock((BlockTableRecord)source.Target, (BlockTable)id.Target, mapping, cloning);
+        }
+
+        private ObjectId CloneBlock(BlockTableRecord source, BlockTable table, IdMapping mapping, DuplicateRecordCloning cloning)
+        {
+            if (mapping.Pairs.TryGetValue(source.ObjectId, out ObjectId done)) return done;
+            BlockTableRecord target;
+            if (table.Has(source.Name))
+            {
+                target = (BlockTableRecord)table[source.Name].Target;
+                mapping.Pairs[source.ObjectId] = target.ObjectId;
+                if (cloning != DuplicateRecordCloning.Replace) return target.ObjectId;
+                foreach (ObjectId old in target) old.Target.Erase();
+            }
+            else
+            {
+                target = new BlockTableRecord { Name = source.Name };
+                table.Add(target);
+                mapping.Pairs[source.ObjectId] = target.ObjectId;
+            }
+            target.Origin = source.Origin;
+            target.Comments = source.Comments;
+            target.Annotative = source.Annotative;
+            target.BlockScaling = source.BlockScaling;
+            var layers = (LayerTable)table.Database.LayerTableId.Target;
+            foreach (ObjectId entityId in source)
+            {
+                var entity = (Entity)entityId.Target;
+                var copy = (Entity)entity.Clone();
+                if (entity is BlockReference nested) ((BlockReference)copy).BlockTableRecord = CloneBlock((BlockTableRecord)nested.BlockTableRecord.Target, table, mapping, cloning);
+                if (!layers.Has(copy.Layer)) layers.Add(new LayerTableRecord { Name = copy.Layer, Color = ((LayerTableRecord)entity.LayerId.Target).Color });
+                target.AppendEntity(copy);
+            }
+            return target.ObjectId;
+        }
+
         internal T Table<T>(ObjectId id) where T : DBObject => (T)id.Target;
 
         internal bool HasRegApp(string name) => !RegAppTableId.IsNull && Table<RegAppTable>(RegAppTableId).Has(name);

@@ -112,6 +112,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal override short TraitColor(short inherited) => Color.IsByColor ? inherited : Color.ColorIndex;
 
+        /// <summary>The simpler entities this one breaks into (not in any database); only block references break up here.</summary>
+        public virtual void Explode(DBObjectCollection entitySet) =>
+            throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be exploded");
+
         public override object Clone()
         {
             var copy = (Entity)Activator.CreateInstance(GetType(), true);

@@ -46,6 +46,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void AddNewlyCreatedDBObject(DBObject obj, bool add) => TopTransaction?.AddNewlyCreatedDBObject(obj, add);
 
         public void QueueForGraphicsFlush() { }
+        public void EnableGraphicsFlush(bool doEnable) { }
         public void FlushGraphics() { }
     }
 }

@@ -33,6 +33,22 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public void UpdateScreen() { }
 
+        private ViewTableRecord view = new ViewTableRecord { CenterPoint = new Point2d(0, 0), Width = 1, Height = 1 };
+
+        public ViewTableRecord GetCurrentView() => GetCopy(view);
+
+        /// <summary>Sets the view and prints it (the stand-in's screen).</summary>
+        public void SetCurrentView(ViewTableRecord value)
+        {
+            view = GetCopy(value);
+            CommandLine.Write("\nView: center " + value.CenterPoint + " width " + Point3d.Format(value.Width) + " height " + Point3d.Format(value.Height));
+        }
+
+        private static ViewTableRecord GetCopy(ViewTableRecord v) => new ViewTableRecord { CenterPoint = v.CenterPoint, Width = v.Width, Height = v.Height };
+
+        /// <summary>No pickfirst set is kept (SelectImplied never has one), so there is nothing to set.</summary>
+        public void SetImpliedSelection(ObjectId[] selectedObjects) { }
+
         /// <summary>Runs a command now: the name, then its inputs (points, numbers, ids, text; "" is Enter).</summary>
         public void Command(params object[] parameter)
         {

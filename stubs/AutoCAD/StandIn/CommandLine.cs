@@ -14,6 +14,13 @@ namespace StandIn
         internal static readonly Dictionary<string, CommandCallback> Commands = new Dictionary<string, CommandCallback>(StringComparer.OrdinalIgnoreCase);
         private static readonly LinkedList<string> input = new LinkedList<string>();
         private static readonly List<string> queued = new List<string>();
+        private static int running;
+
+        /// <summary>How many lines at the head of the input a command sent (SendStringToExecute) rather than the script.</summary>
+        private static int sent;
+
+        /// <summary>The host program sets it: after each command, the script waits while a window the command opened is up.</summary>
+        public static bool WaitForWindows { get; set; }
 
         /// <summary>Where editor messages go (standard output unless the host captures them).</summary>
         public static TextWriter Output { get; set; } = Console.Out;
@@ -28,7 +35,18 @@ namespace StandIn
             {
                 string line = Read().Trim();
                 if (line.Length > 0) Execute(line);
+                while (WaitForWindows && sent == 0 && System.Windows.Forms.Application.OpenForms.Count > 0)
+                {
+                    System.Windows.Forms.Application.DoEvents();
+                    System.Threading.Thread.Sleep(20);
+                }
             }
+        }
+
+        /// <summary>Lines typed ahead: the next prompts take them (a window's pick or selection outside a command).</summary>
+        public static void TypeAhead(params string[] lines)
+        {
+            foreach (string line in lines) input.AddLast(line);
         }
 
         /// <summary>Runs one command now; the inputs go ahead of the script's lines.</summary>
@@ -47,11 +65,13 @@ namespace StandIn
             Write("\nCommand: " + name);
             if (!Commands.TryGetValue(global, out CommandCallback command))
             {
+                if (SetVariable(global)) return;
                 Write("\nUnknown command \"" + global.ToUpperInvariant() + "\".");
                 return;
             }
             Document doc = Application.DocumentManager.MdiActiveDocument;
             doc?.OnCommand(global, "WillStart");
+            running++;
             try
             {
                 command();
@@ -63,10 +83,15 @@ namespace StandIn
                 Write("\n" + inner.GetType().Name + ": " + inner.Message);
                 doc?.OnCommand(global, "Failed");
             }
+            finally
+            {
+                running--;
+            }
             LinkedListNode<string> first = input.First;
             foreach (string line in queued)
                 if (first == null) input.AddLast(line);
                 else input.AddBefore(first, line);
+            sent += queued.Count;
             queued.Clear();
             if (System.Windows.Forms.Application.OpenForms.Count > 0) System.Windows.Forms.Application.DoEvents();
         }
@@ -77,14 +102,59 @@ namespace StandIn
             if (input.Count == 0) return null;
             string line = input.First.Value;
             input.RemoveFirst();
+            if (sent > 0) sent--;
             return line;
         }
 
-        /// <summary>SendStringToExecute: runs when the current command ends; a space or newline ends each item, as typed.</summary>
+        /// <summary>
+        /// SendStringToExecute: runs when the current command ends, or at once when none runs (sent from a window); a space or
+        /// newline ends each item, as typed. ESC cancels nothing here (no command waits); "(command "A" "B")" sends A, B.
+        /// </summary>
         internal static void Queue(string text)
         {
-            string[] items = text.Replace("\r", "").Split(' ', '\n');
-            queued.AddRange(text.EndsWith(" ") || text.EndsWith("\n") ? items.Take(items.Length - 1) : items);
+            text = text.Replace("\u001b", "");
+            System.Text.RegularExpressions.Match lisp = System.Text.RegularExpressions.Regex.Match(text.Trim(), @"^\(command\s+(.*)\)$");
+            List<string> items;
+            if (lisp.Success)
+                items = System.Text.RegularExpressions.Regex.Matches(lisp.Groups[1].Value, "\"([^\"]*)\"|(\\S+)").Cast<System.Text.RegularExpressions.Match>()
+                    .Select(m => m.Groups[1].Success ? m.Groups[1].Value : m.Groups[2].Value).ToList();
+            else
+            {
+                string[] typed = text.Replace("\r", "").Split(' ', '\n');
+                items = (text.EndsWith(" ") || text.EndsWith("\n") ? typed.Take(typed.Length - 1) : typed).ToList();
+            }
+            if (running > 0)
+            {
+                queued.AddRange(items);
+                return;
+            }
+            var script = new List<string>(input);
+            input.Clear();
+            foreach (string item in items) input.AddLast(item);
+            while (input.Count > 0)
+            {
+                string line = Read().Trim();
+                if (line.Length > 0) Execute(line);
+            }
+            foreach (string line in script) input.AddLast(line);
+        }
+
+        /// <summary>A system variable's name entered as a command: asks for its new value.</summary>
+        private static bool SetVariable(string name)
+        {
+            object old;
+            try
+            {
+                old = Application.GetSystemVariable(name);
+            }
+            catch (Autodesk.AutoCAD.Runtime.Exception)
+            {
+                return false;
+            }
+            string value = Read();
+            Write("\nEnter new value for " + name.ToUpperInvariant() + " <" + old + ">: " + (value ?? "*Cancel*"));
+            if (!string.IsNullOrEmpty(value)) Application.SetSystemVariable(name, value.Trim());
+            return true;
         }
     }
 }

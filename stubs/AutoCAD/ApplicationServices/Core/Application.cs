@@ -11,7 +11,10 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         private static readonly Dictionary<string, object> sessionVariables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
         {
             ["CMDECHO"] = (short)1,
-            ["FILEDIA"] = (short)1
+            ["FILEDIA"] = (short)1,
+            ["CANNOSCALE"] = "1:1",
+            ["ANNOAUTOSCALE"] = (short)-4,
+            ["ANNOALLVISIBLE"] = (short)0
         };
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
@@ -36,6 +39,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             if (drawing != null && drawing.ContainsKey(name)) return drawing;
             return sessionVariables.ContainsKey(name) ? sessionVariables : null;
         }
+
+        public static void UpdateScreen() { }
 
         /// <summary>AutoCAD's alert box; the stand-in prints it on the command line so that a script never waits on it.</summary>
         public static void ShowAlertDialog(string message) => StandIn.CommandLine.Write("\n[Alert] " + message);
