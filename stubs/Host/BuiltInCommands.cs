@@ -1,5 +1,5 @@
 // The host's own commands, each plain: LIST (the screen: kind, handle, fields, XData, owned objects and what is drawn),
-// REGEN, OPEN, SAVE, SAVEAS, NETLOAD, and LINE and PLINE (POLYLINE), which parts send and scripts use to make input.
+// REGEN, OPEN, SAVE, SAVEAS, NETLOAD, REBUILDCORRIDOR (Civil 3D's), and LINE and PLINE (POLYLINE), which parts send and scripts use to make input.
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
@@ -30,6 +30,9 @@ namespace Host
             Add("POLYLINE", Pline);
             Add("BLOCKICON", BlockIcon);
             Add("ZOOM", Zoom);
+            Add("REBUILDCORRIDOR", RebuildCorridor);
+            DrawingCommands.Register();
+            WindowCommands.Register();
         }
 
         private static void Add(string name, CommandCallback command) => Utils.AddCommand("HOST", name, name, CommandFlags.Modal, command);
@@ -44,6 +47,7 @@ namespace Host
                 {
                     var entity = (Entity)tr.GetObject(id, OpenMode.ForRead);
                     Print(DrawingFile.ToXml(entity, null), 1);
+                    if (Display.Highlighted.Contains(entity)) CommandLine.Write("\n    highlighted");
                     foreach (string primitive in Display.Draw(entity)) CommandLine.Write("\n    drawn: " + primitive);
                 }
                 tr.Commit();
@@ -170,7 +174,7 @@ namespace Host
             return bitmap;
         }
 
-        /// <summary>ZOOM Extents: the view takes the current space's extents.</summary>
+        /// <summary>ZOOM Extents: the view takes the current space's extents (and is printed: the stand-in's screen).</summary>
         private static void Zoom()
         {
             var options = new PromptKeywordOptions("Specify corner of window or");
@@ -183,13 +187,30 @@ namespace Host
             if (all.Count == 0) return;
             double minX = all.Min(e => e.MinPoint.X), minY = all.Min(e => e.MinPoint.Y);
             double maxX = all.Max(e => e.MaxPoint.X), maxY = all.Max(e => e.MaxPoint.Y);
-            Doc.Editor.SetCurrentView(new ViewTableRecord
+            var view = new ViewTableRecord
             {
                 CenterPoint = new Point2d((minX + maxX) / 2, (minY + maxY) / 2), Width = maxX - minX, Height = maxY - minY
-            });
+            };
+            Doc.Editor.SetCurrentView(view);
+            CommandLine.Write("\nView: center " + view.CenterPoint + " width " + Point3d.Format(view.Width) + " height " + Point3d.Format(view.Height));
         }
 
-        private static void Append(Entity entity)
+        /// <summary>Civil 3D's corridor rebuild: every corridor of the drawing runs its assembly again at each station.</summary>
+        private static void RebuildCorridor()
+        {
+            using (Transaction tr = Doc.TransactionManager.StartTransaction())
+            {
+                foreach (ObjectId id in (BlockTableRecord)tr.GetObject(Doc.Database.CurrentSpaceId, OpenMode.ForRead))
+                    if (tr.GetObject(id, OpenMode.ForWrite) is Autodesk.Civil.DatabaseServices.Corridor corridor)
+                    {
+                        corridor.Rebuild();
+                        CommandLine.Write("\nCorridor " + corridor.Name + " rebuilt.");
+                    }
+                tr.Commit();
+            }
+        }
+
+        internal static void Append(Entity entity)
         {
             using (Transaction tr = Doc.TransactionManager.StartTransaction())
             {

@@ -40,11 +40,12 @@ namespace Host
                 }
             }
             var session = new Session(Console.Out);
-            StandIn.CommandLine.WaitForWindows = true;
             session.LoadPluginList(plugins ?? Path.Combine(Session.RepositoryRoot, "stubs", "Host", "plugins.txt"));
             session.Open(drawing);
             session.Run(script == null ? ReadAll(Console.In).ToArray() : File.ReadAllLines(script));
             Console.WriteLine();
+            // windows the parts left open (palettes) are disposed here, not by finalizers (Mono's WinForms crashes there)
+            foreach (System.Windows.Forms.Form form in System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().ToList()) form.Dispose();
             return 0;
         }
 

@@ -53,26 +53,19 @@ Public Class ShowBlocksTests
         End Using
     End Function
 
-    ''' <summary>While the action runs, each message box is answered with the button of that text and its text kept.</summary>
-    Private Function Answering(button As String, action As Action) As String
-        Dim seen As New List(Of String)
+    ''' <summary>While the action runs, the edit dialog is given scale 2, rotation "90deg" and annotative True, then OK.</summary>
+    Private Sub Editing(action As Action)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
-                For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
-                    If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
-                        seen.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                        f.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = button).PerformClick()
-                    ElseIf TypeOf f Is frmEditBlocks AndAlso f.Visible Then
-                        Dim edit = DirectCast(f, frmEditBlocks)
-                        edit.CheckBoxScale.Checked = True
-                        edit.TextBoxScale.Text = "2"
-                        edit.CheckBoxRotation.Checked = True
-                        edit.TextBoxRotation.Text = "90deg"
-                        edit.CheckBoxAnnotative.Checked = True
-                        edit.ComboBoxAnnotative.SelectedItem = "True"
-                        edit.ButtonOK.PerformClick()
-                    End If
+                For Each edit In System.Windows.Forms.Application.OpenForms.OfType(Of frmEditBlocks).Where(Function(f) f.Visible).ToList()
+                    edit.CheckBoxScale.Checked = True
+                    edit.TextBoxScale.Text = "2"
+                    edit.CheckBoxRotation.Checked = True
+                    edit.TextBoxRotation.Text = "90deg"
+                    edit.CheckBoxAnnotative.Checked = True
+                    edit.ComboBoxAnnotative.SelectedItem = "True"
+                    edit.ButtonOK.PerformClick()
                 Next
             End Sub
         timer.Start()
@@ -81,8 +74,7 @@ Public Class ShowBlocksTests
         Finally
             timer.Dispose()
         End Try
-        Return String.Join("|", seen)
-    End Function
+    End Sub
 
     <Fact>
     Public Sub TheCommandListsTheDrawingsBlocksAndALibrarysAndCopiesCheckedOnesIn()
@@ -122,14 +114,15 @@ Public Class ShowBlocksTests
     <Fact>
     Public Sub EditThenConvertRebuildsTheFirstReferenceAsANewAnnotativeDefinition()
         Check("POLE")
-        Answering("OK", Sub() form.ToolStripMenuItemEditSelected.PerformClick())
+        Editing(Sub() form.ToolStripMenuItemEditSelected.PerformClick())
         Dim pole = Item("POLE")
         Assert.Equal("True|2.0000|90.0000", pole.SubItems(1).Text & "|" & pole.SubItems(4).Text & "|" & pole.SubItems(5).Text)
 
         pole.Text = "POLE2"
-        Dim asked = Answering("Yes", Sub() form.ToolStripMenuItemConvertSelected.PerformClick())
+        WindowCommands.MessageBoxAnswers.Enqueue("Yes")
+        form.ToolStripMenuItemConvertSelected.PerformClick()
 
-        Assert.Equal("Save the original block definitions too?", asked)
+        Assert.Contains("[Block(s) to be Renamed] Save the original block definitions too? Yes", screen.ToString())
         Assert.Equal("KEY,POLE,POLE2,TREE", Names())
         Dim pole2 = Block("POLE2")
         Assert.Equal(AnnotativeStates.True, pole2.Annotative)
@@ -170,13 +163,14 @@ Public Class ShowBlocksTests
     Public Sub ZoomToCentresTheViewOnTheFirstReferenceOfTheRightClickedBlock()
         form.DetailsToolStripMenuItem.PerformClick()
         Dim row = Item("POLE").Bounds
-        Dim shown = Answering("OK", Sub() GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(form.ListViewBlockLibrary, {New MouseEventArgs(MouseButtons.Right, 1, row.X + 5, row.Y + 5, 0)}))
+        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(form.ListViewBlockLibrary, {New MouseEventArgs(MouseButtons.Right, 1, row.X + 5, row.Y + 5, 0)})
         form.ZoomToToolStripMenuItem.PerformClick()
 
-        Assert.Equal("First cell value: POLE", shown)
+        Assert.Contains("[Cell Value] First cell value: POLE", screen.ToString())
         ' POLE at (100,0): x 99..101, y 0..11, 1.2 times
-        Assert.Contains("View: center (100,5.5) width 2.4 height 13.2", screen.ToString())
+        Dim view = Application.DocumentManager.MdiActiveDocument.Editor.GetCurrentView()
+        Assert.Equal("(100,5.5) 2.4 13.2", view.CenterPoint.ToString() & " " & view.Width & " " & Math.Round(view.Height, 9))
         Assert.Contains("Zoomed to block: POLE", screen.ToString())
     End Sub
 End Class

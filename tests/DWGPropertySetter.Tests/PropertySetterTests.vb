@@ -5,7 +5,6 @@ Imports Xunit
 
 Public Class PropertySetterTests
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "dwgprops-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly messages As New List(Of String)
 
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(folder, "sub"))
@@ -14,30 +13,24 @@ Public Class PropertySetterTests
         File.WriteAllText(Path.Combine(folder, "notes.txt"), "not a drawing")
     End Sub
 
-    ''' <summary>Runs the command; while its dialogs are up, fills Mainform with fill and closes each message box.</summary>
+    ''' <summary>Runs the command, filling Mainform with fill and clicking Start; returns what was printed (message boxes too).</summary>
     Private Function RunCommand(fill As Action(Of DWGPropertySetter.Mainform)) As String
         Dim session As New Session()
         session.Load(GetType(DWGPropertySetter.PropertySetter).Assembly)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
-                For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
-                    If TypeOf form Is DWGPropertySetter.Mainform AndAlso form.Visible Then
-                        fill(DirectCast(form, DWGPropertySetter.Mainform))
-                        DirectCast(form, DWGPropertySetter.Mainform).btnStart.PerformClick()
-                    ElseIf form.GetType().Name = "MessageBoxForm" AndAlso form.Visible Then
-                        messages.Add(CStr(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form)))
-                        form.Close()
-                    End If
+                For Each form In Application.OpenForms.OfType(Of DWGPropertySetter.Mainform).Where(Function(f) f.Visible).ToList()
+                    fill(form)
+                    form.btnStart.PerformClick()
                 Next
             End Sub
         timer.Start()
         Try
-            session.Run("DWGPropertySetter")
+            Return session.Run("DWGPropertySetter")
         Finally
             timer.Dispose()
         End Try
-        Return String.Join("|", messages)
     End Function
 
     Private Function Summary(name As String) As DatabaseSummaryInfo
@@ -57,7 +50,7 @@ Public Class PropertySetterTests
                                   f.txtKeywords.Text = "bridge"
                               End Sub)
 
-        Assert.Equal("Processing Completed", text)
+        Assert.EndsWith("] Processing Completed", text)
         Dim a = Summary("A-101.dwg")
         Assert.Equal("A-101.dwg plan", a.Title)
         Assert.Equal("bridge", a.Keywords)
@@ -87,7 +80,7 @@ Public Class PropertySetterTests
         File.WriteAllText(Path.Combine(folder, "C-303.dwg"), "")
         Dim text = RunCommand(Sub(f) f.txtFolder.Text = folder)
 
-        Assert.StartsWith(vbCrLf & "Failed: " & Path.Combine(folder, "C-303.dwg"), text)
-        Assert.EndsWith("|Processing Completed", text)
+        Assert.Contains("] " & vbCrLf & "Failed: " & Path.Combine(folder, "C-303.dwg") & "  :", text)
+        Assert.EndsWith("] Processing Completed", text)
     End Sub
 End Class

@@ -50,9 +50,10 @@ namespace EntityManager20.User_Controls
             var autoCompleteCollection = new AutoCompleteStringCollection();
             autoCompleteCollection.AddRange(itemnames.ToArray());
             toolStripTextBoxPayItemSearch.AutoCompleteCustomSource = autoCompleteCollection;
-            // Subscribes only to the document that is active when the palette is built. Commands
-            // that end in other documents do not reach ActiveDocument_EndCommand.
+            // Subscribes to the document active now and to each document as it becomes active, so
+            // that drawing in any document reaches ActiveDocument_EndCommand (once per document).
             Application.DocumentManager.MdiActiveDocument.CommandEnded += ActiveDocument_EndCommand;
+            Application.DocumentManager.DocumentActivated += (sender, e) => { e.Document.CommandEnded -= ActiveDocument_EndCommand; e.Document.CommandEnded += ActiveDocument_EndCommand; };
     }
         #region TreeView and DataGridView Methods          
         private void LoadTreeViewCategories(EntityManagerItemXmlData entityManagerXmlData)
@@ -561,12 +562,11 @@ namespace EntityManager20.User_Controls
                             bool layerExists = Layers.IsLayerInActiveDocument(itemXmlDataDC.Layer);
                             if (layerExists)
                             {
-                                // The flag is set before the unit type is checked. If the item is
-                                // neither Linear nor has a block, no command is queued and the
-                                // flag stays set until the next command ends.
-                                myCommand = true;
+                                // The flag is set only when a command is queued: an item that is
+                                // neither Linear nor has a block queues nothing.
                                 UnitOfMeasureXmlData uomDataDC = UnitsOfMeasureXmlData.GetUnitOfMeasure(itemXmlDataDC.UnitOfMeasure);
                                 bool blockInDatatable = (!string.IsNullOrWhiteSpace(itemXmlDataDC.Block));
+                                myCommand = uomDataDC.Type == "Linear" || blockInDatatable;
                                 // A Linear unit takes priority over a block, so a linear item that
                                 // also names a block is drawn as a polyline.
                                 if (uomDataDC.Type == "Linear")
@@ -592,6 +592,7 @@ namespace EntityManager20.User_Controls
                                             else
                                             {
                                                 MessageBox.Show($"Block \"{itemXmlDataDC.Block}\" Not Found in PELTELIN Block Library.", "Insert Block", MessageBoxButtons.OK, MessageBoxIcon.Error);//Message Box
+                                            myCommand = false;
                                             return;
                                             }                                        
                                         }                                        
@@ -683,6 +684,7 @@ namespace EntityManager20.User_Controls
                                 else
                                 {
                                     MessageBox.Show($"Block \"{item.Block}\" Not Found in PELTELIN Block Library.", "Insert Block", MessageBoxButtons.OK, MessageBoxIcon.Error);//Message Box
+                                    myCommand = false;
                                     return;
                                 }
                             }
@@ -904,7 +906,7 @@ namespace EntityManager20.User_Controls
                                     doc.SendStringToExecute("_.ELLIPSE ", true, false, true);
                                     break;
                                 case "toolStripButtonDrawEllipseArc":
-                                    doc.SendStringToExecute("_.ELLISPEARC ", true, false, true);
+                                    doc.SendStringToExecute("_.ELLIPSE _A ", true, false, true);
                                     break;
                                 case "toolStripButtonDrawOffset":
                                     doc.SendStringToExecute("_.OFFSET ", true, false, true);
@@ -929,6 +931,7 @@ namespace EntityManager20.User_Controls
                                         else
                                         {
                                             MessageBox.Show($"Block \"{item.Block}\" Not Found in PELTELIN Block Library.", "Insert Block", MessageBoxButtons.OK, MessageBoxIcon.Error);//Message Box
+                                            myCommand = false;
                                             return;
                                         }
                                     }

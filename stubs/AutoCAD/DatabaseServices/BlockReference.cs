@@ -60,14 +60,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Definition.Cast<ObjectId>().Select(id => (Entity)id.Target).Where(e => !(e is AttributeDefinition))
                 .Select(e => e.GetTransformedCopy(BlockTransform));
 
+        internal override IEnumerable<Entity> ExplodedParts() => PlacedEntities().ToList();
+
         internal override IEnumerable<Point3d> ExtentPoints() =>
             PlacedEntities().Concat(AttributeCollection.Items.Where(a => !a.IsErased)).SelectMany(e => e.ExtentPoints());
-
-        /// <summary>The block's entities as placed by this reference (not in any database).</summary>
-        public override void Explode(DBObjectCollection entitySet)
-        {
-            foreach (Entity e in PlacedEntities()) entitySet.Add(e);
-        }
 
         public override void TransformBy(Matrix3d transform)
         {

@@ -35,6 +35,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId LinetypeTableId { get; internal set; }
         public ObjectId TextStyleTableId { get; internal set; }
         public ObjectId RegAppTableId { get; internal set; }
+        public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
@@ -98,7 +99,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (!File.Exists(fileName)) throw new Runtime.Exception(ErrorStatus.FileNotFound, fileName);
             Objects.Clear();
             handSeed = 1;
-            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = NamedObjectsDictionaryId = ObjectId.Null;
+            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = ViewTableId = NamedObjectsDictionaryId = ObjectId.Null;
             try
             {
                 DrawingFile.Read(this, fileName);
@@ -120,45 +121,54 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>
-        /// Copies block definitions (with their entities, the blocks these insert and the layers they use) from this drawing
-        /// into the block table ownerId; a definition of the same name there is replaced (its entities swapped) or kept.
+        /// Copies the block definitions (with their entities, the blocks these insert and the layers they use) of another
+        /// drawing into the block table of this one; a name already here is kept as it is with Ignore; with Replace its
+        /// entities are swapped, so the references to it show the new ones.
         /// </summary>
         public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
         {
-            foreach (ObjectId source in identifiers) CloneBlock((BlockTableRecord)source.Target, (BlockTable)id.Target, mapping, cloning);
+            var blocks = (BlockTable)id.Target;
+            foreach (ObjectId sourceId in identifiers)
+            {
+                if (!(sourceId.Target is BlockTableRecord source))
+                    throw new Runtime.Exception(ErrorStatus.NotApplicable, "the stand-in clones block definitions only");
+                CloneBlock(source, blocks, mapping, cloning);
+            }
         }
 
-        private ObjectId CloneBlock(BlockTableRecord source, BlockTable table, IdMapping mapping, DuplicateRecordCloning cloning)
+        private ObjectId CloneBlock(BlockTableRecord source, BlockTable blocks, IdMapping mapping, DuplicateRecordCloning cloning)
         {
-            if (mapping.Pairs.TryGetValue(source.ObjectId, out ObjectId done)) return done;
-            BlockTableRecord target;
-            if (table.Has(source.Name))
+            foreach (IdPair done in mapping)
+                if (done.Key == source.ObjectId) return done.Value;
+            BlockTableRecord copy;
+            if (blocks.Has(source.Name))
             {
-                target = (BlockTableRecord)table[source.Name].Target;
-                mapping.Pairs[source.ObjectId] = target.ObjectId;
-                if (cloning != DuplicateRecordCloning.Replace) return target.ObjectId;
-                foreach (ObjectId old in target) old.Target.Erase();
+                copy = (BlockTableRecord)blocks[source.Name].Target;
+                mapping.Add(new IdPair(source.ObjectId, copy.ObjectId, cloning == DuplicateRecordCloning.Replace));
+                if (cloning != DuplicateRecordCloning.Replace) return copy.ObjectId;
+                foreach (ObjectId old in copy) old.Target.Erase();
             }
             else
             {
-                target = new BlockTableRecord { Name = source.Name };
-                table.Add(target);
-                mapping.Pairs[source.ObjectId] = target.ObjectId;
+                copy = new BlockTableRecord { Name = source.Name };
+                blocks.Add(copy);
+                mapping.Add(new IdPair(source.ObjectId, copy.ObjectId, true));
             }
-            target.Origin = source.Origin;
-            target.Comments = source.Comments;
-            target.Annotative = source.Annotative;
-            target.BlockScaling = source.BlockScaling;
-            var layers = (LayerTable)table.Database.LayerTableId.Target;
+            copy.Origin = source.Origin;
+            copy.Comments = source.Comments;
+            copy.Annotative = source.Annotative;
+            copy.BlockScaling = source.BlockScaling;
+            var layers = (LayerTable)LayerTableId.Target;
             foreach (ObjectId entityId in source)
             {
                 var entity = (Entity)entityId.Target;
-                var copy = (Entity)entity.Clone();
-                if (entity is BlockReference nested) ((BlockReference)copy).BlockTableRecord = CloneBlock((BlockTableRecord)nested.BlockTableRecord.Target, table, mapping, cloning);
-                if (!layers.Has(copy.Layer)) layers.Add(new LayerTableRecord { Name = copy.Layer, Color = ((LayerTableRecord)entity.LayerId.Target).Color });
-                target.AppendEntity(copy);
+                var clone = (Entity)entity.Clone();
+                if (entity is BlockReference nested)
+                    ((BlockReference)clone).BlockTableRecord = CloneBlock((BlockTableRecord)nested.BlockTableRecord.Target, blocks, mapping, cloning);
+                if (!layers.Has(clone.Layer)) layers.Add(new LayerTableRecord { Name = clone.Layer, Color = ((LayerTableRecord)entity.LayerId.Target).Color });
+                copy.AppendEntity(clone);
             }
-            return target.ObjectId;
+            return copy.ObjectId;
         }
 
         internal T Table<T>(ObjectId id) where T : DBObject => (T)id.Target;
@@ -200,6 +210,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             LinetypeTableId = Ensure(LinetypeTableId, () => new LinetypeTable());
             TextStyleTableId = Ensure(TextStyleTableId, () => new TextStyleTable());
             RegAppTableId = Ensure(RegAppTableId, () => new RegAppTable());
+            ViewTableId = Ensure(ViewTableId, () => new ViewTable());
             NamedObjectsDictionaryId = Ensure(NamedObjectsDictionaryId, () => new DBDictionary());
             EnsureRecord(LinetypeTableId, "ByBlock", () => new LinetypeTableRecord());
             EnsureRecord(LinetypeTableId, "ByLayer", () => new LinetypeTableRecord());

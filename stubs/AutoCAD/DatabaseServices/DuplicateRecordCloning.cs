@@ -3,8 +3,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum DuplicateRecordCloning
     {
-        NotApplicable = 0,
-        Ignore = 1,
-        Replace = 2
+        NotApplicable,
+        Ignore,
+        Replace,
+        XrefMangleName,
+        MangleName
     }
 }

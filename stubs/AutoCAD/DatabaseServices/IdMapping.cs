@@ -1,13 +1,17 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.IdMapping (see stubs/AutoCAD): the source and clone ids of a
-// WblockCloneObjects.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.IdMapping (see stubs/AutoCAD): which object each cloned one became.
+using System.Collections;
 using System.Collections.Generic;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class IdMapping : System.IDisposable
+    public class IdMapping : IEnumerable<IdPair>
     {
-        internal readonly Dictionary<ObjectId, ObjectId> Pairs = new Dictionary<ObjectId, ObjectId>();
+        private readonly List<IdPair> pairs = new List<IdPair>();
 
-        public void Dispose() { }
+        internal void Add(IdPair pair) => pairs.Add(pair);
+
+        public IEnumerator<IdPair> GetEnumerator() => pairs.GetEnumerator();
+
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 }

@@ -16,11 +16,8 @@ namespace StandIn
         private static readonly List<string> queued = new List<string>();
         private static int running;
 
-        /// <summary>How many lines at the head of the input a command sent (SendStringToExecute) rather than the script.</summary>
-        private static int sent;
-
-        /// <summary>The host program sets it: after each command, the script waits while a window the command opened is up.</summary>
-        public static bool WaitForWindows { get; set; }
+        /// <summary>The host's commands that stand for a user's action in a window (a click): they raise no command events.</summary>
+        public static readonly HashSet<string> WindowActions = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
 
         /// <summary>Where editor messages go (standard output unless the host captures them).</summary>
         public static TextWriter Output { get; set; } = Console.Out;
@@ -35,11 +32,6 @@ namespace StandIn
             {
                 string line = Read().Trim();
                 if (line.Length > 0) Execute(line);
-                while (WaitForWindows && sent == 0 && System.Windows.Forms.Application.OpenForms.Count > 0)
-                {
-                    System.Windows.Forms.Application.DoEvents();
-                    System.Threading.Thread.Sleep(20);
-                }
             }
         }
 
@@ -69,7 +61,7 @@ namespace StandIn
                 Write("\nUnknown command \"" + global.ToUpperInvariant() + "\".");
                 return;
             }
-            Document doc = Application.DocumentManager.MdiActiveDocument;
+            Document doc = WindowActions.Contains(global) ? null : Application.DocumentManager.MdiActiveDocument;
             doc?.OnCommand(global, "WillStart");
             running++;
             try
@@ -91,7 +83,6 @@ namespace StandIn
             foreach (string line in queued)
                 if (first == null) input.AddLast(line);
                 else input.AddBefore(first, line);
-            sent += queued.Count;
             queued.Clear();
             if (System.Windows.Forms.Application.OpenForms.Count > 0) System.Windows.Forms.Application.DoEvents();
         }
@@ -102,7 +93,6 @@ namespace StandIn
             if (input.Count == 0) return null;
             string line = input.First.Value;
             input.RemoveFirst();
-            if (sent > 0) sent--;
             return line;
         }
 

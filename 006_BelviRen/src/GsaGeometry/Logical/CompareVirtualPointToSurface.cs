@@ -6,7 +6,7 @@ using System.Windows;
 using BelviRen.SaGeometryBase;
 using BelviRen.GsaGeometry;
 using BelviRen.Enumerations;
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using SybeTraAppUtils.Conversion;
 namespace BelviRen.GsaGeometry.Logical
 {
@@ -18,7 +18,7 @@ namespace BelviRen.GsaGeometry.Logical
 	[GeometryTypeCode(GeometryTypeCodeEnum.CompareVirtualPointToSurface)]
 	[GeometrySubcategory("Surface")]
 	[GeometrySubcategory("Conditions")]
-	public class CompareVirtualPointToSurface : BelviRen.GsaGeometry.LogicalGeometryBase, IHasConditionalBranches
+	public class CompareVirtualPointToSurface : BelviRen.GsaGeometry.Logical.LogicalGeometryBase, IHasConditionalBranches
 	{
 		/// <summary>
 		/// Labels are looked up by the same index as the four point ids returned by GetMyPointIds,
