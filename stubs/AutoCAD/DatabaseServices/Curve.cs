@@ -11,6 +11,54 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public abstract class Curve : Entity
     {
+        /// <summary>A curve defined outside the stand-in (Civil 3D's alignment) gives its path as a polyline; null: none.</summary>
+        protected virtual Polyline PathAsPolyline() => null;
+
+        internal override IList<Segment> Segments() => PathAsPolyline()?.Segments() ?? new Segment[0];
+
+        /// <summary>The part of the curve between two distances along it as a polyline (arcs as bulges), in no database.</summary>
+        internal Polyline Piece(double from, double to)
+        {
+            var piece = new Polyline { Elevation = StartPoint.Z };
+            double at = 0;
+            foreach (Segment s in Segments())
+            {
+                double a = Math.Max(from, at), b = Math.Min(to, at + s.Length);
+                if (b > a + 1e-9)
+                {
+                    double t0 = (a - at) / s.Length, t1 = (b - at) / s.Length;
+                    Point3d p = s.PointAt(t0);
+                    piece.AddVertexAt(piece.NumberOfVertices, new Point2d(p.X, p.Y), s is ArcSegment arc ? Math.Tan(arc.Sweep * (t1 - t0) / 4) : 0, 0, 0);
+                }
+                at += s.Length;
+            }
+            Point3d end = GetPointAtDist(Math.Min(to, at));
+            piece.AddVertexAt(piece.NumberOfVertices, new Point2d(end.X, end.Y), 0, 0, 0);
+            return piece;
+        }
+
+        private double TotalLength()
+        {
+            double length = 0;
+            foreach (Segment s in Segments()) length += s.Length;
+            return length;
+        }
+
+        /// <summary>The curve moved sideways, positive to the right of its direction (as a polyline; see Polyline's).</summary>
+        public virtual DBObjectCollection GetOffsetCurves(double offsetDist) => Piece(0, TotalLength()).GetOffsetCurves(offsetDist);
+
+        /// <summary>The pieces between the points (each taken at its closest point on the curve), as polylines in order.</summary>
+        public DBObjectCollection GetSplitCurves(Point3dCollection points)
+        {
+            var at = new List<double> { 0, TotalLength() };
+            foreach (Point3d p in points) at.Add(GetDistAtPoint(GetClosestPointTo(p, false)));
+            at.Sort();
+            var pieces = new DBObjectCollection();
+            for (int i = 1; i < at.Count; i++)
+                if (at[i] - at[i - 1] > 1e-9) pieces.Add(Piece(at[i - 1], at[i]));
+            return pieces;
+        }
+
         /// <summary>Parameter at fraction t of segment i (polylines: i + t).</summary>
         internal virtual double ParamOf(int i, double t) => i + t;
 

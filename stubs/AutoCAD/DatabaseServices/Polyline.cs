@@ -74,7 +74,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// negative to the left. Each piece is moved square to itself (arcs keep their centre and bulge); two straight
         /// pieces meet again where their moved lines cross. One new polyline, in no database.
         /// </summary>
-        public DBObjectCollection GetOffsetCurves(double offsetDist)
+        public override DBObjectCollection GetOffsetCurves(double offsetDist)
         {
             IList<Segment> segments = Segments();
             var result = new Polyline { Elevation = Elevation, Closed = Closed };

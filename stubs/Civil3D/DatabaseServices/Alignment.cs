@@ -47,6 +47,18 @@ namespace Autodesk.Civil.DatabaseServices
             return pieces;
         }
 
+        /// <summary>The path: tangents and curves as a polyline's straight and bulged pieces.</summary>
+        protected override Polyline PathAsPolyline()
+        {
+            var path = new Polyline();
+            foreach (double[] piece in Pieces()) path.AddVertexAt(path.NumberOfVertices, new Point2d(piece[0], piece[1]), Math.Tan(piece[4] * piece[3] / 4), 0, 0);
+            if (path.NumberOfVertices == 0) return null;
+            double[] last = Pieces()[Pieces().Count - 1];
+            Along(last, last[3], out double x, out double y, out double _);
+            path.AddVertexAt(path.NumberOfVertices, new Point2d(x, y), 0, 0, 0);
+            return path;
+        }
+
         /// <summary>The point and heading a distance s along one piece.</summary>
         private static void Along(double[] piece, double s, out double x, out double y, out double heading)
         {
