@@ -19,6 +19,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public event DocumentCollectionEventHandler DocumentCreated;
         public event DocumentCollectionEventHandler DocumentActivated;
         public event DocumentCollectionEventHandler DocumentToBeDestroyed;
+        public event DocumentCollectionEventHandler DocumentToBeDeactivated;
 
         public IEnumerator GetEnumerator() => documents.GetEnumerator();
 
@@ -55,6 +56,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         private void Activate(Document document)
         {
+            if (MdiActiveDocument != null && MdiActiveDocument != document)
+                DocumentToBeDeactivated?.Invoke(this, new DocumentCollectionEventArgs(MdiActiveDocument));
             MdiActiveDocument = document;
             HostApplicationServices.WorkingDatabase = document?.Database;
             if (document != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(document));

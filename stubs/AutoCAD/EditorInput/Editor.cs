@@ -88,10 +88,26 @@ namespace Autodesk.AutoCAD.EditorInput
                     return options.Keywords.Default != null
                         ? new PromptPointResult(PromptStatus.Keyword, options.Keywords.Default, Point3d.Origin)
                         : new PromptPointResult(PromptStatus.None, null, Point3d.Origin);
-                if (TryPoint(answer, out Point3d point)) return new PromptPointResult(PromptStatus.OK, null, point);
+                if (TryPoint(answer, out Point3d point))
+                {
+                    Monitor(point);
+                    return new PromptPointResult(PromptStatus.OK, null, point);
+                }
                 if (IsKeyword(options, answer, out Keyword k)) return new PromptPointResult(PromptStatus.Keyword, k.GlobalName, Point3d.Origin);
                 CommandLine.Write("\nPoint or option keyword required.");
             }
+        }
+
+        /// <summary>Raised as the cursor moves; in a script the cursor stops only on the points answered.</summary>
+        public event PointMonitorEventHandler PointMonitor;
+
+        /// <summary>Raises PointMonitor for the point and prints the tool tip the handlers add (the stand-in's screen).</summary>
+        private void Monitor(Point3d point)
+        {
+            if (PointMonitor == null) return;
+            var e = new PointMonitorEventArgs(new InputPointContext(point));
+            PointMonitor(this, e);
+            if (e.ToolTip.Length > 0) CommandLine.Write("\n[tool tip] " + e.ToolTip);
         }
 
         internal static bool TryPoint(string text, out Point3d point)
