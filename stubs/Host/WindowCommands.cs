@@ -2,6 +2,8 @@
 //   UICLICK  <control or menu item name>             clicks it (a button, tool strip item or menu item)
 //   UISELECT <control name> <text[|text...]>        selects: a combo box item, the grid rows with a cell of that text,
 //                                                     or the tree node of that path (Parent\Child)
+//   UITYPE   <control name> <text>                   types the text into a text or combo box (a check box: true/false)
+// While a dialog a command opened waits (a modal one), the script's next lines that are these commands act on it.
 // Names are the controls' own (their designer field names), looked up in every open form and its controls.
 // A message box that a part shows is printed on the command line ("[caption] text") and closed, so a script never waits.
 using System;
@@ -28,11 +30,13 @@ namespace Host
         public static void Register()
         {
             MessageBoxCloser.Tick += (sender, e) => CloseMessageBoxes();
+            MessageBoxCloser.Tick += (sender, e) => ActInDialogs();
             MessageBoxCloser.Start();
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UICLICK", "UICLICK", 0, Click);
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UISELECT", "UISELECT", 0, Select);
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UIANSWER", "UIANSWER", 0, Answer);
-            CommandLine.WindowActions.UnionWith(new[] { "UICLICK", "UISELECT", "UIANSWER" });
+            Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UITYPE", "UITYPE", 0, Type);
+            CommandLine.WindowActions.UnionWith(new[] { "UICLICK", "UISELECT", "UIANSWER", "UITYPE" });
         }
 
         private static void Click()
@@ -65,6 +69,25 @@ namespace Host
             }
         }
 
+        private static void Type()
+        {
+            object target = Ask("Control to type in:");
+            if (target == null) return;
+            PromptResult text = Editor.GetString(new PromptStringOptions("Text:") { AllowSpaces = true });
+            if (text.Status != PromptStatus.OK) return;
+            if (target is CheckBox box) box.Checked = text.StringResult.Equals("true", StringComparison.OrdinalIgnoreCase);
+            else if (target is TextBoxBase || target is ComboBox) ((Control)target).Text = text.StringResult;
+            else CommandLine.Write("\n" + target.GetType().Name + " can't take text.");
+        }
+
+        /// <summary>While a modal dialog is up, runs the script's next line if it is a window command (it acts on the dialog).</summary>
+        private static void ActInDialogs()
+        {
+            if (!System.Windows.Forms.Application.OpenForms.Cast<Form>().Any(f => f.Modal && f.Visible && f.GetType().Name != "MessageBoxForm")) return;
+            string next = CommandLine.Peek();
+            if (next != null && CommandLine.WindowActions.Contains(next.Trim())) CommandLine.Execute(CommandLine.Read().Trim());
+        }
+
         private static void Answer()
         {
             PromptResult answer = Editor.GetString("Button to press on the next message box:");
@@ -94,7 +117,8 @@ namespace Host
         {
             PromptResult answer = Editor.GetString(new PromptStringOptions(message) { AllowSpaces = true });
             if (answer.Status != PromptStatus.OK) return null;
-            foreach (Form form in System.Windows.Forms.Application.OpenForms.Cast<Form>().ToList())
+            // the newest window first: a dialog's control before a same-named one of the window that opened it
+            foreach (Form form in System.Windows.Forms.Application.OpenForms.Cast<Form>().Reverse().ToList())
                 foreach (Control control in Controls(form))
                 {
                     FieldInfo field = control.GetType().GetField(answer.StringResult, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic);

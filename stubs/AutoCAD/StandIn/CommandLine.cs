@@ -87,6 +87,9 @@ namespace StandIn
             if (System.Windows.Forms.Application.OpenForms.Count > 0) System.Windows.Forms.Application.DoEvents();
         }
 
+        /// <summary>The next script line without taking it, or null.</summary>
+        internal static string Peek() => input.First?.Value;
+
         /// <summary>The next script line, or null when the script has ended.</summary>
         internal static string Read()
         {
