@@ -30,6 +30,7 @@ namespace Host
             Add("POLYLINE", Pline);
             Add("BLOCKICON", BlockIcon);
             Add("ZOOM", Zoom);
+            RibbonCommands.Register();
             Add("REBUILDCORRIDOR", RebuildCorridor);
             DrawingCommands.Register();
             WindowCommands.Register();

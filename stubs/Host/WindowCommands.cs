@@ -31,7 +31,8 @@ namespace Host
         {
             MessageBoxCloser.Tick += (sender, e) => CloseMessageBoxes();
             MessageBoxCloser.Tick += (sender, e) => ActInDialogs();
-            MessageBoxCloser.Start();
+            // Without a display no window can open, and WinForms' timer can't start: the host runs without it.
+            if (!string.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY"))) MessageBoxCloser.Start();
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UICLICK", "UICLICK", 0, Click);
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UISELECT", "UISELECT", 0, Select);
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UIANSWER", "UIANSWER", 0, Answer);

@@ -26,8 +26,8 @@ Public Class MLineTests
     End Sub
 
     ''' <summary>
-    ''' Runs the action while the dialogs it opens are handled, one handler a dialog in order (again on each tick while that
-    ''' dialog stays open); a dialog still open after ten seconds is closed, so that a test fails rather than waits.
+    ''' Runs the action while the dialogs it opens are handled, one handler a dialog in order; a dialog still open after ten
+    ''' seconds is closed, so that a test fails rather than waits.
     ''' </summary>
     Private Sub WithDialogs(action As Action, ParamArray handlers() As Action(Of Form))
         Dim pending As New Queue(Of Action(Of Form))(handlers)
@@ -45,10 +45,13 @@ Public Class MLineTests
                     Return
                 End If
                 If dialog IsNot current Then
+                    ' the next tick acts on it: a dialog just shown may not take input yet
                     current = dialog
                     handler = If(pending.Count > 0, pending.Dequeue(), Nothing)
+                ElseIf handler IsNot Nothing Then
+                    handler(dialog)
+                    handler = Nothing
                 End If
-                If handler IsNot Nothing Then handler(dialog)
             End Sub
         timer.Start()
         Try

@@ -14,6 +14,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
         internal DocumentCollection() { }
 
         public Document MdiActiveDocument { get; set; }
+
+        /// <summary>The document that has the focus: the active one.</summary>
+        public Document CurrentDocument => MdiActiveDocument;
         public int Count => documents.Count;
 
         public event DocumentCollectionEventHandler DocumentCreated;
@@ -41,6 +44,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         internal void Close(Document document)
         {
+            if (!document.OnBeginClose()) return;
             DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(document));
             documents.Remove(document);
             if (MdiActiveDocument == document) Activate(documents.Count == 0 ? null : documents[documents.Count - 1]);
@@ -49,7 +53,22 @@ namespace Autodesk.AutoCAD.ApplicationServices
         private Document Added(Document document)
         {
             documents.Add(document);
-            DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(document));
+            // the new drawing is current (active, working database) while DocumentCreated runs, then activation is told
+            MdiActiveDocument = document;
+            HostApplicationServices.WorkingDatabase = document.Database;
+            // a handler that throws is reported and the others still run, as AutoCAD's unhandled-exception box lets the
+            // session go on
+            foreach (DocumentCollectionEventHandler handler in DocumentCreated?.GetInvocationList() ?? new System.Delegate[0])
+            {
+                try
+                {
+                    handler(this, new DocumentCollectionEventArgs(document));
+                }
+                catch (System.Exception e)
+                {
+                    StandIn.CommandLine.Write("\n[Unhandled exception in a DocumentCreated handler] " + e.GetType().Name + ": " + e.Message);
+                }
+            }
             Activate(document);
             return document;
         }

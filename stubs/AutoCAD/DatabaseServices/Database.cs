@@ -23,7 +23,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Database(bool buildDefaultDrawing, bool noDocument)
         {
-            TransactionManager = new TransactionManager(this);
+            TransactionManager = new ApplicationServices.TransactionManager(this);
             if (buildDefaultDrawing) AddDefaults();
         }
 
@@ -38,6 +38,32 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
+        /// <summary>The layout dictionary (ACAD_LAYOUT in the named-objects dictionary, made when first asked for).</summary>
+        public ObjectId LayoutDictionaryId => NamedDictionary("ACAD_LAYOUT");
+
+        /// <summary>The ACAD_GROUP dictionary of the named objects (made when first asked for).</summary>
+        public ObjectId GroupDictionaryId => NamedDictionary("ACAD_GROUP");
+
+        /// <summary>The ACAD_MLEADERSTYLE dictionary of the named objects (made when first asked for).</summary>
+        public ObjectId MLeaderStyleDictionaryId => NamedDictionary("ACAD_MLEADERSTYLE");
+
+        private ObjectId NamedDictionary(string key)
+        {
+            var named = (DBDictionary)NamedObjectsDictionaryId.Target;
+            return named.Contains(key) ? named.GetAt(key) : named.SetAt(key, new DBDictionary());
+        }
+
+        /// <summary>The drawing's geographic location (ACAD_GEOGRAPHICDATA in the named objects); eNotInDatabase when it has none.</summary>
+        public ObjectId GeoDataObject
+        {
+            get
+            {
+                var named = (DBDictionary)NamedObjectsDictionaryId.Target;
+                return named.Contains("ACAD_GEOGRAPHICDATA") ? named.GetAt("ACAD_GEOGRAPHICDATA")
+                    : throw new Runtime.Exception(ErrorStatus.NotInDatabase, "the drawing has no geographic location");
+            }
+        }
+
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
 
         public ObjectId Clayer
@@ -50,6 +76,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             get => (UnitsValue)(short)Variables["INSUNITS"];
             set => Variables["INSUNITS"] = (short)value;
+        }
+
+        public short Pdmode
+        {
+            get => Variables.TryGetValue("PDMODE", out object v) ? Convert.ToInt16(v, System.Globalization.CultureInfo.InvariantCulture) : (short)0;
+            set => Variables["PDMODE"] = value;
+        }
+
+        public double Pdsize
+        {
+            get => Variables.TryGetValue("PDSIZE", out object v) ? Convert.ToDouble(v, System.Globalization.CultureInfo.InvariantCulture) : 0;
+            set => Variables["PDSIZE"] = value;
         }
 
         public Handle Handseed => new Handle(handSeed);
@@ -114,8 +152,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void ReadDwgFile(string fileName, FileOpenMode mode, bool allowCPConversion, string password) =>
             ReadDwgFile(fileName, FileShare.Read, allowCPConversion, password);
 
+        /// <summary>Raised when an object is added to the database.</summary>
+        public event ObjectEventHandler ObjectAppended;
+
+        /// <summary>Raised before the database is written to a file.</summary>
+        public event DatabaseIOEventHandler BeginSave;
+
         public void SaveAs(string fileName, DwgVersion version)
         {
+            BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
             DrawingFile.Write(this, fileName);
             Filename = Path.GetFullPath(fileName);
         }
@@ -171,6 +216,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return copy.ObjectId;
         }
 
+        /// <summary>A new block definition of that name holding copies of the other drawing's model-space entities.</summary>
+        public ObjectId Insert(string blockName, Database dataBase, bool preserveSourceDatabase)
+        {
+            var block = new BlockTableRecord { Name = blockName };
+            Table<BlockTable>(BlockTableId).Add(block);
+            foreach (ObjectId entityId in (BlockTableRecord)dataBase.CurrentSpaceId.Target) block.AppendEntity((Entity)entityId.Target.Clone());
+            return block.ObjectId;
+        }
+
         internal T Table<T>(ObjectId id) where T : DBObject => (T)id.Target;
 
         internal bool HasRegApp(string name) => !RegAppTableId.IsNull && Table<RegAppTable>(RegAppTableId).Has(name);
@@ -188,6 +242,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             TransactionManager.TopTransaction?.Created(obj);
             foreach (KeyValuePair<string, DBObject> owned in obj.Owned())
                 if (owned.Value.Database == null) AddObject(owned.Value, obj);
+            ObjectAppended?.Invoke(this, new ObjectEventArgs(obj));
             return obj.ObjectId;
         }
 

@@ -33,15 +33,15 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public void UpdateScreen() { }
 
+        /// <summary>Raised while the cursor moves in a point prompt; the stand-in has no cursor: it raises it on each point answered.</summary>
+        public event PointMonitorEventHandler PointMonitor;
+
         private ViewTableRecord currentView = new ViewTableRecord();
 
         /// <summary>A copy of the current view (the stand-in has no screen: the view is only kept).</summary>
         public ViewTableRecord GetCurrentView() => currentView.Copy();
 
         public void SetCurrentView(ViewTableRecord value) => currentView = value.Copy();
-
-        /// <summary>No pickfirst set is kept (SelectImplied never has one), so there is nothing to set.</summary>
-        public void SetImpliedSelection(ObjectId[] selectedObjects) { }
 
         /// <summary>Runs a command now: the name, then its inputs (points, numbers, ids, text; "" is Enter).</summary>
         public void Command(params object[] parameter)
@@ -98,14 +98,11 @@ namespace Autodesk.AutoCAD.EditorInput
             }
         }
 
-        /// <summary>Raised as the cursor moves; in a script the cursor stops only on the points answered.</summary>
-        public event PointMonitorEventHandler PointMonitor;
-
         /// <summary>Raises PointMonitor for the point and prints the tool tip the handlers add (the stand-in's screen).</summary>
         private void Monitor(Point3d point)
         {
             if (PointMonitor == null) return;
-            var e = new PointMonitorEventArgs(new InputPointContext(point));
+            var e = new PointMonitorEventArgs(new InputPointContext(point, point, null));
             PointMonitor(this, e);
             if (e.ToolTip.Length > 0) CommandLine.Write("\n[tool tip] " + e.ToolTip);
         }
@@ -258,6 +255,7 @@ namespace Autodesk.AutoCAD.EditorInput
                 else CommandLine.Write("\nNothing selected.");
                 if (options.SingleOnly && chosen.Count > 0) break;
             }
+            if (options.RejectObjectsOnLockedLayers) chosen.RemoveAll(e => e.LayerId.Target is LayerTableRecord layer && layer.IsLocked);
             return Selected(chosen.Distinct().Where(e => filter == null || filter.Matches(e)));
         }
 
@@ -266,8 +264,13 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptSelectionResult SelectAll(SelectionFilter filter) =>
             Selected(SpaceEntities().Where(e => filter == null || filter.Matches(e)));
 
-        /// <summary>No entities are picked ahead of a command in a script.</summary>
-        public PromptSelectionResult SelectImplied() => new PromptSelectionResult(PromptStatus.Error, null, null);
+        private ObjectId[] implied = new ObjectId[0];
+
+        /// <summary>What SetImpliedSelection left picked (a script picks nothing ahead of a command).</summary>
+        public PromptSelectionResult SelectImplied() =>
+            implied.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null, null) : new PromptSelectionResult(PromptStatus.OK, null, new SelectionSet(implied.ToList()));
+
+        public void SetImpliedSelection(ObjectId[] selectedObjects) => implied = selectedObjects.Where(id => !id.IsNull && !id.IsErased).ToArray();
 
         private static PromptSelectionResult Selected(IEnumerable<Entity> entities)
         {

@@ -1,17 +1,21 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.InputPointContext (see stubs/AutoCAD): the point under the cursor.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.InputPointContext (see stubs/AutoCAD): the cursor point and the
+// transient drawing context of a point monitor.
 using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
 
 namespace Autodesk.AutoCAD.EditorInput
 {
-    public sealed class InputPointContext
+    public class InputPointContext
     {
-        internal InputPointContext(Point3d point)
+        public InputPointContext(Point3d rawPoint, Point3d computedPoint, ViewportDraw drawContext)
         {
-            RawPoint = point;
-            ComputedPoint = point;
+            RawPoint = rawPoint;
+            ComputedPoint = computedPoint;
+            DrawContext = drawContext;
         }
 
         public Point3d RawPoint { get; }
         public Point3d ComputedPoint { get; }
+        public ViewportDraw DrawContext { get; }
     }
 }

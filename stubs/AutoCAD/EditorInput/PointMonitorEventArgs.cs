@@ -1,19 +1,20 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.PointMonitorEventArgs (see stubs/AutoCAD): the cursor's point (in a
-// script, the point answered) and the tool tip the handlers add to it.
-using System.Text;
+// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.PointMonitorEventArgs (see stubs/AutoCAD): raised while the cursor
+// moves during a point prompt (the stand-in has no cursor, so only a caller that raises it does).
+using System;
 
 namespace Autodesk.AutoCAD.EditorInput
 {
-    public sealed class PointMonitorEventArgs : System.EventArgs
+    public class PointMonitorEventArgs : EventArgs
     {
-        internal readonly StringBuilder ToolTip = new StringBuilder();
-
-        internal PointMonitorEventArgs(InputPointContext context)
+        public PointMonitorEventArgs(InputPointContext context)
         {
             Context = context;
         }
 
         public InputPointContext Context { get; }
+
+        /// <summary>The tool tip the handlers add (the editor prints it).</summary>
+        internal readonly System.Text.StringBuilder ToolTip = new System.Text.StringBuilder();
 
         public void AppendToolTipText(string value) => ToolTip.Append(value);
     }

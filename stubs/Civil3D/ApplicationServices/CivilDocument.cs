@@ -15,9 +15,14 @@ namespace Autodesk.Civil.ApplicationServices
 
         internal Database Database { get; }
 
+        public Autodesk.Civil.DatabaseServices.Styles.StylesRoot Styles { get; } = new Autodesk.Civil.DatabaseServices.Styles.StylesRoot();
+
         public CorridorState CorridorState { get; internal set; } = new CorridorState();
 
         public ObjectIdCollection GetAlignmentIds() => IdsOf<Autodesk.Civil.DatabaseServices.Alignment>();
+
+        /// <summary>The alignments in no site: every alignment here.</summary>
+        public ObjectIdCollection GetSitelessAlignmentIds() => GetAlignmentIds();
 
         public ObjectIdCollection GetSurfaceIds() => IdsOf<Autodesk.Civil.DatabaseServices.Surface>();
 

@@ -24,12 +24,21 @@ namespace Autodesk.Civil.DatabaseServices
         private readonly List<KeyValuePair<double, Dictionary<SuperelevationCrossSegmentType, double>>> superelevation =
             new List<KeyValuePair<double, Dictionary<SuperelevationCrossSegmentType, double>>>();
 
-        public string Name { get; set; } = "";
         public Point3d Start { get; set; }
         public double Direction { get; set; }
         public double StartingStation { get; set; }
         public double Length => Pieces().Sum(p => p[3]);
         public double EndingStation => StartingStation + Length;
+
+        /// <summary>The station as text, hundreds before the '+' (1050.5 gives "10+50.50"); the stand-in's alignments hold
+        /// no station equations, so the station is the distance along from StartingStation.</summary>
+        public string GetStationStringWithEquations(double rawStation)
+        {
+            double rounded = Math.Round(Math.Abs(rawStation), 2);
+            double hundreds = Math.Floor(rounded / 100);
+            return (rawStation < 0 ? "-" : "") + hundreds.ToString("0", CultureInfo.InvariantCulture) + "+" +
+                   (rounded - hundreds * 100).ToString("00.00", CultureInfo.InvariantCulture);
+        }
 
         /// <summary>Each tangent or curve: start point, start heading (radians), length, and signed curvature (1/radius,
         /// positive turning left).</summary>
@@ -45,18 +54,6 @@ namespace Autodesk.Civil.DatabaseServices
                 Along(pieces[pieces.Count - 1], length, out x, out y, out heading);
             }
             return pieces;
-        }
-
-        /// <summary>The path: tangents and curves as a polyline's straight and bulged pieces.</summary>
-        protected override Polyline PathAsPolyline()
-        {
-            var path = new Polyline();
-            foreach (double[] piece in Pieces()) path.AddVertexAt(path.NumberOfVertices, new Point2d(piece[0], piece[1]), Math.Tan(piece[4] * piece[3] / 4), 0, 0);
-            if (path.NumberOfVertices == 0) return null;
-            double[] last = Pieces()[Pieces().Count - 1];
-            Along(last, last[3], out double x, out double y, out double _);
-            path.AddVertexAt(path.NumberOfVertices, new Point2d(x, y), 0, 0, 0);
-            return path;
         }
 
         /// <summary>The point and heading a distance s along one piece.</summary>
@@ -136,8 +133,29 @@ namespace Autodesk.Civil.DatabaseServices
             if (!found) throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.InvalidInput, "point " + easting + "," + northing + " is beyond alignment " + Name);
         }
 
+        /// <summary>The sample line groups on this alignment.</summary>
+        public ObjectIdCollection GetSampleLineGroupIds() =>
+            new ObjectIdCollection(Refs.ModelSpace<SampleLineGroup>(Database).Where(g => g.AlignmentId == ObjectId).Select(g => g.ObjectId).ToArray());
+
         public void StationOffset(double easting, double northing, double tolerance, ref double station, ref double offset) =>
             StationOffset(easting, northing, ref station, ref offset);
+
+        /// <summary>A polyline of the alignment's path added to the drawing's current space; its id.</summary>
+        public ObjectId GetPolyline()
+        {
+            Polyline pline = ToPolyline();
+            pline.Layer = Layer;
+            return ((BlockTableRecord)Database.CurrentSpaceId.GetObject(OpenMode.ForWrite)).AppendEntity(pline);
+        }
+
+        /// <summary>The plane of the plan alignment (z 0).</summary>
+        public Plane GetPlane() => new Plane(Point3d.Origin, Vector3d.ZAxis);
+
+        /// <summary>The path as a polyline, not in the drawing.</summary>
+        public Curve BaseCurve => ToPolyline();
+
+        /// <summary>The curve measures (GetPointAtDist, GetDistAtPoint, ...) run along the path.</summary>
+        protected override Curve PathCurve => ToPolyline();
 
         /// <summary>The same path as a polyline (tangents and arcs), for crossings with other curves.</summary>
         internal Polyline ToPolyline()

@@ -14,13 +14,35 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             ["FILEDIA"] = (short)1,
             ["CANNOSCALE"] = "1:1",
             ["ANNOAUTOSCALE"] = (short)-4,
-            ["ANNOALLVISIBLE"] = (short)0
+            ["ANNOALLVISIBLE"] = (short)0,
+            ["COLORTHEME"] = (short)1
         };
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
 
+        /// <summary>Raised when the command line waits for the next command (after each command of a script).</summary>
+        public static event EventHandler Idle;
+
+        /// <summary>Raised when the session ends.</summary>
+        public static event EventHandler BeginQuit;
+
+        internal static void OnIdle() => Idle?.Invoke(null, EventArgs.Empty);
+
+        internal static void OnBeginQuit() => BeginQuit?.Invoke(null, EventArgs.Empty);
+
+        /// <summary>The status bar of the application window: its tray items.</summary>
+        public static Windows.StatusBar StatusBar { get; } = new Windows.StatusBar();
+
+        public static event SystemVariableChangedEventHandler SystemVariableChanged;
+
+        /// <summary>Shows a WPF window modally (Mono has no WPF: only on Windows).</summary>
+        public static bool? ShowModalWindow(System.Windows.Window formToShow) => formToShow.ShowDialog();
+
         public static object GetSystemVariable(string name)
         {
+            // DWGTITLED: 1 once the active drawing has a file of its own
+            if (string.Equals(name, "DWGTITLED", StringComparison.OrdinalIgnoreCase) && DocumentManager.MdiActiveDocument != null)
+                return (short)(System.IO.Path.IsPathRooted(DocumentManager.MdiActiveDocument.Name) ? 1 : 0);
             Dictionary<string, object> variables = Owner(name);
             if (variables == null) throw new Runtime.Exception(ErrorStatus.InvalidInput, "unknown system variable " + name);
             return variables[name];
@@ -30,7 +52,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             Dictionary<string, object> variables = Owner(name);
             if (variables == null) throw new Runtime.Exception(ErrorStatus.InvalidInput, "unknown system variable " + name);
-            variables[name] = Convert.ChangeType(value, variables[name].GetType(), System.Globalization.CultureInfo.InvariantCulture);
+            object old = variables[name];
+            variables[name] = Convert.ChangeType(value, old.GetType(), System.Globalization.CultureInfo.InvariantCulture);
+            SystemVariableChanged?.Invoke(null, new SystemVariableChangedEventArgs(name, !Equals(old, variables[name])));
         }
 
         private static Dictionary<string, object> Owner(string name)

@@ -1,0 +1,12 @@
+// Stand-in for Civil 3D's Autodesk.Civil.DatabaseServices.Styles.StylesRoot (see stubs/Civil3D): a drawing's styles.
+namespace Autodesk.Civil.DatabaseServices.Styles
+{
+    public class StylesRoot
+    {
+        public LabelStylesRoot LabelStyles { get; } = new LabelStylesRoot();
+
+        public SampleLineStyleCollection SampleLineStyles { get; } = new SampleLineStyleCollection();
+
+        public SectionStyleCollection SectionStyles { get; } = new SectionStyleCollection();
+    }
+}
