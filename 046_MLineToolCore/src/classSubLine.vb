@@ -1,6 +1,6 @@
 ''' <summary>
-''' One line of a multi-line pattern: its name, pay item, layer and offset from the base entity (positive to the right of
-''' its direction).
+''' One line of a multi-line pattern: its name, pay item, layer and offset from the base entity (its sign picks the side,
+''' as the entity's GetOffsetCurves takes it).
 ''' </summary>
 Public Class classSubLine
     Public Property Name As String = ""
