@@ -92,6 +92,33 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Handle Handseed => new Handle(handSeed);
 
+        /// <summary>The file properties, kept as header variables (TITLE, AUTHOR, ...; saved with the drawing).</summary>
+        public DatabaseSummaryInfo SummaryInfo
+        {
+            get => new DatabaseSummaryInfoBuilder
+            {
+                Title = Summary("TITLE"), Author = Summary("AUTHOR"), Comments = Summary("COMMENTS"), Subject = Summary("SUBJECT"),
+                Keywords = Summary("KEYWORDS"), HyperlinkBase = Summary("HYPERLINKBASE"), LastSavedBy = Summary("LASTSAVEDBY"),
+                RevisionNumber = Summary("REVISIONNUMBER")
+            }.ToDatabaseSummaryInfo();
+            set
+            {
+                Variables["TITLE"] = value.Title ?? "";
+                Variables["AUTHOR"] = value.Author ?? "";
+                Variables["COMMENTS"] = value.Comments ?? "";
+                Variables["SUBJECT"] = value.Subject ?? "";
+                Variables["KEYWORDS"] = value.Keywords ?? "";
+                Variables["HYPERLINKBASE"] = value.HyperlinkBase ?? "";
+                Variables["LASTSAVEDBY"] = value.LastSavedBy ?? "";
+                Variables["REVISIONNUMBER"] = value.RevisionNumber ?? "";
+            }
+        }
+
+        private string Summary(string name) => Variables.TryGetValue(name, out object value) ? value as string ?? "" : "";
+
+        /// <summary>The stand-in reads the whole file at once, so the input is always closed.</summary>
+        public void CloseInput(bool closeFile) { }
+
         public ObjectId GetObjectId(bool createIfNotFound, Handle objHandle, int identifier)
         {
             if (TryGetObjectId(objHandle, out ObjectId id)) return id;
@@ -111,7 +138,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Objects.Clear();
             handSeed = 1;
             BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = ViewTableId = NamedObjectsDictionaryId = ObjectId.Null;
-            DrawingFile.Read(this, fileName);
+            try
+            {
+                DrawingFile.Read(this, fileName);
+            }
+            catch (System.Xml.XmlException e)
+            {
+                throw new Runtime.Exception(ErrorStatus.BadDwgHeader, fileName + ": " + e.Message);
+            }
             Filename = Path.GetFullPath(fileName);
         }
 
@@ -132,8 +166,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>
-        /// Copies the block definitions (with their entities) of another drawing into the block table of this one;
-        /// a name already here is kept as it is with Ignore, replaced with Replace.
+        /// Copies the block definitions (with their entities, the blocks these insert and the layers they use) of another
+        /// drawing into the block table of this one; a name already here is kept as it is with Ignore; with Replace its
+        /// entities are swapped, so the references to it show the new ones.
         /// </summary>
         public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
         {
@@ -142,20 +177,43 @@ namespace Autodesk.AutoCAD.DatabaseServices
             {
                 if (!(sourceId.Target is BlockTableRecord source))
                     throw new Runtime.Exception(ErrorStatus.NotApplicable, "the stand-in clones block definitions only");
-                if (blocks.Has(source.Name))
-                {
-                    if (cloning != DuplicateRecordCloning.Replace)
-                    {
-                        mapping.Add(new IdPair(sourceId, blocks[source.Name], false));
-                        continue;
-                    }
-                    blocks[source.Name].Target.Erase();
-                }
-                var copy = new BlockTableRecord { Name = source.Name, Origin = source.Origin, Comments = source.Comments };
-                blocks.Add(copy);
-                foreach (ObjectId entityId in source) copy.AppendEntity((Entity)entityId.Target.Clone());
-                mapping.Add(new IdPair(sourceId, copy.ObjectId, true));
+                CloneBlock(source, blocks, mapping, cloning);
             }
+        }
+
+        private ObjectId CloneBlock(BlockTableRecord source, BlockTable blocks, IdMapping mapping, DuplicateRecordCloning cloning)
+        {
+            foreach (IdPair done in mapping)
+                if (done.Key == source.ObjectId) return done.Value;
+            BlockTableRecord copy;
+            if (blocks.Has(source.Name))
+            {
+                copy = (BlockTableRecord)blocks[source.Name].Target;
+                mapping.Add(new IdPair(source.ObjectId, copy.ObjectId, cloning == DuplicateRecordCloning.Replace));
+                if (cloning != DuplicateRecordCloning.Replace) return copy.ObjectId;
+                foreach (ObjectId old in copy) old.Target.Erase();
+            }
+            else
+            {
+                copy = new BlockTableRecord { Name = source.Name };
+                blocks.Add(copy);
+                mapping.Add(new IdPair(source.ObjectId, copy.ObjectId, true));
+            }
+            copy.Origin = source.Origin;
+            copy.Comments = source.Comments;
+            copy.Annotative = source.Annotative;
+            copy.BlockScaling = source.BlockScaling;
+            var layers = (LayerTable)LayerTableId.Target;
+            foreach (ObjectId entityId in source)
+            {
+                var entity = (Entity)entityId.Target;
+                var clone = (Entity)entity.Clone();
+                if (entity is BlockReference nested)
+                    ((BlockReference)clone).BlockTableRecord = CloneBlock((BlockTableRecord)nested.BlockTableRecord.Target, blocks, mapping, cloning);
+                if (!layers.Has(clone.Layer)) layers.Add(new LayerTableRecord { Name = clone.Layer, Color = ((LayerTableRecord)entity.LayerId.Target).Color });
+                copy.AppendEntity(clone);
+            }
+            return copy.ObjectId;
         }
 
         /// <summary>A new block definition of that name holding copies of the other drawing's model-space entities.</summary>

@@ -12,5 +12,10 @@ namespace Autodesk.AutoCAD.EditorInput
         }
 
         public InputPointContext Context { get; }
+
+        /// <summary>The tool tip the handlers add (the editor prints it).</summary>
+        internal readonly System.Text.StringBuilder ToolTip = new System.Text.StringBuilder();
+
+        public void AppendToolTipText(string value) => ToolTip.Append(value);
     }
 }

@@ -12,6 +12,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             ["CMDECHO"] = (short)1,
             ["FILEDIA"] = (short)1,
+            ["CANNOSCALE"] = "1:1",
+            ["ANNOAUTOSCALE"] = (short)-4,
+            ["ANNOALLVISIBLE"] = (short)0,
             ["COLORTHEME"] = (short)1
         };
 
@@ -60,6 +63,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             if (drawing != null && drawing.ContainsKey(name)) return drawing;
             return sessionVariables.ContainsKey(name) ? sessionVariables : null;
         }
+
+        public static void UpdateScreen() { }
 
         /// <summary>AutoCAD's alert box; the stand-in prints it on the command line so that a script never waits on it.</summary>
         public static void ShowAlertDialog(string message) => StandIn.CommandLine.Write("\n[Alert] " + message);
