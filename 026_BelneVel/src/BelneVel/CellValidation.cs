@@ -10,7 +10,6 @@ using System.Linq;
 using Autodesk.AutoCAD.Runtime;
 using Autodesk.AutoCAD.DatabaseServices;
 
-using PELTELINSignsCommon;
 using Autodesk.AutoCAD.ApplicationServices;
 
 namespace BelneVel
@@ -379,8 +378,8 @@ namespace BelneVel
             catch (System.Exception ex)
             {
                 // Any error is logged and no report is written or opened.
-                PELTELINSignsCommon.LoggerUtility.Log("ToolboxSettings.cs - btnValidateBlocks_Click " + ex.Message);
-                PELTELINSignsCommon.LoggerUtility.LogEx(ex);
+                LoggerUtility.Log("ToolboxSettings.cs - btnValidateBlocks_Click " + ex.Message);
+                LoggerUtility.LogEx(ex);
             }
             finally
             {

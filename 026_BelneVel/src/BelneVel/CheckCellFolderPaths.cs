@@ -32,7 +32,7 @@ namespace BelneVel
         {
             // The following expected paths are all built under the organization folder returned by
             // GetPELTELINOrganization.
-            get { return Path.Combine(PELTELINSignsCommon.OrganizationUtility.GetPELTELINOrganization(), "APPS", "PeltelinSigns"); }
+            get { return Path.Combine(OrganizationUtility.GetPELTELINOrganization(), "APPS", "PeltelinSigns"); }
         }
 
         /// <summary>
@@ -40,7 +40,7 @@ namespace BelneVel
         /// </summary>
         public static string ExpectedPanelPath
         {
-            get { return Path.Combine(PELTELINSignsCommon.OrganizationUtility.GetPELTELINOrganization(),
+            get { return Path.Combine(OrganizationUtility.GetPELTELINOrganization(),
                 "Data", "Blocks"); }
         }
 
@@ -87,7 +87,7 @@ namespace BelneVel
                 }
                 catch(System.Exception ex)
                 {
-                    PELTELINSignsCommon.LoggerUtility.LogEx(ex);
+                    LoggerUtility.LogEx(ex);
                 }
                 return true;
             }
@@ -120,7 +120,7 @@ namespace BelneVel
             }
             catch(System.Exception ex)
             {
-                PELTELINSignsCommon.LoggerUtility.LogEx(ex);
+                LoggerUtility.LogEx(ex);
             }
         }
 
@@ -200,8 +200,8 @@ namespace BelneVel
             }
             catch(System.Exception ex)
             {
-                PELTELINSignsCommon.LoggerUtility.Log("Exception - SignsCommon.CheckCellFolderPaths.GetAllCellNames: " + ex.Message);
-                PELTELINSignsCommon.LoggerUtility.LogEx(ex);
+                LoggerUtility.Log("Exception - SignsCommon.CheckCellFolderPaths.GetAllCellNames: " + ex.Message);
+                LoggerUtility.LogEx(ex);
                 return false;
             }
         }
@@ -217,7 +217,7 @@ namespace BelneVel
 
             if (!File.Exists(SettingsDefaultLocation))
             {
-                PELTELINSignsCommon.LoggerUtility.Log("Settings file not found: " + SettingsDefaultLocation);
+                LoggerUtility.Log("Settings file not found: " + SettingsDefaultLocation);
                 return false;
             }
 
@@ -228,14 +228,14 @@ namespace BelneVel
             XmlNodeList postNameNodes = doc.SelectNodes("Settings/postCells/name");
             if (postNameNodes.Count == 0)
             {
-                PELTELINSignsCommon.LoggerUtility.Log("No post cell names found in " + SettingsDefaultLocation + ".");
+                LoggerUtility.Log("No post cell names found in " + SettingsDefaultLocation + ".");
                 return false;
             }            
 
             List<string> Block_Names=null;
             if (!GetAllBlockNamesFromLibrary(out Block_Names))
             {
-                PELTELINSignsCommon.LoggerUtility.Log("Unable to get block names from " + Properties.Settings.Default.userPostBlockLib + ".");
+                LoggerUtility.Log("Unable to get block names from " + Properties.Settings.Default.userPostBlockLib + ".");
                 return false;
             }
 
@@ -253,7 +253,7 @@ namespace BelneVel
             // settings list is not empty.
             if (blocknames.Count==0)
             {
-                PELTELINSignsCommon.LoggerUtility.Log("No valid block names found in " + SettingsDefaultLocation +
+                LoggerUtility.Log("No valid block names found in " + SettingsDefaultLocation +
                     ". A valid block name must exist in the library " + Properties.Settings.Default.userPostBlockLib);
                 return false;
             }

@@ -85,7 +85,7 @@ namespace BelneVel
 							docs.Add(e.Document.Name);
 
 							// Check if document is upgraded to 2016 version
-							AutoCAD.Upgrade.Upgrade2016();
+							Upgrade.Upgrade2016();
 
 							// Call the modular initialization method
 							PeltelinSigns.InitializeDoc();

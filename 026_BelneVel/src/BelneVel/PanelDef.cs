@@ -41,5 +41,16 @@ namespace BelneVel
         /// The different sizes that the panel comes in.
         /// </summary>
         public List<string> Sizes { get; set; }
+    
+        /// <summary>
+        /// True when the search text is blank or found, ignoring case, in the class, name,
+        /// description or block.
+        /// </summary>
+        public bool Matches(string filter)
+        {
+            if (string.IsNullOrWhiteSpace(filter)) return true;
+            string text = filter.Trim().ToLower();
+            return new[] { ClassName, PanelName, PanelDesc, PanelBlock }.Any(v => v != null && v.ToLower().Contains(text));
+        }
     }
 }

@@ -19,7 +19,6 @@ using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.DatabaseServices;
 
-using PELTELINSignsCommon;
 
 #nullable disable
 namespace BelneVel

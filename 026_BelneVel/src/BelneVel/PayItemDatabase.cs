@@ -20,7 +20,6 @@ using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.DatabaseServices;
 
-using PELTELINSignsCommon;
 
 namespace BelneVel
 {

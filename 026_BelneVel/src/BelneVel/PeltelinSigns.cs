@@ -408,14 +408,14 @@ namespace BelneVel
 							BlockTable libTable = (BlockTable)libTrans.GetObject(libDb.BlockTableId, OpenMode.ForRead);
 
 							// Both transactions are committed before the early return.
-							if (!libTable.Has(post.blockName))
+							if (!libTable.Has(post.BlockName))
 							{
 								libTrans.Commit();
 								trans.Commit();
 								return ObjectId.Null;
 							}
 
-							BlockTableRecord libRecord = (BlockTableRecord)libTrans.GetObject(libTable[post.blockName], OpenMode.ForRead);
+							BlockTableRecord libRecord = (BlockTableRecord)libTrans.GetObject(libTable[post.BlockName], OpenMode.ForRead);
 							ObjectIdCollection ids = new ObjectIdCollection();
 							ids.Add(libRecord.ObjectId);
 							libDb.WblockCloneObjects(ids, db.BlockTableId, new IdMapping(), DuplicateRecordCloning.Ignore, false);
@@ -425,7 +425,7 @@ namespace BelneVel
 
 					BlockTable table = (BlockTable)trans.GetObject(db.BlockTableId, OpenMode.ForRead);
 					BlockTableRecord modelSpace = (BlockTableRecord)trans.GetObject(table[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
-					BlockReference br = new BlockReference(new Point3d(0, 0, 0), table[post.blockName]);
+					BlockReference br = new BlockReference(new Point3d(0, 0, 0), table[post.BlockName]);
 					modelSpace.AppendEntity(br);
 					trans.AddNewlyCreatedDBObject(br, true);
 					trans.Commit();
@@ -2786,7 +2786,7 @@ namespace BelneVel
 			// variant bits, 10.
 			bytes[7] = (byte)((bytes[7] & 0x0F) | 0x50);
 			bytes[8] = (byte)((bytes[8] & 0x3F) | 0x80);
-			return new Guid(bytes);
+			return new Guid(bytes.ToArray());
 		}
 
 		#region CallBacks

@@ -69,5 +69,16 @@ namespace BelneVel
         /// Code matched alongside LengthCode when choosing a post.
         /// </summary>
         public string AreaCode { get; set; }
+    
+        /// <summary>
+        /// True when the search text is blank or found, ignoring case, in the pay item, its name,
+        /// the installation, mounting, sign type, option or block.
+        /// </summary>
+        public bool Matches(string filter)
+        {
+            if (string.IsNullOrWhiteSpace(filter)) return true;
+            string text = filter.Trim().ToLower();
+            return new[] { PayItem, PayName, Installation, Mounting, SignType, Option, BlockName }.Any(v => v != null && v.ToLower().Contains(text));
+        }
     }
 }

@@ -1,4 +1,5 @@
 using Autodesk.AutoCAD.ApplicationServices.Core;
+using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 using System.Windows;
 
 namespace BelneVel;

@@ -2,6 +2,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.Civil.DatabaseServices;
 using System;
+using Entity = Autodesk.AutoCAD.DatabaseServices.Entity;
 
 namespace BelneVel
 {

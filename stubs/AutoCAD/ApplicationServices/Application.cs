@@ -21,5 +21,21 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public static void ShowModelessDialog(Form formToShow) => formToShow.Show();
 
         public static void ShowModelessDialog(IWin32Window owner, Form formToShow, bool persist) => formToShow.Show(owner);
+    
+        public static event SystemVariableChangedEventHandler SystemVariableChanged
+        {
+            add => Core.Application.SystemVariableChanged += value;
+            remove => Core.Application.SystemVariableChanged -= value;
+        }
+
+        /// <summary>WPF windows can't open under Mono: showing one is where a part's run stops.</summary>
+        public static void ShowModelessWindow(System.Windows.Window window) => Core.Application.ShowModelessWindow(window);
+
+        /// <summary>The right-click menus added for objects of a class (the host's CONTEXTMENU opens them).</summary>
+        internal static readonly System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<Runtime.RXClass, Windows.ContextMenuExtension>> ObjectContextMenus =
+            new System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<Runtime.RXClass, Windows.ContextMenuExtension>>();
+
+        public static void AddObjectContextMenuExtension(Runtime.RXClass runtimeClass, Windows.ContextMenuExtension e) =>
+            ObjectContextMenus.Add(new System.Collections.Generic.KeyValuePair<Runtime.RXClass, Windows.ContextMenuExtension>(runtimeClass, e));
     }
 }

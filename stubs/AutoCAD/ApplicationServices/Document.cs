@@ -16,6 +16,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public Database Database { get; }
         public Editor Editor { get; }
+        public GraphicsSystem.Manager GraphicsManager { get; } = new GraphicsSystem.Manager();
         public TransactionManager TransactionManager => (TransactionManager)Database.TransactionManager;
         public bool IsReadOnly => false;
         public Hashtable UserData { get; } = new Hashtable();

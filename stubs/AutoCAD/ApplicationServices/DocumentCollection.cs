@@ -56,5 +56,16 @@ namespace Autodesk.AutoCAD.ApplicationServices
             HostApplicationServices.WorkingDatabase = document?.Database;
             if (document != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(document));
         }
+    
+        /// <summary>The document of the drawing; a side database (which AutoCAD gives no document) gets the active one, so
+        /// locking it works.</summary>
+        public Document GetDocument(Database db)
+        {
+            foreach (Document doc in documents)
+                if (doc.Database == db) return doc;
+            return MdiActiveDocument;
+        }
+
+        public Document CurrentDocument => MdiActiveDocument;
     }
 }

@@ -116,5 +116,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Point3d scale = filer.Has("scale") ? filer.ReadPoint3d("scale") : new Point3d(1, 1, 1);
             ScaleFactors = new Scale3d(scale.X, scale.Y, scale.Z);
         }
+    
+        /// <summary>The stand-in's blocks are not annotative.</summary>
+        public AnnotativeStates Annotative => AnnotativeStates.NotApplicable;
+
+        public void AddContext(ObjectContext context) { }
     }
 }

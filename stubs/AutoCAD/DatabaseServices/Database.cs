@@ -189,5 +189,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
             record.Name = name;
             table.Add(record);
         }
+    
+        /// <summary>The current annotation scale (1:1 unless set).</summary>
+        public AnnotationScale Cannoscale { get; set; } = new AnnotationScale { Name = "1:1" };
+
+        private ObjectContextManager objectContextManager;
+
+        public ObjectContextManager ObjectContextManager => objectContextManager ?? (objectContextManager = new ObjectContextManager(this));
+
+        /// <summary>The file the drawing was read from (the stand-in keeps no other name).</summary>
+        public string OriginalFileName => Filename;
+
+        /// <summary>Model space is current (the stand-in has no layout tabs).</summary>
+        public bool TileMode { get; set; } = true;
+
+        public XrefGraph GetHostDwgXrefGraph(bool includeGhosts) => new XrefGraph(this);
     }
 }

@@ -21,12 +21,26 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public string Description { get; set; } = "";
+
+        /// <summary>The group's key in the group dictionary.</summary>
+        public string Name
+        {
+            get
+            {
+                if (OwnerId.Target is DBDictionary groups)
+                    foreach (DBDictionaryEntry entry in groups)
+                        if (entry.Value == ObjectId) return entry.Key;
+                return "";
+            }
+        }
         public bool Selectable { get; set; } = true;
         public int NumEntities => GetAllEntityIds().Length;
 
         public void InsertAt(int index, ObjectIdCollection ids) => entities.InsertRange(index, ids.Cast<ObjectId>());
 
         public void Append(ObjectId id) => entities.Add(id);
+
+        public void Append(ObjectIdCollection ids) => entities.AddRange(ids.Cast<ObjectId>());
 
         public ObjectId[] GetAllEntityIds()
         {

@@ -11,6 +11,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Target = target;
         }
 
+        /// <summary>The object of the working drawing whose old id (its handle, see OldIdPtr) is given; null when there is none.</summary>
+        public ObjectId(IntPtr oldId)
+        {
+            HostApplicationServices.WorkingDatabase.TryGetObjectId(new Handle(oldId.ToInt64()), out ObjectId id);
+            Target = id.Target;
+        }
+
         internal DBObject Target { get; }
 
         public static ObjectId Null => default(ObjectId);

@@ -11,5 +11,7 @@ namespace Autodesk.AutoCAD.EditorInput
         }
 
         public bool AllowNone { get; set; }
+    
+        public bool AllowArbitraryInput { get; set; }
     }
 }

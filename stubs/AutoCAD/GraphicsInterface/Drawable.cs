@@ -7,6 +7,9 @@ namespace Autodesk.AutoCAD.GraphicsInterface
 {
     public abstract class Drawable : RXObject
     {
+        /// <summary>The object's id when it is a database object in a drawing, else null.</summary>
+        public Autodesk.AutoCAD.DatabaseServices.ObjectId Id => (this as Autodesk.AutoCAD.DatabaseServices.DBObject)?.ObjectId ?? Autodesk.AutoCAD.DatabaseServices.ObjectId.Null;
+
         public bool WorldDraw(WorldDraw wd)
         {
             short color = wd.SubEntityTraits.Color;

@@ -30,5 +30,8 @@ namespace Autodesk.AutoCAD.Internal
         public static void FlushGraphics() { }
 
         public static bool IsCommandDefined(string cmdName) => CommandLine.Commands.ContainsKey(cmdName.TrimStart('_', '.'));
+    
+        /// <summary>No drawing window here: the command line has the focus already.</summary>
+        public static void SetFocusToDwgView() { }
     }
 }

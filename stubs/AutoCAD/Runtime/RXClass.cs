@@ -24,7 +24,7 @@ namespace Autodesk.AutoCAD.Runtime
         private static readonly Dictionary<string, string> DxfNames = new Dictionary<string, string>
         {
             ["Polyline"] = "LWPOLYLINE", ["Polyline2d"] = "POLYLINE", ["Polyline3d"] = "POLYLINE", ["BlockReference"] = "INSERT",
-            ["AttributeReference"] = "ATTRIB", ["AttributeDefinition"] = "ATTDEF", ["DBText"] = "TEXT", ["DBPoint"] = "POINT",
+            ["AttributeReference"] = "ATTRIB", ["AttributeDefinition"] = "ATTDEF", ["DBText"] = "TEXT", ["NoteLabel"] = "AECC_GENERAL_NOTE_LABEL", ["DBPoint"] = "POINT",
             ["Alignment"] = "AECC_ALIGNMENT"
         };
 

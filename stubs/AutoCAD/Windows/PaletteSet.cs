@@ -56,5 +56,18 @@ namespace Autodesk.AutoCAD.Windows
             page.Controls.Add(control);
             tabs.TabPages.Add(page);
         }
+    
+        public DockSides DockEnabled { get; set; }
+
+        /// <summary>Adds a WPF element as a palette; Mono has no WPF, so this is where a run stops.</summary>
+        public void AddVisual(string name, System.Windows.Media.Visual control) =>
+            Add(name, new Panel());
+
+        /// <summary>Brings the palette (tab) at that index to the front.</summary>
+        public void Activate(int index)
+        {
+            tabs.SelectedIndex = index;
+            Visible = true;
+        }
     }
 }

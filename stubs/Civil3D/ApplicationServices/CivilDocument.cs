@@ -11,6 +11,8 @@ namespace Autodesk.Civil.ApplicationServices
         internal CivilDocument(Database database)
         {
             Database = database;
+            Styles.LabelStyles.GeneralNoteLabelStyles.Database = database;
+            Styles.LabelStyles.GeneralNoteLabelStyles.DictionaryName = "AECC_GENERAL_NOTE_LABEL_STYLES";
         }
 
         internal Database Database { get; }

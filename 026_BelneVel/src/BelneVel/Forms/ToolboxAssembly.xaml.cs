@@ -640,6 +640,17 @@ namespace BelneVel.Forms
             }
         }
 
+        // The search lists show the first ten definitions that match the filter text.
+        private void tbPanelFilter_TextChanged(object sender, TextChangedEventArgs e)
+        {
+            lvPanels.ItemsSource = PeltelinSigns.appSettings.panelDefs.Where(a => a.Matches(tbPanelFilter.Text)).Take(10).ToList();
+        }
+
+        private void tbPostFilter_TextChanged(object sender, TextChangedEventArgs e)
+        {
+            lvPosts.ItemsSource = postDefFilter.Where(a => a.Matches(tbPostFilter.Text)).Take(10).ToList();
+        }
+
         private void lvPanels_MouseClick(object sender, MouseButtonEventArgs e)
         {
             try
@@ -1415,7 +1426,7 @@ namespace BelneVel.Forms
                 if ((object)this.imgAssembly == null)
                     return;
 
-                this.imgAssembly.Source = (ImageSource)PeltelinSigns.BuildPreview((object)PeltelinSigns.CurAssembly, this.imageWidth, this.imageWidth);
+                this.imgAssembly.Source = (ImageSource)PeltelinSigns.BuildPreview(PeltelinSigns.CurAssembly, this.imageWidth, this.imageWidth);
                 if (this.imgAssembly.Source != null)
                     this.gbAssembly.Visibility = Visibility.Visible;
                 else
@@ -1447,7 +1458,7 @@ namespace BelneVel.Forms
                 string postBlockNameFromAssembly = PeltelinSigns.GetPostBlockNameFromAssembly(PeltelinSigns.CurAssembly.Name);
                 if (postBlockNameFromAssembly.Trim() != string.Empty)
                     PeltelinSigns.CurAssembly.Post.BlockName = postBlockNameFromAssembly;
-                this.imgPost.Source = (ImageSource)PeltelinSigns.BuildPreview((object)PeltelinSigns.CurAssembly.Post, this.imageWidth, this.imageWidth);
+                this.imgPost.Source = (ImageSource)PeltelinSigns.BuildPreview(PeltelinSigns.CurAssembly.Post, this.imageWidth, this.imageWidth);
             }
             catch (Exception ex)
             {

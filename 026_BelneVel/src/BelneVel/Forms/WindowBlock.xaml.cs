@@ -1,6 +1,7 @@
 using System;
 using System.Windows;
 using Autodesk.AutoCAD.ApplicationServices.Core;
+using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 
 namespace BelneVel.Forms
 {

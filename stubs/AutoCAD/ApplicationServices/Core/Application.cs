@@ -22,6 +22,11 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         /// <summary>Shows a WPF window modally (Mono has no WPF: only on Windows).</summary>
         public static bool? ShowModalWindow(System.Windows.Window formToShow) => formToShow.ShowDialog();
 
+        /// <summary>WPF windows can't open under Mono: showing one is where a part's run stops.</summary>
+        public static void ShowModelessWindow(System.Windows.Window formToShow) => formToShow.Show();
+
+        public static void ShowModelessWindow(System.Windows.Window owner, System.Windows.Window formToShow, bool persistSizeAndPosition) => formToShow.Show();
+
         public static object GetSystemVariable(string name)
         {
             // DWGTITLED: 1 once the active drawing has a file of its own

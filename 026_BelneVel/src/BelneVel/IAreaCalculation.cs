@@ -1,0 +1,7 @@
+namespace BelneVel
+{
+    public interface IAreaCalculation
+    {
+        double Area(double first, double second);
+    }
+}
