@@ -1823,7 +1823,7 @@ namespace BelneVel
 					// takes over its post fields.
 					if (post != null)
 					{
-						assembly.Post.PayItem = post.PayItem;
+						assembly.Post.PayItem = post.PayName;
 						assembly.Post.AssemblyName = post.AssemblyName;
 						assembly.Post.Installation = post.Installation;
 						assembly.Post.Mounting = post.Mounting;

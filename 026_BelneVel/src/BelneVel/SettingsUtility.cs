@@ -37,7 +37,7 @@ namespace BelneVel
         public void LoadFolderSettings()
         {
             Settings.Default.userBrowse = CheckCellFolderPaths.ExpectedBrowsePath;
-            Settings.Default.userPanelBlockFolder = CheckCellFolderPaths.ExpectedPanelPath;
+            Settings.Default.userPanelBlockFolder = CheckCellFolderPaths.ExpectedPanelPath + Path.DirectorySeparatorChar;
             Settings.Default.userPostBlockLib = CheckCellFolderPaths.ExpectedPostPathFile;
             Settings.Default.userCustomGuide = CheckCellFolderPaths.ExpectedGuideSignsPathFile;
             Settings.Default.Save();

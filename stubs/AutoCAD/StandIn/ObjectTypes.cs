@@ -24,8 +24,15 @@ namespace StandIn
             scanned = assemblies.Length;
             known = assemblies
                 .SelectMany(a => { try { return a.GetExportedTypes(); } catch { return new Type[0]; } })
-                .Where(t => typeof(DBObject).IsAssignableFrom(t) && !t.IsAbstract).ToList();
+                .Where(IsObjectKind).ToList();
             return known;
+        }
+
+        /// <summary>A class of drawing objects; a type that can't load here (one naming WPF types Mono lacks) is none.</summary>
+        private static bool IsObjectKind(Type type)
+        {
+            try { return typeof(DBObject).IsAssignableFrom(type) && !type.IsAbstract; }
+            catch (TypeLoadException) { return false; }
         }
 
         public static string ElementName(Type type) =>

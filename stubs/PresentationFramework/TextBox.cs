@@ -1,0 +1,8 @@
+// Stand-in for WPF's System.Windows.Controls.TextBox (Mono has no PresentationFramework): only the type, so that classes whose fields or bases name
+// it load (026's palette and windows, held in static fields of its plain classes). It shows nothing.
+namespace System.Windows.Controls
+{
+    public class TextBox : Control
+    {
+    }
+}
