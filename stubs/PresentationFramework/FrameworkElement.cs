@@ -2,7 +2,7 @@
 // signatures naming it load (006's invoked-subassembly graphics). It shows nothing.
 namespace System.Windows
 {
-    public class FrameworkElement
+    public class FrameworkElement : UIElement
     {
     }
 }

@@ -31,6 +31,8 @@ namespace BelneVel.Tests
             Upgrade.Upgrade2016();
             PeltelinSigns.ImportFromDrawing();
             PeltelinSigns.InitializeDoc();
+            Program.GetAndEnsureCompanyFolder();
+            LoggerUtility.Initialize(Program.GetAndEnsureLoggerFolder(), Program.LoggerUtilityFileName);
             Active.InfoMessage(PeltelinSigns.appSettings.panelDefs.Count + " panel definitions, " + PeltelinSigns.Assemblies.Count + " assemblies.");
         }
 

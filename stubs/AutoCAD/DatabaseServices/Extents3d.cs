@@ -6,6 +6,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public struct Extents3d
     {
+        /// <summary>Empty, as AutoCAD's: its minimum above its maximum, so the first point or box added is the extents.</summary>
+        public Extents3d()
+        {
+            MinPoint = new Point3d(1e20, 1e20, 1e20);
+            MaxPoint = new Point3d(-1e20, -1e20, -1e20);
+        }
+
         public Extents3d(Point3d min, Point3d max)
         {
             MinPoint = min;

@@ -62,10 +62,11 @@ namespace Autodesk.AutoCAD.EditorInput
             }
         }
 
-        /// <summary>Shows the prompt and takes the script's next line (null: cancelled).</summary>
+        /// <summary>Shows the prompt and takes the script's next line (null: cancelled, also by a line *Cancel*, the Esc key).</summary>
         private static string Ask(string message)
         {
             string answer = CommandLine.Read();
+            if (answer?.Trim() == "*Cancel*") answer = null;
             CommandLine.Write("\n" + message.TrimStart('\n') + " " + (answer ?? "*Cancel*"));
             return answer?.Trim();
         }

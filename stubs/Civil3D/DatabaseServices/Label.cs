@@ -14,6 +14,9 @@ namespace Autodesk.Civil.DatabaseServices
 
         public override Extents3d GeometricExtents => new Extents3d(LabelLocation, LabelLocation);
 
+        /// <summary>A label is picked at its location.</summary>
+        protected override Curve PathCurve => new Line(LabelLocation, LabelLocation);
+
         public override void TransformBy(Matrix3d transform) => LabelLocation = transform * LabelLocation;
 
         protected override void WriteTo(DrawingFiler filer)

@@ -10,7 +10,14 @@ namespace BelneVel.Forms
     {
         public WindowMessage(string message, bool success)
         {
+            // Also on the command line, where it stays.
+            Active.Editor.WriteMessage("\n" + message);
             InitializeComponent();
+            ShowText(message, success);
+        }
+
+        private void ShowText(string message, bool success)
+        {
             labelMessage.Content = message;
             labelMessage.Foreground = success ? Brushes.Green : Brushes.Red;
         }
