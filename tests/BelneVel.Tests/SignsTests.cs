@@ -105,6 +105,38 @@ namespace BelneVel.Tests
         }
 
         [Fact]
+        public void ActivatingALegacyDrawingUpgradesItsSignDataAndImportsTheAssembly()
+        {
+            Session session = Start();
+            session.Open(Path.Combine(Folder, "legacy.xml"));
+            // The activation imports the upgraded assembly; what it changes in the drawing is undone, as its transaction
+            // ends at the palette, which isn't there. The start upgrades it for good.
+            Assert.Contains(PeltelinSigns.Assemblies, a => a.Name == "SA-OLD");
+            session.Run("SIGNSPALETTE");
+            string list = session.Run("LIST", "ALL", "");
+            Assert.Matches("SA-OLD\\|Conventional\\|Regulatory\\|R1-1\\|Stop\\|30x30\\|Proposed\\|true\\|0\\|0\\|\\d+\\|\\|", Record(list, "30", "Panel"));
+            Assert.Equal("SA-OLD|700-1-11|Ground|Single Post|Proposed|Single Column|F&I|0", Record(list, "31", "Post"));
+            Assert.DoesNotContain("peltelin.signs", list);
+            SignAssembly assembly = PeltelinSigns.Assemblies.Single(a => a.Name == "SA-OLD");
+            Assert.Equal("R1-1", assembly.Panels.Single().PanelName);
+            Assert.Equal("Panel and Post", assembly.Structure);
+        }
+
+        [Fact]
+        public void ZoomFramesTheAssemblyScaledByTheSettingAndHighlightsIt()
+        {
+            Session session = Start();
+            Place(session);
+            Settings.Default.userZoom = 2;
+            ZoomAndHighlight.ZoomAndHighlightAssembly("SA-001-001");
+            ViewTableRecord view = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor.GetCurrentView();
+            // Panels from x 111 to 173 and y 20 to 50, the post down to y 9.
+            Assert.Equal(2 * (173 - 99), view.Width, 6);
+            Assert.Equal(2 * (50 - 9), view.Height, 6);
+            Assert.Equal(136, view.CenterPoint.X, 6);
+        }
+
+        [Fact]
         public void SignAssemblyFileRoundTripsAndLocationSetsFrontRowAndColumn()
         {
             SignAssembly assembly = SignAssembly.XMLOpen(Path.Combine(Folder, "assembly.xml"), true);

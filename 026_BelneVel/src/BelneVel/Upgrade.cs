@@ -137,12 +137,13 @@ internal static class Upgrade
             rb.Add(new TypedValue(1, (object)xdata_parsed[4]));
             rb.Add(new TypedValue(1, (object)xdata_parsed[5]));
             rb.Add(new TypedValue(290, (object)refl));
-            rb.Add(new TypedValue(90, (object)height));
-            rb.Add(new TypedValue(90, (object)width));
-            long longObjectId = 0;
-            // A field 17 that does not parse leaves 0 in place of the stored id.
-            long.TryParse(xdata_parsed[17], out longObjectId);
-            rb.Add(new TypedValue(160, (object)longObjectId));
+            // The panel reader takes 13 values: 7 front, 8 row, 9 column, 10 creation ticks, 11 pay name,
+            // 12 pay item; the old data has no place on the grid, so the panel goes to F(0,0).
+            rb.Add(new TypedValue(90, (object)0));
+            rb.Add(new TypedValue(90, (object)0));
+            rb.Add(new TypedValue(1, (object)DateTime.Now.Ticks.ToString()));
+            rb.Add(new TypedValue(1, (object)string.Empty));
+            rb.Add(new TypedValue(1, (object)string.Empty));
 
             PeltelinSigns.AddXrecord(id, "Panel", rb);
         }
@@ -457,11 +458,13 @@ internal static class Upgrade
             rb.Add(new TypedValue(1, (object)xdata_parsed[4]));
             rb.Add(new TypedValue(1, (object)xdata_parsed[5]));
             rb.Add(new TypedValue(290, (object)refl));
-            rb.Add(new TypedValue(90, (object)height));
-            rb.Add(new TypedValue(90, (object)width));
-            long longObjectId = 0;
-            long.TryParse(xdata_parsed[17], out longObjectId);
-            rb.Add(new TypedValue(160, (object)longObjectId));
+            // The panel reader takes 13 values: 7 front, 8 row, 9 column, 10 creation ticks, 11 pay name,
+            // 12 pay item; the old data has no place on the grid, so the panel goes to F(0,0).
+            rb.Add(new TypedValue(90, (object)0));
+            rb.Add(new TypedValue(90, (object)0));
+            rb.Add(new TypedValue(1, (object)DateTime.Now.Ticks.ToString()));
+            rb.Add(new TypedValue(1, (object)string.Empty));
+            rb.Add(new TypedValue(1, (object)string.Empty));
 
             PeltelinSigns.AddXrecord(id, "Panel", rb);
 
