@@ -5,7 +5,18 @@ namespace BelneVel.Properties
 {
     internal sealed partial class Settings : ApplicationSettingsBase
     {
-        public static Settings Default { get; } = (Settings)Synchronized(new Settings());
+        public static Settings Default { get; } = (Settings)Synchronized(Loaded(new Settings()));
+
+        /// <summary>
+        /// Every value read once: Mono's settings file writer saves a value never read as empty, which would then be
+        /// read back in its place.
+        /// </summary>
+        private static Settings Loaded(Settings settings)
+        {
+            foreach (SettingsProperty property in settings.Properties)
+                _ = settings[property.Name];
+            return settings;
+        }
 
         [UserScopedSetting, DefaultSettingValue("")]
         public string userPostBlockLib { get => (string)this[nameof(userPostBlockLib)]; set => this[nameof(userPostBlockLib)] = value; }
