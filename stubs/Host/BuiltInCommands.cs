@@ -32,6 +32,7 @@ namespace Host
             Add("REBUILDCORRIDOR", RebuildCorridor);
             DrawingCommands.Register();
             WindowCommands.Register();
+            ContextMenuCommands.Register();
         }
 
         private static void Add(string name, CommandCallback command) => Utils.AddCommand("HOST", name, name, CommandFlags.Modal, command);

@@ -96,6 +96,21 @@ namespace BelneVel.Tests
         }
 
         [Fact]
+        public void RightClickMenuConnectsEveryPanelAndLabelsThePost()
+        {
+            Session session = Start();
+            Place(session);
+            Settings.Default.userLabelWarning = false;
+            string menu = session.Run("CONTEXTMENU", "48", "", "PELTELIN Signs|Connect");
+            Assert.Contains("PELTELIN Signs|Highlight", menu);
+            Assert.Equal(2, Regex.Matches(session.Run("LIST", "ALL", ""), "key=Connector").Count);
+            session.Run("CONTEXTMENU", "50", "", "PELTELIN Signs|Label", "80,0", "*Cancel*");
+            string list = session.Run("LIST", "ALL", "");
+            Assert.Contains("location=80,0,0", list);
+            Assert.Contains("L2=STA. 11+00.00", list);
+        }
+
+        [Fact]
         public void XDataCommandsPrintTheRecordsValues()
         {
             Session session = Start();

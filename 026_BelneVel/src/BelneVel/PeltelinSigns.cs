@@ -1317,7 +1317,7 @@ namespace BelneVel
 
 			TypedValue[] values = GetXrecordValues(id, "Connector");
 
-			// Slot 1 is the post id and slot 2 is the panel id.
+			// Slot 1 is the panel id and slot 2 is the post id, as the legacy upgrade reads them.
 			if (values == null || values.Length != 3)
 				return false; // exactly three values to have valid post-connector-panel group
 
@@ -1327,8 +1327,8 @@ namespace BelneVel
 			if (values[1].TypeCode != (int)DxfCode.SoftPointerId || values[2].TypeCode != (int)DxfCode.SoftPointerId)
 				return false; // connector assemblies are all saved in soft pointer ids!?
 
-			postId = (ObjectId)values[1].Value;
-			panelId = (ObjectId)values[2].Value;
+			panelId = (ObjectId)values[1].Value;
+			postId = (ObjectId)values[2].Value;
 			return true;
 		}
 
