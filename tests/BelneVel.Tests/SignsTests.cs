@@ -111,6 +111,30 @@ namespace BelneVel.Tests
         }
 
         [Fact]
+        public void GroupTakesThePanelsAndTheirLabelsAndUngroupRemovesItOnce()
+        {
+            Session session = Start();
+            Place(session);
+            session.Run("FDOTPANELLABEL", "141,30", "130,80", "*Cancel*");
+            Assert.Contains("Group SA-001-001: 3 object(s).", session.Run("FDOTGROUPLABEL", "42"));
+            Assert.Contains("Group SA-001-001 removed.", session.Run("FDOTUNGROUPLABEL", "48"));
+            Assert.Contains("No group SA-001-001.", session.Run("FDOTUNGROUPLABEL", "48"));
+        }
+
+        [Fact]
+        public void WithoutAnAlignmentThePostTakesTheAngleGivenAndUpdateAlignmentTurnsItToTheAlignment()
+        {
+            Session session = Start();
+            session.Run("SIGNSSET", "userActiveAlignmentName", "", "SIGNSOPEN", Path.Combine(Folder, "assembly.xml"), "FDOTDRAWPOSTENT", "100,10", "30");
+            Assert.Contains("block=POST position=100,10,0 rotation=0.5235987755982", session.Run("LIST", "ALL", ""));
+            session.Run("SIGNSSET", "userActiveAlignmentName", "CL");
+            Assert.Contains("follows alignment CL", session.Run("FDOTUPDATEALIGNMENT", "101,10"));
+            string list = session.Run("LIST", "ALL", "");
+            Assert.DoesNotContain("rotation=0.5235987755982", list);
+            Assert.Equal("2A", Record(list, Regex.Match(list, "handle=(\\w+) layer=POST").Groups[1].Value, "Alignment"));
+        }
+
+        [Fact]
         public void XDataCommandsPrintTheRecordsValues()
         {
             Session session = Start();

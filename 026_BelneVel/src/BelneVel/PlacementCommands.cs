@@ -297,8 +297,7 @@ namespace BelneVel
             {
                 var groups = (DBDictionary)trans.GetObject(Active.Database.GroupDictionaryId, OpenMode.ForWrite);
                 if (!groups.Contains(name)) return false;
-                trans.GetObject(groups.GetAt(name), OpenMode.ForWrite).Erase();
-                groups.Remove(name);
+                trans.GetObject(groups.Remove(name), OpenMode.ForWrite).Erase();
                 trans.Commit();
                 return true;
             }
