@@ -45,6 +45,10 @@ namespace BelneVel.Tests
             Settings.Default[name] = Convert.ChangeType(value, Settings.Default[name].GetType(), System.Globalization.CultureInfo.InvariantCulture);
         }
 
+        /// <summary>SIGNSVALIDATE: the User Settings tab's Validate Blocks button.</summary>
+        [CommandMethod("SIGNSVALIDATE")]
+        public static void ValidateBlocks() => CellValidation.ValidateCellsAvailable(Program.PeltelinSignsXmlPath);
+
         /// <summary>SIGNSOPEN: an assembly file, opened as the Open button does, with its settings.</summary>
         [CommandMethod("SIGNSOPEN")]
         public static void OpenAssembly()

@@ -135,6 +135,15 @@ namespace BelneVel.Tests
         }
 
         [Fact]
+        public void ValidateBlocksAsksFirstAndWritesNoReportWhenNotConfirmed()
+        {
+            Session session = Start();
+            File.Delete(Program.BlockLogFilePath);
+            Assert.Contains("[Block Validation] Block validation will take about 30 seconds", session.Run("SIGNSVALIDATE"));
+            Assert.False(File.Exists(Program.BlockLogFilePath));
+        }
+
+        [Fact]
         public void XDataCommandsPrintTheRecordsValues()
         {
             Session session = Start();
