@@ -1,4 +1,5 @@
-// Stand-in for WPF's System.Windows.MessageBoxButton (see PresentationFramework.csproj); values as WinForms' buttons.
+// Stand-in for WPF's System.Windows.MessageBoxButton (Mono has no PresentationFramework); the values are WPF's, which are
+// also those of WinForms' MessageBoxButtons.
 namespace System.Windows
 {
     public enum MessageBoxButton

@@ -1,4 +1,5 @@
-// Stand-in for WPF's System.Windows.MessageBoxImage (see PresentationFramework.csproj); values as WinForms' icons.
+// Stand-in for WPF's System.Windows.MessageBoxImage (Mono has no PresentationFramework); the values are WPF's, which are
+// also those of WinForms' MessageBoxIcon.
 namespace System.Windows
 {
     public enum MessageBoxImage

@@ -1,4 +1,5 @@
-// Stand-in for WPF's System.Windows.MessageBoxResult (see PresentationFramework.csproj); values as WinForms' results.
+// Stand-in for WPF's System.Windows.MessageBoxResult (Mono has no PresentationFramework); the values are WPF's, which are
+// also those of WinForms' DialogResult.
 namespace System.Windows
 {
     public enum MessageBoxResult

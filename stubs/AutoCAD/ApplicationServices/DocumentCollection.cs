@@ -26,9 +26,6 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public IEnumerator GetEnumerator() => documents.GetEnumerator();
 
-        /// <summary>The open document whose database this is, or null.</summary>
-        public Document GetDocument(Database database) => documents.Find(d => d.Database == database);
-
         /// <summary>A new drawing (the template is not read: the stand-in's default drawing is used).</summary>
         internal Document New()
         {
@@ -81,5 +78,15 @@ namespace Autodesk.AutoCAD.ApplicationServices
             HostApplicationServices.WorkingDatabase = document?.Database;
             if (document != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(document));
         }
+    
+        /// <summary>The document of the drawing; a side database (which AutoCAD gives no document) gets the active one, so
+        /// locking it works.</summary>
+        public Document GetDocument(Database db)
+        {
+            foreach (Document doc in documents)
+                if (doc.Database == db) return doc;
+            return MdiActiveDocument;
+        }
+
     }
 }
