@@ -1,5 +1,5 @@
 // The host's own commands, each plain: LIST (the screen: kind, handle, fields, XData, owned objects and what is drawn),
-// REGEN, OPEN, SAVE, SAVEAS, NETLOAD, REBUILDCORRIDOR (Civil 3D's), and LINE and PLINE (POLYLINE), which parts send and scripts use to make input.
+// REGEN, OPEN, SAVE, SAVEAS, NETLOAD, REBUILDCORRIDOR and APPLYRULES (Civil 3D's), and LINE and PLINE (POLYLINE), which parts send and scripts use to make input.
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
@@ -29,6 +29,7 @@ namespace Host
             Add("PLINE", Pline);
             Add("POLYLINE", Pline);
             Add("REBUILDCORRIDOR", RebuildCorridor);
+            Add("APPLYRULES", ApplyRules);
             DrawingCommands.Register();
             WindowCommands.Register();
         }
@@ -130,6 +131,21 @@ namespace Host
         }
 
         /// <summary>Civil 3D's corridor rebuild: every corridor of the drawing runs its assembly again at each station.</summary>
+        /// <summary>Civil 3D's Apply Rules: the network rules on the chosen pipes and structures, in the order chosen.</summary>
+        private static void ApplyRules()
+        {
+            PromptSelectionResult selection = Doc.Editor.GetSelection();
+            if (selection.Status != PromptStatus.OK) return;
+            using (Transaction tr = Doc.TransactionManager.StartTransaction())
+            {
+                var parts = selection.Value.GetObjectIds().Where(id => tr.GetObject(id, OpenMode.ForRead) is Autodesk.Civil.DatabaseServices.Part).ToList();
+                foreach (var network in parts.GroupBy(id => ((Autodesk.Civil.DatabaseServices.Part)tr.GetObject(id, OpenMode.ForRead)).NetworkId))
+                    foreach (string line in ((Autodesk.Civil.DatabaseServices.Network)tr.GetObject(network.Key, OpenMode.ForRead)).ApplyRules(network))
+                        CommandLine.Write("\n" + line);
+                tr.Commit();
+            }
+        }
+
         private static void RebuildCorridor()
         {
             using (Transaction tr = Doc.TransactionManager.StartTransaction())

@@ -101,7 +101,7 @@ namespace JalreTec
                     {
                         if(_aeccDatabase != null)
                         {
-                             _aeccDatabase.AddEvent(AeccEventMessageType.aeccEventMessageError, this.GetType().FullName, "No surface for the elevation calculation defined!");
+                             _aeccDatabase.AddEvent(AeccEventMessageType.aeccEventMessageTypeError, this.GetType().FullName, "No surface for the elevation calculation defined!");
                              return;
                         }
                         else
@@ -129,7 +129,7 @@ namespace JalreTec
                     {
                         if (_aeccDatabase != null)
                         {
-                            _aeccDatabase.AddEvent(AeccEventMessageType.aeccEventMessageError, this.GetType().FullName, "Failed to calculate object offset and rotation: " + ex.Message);
+                            _aeccDatabase.AddEvent(AeccEventMessageType.aeccEventMessageTypeError, this.GetType().FullName, "Failed to calculate object offset and rotation: " + ex.Message);
                         }
                         else
                         {

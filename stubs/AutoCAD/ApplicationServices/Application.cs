@@ -8,6 +8,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
     {
         public static DocumentCollection DocumentManager => Core.Application.DocumentManager;
 
+        /// <summary>AutoCAD's COM application object (see Interop.AcadApplication).</summary>
+        public static object AcadApplication { get; } = new Interop.AcadApplication();
+
         public static object GetSystemVariable(string name) => Core.Application.GetSystemVariable(name);
 
         public static void SetSystemVariable(string name, object value) => Core.Application.SetSystemVariable(name, value);

@@ -88,6 +88,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return Segments()[i].PointAt(t);
         }
 
+        /// <summary>The closest point seen along direction (in plan: direction Z).</summary>
+        public Point3d GetClosestPointTo(Point3d givenPoint, Vector3d direction, bool extend)
+        {
+            if (!direction.IsParallelTo(Vector3d.ZAxis)) throw new Runtime.Exception(ErrorStatus.NotApplicable, "only projection along Z");
+            Closest(new Point3d(givenPoint.X, givenPoint.Y, StartPoint.Z), extend && Extendable, out int i, out double t, out double _);
+            return Segments()[i].PointAt(t);
+        }
+
         public Vector3d GetFirstDerivative(double value)
         {
             Locate(value, out int i, out double t);

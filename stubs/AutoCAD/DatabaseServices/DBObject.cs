@@ -31,6 +31,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void UpgradeOpen() { }
         public void DowngradeOpen() { }
 
+        /// <summary>Whether the top transaction has changed the object; throws once the object has left its database.</summary>
+        public bool IsModified => Database == null ? throw new Runtime.Exception(ErrorStatus.WasErased) :
+            Database.TransactionManager.TopTransaction?.Modified(this) ?? false;
+
         public void Erase() => Erase(true);
 
         public void Erase(bool erasing)

@@ -40,6 +40,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (add && obj.Database != null && !created.Contains(obj)) created.Add(obj);
         }
 
+        /// <summary>Whether the object differs from when this transaction first opened it (created under it: true).</summary>
+        internal bool Modified(DBObject obj) => opened.TryGetValue(obj, out Snapshot snapshot) ? snapshot.Differs(obj) : created.Contains(obj);
+
         internal void Created(DBObject obj)
         {
             if (!created.Contains(obj)) created.Add(obj);
@@ -87,6 +90,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 obj.WriteTo(new DrawingFiler(fields));
                 erased = obj.IsErased;
                 extensionDictionary = obj.ExtensionDictionary;
+            }
+
+            public bool Differs(DBObject obj)
+            {
+                var now = new XElement("snapshot");
+                obj.WriteTo(new DrawingFiler(now));
+                return !XNode.DeepEquals(now, fields) || obj.IsErased != erased;
             }
 
             public void Restore(DBObject obj)

@@ -12,6 +12,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         Meters = 6,
         Kilometers = 7,
         Yards = 10,
+        Decimeters = 14,
         USSurveyFeet = 21
     }
 }

@@ -18,6 +18,10 @@ namespace Autodesk.AutoCAD.Geometry
 
         public Vector3d Translation => new Vector3d(this[0, 3], this[1, 3], this[2, 3]);
 
+        /// <summary>The coordinate system the matrix maps the world one to (origin: the translation; axes: the first two columns).</summary>
+        public CoordinateSystem3d CoordinateSystem3d =>
+            new CoordinateSystem3d(new Point3d(this[0, 3], this[1, 3], this[2, 3]), new Vector3d(this[0, 0], this[1, 0], this[2, 0]), new Vector3d(this[0, 1], this[1, 1], this[2, 1]));
+
         public static Matrix3d Displacement(Vector3d v) =>
             new Matrix3d(new double[] { 1, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z, 0, 0, 0, 1 });
 

@@ -19,6 +19,12 @@ namespace Autodesk.Civil.ApplicationServices
 
         public CorridorState CorridorState { get; internal set; } = new CorridorState();
 
+        /// <summary>The state of the pipe-network rules running (Network.ApplyRules).</summary>
+        public PipeNetworkState NetworkState { get; internal set; } = new PipeNetworkState();
+
+        /// <summary>The drawing's settings (drawing units from INSUNITS).</summary>
+        public Autodesk.Civil.Settings.SettingsRoot Settings => new Autodesk.Civil.Settings.SettingsRoot(Database);
+
         public ObjectIdCollection GetAlignmentIds() => IdsOf<Autodesk.Civil.DatabaseServices.Alignment>();
 
         public ObjectIdCollection GetSurfaceIds() => IdsOf<Autodesk.Civil.DatabaseServices.Surface>();

@@ -24,7 +24,6 @@ namespace Autodesk.Civil.DatabaseServices
         private readonly List<KeyValuePair<double, Dictionary<SuperelevationCrossSegmentType, double>>> superelevation =
             new List<KeyValuePair<double, Dictionary<SuperelevationCrossSegmentType, double>>>();
 
-        public string Name { get; set; } = "";
         public Point3d Start { get; set; }
         public double Direction { get; set; }
         public double StartingStation { get; set; }

@@ -15,7 +15,6 @@ namespace Autodesk.Civil.DatabaseServices
     {
         private List<Point3d[]> links = new List<Point3d[]>();
 
-        public string Name { get; set; } = "";
         public Point3d Location { get; set; }
 
         private IEnumerable<Point3d> AllPoints() => new[] { Location }.Concat(links.SelectMany(l => l));

@@ -29,8 +29,6 @@ namespace Autodesk.Civil.DatabaseServices
         private XElement definition = new XElement("definition");
         private List<XElement> sections = new List<XElement>();
 
-        public string Name { get; set; } = "";
-
         private string Text(string name, string fallback = "") => (string)definition.Attribute(name) ?? fallback;
         private double Number(string name, double fallback) =>
             definition.Attribute(name) == null ? fallback : double.Parse(Text(name), CultureInfo.InvariantCulture);

@@ -4,5 +4,6 @@ namespace Autodesk.Civil.DatabaseServices
 {
     public abstract class Entity : Autodesk.AutoCAD.DatabaseServices.Curve
     {
+        public string Name { get; set; } = "";
     }
 }

@@ -15,7 +15,6 @@ namespace Autodesk.Civil.DatabaseServices
         private string alignment;
         private List<Point2d> pvis = new List<Point2d>();
 
-        public string Name { get; set; } = "";
         public ObjectId AlignmentId => Refs.Find(Database, alignment);
 
         public double ElevationAt(double station)

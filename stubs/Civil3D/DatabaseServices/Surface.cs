@@ -3,8 +3,6 @@ namespace Autodesk.Civil.DatabaseServices
 {
     public abstract class Surface : Entity
     {
-        public string Name { get; set; } = "";
-
         /// <summary>The surface's elevation at a plan point; throws outside the surface.</summary>
         public abstract double FindElevationAtXY(double x, double y);
     }

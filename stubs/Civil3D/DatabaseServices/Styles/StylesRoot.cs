@@ -4,5 +4,8 @@ namespace Autodesk.Civil.DatabaseServices.Styles
     public class StylesRoot
     {
         public LabelStylesRoot LabelStyles { get; } = new LabelStylesRoot();
+
+        /// <summary>The working drawing's parts lists by name.</summary>
+        public PartsListCollection PartsListSet { get; } = new PartsListCollection();
     }
 }
