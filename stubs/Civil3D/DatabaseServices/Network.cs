@@ -90,6 +90,8 @@ namespace Autodesk.Civil.DatabaseServices
                 foreach (string entryPoint in new[] { "ApplyRule", "ValidateRule" })
                 {
                     if (entryPoint == "ApplyRule" && !state.IsInLayoutMode) continue;
+                    // what validation finds after the apply is what the part shows
+                    if (entryPoint == "ValidateRule") part.RuleResults.Clear();
                     foreach (var item in active)
                     {
                         state.Reset((item.r.Elements("param").Where(p => p.Attribute("resource") != null)

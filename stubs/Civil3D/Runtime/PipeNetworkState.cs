@@ -42,6 +42,6 @@ namespace Autodesk.Civil.Runtime
         public void SetErrorMsgOnCurrentPart(string paramName, string message) => CurrentPart.RuleResults.Add(new[] { "error", paramName, message });
 
         public void SetDoubleOnCurrentPart(string paramName, double value) =>
-            CurrentPart.RuleResults.Add(new[] { "value", paramName, StandIn.DrawingFiler.Format(value) });
+            CurrentPart.RuleResults.Add(new[] { "value", paramName, StandIn.DrawingFiler.Format(System.Math.Round(value, 6)) });
     }
 }
