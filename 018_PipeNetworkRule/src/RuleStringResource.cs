@@ -1,7 +1,6 @@
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.Civil.DatabaseServices;
 using C3DPipeNetworkRules;
-using C3DPipeNetworkRules.DotNetRules.PipeStructureRule;
 using PipeNetworkRule;
 using Autodesk.Civil.DatabaseServices.Styles;
 

@@ -5,7 +5,6 @@ using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Interop;
-using Autodesk.AutoCAD.Interop.Common;
 using Autodesk.AutoCAD.Runtime;
 using Autodesk.Civil.ApplicationServices;
 using AecLandAeccDatabase = Autodesk.AECC.Interop.Land.AeccDatabase;
@@ -13,12 +12,12 @@ using Autodesk.AECC.Interop.Land;
 using Autodesk.AECC.Interop.UiLand;
 using Autodesk.Civil.DatabaseServices;
 using Autodesk.Civil.Land.DatabaseServices;
-using Autodesk.Civil.PipeNetwork.DatabaseServices;
 using Autodesk.Civil.Roadway.DatabaseServices;
 using C3DPipeNetworkRules;
 using Autodesk.Civil.Runtime;
 using Autodesk.Civil.Settings;
 using Autodesk.Civil;
+using Exception = System.Exception;
 
 #region Namespace explanation
 using AecEditor = Autodesk.AutoCAD.EditorInput;
@@ -47,6 +46,7 @@ namespace PipeNetworkRule
         {"in", UnitsValue.Inches},
         {"inches", UnitsValue.Inches},
         {"meter", UnitsValue.Meters},
+        {"meters", UnitsValue.Meters},
         {"mile", UnitsValue.Miles},
         {"yard", UnitsValue.Yards}
       };
@@ -340,7 +340,7 @@ namespace PipeNetworkRule
               // no surface found so exit method
               if (_aeccDatabase != null)
               {
-                _aeccDatabase.AddEvent(AeccEventMessageType.aeccMessageWarning,
+                _aeccDatabase.AddEvent(AeccEventMessageType.aeccEventMessageTypeWarning,
                                        GetType().FullName,
                                        "No surface for the elevation calculation defined!");
               }
@@ -385,13 +385,13 @@ namespace PipeNetworkRule
                 // the ending station. Comparing its ground elevation with the elevation at the
                 // pick decides whether the rotation is flipped. Example: station 98 with tolerance
                 // 5 on a 100-long alignment gives the end point.
-                if (station + tolerance.EqualPoint == baseAlign.Length || station + pickTolerance > baseAlign.Length)
+                if (station + tolerance.EqualPoint == baseAlign.EndingStation || station + pickTolerance > baseAlign.EndingStation)
                 {
-                  structureLocation = baseAlign.GetPointAtDist(baseAlign.EndingStation);
+                  structureLocation = baseAlign.GetPointAtDist(baseAlign.Length);
                 }
                 else
                 {
-                  structureLocation = baseAlign.GetPointAtDist(station + pickTolerance);
+                  structureLocation = baseAlign.GetPointAtDist(station - baseAlign.StartingStation + pickTolerance);
                 }
 
                 if (structureSettings.UseRotation)
@@ -446,7 +446,7 @@ namespace PipeNetworkRule
               {
                 if (_aeccDatabase != null)
                 {
-                  _aeccDatabase.AddEvent(AeccEventMessageType.aeccMessageWarning,
+                  _aeccDatabase.AddEvent(AeccEventMessageType.aeccEventMessageTypeWarning,
                                          GetType().FullName,
                                          "Failed to calculate offset/rotation on an Alignment: " + ex.Message);
                 }
@@ -508,7 +508,7 @@ namespace PipeNetworkRule
                             {
                               if (_aeccDatabase != null)
                               {
-                                _aeccDatabase.AddEvent(AeccEventMessageType.aeccMessageWarning,
+                                _aeccDatabase.AddEvent(AeccEventMessageType.aeccEventMessageTypeWarning,
                                                        GetType().FullName,
                                                        "Failed to calculate offset/rotation on a Corridor: " + ex.Message);
                               }
@@ -556,7 +556,7 @@ namespace PipeNetworkRule
                 #region Calculation for placed structures on base Featurelines
                 try
                 {
-                  if (!CalculateOnPolyline3D(structure, pickedPoint, (Polyline3d)featureLine.BaseCurve, tolerance, structureSettings, pickedSidePoint))
+                  if (!CalculateOnPolyline3D(ts, structure, pickedPoint, (Polyline3d)featureLine.BaseCurve, tolerance, structureSettings, pickedSidePoint))
                   {
                     ed.WriteMessage("\nNo segment found for position calculation of structure ! Please check you tolerance settings!");
                   }
@@ -565,7 +565,7 @@ namespace PipeNetworkRule
                 {
                   if (_aeccDatabase != null)
                   {
-                    _aeccDatabase.AddEvent(AeccEventMessageType.aeccMessageWarning,
+                    _aeccDatabase.AddEvent(AeccEventMessageType.aeccEventMessageTypeWarning,
                                            GetType().FullName,
                                            "Failed to calculate offset/rotation on a FeatureLine: " + ex.Message);
                   }
@@ -601,7 +601,7 @@ namespace PipeNetworkRule
               {
                 if (_aeccDatabase != null)
                 {
-                  _aeccDatabase.AddEvent(AeccEventMessageType.aeccMessageWarning,
+                  _aeccDatabase.AddEvent(AeccEventMessageType.aeccEventMessageTypeWarning,
                                          GetType().FullName,
                                          "Failed to calculate offset/rotation on a Polyline3d: " + ex.Message);
                 }

@@ -433,8 +433,8 @@ namespace JalreTec
         private const double DefaultMinTolerance = 0.5;
 
         /// <summary>
-        /// Matching ignores case; "meters" and any unit missing from this map leave the conversion
-        /// factor unchanged.
+        /// Matching ignores case; any unit missing from this map leaves the conversion factor
+        /// unchanged.
         /// </summary>
         private static readonly Dictionary<string, UnitsValue> UnitMapping = new Dictionary<String, UnitsValue>(StringComparer.CurrentCultureIgnoreCase)
                                                                                  {{"feet", UnitsValue.Feet},
@@ -443,6 +443,7 @@ namespace JalreTec
                                                                                   {"in", UnitsValue.Inches},
                                                                                   {"inches", UnitsValue.Inches},
                                                                                   {"meter", UnitsValue.Meters},
+                                                                                  {"meters", UnitsValue.Meters},
                                                                                   {"mile", UnitsValue.Miles},
                                                                                   {"yard", UnitsValue.Yards}
                                                                                  };

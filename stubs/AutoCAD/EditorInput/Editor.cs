@@ -211,7 +211,7 @@ namespace Autodesk.AutoCAD.EditorInput
 
         private static double DistanceTo(Entity e, Point3d p)
         {
-            if (e is Curve c) return c.GetClosestPointTo(p, false).DistanceTo(p);
+            if (e is Curve c && c.Segments().Count > 0) return c.GetClosestPointTo(p, false).DistanceTo(p);
             Extents3d? box = e.Bounds;
             if (box == null) return double.MaxValue;
             Point3d min = box.Value.MinPoint, max = box.Value.MaxPoint;

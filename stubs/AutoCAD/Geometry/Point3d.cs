@@ -31,6 +31,11 @@ namespace Autodesk.AutoCAD.Geometry
         public Point3d DivideBy(double divisor) => new Point3d(X / divisor, Y / divisor, Z / divisor);
         public Point3d TransformBy(Matrix3d matrix) => matrix * this;
         public Point2d Convert2d() => new Point2d(X, Y);
+
+        /// <summary>The point in the plane's 2D coordinates (planes parallel to XY only: measured from the plane's point).</summary>
+        public Point2d Convert2d(Plane plane) =>
+            plane.Normal.IsParallelTo(Vector3d.ZAxis) ? new Point2d(X - plane.PointOnPlane.X, Y - plane.PointOnPlane.Y) :
+            throw new System.NotSupportedException("the stand-in converts to planes parallel to XY only");
         public Vector3d GetAsVector() => new Vector3d(X, Y, Z);
         public double[] ToArray() => new[] { X, Y, Z };
 

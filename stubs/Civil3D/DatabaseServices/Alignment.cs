@@ -82,11 +82,23 @@ namespace Autodesk.Civil.DatabaseServices
             }
         }
 
-        /// <summary>As above, with the z of the plan alignment (0).</summary>
-        public void PointLocation(double station, double offset, double tolerance, ref double easting, ref double northing, ref double z)
+        /// <summary>As above, with the alignment's bearing there (radians clockwise from north, 0 to 2 pi).</summary>
+        public void PointLocation(double station, double offset, double tolerance, ref double easting, ref double northing, ref double bearing)
         {
             PointLocation(station, offset, ref easting, ref northing);
-            z = 0;
+            double along = station - StartingStation;
+            List<double[]> pieces = Pieces();
+            foreach (double[] piece in pieces)
+            {
+                if (along <= piece[3] + 1e-9 || piece == pieces[pieces.Count - 1])
+                {
+                    Along(piece, Math.Max(0, Math.Min(piece[3], along)), out double _, out double _, out double heading);
+                    bearing = Math.PI / 2 - heading;
+                    bearing -= 2 * Math.PI * Math.Floor(bearing / (2 * Math.PI));
+                    return;
+                }
+                along -= piece[3];
+            }
         }
 
         /// <summary>Station and offset of a plan point; it must lie square to the alignment between its ends.</summary>

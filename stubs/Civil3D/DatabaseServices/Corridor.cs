@@ -113,6 +113,40 @@ namespace Autodesk.Civil.DatabaseServices
             }
         }
 
+        /// <summary>The main baseline with its feature lines: per code, the k-th point of that code at each station, joined in
+        /// station order (plan point from the baseline, elevation as built).</summary>
+        public IList<Autodesk.Civil.Roadway.DatabaseServices.Baseline> Baselines
+        {
+            get
+            {
+                var baseline = (Alignment)Refs.Find(Database, Text("baseline")).GetObject(OpenMode.ForRead);
+                var lines = new Dictionary<string, Dictionary<int, List<Autodesk.Civil.Roadway.DatabaseServices.FeatureLinePoint>>>();
+                foreach (XElement section in sections)
+                {
+                    double station = Attr(section, "station");
+                    var seen = new Dictionary<string, int>();
+                    foreach (XElement point in section.Elements("subassembly").Elements("point"))
+                        foreach (string code in ((string)point.Attribute("codes") ?? "").Split(',').Where(c => c.Length > 0))
+                        {
+                            seen.TryGetValue(code, out int k);
+                            seen[code] = k + 1;
+                            double x = 0, y = 0;
+                            baseline.PointLocation(station, Attr(point, "offset"), ref x, ref y);
+                            if (!lines.ContainsKey(code)) lines[code] = new Dictionary<int, List<Autodesk.Civil.Roadway.DatabaseServices.FeatureLinePoint>>();
+                            if (!lines[code].ContainsKey(k)) lines[code][k] = new List<Autodesk.Civil.Roadway.DatabaseServices.FeatureLinePoint>();
+                            lines[code][k].Add(new Autodesk.Civil.Roadway.DatabaseServices.FeatureLinePoint(new Autodesk.AutoCAD.Geometry.Point3d(x, y, Attr(point, "elevation"))));
+                        }
+                }
+                var map = lines.Select(code =>
+                {
+                    var collection = new Autodesk.Civil.Roadway.DatabaseServices.FeatureLineCollection();
+                    foreach (var line in code.Value.Values) collection.Add(new Autodesk.Civil.Roadway.DatabaseServices.FeatureLine(code.Key, line));
+                    return collection;
+                }).ToList();
+                return new[] { new Autodesk.Civil.Roadway.DatabaseServices.Baseline(new Autodesk.Civil.Roadway.DatabaseServices.BaselineFeatureLines(map)) };
+            }
+        }
+
         private static double Attr(XElement e, string name) =>
             e.Attribute(name) == null ? 0 : double.Parse((string)e.Attribute(name), CultureInfo.InvariantCulture);
 

@@ -90,8 +90,8 @@ namespace Autodesk.Civil.DatabaseServices
                 foreach (string entryPoint in new[] { "ApplyRule", "ValidateRule" })
                 {
                     if (entryPoint == "ApplyRule" && !state.IsInLayoutMode) continue;
-                    // what validation finds after the apply is what the part shows
-                    if (entryPoint == "ValidateRule") part.RuleResults.Clear();
+                    // what validation finds after the apply is what the part shows (with any rule that failed)
+                    if (entryPoint == "ValidateRule") part.RuleResults.RemoveAll(r => r[0] != "failure");
                     foreach (var item in active)
                     {
                         state.Reset((item.r.Elements("param").Where(p => p.Attribute("resource") != null)
@@ -105,7 +105,7 @@ namespace Autodesk.Civil.DatabaseServices
                         catch (Exception e)
                         {
                             Exception inner = e is TargetInvocationException t && t.InnerException != null ? t.InnerException : e;
-                            ((Part)id.GetObject(OpenMode.ForWrite)).RuleResults.Add(new[] { "error", (string)item.r.Attribute("class"), inner.GetType().Name + ": " + inner.Message });
+                            ((Part)id.GetObject(OpenMode.ForWrite)).RuleResults.Add(new[] { "failure", (string)item.r.Attribute("class"), inner.GetType().Name + ": " + inner.Message });
                         }
                     }
                 }

@@ -25,6 +25,8 @@ namespace Autodesk.Civil.DatabaseServices
         public double FloorThickness { get; set; }
         public double SumpDepth { get; set; }
         public double DiameterOrWidth { get; set; }
+        /// <summary>A box's length (0 for others).</summary>
+        public double Length { get; set; }
         public double InnerDiameterOrWidth { get => inner ?? DiameterOrWidth; set => inner = value; }
 
         private double? height, inner;
@@ -72,6 +74,7 @@ namespace Autodesk.Civil.DatabaseServices
             filer.Write("rimToSump", RimToSumpHeight);
             if (height != null) filer.Write("height", height.Value);
             filer.Write("diameter", DiameterOrWidth);
+            if (Length != 0) filer.Write("length", Length);
             if (inner != null) filer.Write("innerDiameter", inner.Value);
             filer.Write("floorThickness", FloorThickness);
             filer.Write("sumpDepth", SumpDepth);
@@ -86,6 +89,7 @@ namespace Autodesk.Civil.DatabaseServices
             RimToSumpHeight = filer.ReadDouble("rimToSump");
             height = filer.Has("height") ? filer.ReadDouble("height") : (double?)null;
             DiameterOrWidth = filer.ReadDouble("diameter");
+            Length = filer.ReadDouble("length");
             inner = filer.Has("innerDiameter") ? filer.ReadDouble("innerDiameter") : (double?)null;
             FloorThickness = filer.ReadDouble("floorThickness");
             SumpDepth = filer.ReadDouble("sumpDepth");

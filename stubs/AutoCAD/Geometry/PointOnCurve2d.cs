@@ -1,0 +1,15 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.Geometry.PointOnCurve2d (see stubs/AutoCAD): a point of a 2D curve and its parameter.
+namespace Autodesk.AutoCAD.Geometry
+{
+    public class PointOnCurve2d
+    {
+        internal PointOnCurve2d(Point2d point, double parameter)
+        {
+            Point = point;
+            Parameter = parameter;
+        }
+
+        public Point2d Point { get; }
+        public double Parameter { get; }
+    }
+}
