@@ -1,0 +1,71 @@
+using System;
+using System.IO;
+using System.Linq;
+using Xunit;
+
+namespace StructureInsertionRotation.Tests
+{
+    /// <summary>Runs try.scr on base.xml in the host once (018's rule placing a structure on each kind of base object),
+    /// and the last placement again in a metric copy of the drawing; checks the structures listed.</summary>
+    public class PlacementTests
+    {
+        private static readonly Host.Session Session = new Host.Session();
+        private static string Folder => AppDomain.CurrentDomain.BaseDirectory;
+
+        private static readonly Lazy<string> Printed = new Lazy<string>(() =>
+        {
+            Session.Open(Path.Combine(Folder, "base.xml"));
+            return Session.Run(File.ReadAllLines(Path.Combine(Folder, "try.scr")));
+        });
+
+        private static readonly Lazy<string> PrintedInMeters = new Lazy<string>(() =>
+        {
+            string metric = Path.Combine(Path.GetTempPath(), "base-meters-" + Guid.NewGuid().ToString("N") + ".xml");
+            File.WriteAllText(metric, File.ReadAllText(Path.Combine(Folder, "base.xml")).Replace("INSUNITS=\"2\"", "INSUNITS=\"6\""));
+            Session.Open(metric);
+            return Session.Run("APPLYRULES", "64", "", "10,30.1,100.2", "10,20", "LIST", "64", "");
+        });
+
+        private static string Listed(string printed, string name) => printed.Split('\n').Single(l => l.Contains(" name=" + name + " "));
+
+        [Fact]
+        public void OnAnAlignment_OffsetsToTheSidePointsSideAtThePickedStationAndTurnsWhereTheGroundRises()
+        {
+            // stations start at 1000: the point ahead is found by its distance along the alignment
+            Assert.Contains(" location=50,-2,101 rotation=3.1415926535897931 ", Listed(Printed.Value, "OnAlignment"));
+        }
+
+        [Fact]
+        public void OnA3dPolyline_OffsetsSquareToTheSegmentTowardTheSidePoint()
+        {
+            Assert.Contains(" location=40,32,100.79999999999998 rotation=3.1415926535897931 ", Listed(Printed.Value, "OnPolyline"));
+        }
+
+        [Fact]
+        public void OnAFeatureLine_UsesHalfTheBoxLengthOnItsBaseCurve()
+        {
+            Assert.Contains(" location=40,62.5,100.8 rotation=3.1415926535897931 ", Listed(Printed.Value, "OnFeatureLine"));
+        }
+
+        [Fact]
+        public void OnACorridor_UsesTheFeatureLineSegmentAtThePick()
+        {
+            Assert.Contains(" location=-3.6738190614671318E-16,-2,100 rotation=3.1415926535897931 ", Listed(Printed.Value, "OnCorridor"));
+        }
+
+        [Fact]
+        public void WithoutASurface_WarnsInTheEventViewerAndLeavesTheStructure()
+        {
+            Assert.Contains("\n[Event Viewer] Warning PipeNetworkRule.StructureInsertionRotation: No surface for the elevation calculation defined!", Printed.Value);
+            Assert.Contains(" location=50,0,0 rotation=0 ", Listed(Printed.Value, "NoSurface"));
+        }
+
+        [Fact]
+        public void InOff_IsTakenInItsUnitsAndConvertedToTheDrawingUnits()
+        {
+            Assert.Contains(" location=10,28,100.2 ", Listed(Printed.Value, "WithInOff"));
+            // 2 feet in a metric drawing: 0.6096
+            Assert.Contains(" location=10,29.3904,", Listed(PrintedInMeters.Value, "WithInOff"));
+        }
+    }
+}
