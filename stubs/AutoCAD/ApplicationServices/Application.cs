@@ -10,6 +10,19 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         /// <summary>AutoCAD's COM application object (see Interop.AcadApplication).</summary>
         public static object AcadApplication { get; } = new Interop.AcadApplication();
+        public static event System.EventHandler Idle
+        {
+            add => Core.Application.Idle += value;
+            remove => Core.Application.Idle -= value;
+        }
+
+        public static event System.EventHandler BeginQuit
+        {
+            add => Core.Application.BeginQuit += value;
+            remove => Core.Application.BeginQuit -= value;
+        }
+
+        public static Windows.StatusBar StatusBar => Core.Application.StatusBar;
 
         public static object GetSystemVariable(string name) => Core.Application.GetSystemVariable(name);
 

@@ -16,7 +16,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public Database Database { get; }
         public Editor Editor { get; }
-        public TransactionManager TransactionManager => Database.TransactionManager;
+        public TransactionManager TransactionManager => (TransactionManager)Database.TransactionManager;
         public bool IsReadOnly => false;
         public Hashtable UserData { get; } = new Hashtable();
 
@@ -27,6 +27,19 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public event CommandEventHandler CommandEnded;
         public event CommandEventHandler CommandFailed;
         public event CommandEventHandler CommandCancelled;
+
+        /// <summary>Raised before the document closes; a handler may veto the close, which then raises CloseAborted.</summary>
+        public event DocumentBeginCloseEventHandler BeginDocumentClose;
+        public event System.EventHandler CloseAborted;
+
+        /// <summary>Whether the close may go ahead (no handler vetoed it).</summary>
+        internal bool OnBeginClose()
+        {
+            var args = new DocumentBeginCloseEventArgs();
+            BeginDocumentClose?.Invoke(this, args);
+            if (args.Vetoed) CloseAborted?.Invoke(this, System.EventArgs.Empty);
+            return !args.Vetoed;
+        }
 
         public DocumentLock LockDocument() => new DocumentLock();
 

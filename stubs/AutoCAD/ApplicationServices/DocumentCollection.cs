@@ -14,13 +14,20 @@ namespace Autodesk.AutoCAD.ApplicationServices
         internal DocumentCollection() { }
 
         public Document MdiActiveDocument { get; set; }
+
+        /// <summary>The document that has the focus: the active one.</summary>
+        public Document CurrentDocument => MdiActiveDocument;
         public int Count => documents.Count;
 
         public event DocumentCollectionEventHandler DocumentCreated;
         public event DocumentCollectionEventHandler DocumentActivated;
         public event DocumentCollectionEventHandler DocumentToBeDestroyed;
+        public event DocumentCollectionEventHandler DocumentToBeDeactivated;
 
         public IEnumerator GetEnumerator() => documents.GetEnumerator();
+
+        /// <summary>The open document whose database this is, or null.</summary>
+        public Document GetDocument(Database database) => documents.Find(d => d.Database == database);
 
         /// <summary>A new drawing (the template is not read: the stand-in's default drawing is used).</summary>
         internal Document New()
@@ -37,6 +44,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         internal void Close(Document document)
         {
+            if (!document.OnBeginClose()) return;
             DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(document));
             documents.Remove(document);
             if (MdiActiveDocument == document) Activate(documents.Count == 0 ? null : documents[documents.Count - 1]);
@@ -45,13 +53,30 @@ namespace Autodesk.AutoCAD.ApplicationServices
         private Document Added(Document document)
         {
             documents.Add(document);
-            DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(document));
+            // the new drawing is current (active, working database) while DocumentCreated runs, then activation is told
+            MdiActiveDocument = document;
+            HostApplicationServices.WorkingDatabase = document.Database;
+            // a handler that throws is reported and the others still run, as AutoCAD's unhandled-exception box lets the
+            // session go on
+            foreach (DocumentCollectionEventHandler handler in DocumentCreated?.GetInvocationList() ?? new System.Delegate[0])
+            {
+                try
+                {
+                    handler(this, new DocumentCollectionEventArgs(document));
+                }
+                catch (System.Exception e)
+                {
+                    StandIn.CommandLine.Write("\n[Unhandled exception in a DocumentCreated handler] " + e.GetType().Name + ": " + e.Message);
+                }
+            }
             Activate(document);
             return document;
         }
 
         private void Activate(Document document)
         {
+            if (MdiActiveDocument != null && MdiActiveDocument != document)
+                DocumentToBeDeactivated?.Invoke(this, new DocumentCollectionEventArgs(MdiActiveDocument));
             MdiActiveDocument = document;
             HostApplicationServices.WorkingDatabase = document?.Database;
             if (document != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(document));

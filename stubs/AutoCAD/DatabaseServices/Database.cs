@@ -23,7 +23,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Database(bool buildDefaultDrawing, bool noDocument)
         {
-            TransactionManager = new TransactionManager(this);
+            TransactionManager = new ApplicationServices.TransactionManager(this);
             if (buildDefaultDrawing) AddDefaults();
         }
 
@@ -38,6 +38,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
+        /// <summary>The layout dictionary (ACAD_LAYOUT in the named-objects dictionary, made when first asked for).</summary>
+        public ObjectId LayoutDictionaryId => NamedDictionary("ACAD_LAYOUT");
+
         /// <summary>The ACAD_GROUP dictionary of the named objects (made when first asked for).</summary>
         public ObjectId GroupDictionaryId => NamedDictionary("ACAD_GROUP");
 
@@ -48,6 +51,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             var named = (DBDictionary)NamedObjectsDictionaryId.Target;
             return named.Contains(key) ? named.GetAt(key) : named.SetAt(key, new DBDictionary());
+        }
+
+        /// <summary>The drawing's geographic location (ACAD_GEOGRAPHICDATA in the named objects); eNotInDatabase when it has none.</summary>
+        public ObjectId GeoDataObject
+        {
+            get
+            {
+                var named = (DBDictionary)NamedObjectsDictionaryId.Target;
+                return named.Contains("ACAD_GEOGRAPHICDATA") ? named.GetAt("ACAD_GEOGRAPHICDATA")
+                    : throw new Runtime.Exception(ErrorStatus.NotInDatabase, "the drawing has no geographic location");
+            }
         }
 
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
@@ -64,7 +78,46 @@ namespace Autodesk.AutoCAD.DatabaseServices
             set => Variables["INSUNITS"] = (short)value;
         }
 
+        public short Pdmode
+        {
+            get => Variables.TryGetValue("PDMODE", out object v) ? Convert.ToInt16(v, System.Globalization.CultureInfo.InvariantCulture) : (short)0;
+            set => Variables["PDMODE"] = value;
+        }
+
+        public double Pdsize
+        {
+            get => Variables.TryGetValue("PDSIZE", out object v) ? Convert.ToDouble(v, System.Globalization.CultureInfo.InvariantCulture) : 0;
+            set => Variables["PDSIZE"] = value;
+        }
+
         public Handle Handseed => new Handle(handSeed);
+
+        /// <summary>The file properties, kept as header variables (TITLE, AUTHOR, ...; saved with the drawing).</summary>
+        public DatabaseSummaryInfo SummaryInfo
+        {
+            get => new DatabaseSummaryInfoBuilder
+            {
+                Title = Summary("TITLE"), Author = Summary("AUTHOR"), Comments = Summary("COMMENTS"), Subject = Summary("SUBJECT"),
+                Keywords = Summary("KEYWORDS"), HyperlinkBase = Summary("HYPERLINKBASE"), LastSavedBy = Summary("LASTSAVEDBY"),
+                RevisionNumber = Summary("REVISIONNUMBER")
+            }.ToDatabaseSummaryInfo();
+            set
+            {
+                Variables["TITLE"] = value.Title ?? "";
+                Variables["AUTHOR"] = value.Author ?? "";
+                Variables["COMMENTS"] = value.Comments ?? "";
+                Variables["SUBJECT"] = value.Subject ?? "";
+                Variables["KEYWORDS"] = value.Keywords ?? "";
+                Variables["HYPERLINKBASE"] = value.HyperlinkBase ?? "";
+                Variables["LASTSAVEDBY"] = value.LastSavedBy ?? "";
+                Variables["REVISIONNUMBER"] = value.RevisionNumber ?? "";
+            }
+        }
+
+        private string Summary(string name) => Variables.TryGetValue(name, out object value) ? value as string ?? "" : "";
+
+        /// <summary>The stand-in reads the whole file at once, so the input is always closed.</summary>
+        public void CloseInput(bool closeFile) { }
 
         public ObjectId GetObjectId(bool createIfNotFound, Handle objHandle, int identifier)
         {
@@ -85,22 +138,37 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Objects.Clear();
             handSeed = 1;
             BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = ViewTableId = NamedObjectsDictionaryId = ObjectId.Null;
-            DrawingFile.Read(this, fileName);
+            try
+            {
+                DrawingFile.Read(this, fileName);
+            }
+            catch (System.Xml.XmlException e)
+            {
+                throw new Runtime.Exception(ErrorStatus.BadDwgHeader, fileName + ": " + e.Message);
+            }
             Filename = Path.GetFullPath(fileName);
         }
 
         public void ReadDwgFile(string fileName, FileOpenMode mode, bool allowCPConversion, string password) =>
             ReadDwgFile(fileName, FileShare.Read, allowCPConversion, password);
 
+        /// <summary>Raised when an object is added to the database.</summary>
+        public event ObjectEventHandler ObjectAppended;
+
+        /// <summary>Raised before the database is written to a file.</summary>
+        public event DatabaseIOEventHandler BeginSave;
+
         public void SaveAs(string fileName, DwgVersion version)
         {
+            BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
             DrawingFile.Write(this, fileName);
             Filename = Path.GetFullPath(fileName);
         }
 
         /// <summary>
-        /// Copies the block definitions (with their entities) of another drawing into the block table of this one;
-        /// a name already here is kept as it is with Ignore, replaced with Replace.
+        /// Copies the block definitions (with their entities, the blocks these insert and the layers they use) of another
+        /// drawing into the block table of this one; a name already here is kept as it is with Ignore; with Replace its
+        /// entities are swapped, so the references to it show the new ones.
         /// </summary>
         public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
         {
@@ -109,20 +177,52 @@ namespace Autodesk.AutoCAD.DatabaseServices
             {
                 if (!(sourceId.Target is BlockTableRecord source))
                     throw new Runtime.Exception(ErrorStatus.NotApplicable, "the stand-in clones block definitions only");
-                if (blocks.Has(source.Name))
-                {
-                    if (cloning != DuplicateRecordCloning.Replace)
-                    {
-                        mapping.Add(new IdPair(sourceId, blocks[source.Name], false));
-                        continue;
-                    }
-                    blocks[source.Name].Target.Erase();
-                }
-                var copy = new BlockTableRecord { Name = source.Name, Origin = source.Origin, Comments = source.Comments };
-                blocks.Add(copy);
-                foreach (ObjectId entityId in source) copy.AppendEntity((Entity)entityId.Target.Clone());
-                mapping.Add(new IdPair(sourceId, copy.ObjectId, true));
+                CloneBlock(source, blocks, mapping, cloning);
             }
+        }
+
+        private ObjectId CloneBlock(BlockTableRecord source, BlockTable blocks, IdMapping mapping, DuplicateRecordCloning cloning)
+        {
+            foreach (IdPair done in mapping)
+                if (done.Key == source.ObjectId) return done.Value;
+            BlockTableRecord copy;
+            if (blocks.Has(source.Name))
+            {
+                copy = (BlockTableRecord)blocks[source.Name].Target;
+                mapping.Add(new IdPair(source.ObjectId, copy.ObjectId, cloning == DuplicateRecordCloning.Replace));
+                if (cloning != DuplicateRecordCloning.Replace) return copy.ObjectId;
+                foreach (ObjectId old in copy) old.Target.Erase();
+            }
+            else
+            {
+                copy = new BlockTableRecord { Name = source.Name };
+                blocks.Add(copy);
+                mapping.Add(new IdPair(source.ObjectId, copy.ObjectId, true));
+            }
+            copy.Origin = source.Origin;
+            copy.Comments = source.Comments;
+            copy.Annotative = source.Annotative;
+            copy.BlockScaling = source.BlockScaling;
+            var layers = (LayerTable)LayerTableId.Target;
+            foreach (ObjectId entityId in source)
+            {
+                var entity = (Entity)entityId.Target;
+                var clone = (Entity)entity.Clone();
+                if (entity is BlockReference nested)
+                    ((BlockReference)clone).BlockTableRecord = CloneBlock((BlockTableRecord)nested.BlockTableRecord.Target, blocks, mapping, cloning);
+                if (!layers.Has(clone.Layer)) layers.Add(new LayerTableRecord { Name = clone.Layer, Color = ((LayerTableRecord)entity.LayerId.Target).Color });
+                copy.AppendEntity(clone);
+            }
+            return copy.ObjectId;
+        }
+
+        /// <summary>A new block definition of that name holding copies of the other drawing's model-space entities.</summary>
+        public ObjectId Insert(string blockName, Database dataBase, bool preserveSourceDatabase)
+        {
+            var block = new BlockTableRecord { Name = blockName };
+            Table<BlockTable>(BlockTableId).Add(block);
+            foreach (ObjectId entityId in (BlockTableRecord)dataBase.CurrentSpaceId.Target) block.AppendEntity((Entity)entityId.Target.Clone());
+            return block.ObjectId;
         }
 
         internal T Table<T>(ObjectId id) where T : DBObject => (T)id.Target;
@@ -142,6 +242,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             TransactionManager.TopTransaction?.Created(obj);
             foreach (KeyValuePair<string, DBObject> owned in obj.Owned())
                 if (owned.Value.Database == null) AddObject(owned.Value, obj);
+            ObjectAppended?.Invoke(this, new ObjectEventArgs(obj));
             return obj.ObjectId;
         }
 

@@ -33,7 +33,7 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public void UpdateScreen() { }
 
-        /// <summary>Raised while the cursor moves in a point prompt; the stand-in has no cursor and never raises it.</summary>
+        /// <summary>Raised while the cursor moves in a point prompt; the stand-in has no cursor: it raises it on each point answered.</summary>
         public event PointMonitorEventHandler PointMonitor;
 
         private ViewTableRecord currentView = new ViewTableRecord();
@@ -88,10 +88,23 @@ namespace Autodesk.AutoCAD.EditorInput
                     return options.Keywords.Default != null
                         ? new PromptPointResult(PromptStatus.Keyword, options.Keywords.Default, Point3d.Origin)
                         : new PromptPointResult(PromptStatus.None, null, Point3d.Origin);
-                if (TryPoint(answer, out Point3d point)) return new PromptPointResult(PromptStatus.OK, null, point);
+                if (TryPoint(answer, out Point3d point))
+                {
+                    Monitor(point);
+                    return new PromptPointResult(PromptStatus.OK, null, point);
+                }
                 if (IsKeyword(options, answer, out Keyword k)) return new PromptPointResult(PromptStatus.Keyword, k.GlobalName, Point3d.Origin);
                 CommandLine.Write("\nPoint or option keyword required.");
             }
+        }
+
+        /// <summary>Raises PointMonitor for the point and prints the tool tip the handlers add (the stand-in's screen).</summary>
+        private void Monitor(Point3d point)
+        {
+            if (PointMonitor == null) return;
+            var e = new PointMonitorEventArgs(new InputPointContext(point, point, null));
+            PointMonitor(this, e);
+            if (e.ToolTip.Length > 0) CommandLine.Write("\n[tool tip] " + e.ToolTip);
         }
 
         internal static bool TryPoint(string text, out Point3d point)
@@ -242,6 +255,7 @@ namespace Autodesk.AutoCAD.EditorInput
                 else CommandLine.Write("\nNothing selected.");
                 if (options.SingleOnly && chosen.Count > 0) break;
             }
+            if (options.RejectObjectsOnLockedLayers) chosen.RemoveAll(e => e.LayerId.Target is LayerTableRecord layer && layer.IsLocked);
             return Selected(chosen.Distinct().Where(e => filter == null || filter.Matches(e)));
         }
 

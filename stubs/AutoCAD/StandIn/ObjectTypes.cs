@@ -24,8 +24,22 @@ namespace StandIn
             scanned = assemblies.Length;
             known = assemblies
                 .SelectMany(a => { try { return a.GetExportedTypes(); } catch { return new Type[0]; } })
-                .Where(t => typeof(DBObject).IsAssignableFrom(t) && !t.IsAbstract).ToList();
+                .Where(IsKind).ToList();
             return known;
+        }
+
+        /// <summary>A drawing kind: a DBObject class that can be made; a type that can't be loaded (one naming WPF types under
+        /// Mono) is none.</summary>
+        private static bool IsKind(Type t)
+        {
+            try
+            {
+                return typeof(DBObject).IsAssignableFrom(t) && !t.IsAbstract;
+            }
+            catch (Exception)
+            {
+                return false;
+            }
         }
 
         public static string ElementName(Type type) =>

@@ -30,6 +30,16 @@ namespace Autodesk.Civil.DatabaseServices
         public double Length => Pieces().Sum(p => p[3]);
         public double EndingStation => StartingStation + Length;
 
+        /// <summary>The station as text, hundreds before the '+' (1050.5 gives "10+50.50"); the stand-in's alignments hold
+        /// no station equations, so the station is the distance along from StartingStation.</summary>
+        public string GetStationStringWithEquations(double rawStation)
+        {
+            double rounded = Math.Round(Math.Abs(rawStation), 2);
+            double hundreds = Math.Floor(rounded / 100);
+            return (rawStation < 0 ? "-" : "") + hundreds.ToString("0", CultureInfo.InvariantCulture) + "+" +
+                   (rounded - hundreds * 100).ToString("00.00", CultureInfo.InvariantCulture);
+        }
+
         /// <summary>Each tangent or curve: start point, start heading (radians), length, and signed curvature (1/radius,
         /// positive turning left).</summary>
         private List<double[]> Pieces()
@@ -135,24 +145,29 @@ namespace Autodesk.Civil.DatabaseServices
             if (!found) throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.InvalidInput, "point " + easting + "," + northing + " is beyond alignment " + Name);
         }
 
+        /// <summary>The sample line groups on this alignment.</summary>
+        public ObjectIdCollection GetSampleLineGroupIds() =>
+            new ObjectIdCollection(Refs.ModelSpace<SampleLineGroup>(Database).Where(g => g.AlignmentId == ObjectId).Select(g => g.ObjectId).ToArray());
+
         public void StationOffset(double easting, double northing, double tolerance, ref double station, ref double offset) =>
             StationOffset(easting, northing, ref station, ref offset);
+
+        /// <summary>A polyline of the alignment's path added to the drawing's current space; its id.</summary>
+        public ObjectId GetPolyline()
+        {
+            Polyline pline = ToPolyline();
+            pline.Layer = Layer;
+            return ((BlockTableRecord)Database.CurrentSpaceId.GetObject(OpenMode.ForWrite)).AppendEntity(pline);
+        }
+
+        /// <summary>The plane of the plan alignment (z 0).</summary>
+        public Plane GetPlane() => new Plane(Point3d.Origin, Vector3d.ZAxis);
 
         /// <summary>The path as a polyline, not in the drawing.</summary>
         public Curve BaseCurve => ToPolyline();
 
         /// <summary>The curve measures (GetPointAtDist, GetDistAtPoint, ...) run along the path.</summary>
         protected override Curve PathCurve => ToPolyline();
-
-        /// <summary>A station as "12+34.50" (hundreds, then the rest to two places); the stand-in's alignments have no
-        /// station equations.</summary>
-        public string GetStationStringWithEquations(double station)
-        {
-            double rounded = Math.Round(station, 2);
-            double hundreds = Math.Floor(Math.Abs(rounded) / 100);
-            return (rounded < 0 ? "-" : "") + hundreds.ToString(CultureInfo.InvariantCulture) + "+" +
-                (Math.Abs(rounded) - hundreds * 100).ToString("00.00", CultureInfo.InvariantCulture);
-        }
 
         /// <summary>The same path as a polyline (tangents and arcs), for crossings with other curves.</summary>
         internal Polyline ToPolyline()

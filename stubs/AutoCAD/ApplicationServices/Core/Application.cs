@@ -12,10 +12,26 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             ["CMDECHO"] = (short)1,
             ["FILEDIA"] = (short)1,
+            ["CANNOSCALE"] = "1:1",
+            ["ANNOAUTOSCALE"] = (short)-4,
+            ["ANNOALLVISIBLE"] = (short)0,
             ["COLORTHEME"] = (short)1
         };
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
+
+        /// <summary>Raised when the command line waits for the next command (after each command of a script).</summary>
+        public static event EventHandler Idle;
+
+        /// <summary>Raised when the session ends.</summary>
+        public static event EventHandler BeginQuit;
+
+        internal static void OnIdle() => Idle?.Invoke(null, EventArgs.Empty);
+
+        internal static void OnBeginQuit() => BeginQuit?.Invoke(null, EventArgs.Empty);
+
+        /// <summary>The status bar of the application window: its tray items.</summary>
+        public static Windows.StatusBar StatusBar { get; } = new Windows.StatusBar();
 
         public static event SystemVariableChangedEventHandler SystemVariableChanged;
 
@@ -24,6 +40,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
 
         public static object GetSystemVariable(string name)
         {
+            // DWGTITLED: 1 once the active drawing has a file of its own
+            if (string.Equals(name, "DWGTITLED", StringComparison.OrdinalIgnoreCase) && DocumentManager.MdiActiveDocument != null)
+                return (short)(System.IO.Path.IsPathRooted(DocumentManager.MdiActiveDocument.Name) ? 1 : 0);
             Dictionary<string, object> variables = Owner(name);
             if (variables == null) throw new Runtime.Exception(ErrorStatus.InvalidInput, "unknown system variable " + name);
             return variables[name];
@@ -44,6 +63,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             if (drawing != null && drawing.ContainsKey(name)) return drawing;
             return sessionVariables.ContainsKey(name) ? sessionVariables : null;
         }
+
+        public static void UpdateScreen() { }
 
         /// <summary>AutoCAD's alert box; the stand-in prints it on the command line so that a script never waits on it.</summary>
         public static void ShowAlertDialog(string message) => StandIn.CommandLine.Write("\n[Alert] " + message);
