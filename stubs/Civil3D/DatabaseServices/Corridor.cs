@@ -190,7 +190,8 @@ namespace Autodesk.Civil.DatabaseServices
         private static double Attr(XElement e, string name) =>
             e.Attribute(name) == null ? 0 : double.Parse((string)e.Attribute(name), CultureInfo.InvariantCulture);
 
-        private static object Create(XElement e)
+        /// <summary>An instance of the element's class (attribute class) from its DLL (attribute dll; also the networks' rules).</summary>
+        internal static object Create(XElement e)
         {
             string dll = (string)e.Attribute("dll");
             System.Reflection.Assembly assembly = System.Reflection.Assembly.LoadFrom(Path.IsPathRooted(dll) ? dll : Path.Combine(RepositoryRoot(), dll));

@@ -13,7 +13,6 @@
 using System;
 using System.Collections.Generic;
 using System.Globalization;
-using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Xml.Linq;
@@ -86,7 +85,7 @@ namespace Autodesk.Civil.DatabaseServices
                 bool isStructure = part is Structure;
                 state.CurrentStructureId = isStructure ? id : ObjectId.Null;
                 state.CurrentPipeId = isStructure ? ObjectId.Null : id;
-                var active = rules.Where(r => (string)r.Attribute("domain") == (isStructure ? "Structure" : "Pipe")).Select(r => new { r, rule = Create(r) }).ToList();
+                var active = rules.Where(r => (string)r.Attribute("domain") == (isStructure ? "Structure" : "Pipe")).Select(r => new { r, rule = Corridor.Create(r) }).ToList();
                 foreach (string entryPoint in new[] { "ApplyRule", "ValidateRule" })
                 {
                     if (entryPoint == "ApplyRule" && !state.IsInLayoutMode) continue;
@@ -113,18 +112,6 @@ namespace Autodesk.Civil.DatabaseServices
                     string.Join("; ", part.RuleResults.Select(r => r[1] + (r[0] == "value" ? " = " : " error: ") + r[2]))));
             }
             return report;
-        }
-
-        private static object Create(XElement rule)
-        {
-            string dll = (string)rule.Attribute("dll");
-            if (!Path.IsPathRooted(dll))
-            {
-                var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
-                while (dir != null && !File.Exists(Path.Combine(dir.FullName, "All.slnx"))) dir = dir.Parent;
-                dll = Path.Combine(dir?.FullName ?? Directory.GetCurrentDirectory(), dll);
-            }
-            return Activator.CreateInstance(System.Reflection.Assembly.LoadFrom(dll).GetType((string)rule.Attribute("class"), true), true);
         }
 
         private static void Call(object rule, string entryPoint, PipeNetworkState state) =>
