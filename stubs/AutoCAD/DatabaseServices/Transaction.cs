@@ -40,6 +40,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (add && obj.Database != null && !created.Contains(obj)) created.Add(obj);
         }
 
+        /// <summary>Whether the object differs from when this transaction first opened it (created under it: true).</summary>
+        internal bool Modified(DBObject obj) => opened.TryGetValue(obj, out Snapshot snapshot) ? snapshot.Changed(obj) : created.Contains(obj);
+
         internal void Created(DBObject obj)
         {
             if (!created.Contains(obj)) created.Add(obj);

@@ -1,5 +1,5 @@
 // Stand-in for Civil 3D's Autodesk.Civil.DatabaseServices.Baseline (see stubs/Civil3D): a corridor's baseline (its
-// alignment and profile) and its regions; the stand-in's corridor has one of each (see Corridor).
+// alignment and profile), its regions and feature lines; the stand-in's corridor has one of each (see Corridor).
 using System.Collections.Generic;
 using Autodesk.AutoCAD.DatabaseServices;
 
@@ -20,5 +20,6 @@ namespace Autodesk.Civil.DatabaseServices
         public ObjectId CorridorId => corridor.ObjectId;
         public CorridorBaselineType BaselineType => CorridorBaselineType.Main;
         public List<BaselineRegion> BaselineRegions { get; }
+        public Autodesk.Civil.Roadway.DatabaseServices.BaselineFeatureLines MainBaselineFeatureLines => corridor.FeatureLines();
     }
 }

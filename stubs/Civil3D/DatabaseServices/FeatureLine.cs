@@ -1,6 +1,6 @@
 // Stand-in for Civil 3D's Autodesk.Civil.DatabaseServices.FeatureLine (see stubs/Civil3D): a 3D line through its points. In
 // the drawing file:
-//   <FeatureLine name="Toe" style="Standard" points="0,20,100 50,22,101 100,20,102" />
+//   <FeatureLine name="Toe" style="Standard" points="0,20,100 50,22,101 100,20,102" />   (baseCurve="2B": see Land.FeatureLine)
 using System.Collections.Generic;
 using System.Linq;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -9,7 +9,7 @@ using StandIn;
 
 namespace Autodesk.Civil.DatabaseServices
 {
-    public class FeatureLine : Entity
+    public class FeatureLine : Autodesk.Civil.Land.DatabaseServices.FeatureLine
     {
         private List<Point3d> points = new List<Point3d>();
 

@@ -5,6 +5,8 @@ namespace Autodesk.Civil.DatabaseServices.Styles
     {
         public LabelStylesRoot LabelStyles { get; } = new LabelStylesRoot();
 
+        /// <summary>The working drawing's parts lists by name.</summary>
+        public PartsListCollection PartsListSet { get; } = new PartsListCollection();
         public SampleLineStyleCollection SampleLineStyles { get; } = new SampleLineStyleCollection();
 
         public SectionStyleCollection SectionStyles { get; } = new SectionStyleCollection();
