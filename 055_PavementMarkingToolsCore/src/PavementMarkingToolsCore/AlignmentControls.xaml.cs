@@ -5,7 +5,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using Autodesk.AutoCAD.DatabaseServices;
-using PavementMarkingToolsCore.Common;
+using Common;
 using PavementMarkingToolsCore.Drawing;
 using Curve = Autodesk.AutoCAD.DatabaseServices.Curve;
 
@@ -84,7 +84,7 @@ namespace PavementMarkingToolsCore
             Autodesk.Civil.DatabaseServices.Alignment align = this.Alignment;
             // The current alignment is replaced only when the lookup by name succeeds; otherwise
             // the previous one is kept.
-            if (PavementMarkingToolsCore.Common.AlignmentUtility.SetCurrentAlignmentFromName(this.AlignmentCombo.SelectedValue.ToString(), ref align))
+            if (Common.AlignmentUtility.SetCurrentAlignmentFromName(this.AlignmentCombo.SelectedValue.ToString(), ref align))
                 this.Alignment = align;
         }
 

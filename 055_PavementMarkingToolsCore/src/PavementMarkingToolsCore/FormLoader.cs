@@ -3,7 +3,7 @@ using System.Text;
 using System.Windows;
 using System.Windows.Forms.Integration;
 using Autodesk.AutoCAD.Windows;
-using PavementMarkingToolsCore.Common;
+using Common;
 using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 using Autodesk.AutoCAD.ApplicationServices;
 using Renvoto.Logging;
@@ -22,7 +22,7 @@ namespace PavementMarkingToolsCore
         private static Guid CreateDeterministicGuid(Guid namespaceId, string value)
         {
             string payload = $"{namespaceId:N}:{value ?? string.Empty}";
-            byte[] hash = System.Security.Cryptography.SHA256.HashData(Encoding.UTF8.GetBytes(payload));
+            byte[] hash = System.Security.Cryptography.SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(payload));
 
             Span<byte> rawGuid = stackalloc byte[16];
             hash.AsSpan(0, 16).CopyTo(rawGuid);
@@ -33,7 +33,7 @@ namespace PavementMarkingToolsCore
             // Sets the RFC 4122 variant bits (10xx) in byte 8.
             rawGuid[8] = (byte)((rawGuid[8] & 0x3F) | 0x80);
 
-            return new Guid(rawGuid);
+            return new Guid(rawGuid.ToArray());
         }
         public static PaletteSet paletteset = null;
         public static mainuserform mainUC = null;

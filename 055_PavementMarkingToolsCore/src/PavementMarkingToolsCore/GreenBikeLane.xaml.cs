@@ -4,7 +4,7 @@ using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Runtime;
 using Autodesk.Civil.DatabaseServices;
-using PavementMarkingToolsCore.Common;
+using Common;
 using PavementMarkingToolsCore.Drawing;
 using PavementMarkingToolsCore.Utilities;
 using System;
@@ -107,7 +107,7 @@ namespace PavementMarkingToolsCore
         /// <param name="value">The value to be assigned.</param>
         /// <param name="propertyName">The name of the property that is being set.</param>
 
-        private bool SetProperty<T>(ref T storage, T value, [System.Runtime.CompilerServices.CallerMemberName] string propertyName = "") => PavementMarkingToolsCore.Common.ObservableObjectUtility.SetProperty(ref storage, value, NotifyPropertyChanged, propertyName);
+        private bool SetProperty<T>(ref T storage, T value, [System.Runtime.CompilerServices.CallerMemberName] string propertyName = "") => Common.ObservableObjectUtility.SetProperty(ref storage, value, NotifyPropertyChanged, propertyName);
 
         /// <summary>
         /// Builds the type label shown in the Element field. Null gives an empty label, and a curve

@@ -117,7 +117,7 @@ namespace PavementMarkingToolsCore
                 GreenBikeLaneHelpers.SendToBack(band, btr, tr);
 
                 // add a default solid hatch inside for the solid preset
-                GreenBikeLaneHelpers.AddSolidHatch(band, skipIndex: 3, btr: btr, tr: tr, owner: owner);
+                GreenBikeLaneHelpers.AddSolidHatch(band, colorIndex: 3, btr: btr, tr: tr, owner: owner);
 
                 // group the band together with the last entity in the space
                 List<ObjectId> created = new List<ObjectId> { band.ObjectId };
@@ -203,7 +203,7 @@ namespace PavementMarkingToolsCore
                 tr.AddNewlyCreatedDBObject(mstBand, true);
                 GreenBikeLaneHelpers.SendToBack(mstBand, btr, tr);
                 // add a default solid hatch inside for the skip preset
-                GreenBikeLaneHelpers.AddSolidHatch(mstBand, skipIndex: 3, btr: btr, tr: tr, owner: owner);
+                GreenBikeLaneHelpers.AddSolidHatch(mstBand, colorIndex: 3, btr: btr, tr: tr, owner: owner);
                 // capture the mst band id
                 createdIds.Add(mstBand.ObjectId);
                 // Takes the last id in the current space, which is whatever was appended after the

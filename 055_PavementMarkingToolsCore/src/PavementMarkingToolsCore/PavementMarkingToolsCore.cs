@@ -20,6 +20,7 @@ using Autodesk.AutoCAD.EditorInput;
 
 using Common;
 using Common.AECObjects;
+using PayItem = Common.PayItem;
 using PavementMarkingToolsCore.Drawing;
 using static PavementMarkingToolsCore.FormLoader;
 using static PavementMarkingToolsCore.UIUtility;

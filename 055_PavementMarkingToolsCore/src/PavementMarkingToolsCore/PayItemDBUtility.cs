@@ -8,6 +8,7 @@ using Common.AECObjects;
                     using Microsoft.Win32;
 using System.Xml.Serialization;
 using System.Text.RegularExpressions;
+using OpenFileDialog = System.Windows.Forms.OpenFileDialog;
 
 namespace PavementMarkingToolsCore
 {

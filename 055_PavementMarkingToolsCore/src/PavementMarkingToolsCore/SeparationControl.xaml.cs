@@ -440,7 +440,7 @@ namespace PavementMarkingToolsCore
             }
 
             // Alignment is still null here when no alignments were found.
-            AlignmentHighlight.SetAlignmentHighlight(Alignment);
+            AlignmentHighlight.SetAlignmentHighlight(Alignment, true);
         }
 
         /// <summary>
@@ -494,7 +494,7 @@ namespace PavementMarkingToolsCore
 
                 var xdata = StripingUtilityDWG.GetStripeXData(per.ObjectId);
 
-                TypedValue[] xrecordVals = GreenBikeLaneHelpers.GetXrecordValues(per.ObjectId, "Diverge");
+                TypedValue[] xrecordVals = GreenBikeLaneHelpers.GetXrecordValues(per.ObjectId, "Separation");
 
 
                 // get the pay item description from the stripe data
@@ -579,7 +579,7 @@ namespace PavementMarkingToolsCore
             }
 
             Alignment = addedItem;
-            AlignmentHighlight.SetAlignmentHighlight(Alignment);
+            AlignmentHighlight.SetAlignmentHighlight(Alignment, true);
 
             // Persisting the name keeps the bound SelectedValue and the Alignment property in
             // step.
@@ -673,7 +673,7 @@ namespace PavementMarkingToolsCore
 
             // Update
             Alignment = selectedAlignment;
-            AlignmentHighlight.SetAlignmentHighlight(Alignment);
+            AlignmentHighlight.SetAlignmentHighlight(Alignment, true);
 
             // Refresh the combo for show and reselect newly added!
             isRefresh = true;
@@ -688,7 +688,7 @@ namespace PavementMarkingToolsCore
 
             isRefresh = true;
 
-            AlignmentHighlight.SetAlignmentHighlight(Alignment);
+            AlignmentHighlight.SetAlignmentHighlight(Alignment, true);
             // The existing collection is refilled rather than replaced, so the combo keeps the
             // same ItemsSource.
             AlignmentUtility.SetAlignmentNames(Alignments);

@@ -24,7 +24,7 @@ namespace PavementMarkingToolsCore
         /// with 00=4, stripe 01 on at 6 and stripe 02 on with all distances equal, the total is
         /// 4+6+4=14, and center gives (4+14)/2=9.
         /// </summary>
-        private static double InitialStripeSpacing(bool noInitialStripeSpacing)
+        internal static double InitialStripeSpacing(bool noInitialStripeSpacing)
         {
             if (noInitialStripeSpacing)
                 return 0;

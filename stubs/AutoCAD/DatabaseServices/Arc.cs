@@ -38,6 +38,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public double Length => TotalAngle * Radius;
 
+        /// <summary>The area between the arc and its chord.</summary>
+        public double Area => Radius * Radius / 2 * (TotalAngle - Math.Sin(TotalAngle));
+
         internal override IList<Segment> Segments() => new Segment[] { new ArcSegment(Center, Radius, StartAngle, TotalAngle) };
         internal override bool Extendable => true;
         internal override double ParamOf(int i, double t) => StartAngle + t * TotalAngle;

@@ -36,6 +36,27 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return entity.ObjectId;
         }
 
+        private DrawOrderTable drawOrder;
+
+        /// <summary>The table that orders the block's entities for drawing (made when first asked for).</summary>
+        public ObjectId DrawOrderTableId
+        {
+            get
+            {
+                drawOrder ??= new DrawOrderTable(this);
+                if (drawOrder.Database == null) Database.AddObject(drawOrder, this);
+                return drawOrder.ObjectId;
+            }
+        }
+
+        /// <summary>Puts the entities first (drawn below the others) or last, keeping their order.</summary>
+        internal void MoveEntities(ObjectIdCollection ids, bool toBottom)
+        {
+            var moved = entities.Where(e => ids.Contains(e.ObjectId)).ToList();
+            entities.RemoveAll(moved.Contains);
+            entities.InsertRange(toBottom ? 0 : entities.Count, moved);
+        }
+
         /// <summary>The block references (in any space or block) that insert this block.</summary>
         public ObjectIdCollection GetBlockReferenceIds(bool directOnly, bool forceValidity) =>
             new ObjectIdCollection(Database.Objects.Values.OfType<BlockReference>()

@@ -28,6 +28,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public TransactionManager TransactionManager { get; }
+
+        /// <summary>The drawing's identity, made when the database is.</summary>
+        public string FingerprintGuid { get; } = "{" + Guid.NewGuid().ToString().ToUpperInvariant() + "}";
+
+        /// <summary>The current annotation scale (1:1).</summary>
+        public AnnotationScale Cannoscale { get; } = new AnnotationScale { Name = "1:1", PaperUnits = 1, DrawingUnits = 1 };
+
+        /// <summary>The drawing's annotation scales: the stand-in holds the current one alone.</summary>
+        public ObjectContextManager ObjectContextManager => new ObjectContextManager(this);
+
+        /// <summary>The drawing's external references: the stand-in attaches none, so the graph holds the host drawing alone.</summary>
+        public XrefGraph GetHostDwgXrefGraph(bool includeGhosts) => new XrefGraph(new XrefGraphNode(System.IO.Path.GetFileNameWithoutExtension(Filename), this));
         public string Filename { get; internal set; } = "";
 
         public ObjectId BlockTableId { get; internal set; }

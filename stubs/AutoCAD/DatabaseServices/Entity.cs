@@ -17,6 +17,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string Layer { get; set; }
         public Color Color { get; set; } = Color.FromColorIndex(ColorMethod.ByLayer, 256);
         public string Linetype { get; set; } = "ByLayer";
+        public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
         public double LinetypeScale { get; set; } = 1;
         public bool Visible { get; set; } = true;
 

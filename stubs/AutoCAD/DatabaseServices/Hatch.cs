@@ -43,8 +43,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             var loop = new Loop { Type = loopType };
             foreach (ObjectId id in dbObjIds)
             {
-                if (!(id.Target is Curve curve)) throw new Runtime.Exception(ErrorStatus.InvalidInput, "a hatch boundary must be curves");
-                foreach (Segment s in curve.Segments())
+                if (!(id.Target is Curve || id.Target is Region)) throw new Runtime.Exception(ErrorStatus.InvalidInput, "a hatch boundary must be curves or a region");
+                foreach (Segment s in ((Entity)id.Target).Segments())
                 {
                     Elevation = s.PointAt(0).Z;
                     if (s is ArcSegment arc && Math.Abs(arc.Sweep) > Math.PI)

@@ -11,7 +11,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Target = target;
         }
 
-        internal DBObject Target { get; }
+
+
+        /// <summary>An id from a native object's number: the stand-in has no native objects, so the null id.</summary>
+        public ObjectId(IntPtr oldId) : this((DBObject)null) { }        internal DBObject Target { get; }
 
         public static ObjectId Null => default(ObjectId);
 

@@ -25,7 +25,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Polyline(int vertices) { }
 
         public double Elevation { get; set; }
-        public Vector3d Normal => Vector3d.ZAxis;
+        /// <summary>Polylines lie in planes parallel to XY here: a normal that is set is not kept.</summary>
+        public Vector3d Normal { get => Vector3d.ZAxis; set { } }
         public new bool Closed { get; set; }
         public int NumberOfVertices => vertices.Count;
 

@@ -193,8 +193,39 @@ namespace Autodesk.AutoCAD.EditorInput
                 Entity picked = Pick(answer, out Point3d at);
                 if (picked == null) CommandLine.Write("\nNothing selected.");
                 else if (!options.Allows(picked.GetType())) CommandLine.Write("\n" + options.RejectMessage.TrimStart('\n'));
-                else return new PromptEntityResult(PromptStatus.OK, null, picked.ObjectId, at);
+                else return EntityEnding(new PromptEntityResult(PromptStatus.OK, null, picked.ObjectId, at));
             }
+        }
+
+        /// <summary>Raised as an entity prompt ends; a handler may put another object in the result.</summary>
+        public event PromptForEntityEndingEventHandler PromptForEntityEnding;
+
+        private PromptEntityResult EntityEnding(PromptEntityResult result)
+        {
+            if (PromptForEntityEnding == null) return result;
+            var e = new PromptForEntityEndingEventArgs(result);
+            PromptForEntityEnding(this, e);
+            return e.Result;
+        }
+
+        /// <summary>The object under the pick point (the stand-in's drawings nest nothing under a pick, so it is the entity itself).</summary>
+        public PromptNestedEntityResult GetNestedEntity(PromptNestedEntityOptions options)
+        {
+            Entity picked = options.UseNonInteractivePickPoint ? Pick(Point3d.Format(options.NonInteractivePickPoint.X) + "," + Point3d.Format(options.NonInteractivePickPoint.Y), out _) : null;
+            return picked == null
+                ? new PromptNestedEntityResult(PromptStatus.Error, null, ObjectId.Null, Point3d.Origin)
+                : new PromptNestedEntityResult(PromptStatus.OK, null, picked.ObjectId, options.NonInteractivePickPoint);
+        }
+
+        /// <summary>Runs one step of a jig: its sampler takes the next input, then it updates; returns that input's result.</summary>
+        public PromptResult Drag(Jig jig)
+        {
+            var prompts = new JigPrompts(this);
+            SamplerStatus status = jig.RunSampler(prompts);
+            PromptResult result = prompts.Last ?? new PromptResult(PromptStatus.Cancel, null);
+            if (status == SamplerStatus.Cancel && result.Status == PromptStatus.OK) return new PromptResult(PromptStatus.Cancel, null);
+            if (result.Status == PromptStatus.OK) jig.RunUpdate();
+            return result;
         }
 
         /// <summary>The entity of the current space that a handle names, or the nearest one within 1 unit of a point.</summary>

@@ -18,6 +18,10 @@ namespace Autodesk.AutoCAD.Geometry
 
         public Vector3d Translation => new Vector3d(this[0, 3], this[1, 3], this[2, 3]);
 
+        /// <summary>The coordinate system the matrix maps the world's onto (a UCS matrix: its origin and axes).</summary>
+        public CoordinateSystem3d CoordinateSystem3d =>
+            new CoordinateSystem3d(this * Point3d.Origin, this * Vector3d.XAxis, this * Vector3d.YAxis);
+
         public static Matrix3d Displacement(Vector3d v) =>
             new Matrix3d(new double[] { 1, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z, 0, 0, 0, 1 });
 

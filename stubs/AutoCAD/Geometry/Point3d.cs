@@ -31,6 +31,19 @@ namespace Autodesk.AutoCAD.Geometry
         public Point3d DivideBy(double divisor) => new Point3d(X / divisor, Y / divisor, Z / divisor);
         public Point3d TransformBy(Matrix3d matrix) => matrix * this;
         public Point2d Convert2d() => new Point2d(X, Y);
+        /// <summary>The point's coordinates in the plane's own system (origin at the plane's point, axes by the arbitrary-axis rule).</summary>
+        public Point2d Convert2d(Plane plane)
+        {
+            Point3d local = Matrix3d.PlaneToWorld(plane.Normal).Inverse() * (this - plane.PointOnPlane.GetAsVector());
+            return new Point2d(local.X, local.Y);
+        }
+
+        /// <summary>The point moved along the direction onto the plane.</summary>
+        public Point3d Project(Plane plane, Vector3d projectDirection)
+        {
+            double t = plane.Normal.DotProduct(plane.PointOnPlane - this) / plane.Normal.DotProduct(projectDirection);
+            return this + projectDirection * t;
+        }
         public Vector3d GetAsVector() => new Vector3d(X, Y, Z);
         public double[] ToArray() => new[] { X, Y, Z };
 

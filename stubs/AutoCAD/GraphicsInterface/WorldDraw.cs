@@ -12,5 +12,7 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public WorldGeometry Geometry { get; }
         public SubEntityTraits SubEntityTraits { get; } = new SubEntityTraits();
         public bool IsDragging => false;
+        /// <summary>The stand-in never breaks off a drawing.</summary>
+        public bool RegenAbort => false;
     }
 }

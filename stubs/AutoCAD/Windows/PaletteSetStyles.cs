@@ -7,6 +7,7 @@ namespace Autodesk.AutoCAD.Windows
     public enum PaletteSetStyles
     {
         ShowPropertiesMenu = 0x2,
+        Snappable = 0x20,
         ShowAutoHideButton = 0x4,
         ShowCloseButton = 0x8,
         NameEditable = 0x10,

@@ -138,7 +138,7 @@ namespace Autodesk.Civil.DatabaseServices
             StationOffset(easting, northing, ref station, ref offset);
 
         /// <summary>The path as a polyline, not in the drawing.</summary>
-        public Curve BaseCurve => ToPolyline();
+        public override Curve BaseCurve => ToPolyline();
 
         /// <summary>The curve measures (GetPointAtDist, GetDistAtPoint, ...) run along the path.</summary>
         protected override Curve PathCurve => ToPolyline();

@@ -4,5 +4,7 @@ namespace Autodesk.Civil.DatabaseServices
 {
     public abstract class Entity : Autodesk.AutoCAD.DatabaseServices.Curve
     {
+        /// <summary>The plan curve the object follows (an alignment's path; none for the others).</summary>
+        public virtual Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve => null;
     }
 }

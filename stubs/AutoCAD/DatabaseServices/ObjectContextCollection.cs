@@ -1,0 +1,30 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.ObjectContextCollection (see stubs/AutoCAD): the contexts of one
+// kind, by name.
+using System.Collections;
+using System.Collections.Generic;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class ObjectContextCollection : IEnumerable<ObjectContext>
+    {
+        private readonly List<ObjectContext> contexts = new List<ObjectContext>();
+
+        internal ObjectContextCollection(string name)
+        {
+            Name = name;
+        }
+
+        public string Name { get; }
+
+        public void AddContext(ObjectContext context)
+        {
+            if (!contexts.Exists(c => c.Name == context.Name)) contexts.Add(context);
+        }
+
+        public bool HasContext(string name) => contexts.Exists(c => c.Name == name);
+
+        public IEnumerator<ObjectContext> GetEnumerator() => contexts.GetEnumerator();
+
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+    }
+}

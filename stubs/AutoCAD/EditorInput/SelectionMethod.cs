@@ -1,0 +1,13 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.SelectionMethod (see stubs/AutoCAD).
+namespace Autodesk.AutoCAD.EditorInput
+{
+    public enum SelectionMethod
+    {
+        NonGraphical = 0,
+        Pick = 1,
+        Window = 2,
+        Crossing = 3,
+        Fence = 4,
+        SubEntity = 5
+    }
+}
