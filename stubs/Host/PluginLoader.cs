@@ -64,8 +64,9 @@ namespace Host
             {
                 return method.GetCustomAttributes<CommandMethodAttribute>().ToArray();
             }
-            catch (FileNotFoundException)
+            catch (System.Exception e) when (e is FileNotFoundException || e is TypeLoadException)
             {
+                // TypeLoadException: the type-only WPF stand-in lies beside the plug-in but lacks the type
                 return new CommandMethodAttribute[0];
             }
         }

@@ -491,7 +491,7 @@ namespace PavementMarkingToolsCore
 			StripeLength = 0;
 			SkipLength = 0;
 			string layer = payItem.attributes.Layer;
-			string pattern = @"(?<stripeLength>\w+)-(?<skipLength>\w+)";
+			string pattern = @"(?<stripeLength>\d+(?:\.\d+)?)-(?<skipLength>\d+(?:\.\d+)?)";
 			Regex regex = new Regex(pattern, RegexOptions.ECMAScript);
 			Match match = regex.Match(layer);
 			if(match.Success == false) return;
@@ -690,7 +690,7 @@ namespace PavementMarkingToolsCore
         public static FDOTPMT fdotpmt = null;
  		public static PavementMarking iStripe = null;
  		public static PavementMarking oStripe = null;
-		public static List<PavementMarking> iStripes = null;
+		public static List<PavementMarking> iStripes = new List<PavementMarking>();
 		public static List<PavementMarking> StripingControlList0 = null;
 		public static List<PavementMarking> StripingControlList1 = null;
 		public static List<PavementMarking> StripingControlList2 = null;

@@ -12,7 +12,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             ["CMDECHO"] = (short)1,
             ["FILEDIA"] = (short)1,
-            ["COLORTHEME"] = (short)1
+            ["COLORTHEME"] = (short)1,
+            ["OSMODE"] = (short)4133
         };
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();

@@ -1,0 +1,8 @@
+// Stand-in for WPF's System.Windows.MessageBoxButton (Mono has no PresentationFramework).
+namespace System.Windows
+{
+    public enum MessageBoxButton
+    {
+        OK = 0, OKCancel = 1, YesNoCancel = 3, YesNo = 4
+    }
+}
