@@ -1,0 +1,130 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using Host;
+using PavementMarkingToolsCore.Drawing;
+using PavementMarkingToolsCore.Properties;
+using Xunit;
+
+namespace PavementMarkingToolsCore.Tests
+{
+    // One class: the host session (documents, commands) and the settings are one per process, as in AutoCAD.
+    public class PavementMarkingToolsTests
+    {
+        private static readonly string Folder = Path.Combine(Session.RepositoryRoot, "tests", "PavementMarkingToolsCore.Tests");
+
+        private static Session Start()
+        {
+            Environment.SetEnvironmentVariable("PELTELIN2027.C3D.LOCAL", Path.Combine(Folder, "statekit"));
+            Settings.Default.Reset();
+            Program.Stripe00 = Program.Stripe01 = Program.iStripe = null;
+            var session = new Session();
+            session.Load(typeof(ApplicationStartup).Assembly);
+            session.Load(typeof(PaletteButtons).Assembly);
+            session.Open(Path.Combine(Folder, "lanes.xml"));
+            session.Run("PMTPID", Path.Combine(Folder, "pid.xml"));
+            return session;
+        }
+
+        /// <summary>The vertices of the listed polylines on a layer, one string each ("x,y x,y").</summary>
+        private static string[] Polylines(string list, string layer) =>
+            Regex.Split(list, @"\n  (?=\w)").Where(e => e.StartsWith("Polyline") && e.Contains("layer=" + layer + "\n"))
+                .Select(e => string.Join(" ", Regex.Matches(e, @"vertex at=([-\d.E]+),([-\d.E]+)").Cast<Match>()
+                    .Select(m => Math.Round(double.Parse(m.Groups[1].Value), 3) + "," + Math.Round(double.Parse(m.Groups[2].Value), 3))))
+                .ToArray();
+
+        [Fact]
+        public void StartUpLogsAndTheCommandRunsUpToThePaletteWhichNeedsWpf()
+        {
+            Session session = Start();
+            string log = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Renvoto", "Logs", "FDOTPMTC3D.LOG");
+            Assert.True(File.Exists(log));
+            Assert.Contains("WindowsFormsIntegration", session.Run("PavementMarkingTool"));
+            Assert.DoesNotContain("Exception", session.Run("TestOpenPBG"));
+        }
+
+        [Fact]
+        public void FreeformArcDrawsTheArcAndEachEnabledStripeBesideIt()
+        {
+            Session session = Start();
+            Settings.Default.userStripe01 = true;
+            Settings.Default.userStripeSpacing01 = 2;
+            session.Run("FFARC", "0,200", "10,210", "20,200", "");
+            string list = session.Run("LIST", "ALL", "");
+            // a clockwise half circle: bulge -1; stripe 01 lies 2 to the left of the direction, outside the arc
+            Assert.Equal(new[] { "0,200 20,200", "-2,200 22,200" }, Polylines(list, "0").Skip(3).ToArray());
+            Assert.Equal(2, Regex.Matches(list, @"bulge=-0\.9999").Count);
+        }
+
+        [Fact]
+        public void StripingDrawsEachStripeAtItsSpacingWithItsPayItemXData()
+        {
+            Session session = Start();
+            Settings.Default.userStripe01 = true;
+            Settings.Default.userStripeSpacing01 = 2;
+            session.Run("PMTPAYITEM", "00", "0711-11-125", "Stripe,Solid,White,Solid,6 IN",
+                "PMTPAYITEM", "01", "0711-11-141", "Stripe,Skip,White,Skip,6 IN", "PMTSTRIPING", "1C", "10,50", "30,50");
+            string list = session.Run("LIST", "ALL", "");
+            // centre justification: stripe 00 at (4 + 4 + 2) / 2 = 5 to the right, stripe 01 two back
+            Assert.Equal(new[] { "10,45 30,45" }, Polylines(list, "PM-WHITE"));
+            Assert.Equal(new[] { "10,47 30,47" }, Polylines(list, "PM-WHITE-10-30"));
+            Assert.Contains("PayItem=0711-11-141\n", list.Replace("value code=1000 ", "").Replace("      ", ""));
+            Assert.Matches(@"Side=stripe01\s+value code=1000 TotalLength=20.0000\s+value code=1000 SkipLength=30\s+value code=1000 StripeLength=10", list);
+            Assert.Contains("UnitOfMeasure=GM", list);
+        }
+
+        [Fact]
+        public void DivergeDrawsAChevronEverySpacingAlongTheCentreLine()
+        {
+            Session session = Start();
+            Settings.Default.userDivergeSpacing = 20;
+            session.Run("PMTPAYITEM", "chevron", "0711-11-170", "Chevron,Diagonal,White,Solid,18 IN", "PMTDIVERGE", "1A", "1B", "0,0", "100,0");
+            string list = session.Run("LIST", "ALL", "");
+            Assert.Equal(new[] { "80,5 75,0", "80,5 75,10", "60,5 55,0", "60,5 55,10", "40,5 35,0", "40,5 35,10", "20,5 15,0", "20,5 15,10" },
+                Polylines(list, "PM-CHEVRON"));
+            Assert.Equal(8, Regex.Matches(list, @"TotalLength=7\.0711").Count);
+            Assert.Equal(8, Regex.Matches(list, @"key=Diverge\s+value code=1000 20\s").Count);
+        }
+
+        [Fact]
+        public void SeparationDrawsAStripeAcrossAtItsAngleAndItsMatchRecord()
+        {
+            Session session = Start();
+            Settings.Default.userSeparationSpacing = 25;
+            Settings.Default.userSeparationAngle = 45;
+            Settings.Default.userSeparationType = "Diagonal";
+            session.Run("PMTPAYITEM", "separation", "0711-11-170", "Chevron,Diagonal,White,Solid,18 IN", "PMTSEPARATION", "1A", "1B", "0,0", "100,0");
+            string list = session.Run("LIST", "ALL", "");
+            // the centre line runs from x=100 back to 0: stations at 75, 50, 25 from its start
+            Assert.Equal(new[] { "20,0 30,10", "45,0 55,10", "70,0 80,10" }, Polylines(list, "PM-CHEVRON").OrderBy(s => s).ToArray());
+            Assert.Equal(3, Regex.Matches(list, @"key=Separation\s+value code=1000 25\s+value code=1000 45\s+value code=1000 Diagonal\s").Count);
+        }
+
+        [Theory]
+        [InlineData("Inside", "4 2")]
+        [InlineData("Center", "5 3")]
+        [InlineData("Outside", "6 4")]
+        public void StripesLieOnTheJustifiedSideOfTheFirstSpacing(string justification, string offsets)
+        {
+            Settings.Default.Reset();
+            Settings.Default.userJustification = justification;
+            Settings.Default.userStripe01 = true;
+            Settings.Default.userStripeSpacing01 = 2;
+            var striping = new DrawStriping(null, 0, default, null, null, null, null, false);
+            Assert.Equal(offsets, string.Join(" ", striping.Offsets()));
+        }
+
+        [Theory]
+        [InlineData("PM-WHITE", 0, 0)]
+        [InlineData("PM-WHITE-10-30", 10, 30)]
+        [InlineData("PM-2.5-7.5", 2.5, 7.5)]
+        public void StripeAndSkipLengthsComeFromTheLayerName(string layer, double stripe, double skip)
+        {
+            var payItem = new Common.PayItem { attributes = new Common.Attributes { Id = "1", Layer = layer, Description = "Stripe,Skip,White,Skip,6 IN" } };
+            var marking = new PavementMarking(payItem);
+            Assert.Equal(stripe, marking.StripeLength);
+            Assert.Equal(skip, marking.SkipLength);
+        }
+    }
+}
