@@ -39,9 +39,20 @@ namespace PavementMarkingToolsCore.Tests
         {
             Session session = Start();
             string log = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Renvoto", "Logs", "FDOTPMTC3D.LOG");
-            Assert.True(File.Exists(log));
             Assert.Contains("WindowsFormsIntegration", session.Run("PavementMarkingTool"));
+            Assert.Contains("PELTELIN PAVEMENT MARKING TOOL STARTED", File.ReadAllText(log));
             Assert.DoesNotContain("Exception", session.Run("TestOpenPBG"));
+        }
+
+        [Fact]
+        public void EntityManagersEntryWithAPayItemRunsUpToThePaletteToo()
+        {
+            Start();
+            // as 014's ExternalApplicationLauncher calls it: by reflection on a new ApplicationStartup
+            Type startup = typeof(ApplicationStartup).Assembly.GetType("PavementMarkingToolsCore.ApplicationStartup");
+            var error = Assert.Throws<System.Reflection.TargetInvocationException>(() =>
+                startup.GetMethod("LoadMainPavementMarkingToolWithPayItem").Invoke(Activator.CreateInstance(startup), new object[] { "0711-11-125" }));
+            Assert.Contains("WindowsFormsIntegration", error.InnerException.Message);
         }
 
         [Fact]
@@ -99,6 +110,18 @@ namespace PavementMarkingToolsCore.Tests
             // the centre line runs from x=100 back to 0: stations at 75, 50, 25 from its start
             Assert.Equal(new[] { "20,0 30,10", "45,0 55,10", "70,0 80,10" }, Polylines(list, "PM-CHEVRON").OrderBy(s => s).ToArray());
             Assert.Equal(3, Regex.Matches(list, @"key=Separation\s+value code=1000 25\s+value code=1000 45\s+value code=1000 Diagonal\s").Count);
+        }
+
+        [Fact]
+        public void AStripesXDataReadsBackAsThePavementMarkingItWasDrawnWith()
+        {
+            Session session = Start();
+            session.Run("PMTPAYITEM", "00", "0711-11-141", "Stripe,Skip,White,Skip,6 IN", "PMTSTRIPING", "1C", "0,50", "40,50");
+            string handle = Regex.Match(session.Run("LIST", "ALL", ""), @"Polyline handle=(\w+) layer=PM-WHITE-10-30").Groups[1].Value;
+            var db = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database;
+            var entity = new PavmentMarkingEntity(db.GetObjectId(false, new Autodesk.AutoCAD.DatabaseServices.Handle(Convert.ToInt64(handle, 16)), 0));
+            Assert.Equal(new[] { "0711-11-141", "PM-WHITE-10-30", "GM", "stripe00", "40.0000", "30", "10" },
+                new[] { entity.PayItem, entity.Layer, entity.UnitOfMeasure, entity.Side, entity.TotalLength, entity.SkipLength, entity.StripeLength });
         }
 
         [Theory]

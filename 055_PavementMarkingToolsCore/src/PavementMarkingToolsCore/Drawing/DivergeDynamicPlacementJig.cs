@@ -13,7 +13,7 @@ namespace PavementMarkingToolsCore.Drawing;
 /// Two-stage point jig: the narrow end and then the wide end are snapped to the first curve, and
 /// once the first point is fixed the chevron preview follows the cursor.
 /// </summary>
-internal sealed class DivergeDynamicPlacementJig : DrawJig
+internal class DivergeDynamicPlacementJig : DrawJig
 {
     private enum InputStage
     {
@@ -164,11 +164,14 @@ internal sealed class DivergeDynamicPlacementJig : DrawJig
 		if (_centerLine is null)
 			return;
 
-		_previewChevrons.AddRange(DivergeStripes.CreatePreview(
+		_previewChevrons.AddRange(CreatePreview(
 			_centerLine,
 			_firstCurve,
 			_secondCurve));
     }
+
+    protected virtual List<Polyline> CreatePreview(Polyline centerLine, Curve firstCurve, Curve secondCurve) =>
+        DivergeStripes.CreatePreview(centerLine, firstCurve, secondCurve);
 
     /// <summary>
     /// The preview chevrons and the midline are never added to the database, so this disposes them;
