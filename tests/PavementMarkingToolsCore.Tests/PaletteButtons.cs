@@ -57,17 +57,11 @@ namespace PavementMarkingToolsCore.Tests
             }
         }
 
-        /// <summary>PMTSTRIPING: Draw Stripes: the curve, then the start and end points on it.</summary>
+        /// <summary>PMTSTRIPING: Draw Stripes, by the striping method (userStripingMethod): for Entity Points the curve, then
+        /// the start and end points on it; for Alignment the alignment, then the points; for Freeform Line the points, then
+        /// Enter; for Freeform Arc the FFARC jig.</summary>
         [CommandMethod("PMTSTRIPING")]
-        public static void DrawStripes()
-        {
-            Curve curve = null;
-            CurveUtility.PromptUserForCurve(ref curve);
-            if (curve == null) return;
-            Point3d start = Active.Editor.GetPoint("\nStart point: ").Value;
-            Point3d end = Active.Editor.GetPoint("\nEnd point: ").Value;
-            DrawStriping.Draw(curve, start, end);
-        }
+        public static void DrawStripes() => DrawStriping.DrawByMethod();
 
         /// <summary>PMTDIVERGE / PMTSEPARATION: the two edges, then the start and end points on the first
         /// (Element 1, Element 2, Start and End Point boxes), then Draw.</summary>

@@ -74,6 +74,7 @@ namespace PavementMarkingToolsCore.Tests
             Session session = Start();
             Settings.Default.userStripe01 = true;
             Settings.Default.userStripeSpacing01 = 2;
+            Settings.Default.userStripingMethod = "Entity Points";
             session.Run("PMTPAYITEM", "00", "0711-11-125", "Stripe,Solid,White,Solid,6 IN",
                 "PMTPAYITEM", "01", "0711-11-141", "Stripe,Skip,White,Skip,6 IN", "PMTSTRIPING", "1C", "10,50", "30,50");
             string list = session.Run("LIST", "ALL", "");
@@ -83,6 +84,19 @@ namespace PavementMarkingToolsCore.Tests
             Assert.Contains("PayItem=0711-11-141\n", list.Replace("value code=1000 ", "").Replace("      ", ""));
             Assert.Matches(@"Side=stripe01\s+value code=1000 TotalLength=20.0000\s+value code=1000 SkipLength=30\s+value code=1000 StripeLength=10", list);
             Assert.Contains("UnitOfMeasure=GM", list);
+        }
+
+        [Theory]
+        [InlineData("Alignment", "2A\n20,300\n60,300", "20,296 60,296", "AlignmentName=CL")]
+        [InlineData("Freeform Line", "0,400\n10,400\n10,420\n", "0,396 14,396 14,420", "AlignmentName=\n")]
+        public void StripingByAlignmentOrFreeformLineFollowsThePickedPath(string method, string picks, string expected, string alignment)
+        {
+            Session session = Start();
+            Settings.Default.userStripingMethod = method;
+            session.Run(new[] { "PMTPAYITEM", "00", "0711-11-125", "Stripe,Solid,White,Solid,6 IN", "PMTSTRIPING" }.Concat(picks.Split('\n')).ToArray());
+            string list = session.Run("LIST", "ALL", "");
+            Assert.Equal(new[] { expected }, Polylines(list, "PM-WHITE"));
+            Assert.Contains(alignment, list);
         }
 
         [Fact]
@@ -116,6 +130,7 @@ namespace PavementMarkingToolsCore.Tests
         public void AStripesXDataReadsBackAsThePavementMarkingItWasDrawnWith()
         {
             Session session = Start();
+            Settings.Default.userStripingMethod = "Entity Points";
             session.Run("PMTPAYITEM", "00", "0711-11-141", "Stripe,Skip,White,Skip,6 IN", "PMTSTRIPING", "1C", "0,50", "40,50");
             string handle = Regex.Match(session.Run("LIST", "ALL", ""), @"Polyline handle=(\w+) layer=PM-WHITE-10-30").Groups[1].Value;
             var db = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database;

@@ -59,7 +59,7 @@ namespace PavementMarkingToolsCore
             comboBox.SelectedIndex = selectLast ? comboBox.Items.Count - 1 : 0;
         }
 
-        /// <summary>Takes each stripe's pay item from its list, then draws along a picked curve between two picked points.</summary>
+        /// <summary>Takes each stripe's pay item from its list, then draws by the striping method.</summary>
         private void ButtonDrawStripes_Click(object sender, System.Windows.RoutedEventArgs e)
         {
             Program.Stripe00 = ComboBoxStripe00.SelectedItem as PavementMarking;
@@ -68,14 +68,7 @@ namespace PavementMarkingToolsCore
             Program.Stripe03 = ComboBoxStripe03.SelectedItem as PavementMarking;
             Program.Stripe04 = ComboBoxStripe04.SelectedItem as PavementMarking;
             Program.Stripe05 = ComboBoxStripe05.SelectedItem as PavementMarking;
-            Curve curve = null;
-            CurveUtility.PromptUserForCurve(ref curve);
-            if (curve == null) return;
-            selectedEntity = curve;
-            using Transaction tr = Active.Database.TransactionManager.StartTransaction();
-            Point3d start = StripingUtilityDWG.GetPoint(tr, "Select start point");
-            Point3d end = StripingUtilityDWG.GetPoint(tr, "Select end point");
-            DrawStriping.Draw(curve, start, end);
+            DrawStriping.DrawByMethod();
         }
     }
 }

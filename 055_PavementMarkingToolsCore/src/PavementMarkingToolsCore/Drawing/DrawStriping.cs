@@ -32,6 +32,9 @@ public class DrawStriping
         this.noInitialStripeSpacing = noInitialStripeSpacing;
     }
 
+    /// <summary>The alignment the stripes follow, written in their XData.</summary>
+    public string AlignmentName { get; set; } = "";
+
     /// <summary>The numbers (0 to 5) of the stripes drawn, from firstStripe on.</summary>
     public static List<int> EnabledStripes(int firstStripe)
     {
@@ -79,7 +82,7 @@ public class DrawStriping
             StripingUtilityDWG.AddLayerToStripe(marking, ref stripe, tr);
             StripingUtilityDWG.AddSymbologyToPolyLine(ref stripe);
             var rb = new ResultBuffer();
-            StripingUtilityDWG.SetStripeXData(marking, ref rb, "", Sides[stripes[i]], stripe.Length.ToString("F4"));
+            StripingUtilityDWG.SetStripeXData(marking, ref rb, AlignmentName, Sides[stripes[i]], stripe.Length.ToString("F4"));
             stripe.XData = rb;
         }
     }
@@ -94,6 +97,55 @@ public class DrawStriping
         _ => Program.Stripe05
     };
 
+    /// <summary>
+    /// Draw Stripes by the striping method: Entity Points (a curve, then the start and end points on it), Alignment (an
+    /// alignment, then the points), Freeform Line or Freeform Stripe (points picked until Enter), Freeform Arc (the FFARC
+    /// jig). Returns the stripes drawn.
+    /// </summary>
+    public static List<Polyline> DrawByMethod()
+    {
+        if (StripingMethod.IsFreeformArc)
+        {
+            FreeformArc.RunFreeformArcJig();
+            return new List<Polyline>();
+        }
+        Curve curve = null;
+        if (StripingMethod.IsFreeformLine || StripingMethod.IsFreeformStripe)
+        {
+            curve = PickPolyline();
+            return curve == null ? new List<Polyline>() : Draw(curve, curve.StartPoint, curve.StartPoint);
+        }
+        if (StripingMethod.IsAlignment)
+        {
+            Alignment alignment = null;
+            string message = string.Empty;
+            Common.AlignmentUtility.PromptUserForAlignmentALT(ref curve, ref alignment, ref message);
+            curve = alignment;
+        }
+        else if (StripingMethod.IsEntityPoints)
+            CurveUtility.PromptUserForCurve(ref curve);
+        else
+            Active.InfoMessage("Striping method " + Properties.Settings.Default.userStripingMethod + " is not available.");
+        if (curve == null) return new List<Polyline>();
+        Point3d start = StripingUtilityDWG.GetPoint(null, "Select start point");
+        Point3d end = StripingUtilityDWG.GetPoint(null, "Select end point");
+        return Draw(curve, start, end);
+    }
+
+    /// <summary>A polyline through the points picked until Enter; null with fewer than two.</summary>
+    private static Polyline PickPolyline()
+    {
+        var polyline = new Polyline();
+        while (true)
+        {
+            var options = new Autodesk.AutoCAD.EditorInput.PromptPointOptions("\nNext point (Enter to end): ") { AllowNone = true };
+            var result = Active.Editor.GetPoint(options);
+            if (result.Status != Autodesk.AutoCAD.EditorInput.PromptStatus.OK) break;
+            polyline.AddVertexAt(polyline.NumberOfVertices, new Point2d(result.Value.X, result.Value.Y), 0, 0, 0);
+        }
+        return polyline.NumberOfVertices < 2 ? null : polyline;
+    }
+
     /// <summary>Draws the enabled stripes along the curve between the two points, in model space; returns them.</summary>
     public static List<Polyline> Draw(Curve curve, Point3d startPoint, Point3d endPoint)
     {
@@ -104,7 +156,8 @@ public class DrawStriping
         var btr = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
         Polyline path = ToPolyline(curve);
         foreach (int _ in EnabledStripes(0)) plines.Add(new Polyline());
-        new DrawStriping(path, 0, startPoint, tr, docLock, bt, btr, false).AddToDrawing(ref plines, startPoint, endPoint);
+        var striping = new DrawStriping(path, 0, startPoint, tr, docLock, bt, btr, false) { AlignmentName = (curve as Alignment)?.Name ?? "" };
+        striping.AddToDrawing(ref plines, startPoint, endPoint);
         foreach (Polyline stripe in plines)
         {
             btr.AppendEntity(stripe);
