@@ -113,6 +113,18 @@ namespace PavementMarkingToolsCore.Tests
         }
 
         [Fact]
+        public void DivergeBetweenPointsInsideTheEdgeCoversOnlyThatSpan()
+        {
+            Session session = Start();
+            Settings.Default.userDivergeSpacing = 20;
+            Settings.Default.userDivergeType = "Merge";
+            session.Run("PMTPAYITEM", "chevron", "0711-11-170", "Chevron,Diagonal,White,Solid,18 IN", "PMTDIVERGE", "1A", "1B", "20,0", "90,0");
+            // the centre line runs from 90 back to 20: stations 20, 40, 60 along it; merge legs at 135 degrees point back
+            Assert.Equal(new[] { "70,5 75,0", "70,5 75,10", "50,5 55,0", "50,5 55,10", "30,5 35,0", "30,5 35,10" },
+                Polylines(session.Run("LIST", "ALL", ""), "PM-CHEVRON"));
+        }
+
+        [Fact]
         public void SeparationDrawsAStripeAcrossAtItsAngleAndItsMatchRecord()
         {
             Session session = Start();

@@ -173,9 +173,10 @@ public static class CenterLineBetween2Plines
 		// Step length for count samples; with count 100 and a span of 99 units, each step is 1
 		// unit.
 		distance = max / (count - 1);
+		double stop = begin + max;
 		for (int i = 0; i < count; i++)
 		{
-			if (begin < max)
+			if (begin < stop)
 				collection.Add(curve.GetPointAtDist(begin));
 			else break;
 			begin += distance;
