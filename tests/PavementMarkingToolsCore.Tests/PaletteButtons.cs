@@ -77,9 +77,26 @@ namespace PavementMarkingToolsCore.Tests
             CurveUtility.PromptUserForCurve(ref curve1);
             CurveUtility.PromptUserForCurve(ref curve2);
             if (curve1 == null || curve2 == null) return;
-            Point3d start = Active.Editor.GetPoint("\nStart point: ").Value;
-            Point3d end = Active.Editor.GetPoint("\nEnd point: ").Value;
-            Polyline centerLine = CenterLineBetween2Plines.GetCenterLineCurve(curve1, curve2, start, end);
+            string mode = diverge ? Settings.Default.userDivergeMode : Settings.Default.userSeparationMode;
+            Polyline centerLine;
+            if (mode.Equals("Dynamic Placement", StringComparison.OrdinalIgnoreCase))
+            {
+                // DrawChevronsDynamically / DrawSeparationDynamically: the jig takes the two points on the first edge
+                DivergeDynamicPlacementJig jig = diverge ? new DivergeDynamicPlacementJig(curve1, curve2) : new SeparationDynamicPlacementJig(curve1, curve2);
+                while (!jig.IsComplete)
+                {
+                    if (Active.Editor.Drag(jig).Status != PromptStatus.OK) return;
+                    if (!jig.AcceptCurrentPoint()) Active.Editor.WriteMessage("\nThe start and end points must be different.");
+                }
+                jig.DisposePreview();
+                centerLine = CenterLineBetween2Plines.CreateDynamicCenterLineCurve(curve1, curve2, jig.StartPoint, jig.EndPoint);
+            }
+            else
+            {
+                Point3d start = Active.Editor.GetPoint("\nStart point: ").Value;
+                Point3d end = Active.Editor.GetPoint("\nEnd point: ").Value;
+                centerLine = CenterLineBetween2Plines.GetCenterLineCurve(curve1, curve2, start, end);
+            }
             if (diverge) DivergeStripes.Draw(Program.iStripe, centerLine, curve1, curve2, Settings.Default.userDivergeAlignmentName);
             else SeparationStripes.DrawByEntity(Program.iStripe, centerLine, curve1, curve2, Settings.Default.userSeparationAlignmentName);
         }

@@ -151,6 +151,19 @@ namespace PavementMarkingToolsCore.Tests
                 new[] { entity.PayItem, entity.Layer, entity.UnitOfMeasure, entity.Side, entity.TotalLength, entity.SkipLength, entity.StripeLength });
         }
 
+        [Fact]
+        public void DynamicPlacementTakesBothPointsFromTheJigSnappedToTheFirstEdge()
+        {
+            Session session = Start();
+            Settings.Default.userSeparationSpacing = 25;
+            Settings.Default.userSeparationMode = "Dynamic Placement";
+            string run = session.Run("PMTPAYITEM", "separation", "0711-11-170", "Chevron,Diagonal,White,Solid,18 IN",
+                "PMTSEPARATION", "1A", "1B", "10,3", "10,3", "90,-2");
+            Assert.Contains("The start and end points must be different.", run);
+            // from 10 to 90 along the first edge, stations 25, 50 and 75 along the centre line (from its start at 10)
+            Assert.Equal(new[] { "30,0 40,10", "55,0 65,10", "80,0 90,10" }, Polylines(session.Run("LIST", "ALL", ""), "PM-CHEVRON"));
+        }
+
         [Theory]
         [InlineData("Inside", "4 2")]
         [InlineData("Center", "5 3")]
