@@ -28,6 +28,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public TransactionManager TransactionManager { get; }
+
+        /// <summary>The drawing's identity, made when the database is.</summary>
+        public string FingerprintGuid { get; } = "{" + Guid.NewGuid().ToString().ToUpperInvariant() + "}";
+
         public string Filename { get; internal set; } = "";
 
         public ObjectId BlockTableId { get; internal set; }

@@ -164,7 +164,7 @@ namespace Autodesk.Civil.DatabaseServices
         public Plane GetPlane() => new Plane(Point3d.Origin, Vector3d.ZAxis);
 
         /// <summary>The path as a polyline, not in the drawing.</summary>
-        public Curve BaseCurve => ToPolyline();
+        public override Curve BaseCurve => ToPolyline();
 
         /// <summary>The curve measures (GetPointAtDist, GetDistAtPoint, ...) run along the path.</summary>
         protected override Curve PathCurve => ToPolyline();

@@ -21,5 +21,8 @@ namespace Autodesk.Civil.DatabaseServices
             base.ReadFrom(filer);
             StyleName = filer.ReadString("style", "");
         }
+
+        /// <summary>The plan curve the object follows (an alignment's path; none for the others).</summary>
+        public virtual Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve => null;
     }
 }

@@ -16,7 +16,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             ["ANNOAUTOSCALE"] = (short)-4,
             ["ANNOALLVISIBLE"] = (short)0,
             ["COLORTHEME"] = (short)1,
-            ["AUTOSNAP"] = (short)63
+            ["AUTOSNAP"] = (short)63,
+            ["OSMODE"] = (short)4133
         };
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();

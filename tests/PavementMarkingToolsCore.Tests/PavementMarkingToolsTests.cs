@@ -1,0 +1,193 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using Host;
+using PavementMarkingToolsCore.Drawing;
+using PavementMarkingToolsCore.Properties;
+using Xunit;
+
+namespace PavementMarkingToolsCore.Tests
+{
+    // One class: the host session (documents, commands) and the settings are one per process, as in AutoCAD.
+    public class PavementMarkingToolsTests
+    {
+        private static readonly string Folder = Path.Combine(Session.RepositoryRoot, "tests", "PavementMarkingToolsCore.Tests");
+
+        private static Session Start()
+        {
+            Environment.SetEnvironmentVariable("PELTELIN2027.C3D.LOCAL", Path.Combine(Folder, "statekit"));
+            Settings.Default.Reset();
+            Program.Stripe00 = Program.Stripe01 = Program.iStripe = null;
+            var session = new Session();
+            session.Load(typeof(ApplicationStartup).Assembly);
+            session.Load(typeof(PaletteButtons).Assembly);
+            session.Open(Path.Combine(Folder, "lanes.xml"));
+            session.Run("PMTPID", Path.Combine(Folder, "pid.xml"));
+            return session;
+        }
+
+        /// <summary>The vertices of the listed polylines on a layer, one string each ("x,y x,y").</summary>
+        private static string[] Polylines(string list, string layer) =>
+            Regex.Split(list, @"\n  (?=\w)").Where(e => e.StartsWith("Polyline") && e.Contains("layer=" + layer + "\n"))
+                .Select(e => string.Join(" ", Regex.Matches(e, @"vertex at=([-\d.E]+),([-\d.E]+)").Cast<Match>()
+                    .Select(m => Math.Round(double.Parse(m.Groups[1].Value), 3) + "," + Math.Round(double.Parse(m.Groups[2].Value), 3))))
+                .ToArray();
+
+        [Fact]
+        public void StartUpLogsAndTheCommandRunsUpToThePaletteWhichNeedsWpf()
+        {
+            Session session = Start();
+            string log = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Renvoto", "Logs", "FDOTPMTC3D.LOG");
+            Assert.Contains("WindowsFormsIntegration", session.Run("PavementMarkingTool"));
+            Assert.Contains("PELTELIN PAVEMENT MARKING TOOL STARTED", File.ReadAllText(log));
+            Assert.DoesNotContain("Exception", session.Run("TestOpenPBG"));
+        }
+
+        [Fact]
+        public void EntityManagersEntryWithAPayItemRunsUpToThePaletteToo()
+        {
+            Start();
+            // as 014's ExternalApplicationLauncher calls it: by reflection on a new ApplicationStartup
+            Type startup = typeof(ApplicationStartup).Assembly.GetType("PavementMarkingToolsCore.ApplicationStartup");
+            var error = Assert.Throws<System.Reflection.TargetInvocationException>(() =>
+                startup.GetMethod("LoadMainPavementMarkingToolWithPayItem").Invoke(Activator.CreateInstance(startup), new object[] { "0711-11-125" }));
+            Assert.Contains("WindowsFormsIntegration", error.InnerException.Message);
+        }
+
+        [Fact]
+        public void FreeformArcDrawsTheArcAndEachEnabledStripeBesideIt()
+        {
+            Session session = Start();
+            Settings.Default.userStripe01 = true;
+            Settings.Default.userStripeSpacing01 = 2;
+            session.Run("FFARC", "0,200", "10,210", "20,200", "");
+            string list = session.Run("LIST", "ALL", "");
+            // a clockwise half circle: bulge -1; stripe 01 lies 2 to the left of the direction, outside the arc
+            Assert.Equal(new[] { "0,200 20,200", "-2,200 22,200" }, Polylines(list, "0").Skip(3).ToArray());
+            Assert.Equal(2, Regex.Matches(list, @"bulge=-0\.9999").Count);
+        }
+
+        [Fact]
+        public void StripingDrawsEachStripeAtItsSpacingWithItsPayItemXData()
+        {
+            Session session = Start();
+            Settings.Default.userStripe01 = true;
+            Settings.Default.userStripeSpacing01 = 2;
+            Settings.Default.userStripingMethod = "Entity Points";
+            session.Run("PMTPAYITEM", "00", "0711-11-125", "Stripe,Solid,White,Solid,6 IN",
+                "PMTPAYITEM", "01", "0711-11-141", "Stripe,Skip,White,Skip,6 IN", "PMTSTRIPING", "1C", "10,50", "30,50");
+            string list = session.Run("LIST", "ALL", "");
+            // centre justification: stripe 00 at (4 + 4 + 2) / 2 = 5 to the right, stripe 01 two back
+            Assert.Equal(new[] { "10,45 30,45" }, Polylines(list, "PM-WHITE"));
+            Assert.Equal(new[] { "10,47 30,47" }, Polylines(list, "PM-WHITE-10-30"));
+            Assert.Contains("PayItem=0711-11-141\n", list.Replace("value code=1000 ", "").Replace("      ", ""));
+            Assert.Matches(@"Side=stripe01\s+value code=1000 TotalLength=20.0000\s+value code=1000 SkipLength=30\s+value code=1000 StripeLength=10", list);
+            Assert.Contains("UnitOfMeasure=GM", list);
+        }
+
+        [Theory]
+        [InlineData("Alignment", "2A\n20,300\n60,300", "20,296 60,296", "AlignmentName=CL")]
+        [InlineData("Freeform Line", "0,400\n10,400\n10,420\n", "0,396 14,396 14,420", "AlignmentName=\n")]
+        public void StripingByAlignmentOrFreeformLineFollowsThePickedPath(string method, string picks, string expected, string alignment)
+        {
+            Session session = Start();
+            Settings.Default.userStripingMethod = method;
+            session.Run(new[] { "PMTPAYITEM", "00", "0711-11-125", "Stripe,Solid,White,Solid,6 IN", "PMTSTRIPING" }.Concat(picks.Split('\n')).ToArray());
+            string list = session.Run("LIST", "ALL", "");
+            Assert.Equal(new[] { expected }, Polylines(list, "PM-WHITE"));
+            Assert.Contains(alignment, list);
+        }
+
+        [Fact]
+        public void DivergeDrawsAChevronEverySpacingAlongTheCentreLine()
+        {
+            Session session = Start();
+            Settings.Default.userDivergeSpacing = 20;
+            session.Run("PMTPAYITEM", "chevron", "0711-11-170", "Chevron,Diagonal,White,Solid,18 IN", "PMTDIVERGE", "1A", "1B", "0,0", "100,0");
+            string list = session.Run("LIST", "ALL", "");
+            Assert.Equal(new[] { "80,5 75,0", "80,5 75,10", "60,5 55,0", "60,5 55,10", "40,5 35,0", "40,5 35,10", "20,5 15,0", "20,5 15,10" },
+                Polylines(list, "PM-CHEVRON"));
+            Assert.Equal(8, Regex.Matches(list, @"TotalLength=7\.0711").Count);
+            Assert.Equal(8, Regex.Matches(list, @"key=Diverge\s+value code=1000 20\s").Count);
+        }
+
+        [Fact]
+        public void DivergeBetweenPointsInsideTheEdgeCoversOnlyThatSpan()
+        {
+            Session session = Start();
+            Settings.Default.userDivergeSpacing = 20;
+            Settings.Default.userDivergeType = "Merge";
+            session.Run("PMTPAYITEM", "chevron", "0711-11-170", "Chevron,Diagonal,White,Solid,18 IN", "PMTDIVERGE", "1A", "1B", "20,0", "90,0");
+            // the centre line runs from 90 back to 20: stations 20, 40, 60 along it; merge legs at 135 degrees point back
+            Assert.Equal(new[] { "70,5 75,0", "70,5 75,10", "50,5 55,0", "50,5 55,10", "30,5 35,0", "30,5 35,10" },
+                Polylines(session.Run("LIST", "ALL", ""), "PM-CHEVRON"));
+        }
+
+        [Fact]
+        public void SeparationDrawsAStripeAcrossAtItsAngleAndItsMatchRecord()
+        {
+            Session session = Start();
+            Settings.Default.userSeparationSpacing = 25;
+            Settings.Default.userSeparationAngle = 45;
+            Settings.Default.userSeparationType = "Diagonal";
+            session.Run("PMTPAYITEM", "separation", "0711-11-170", "Chevron,Diagonal,White,Solid,18 IN", "PMTSEPARATION", "1A", "1B", "0,0", "100,0");
+            string list = session.Run("LIST", "ALL", "");
+            // the centre line runs from x=100 back to 0: stations at 75, 50, 25 from its start
+            Assert.Equal(new[] { "20,0 30,10", "45,0 55,10", "70,0 80,10" }, Polylines(list, "PM-CHEVRON").OrderBy(s => s).ToArray());
+            Assert.Equal(3, Regex.Matches(list, @"key=Separation\s+value code=1000 25\s+value code=1000 45\s+value code=1000 Diagonal\s").Count);
+        }
+
+        [Fact]
+        public void AStripesXDataReadsBackAsThePavementMarkingItWasDrawnWith()
+        {
+            Session session = Start();
+            Settings.Default.userStripingMethod = "Entity Points";
+            session.Run("PMTPAYITEM", "00", "0711-11-141", "Stripe,Skip,White,Skip,6 IN", "PMTSTRIPING", "1C", "0,50", "40,50");
+            string handle = Regex.Match(session.Run("LIST", "ALL", ""), @"Polyline handle=(\w+) layer=PM-WHITE-10-30").Groups[1].Value;
+            var db = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database;
+            var entity = new PavmentMarkingEntity(db.GetObjectId(false, new Autodesk.AutoCAD.DatabaseServices.Handle(Convert.ToInt64(handle, 16)), 0));
+            Assert.Equal(new[] { "0711-11-141", "PM-WHITE-10-30", "GM", "stripe00", "40.0000", "30", "10" },
+                new[] { entity.PayItem, entity.Layer, entity.UnitOfMeasure, entity.Side, entity.TotalLength, entity.SkipLength, entity.StripeLength });
+        }
+
+        [Fact]
+        public void DynamicPlacementTakesBothPointsFromTheJigSnappedToTheFirstEdge()
+        {
+            Session session = Start();
+            Settings.Default.userSeparationSpacing = 25;
+            Settings.Default.userSeparationMode = "Dynamic Placement";
+            string run = session.Run("PMTPAYITEM", "separation", "0711-11-170", "Chevron,Diagonal,White,Solid,18 IN",
+                "PMTSEPARATION", "1A", "1B", "10,3", "10,3", "90,-2");
+            Assert.Contains("The start and end points must be different.", run);
+            // from 10 to 90 along the first edge, stations 25, 50 and 75 along the centre line (from its start at 10)
+            Assert.Equal(new[] { "30,0 40,10", "55,0 65,10", "80,0 90,10" }, Polylines(session.Run("LIST", "ALL", ""), "PM-CHEVRON"));
+        }
+
+        [Theory]
+        [InlineData("Inside", "4 2")]
+        [InlineData("Center", "5 3")]
+        [InlineData("Outside", "6 4")]
+        public void StripesLieOnTheJustifiedSideOfTheFirstSpacing(string justification, string offsets)
+        {
+            Settings.Default.Reset();
+            Settings.Default.userJustification = justification;
+            Settings.Default.userStripe01 = true;
+            Settings.Default.userStripeSpacing01 = 2;
+            var striping = new DrawStriping(null, 0, default, null, null, null, null, false);
+            Assert.Equal(offsets, string.Join(" ", striping.Offsets()));
+        }
+
+        [Theory]
+        [InlineData("PM-WHITE", 0, 0)]
+        [InlineData("PM-WHITE-10-30", 10, 30)]
+        [InlineData("PM-2.5-7.5", 2.5, 7.5)]
+        public void StripeAndSkipLengthsComeFromTheLayerName(string layer, double stripe, double skip)
+        {
+            var payItem = new Common.PayItem { attributes = new Common.Attributes { Id = "1", Layer = layer, Description = "Stripe,Skip,White,Skip,6 IN" } };
+            var marking = new PavementMarking(payItem);
+            Assert.Equal(stripe, marking.StripeLength);
+            Assert.Equal(skip, marking.SkipLength);
+        }
+    }
+}
