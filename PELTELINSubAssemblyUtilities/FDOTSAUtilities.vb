@@ -71,6 +71,19 @@ Public Class FDOTSAUtilities
     End Sub
 
     ''' <summary>
+    ''' The surface's cross slope between two plan points at the station: the rise from the first point's elevation to the
+    ''' second's over the run between their offsets (points 12 apart, 0.24 lower gives -0.02).
+    ''' </summary>
+    Public Shared Function CalcSlope(surfaceId As ObjectId, alignment As Alignment, station As Double, point1 As Point3d, point2 As Point3d) As Double
+        Dim station1, offset1, station2, offset2, elevation1, elevation2 As Double
+        alignment.StationOffset(point1.X, point1.Y, station1, offset1)
+        alignment.StationOffset(point2.X, point2.Y, station2, offset2)
+        CalcElevationOnSurface(surfaceId, alignment.Id, station, offset1, elevation1)
+        CalcElevationOnSurface(surfaceId, alignment.Id, station, offset2, elevation2)
+        Return (elevation2 - elevation1) / (offset2 - offset1)
+    End Function
+
+    ''' <summary>
     ''' A marked point of the corridor by name. Its plan X and Y ride in Station and Offset, as the callers read them
     ''' (Alignment.StationOffset(point.Station, point.Offset, ...)), with its elevation. Throws when there is none.
     ''' </summary>

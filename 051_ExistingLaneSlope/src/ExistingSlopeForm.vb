@@ -47,6 +47,14 @@ Partial Public Class ExistingSlopeForm
 
     End Sub
 
+    ''' <summary>Tells how the window is used.</summary>
+    Private Sub ButtonHelp_Click(sender As Object, e As System.EventArgs)
+        MessageBox.Show("Pick the surface and the alignment, the beginning and ending stations (typed as 12+50 or picked on " &
+                        "the alignment), the sampling increment and the swath offsets left and right, and the layers of the " &
+                        "edges of pavement and of the lane lines. Create samples each station and saves the lane slopes as CSV.",
+                        "Existing Slope", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+
     Private Sub ExistingSlopeForm_Load(sender As Object, e As System.EventArgs) Handles Me.Load
 
         surfaces = New Classes.Surfaces()
@@ -205,7 +213,6 @@ Partial Public Class ExistingSlopeForm
     Private Sub ButtonCreate_Click(sender As System.Object, e As System.EventArgs) Handles ButtonCreate.Click
 
 
-        Dim pavementStructs As New Classes.PavementStructures
         Dim elsStations As New Classes.ELS_Stations
 
         ' Tag is set by the station TextChanged handlers or by a pick, and holds the numeric
@@ -244,6 +251,7 @@ Partial Public Class ExistingSlopeForm
                         Dim error_msgLane As String = ""
 
                         Dim existPavStructs As New List(Of Classes.PavementStructure)
+                        Dim pavementStructs As New Classes.PavementStructures
 
                         'Step 1.   Retrieve existing roadway information.
                         '          a. Create a perpendicular line at each developed slope station based on
@@ -298,9 +306,7 @@ Partial Public Class ExistingSlopeForm
                             'Create Pavement Structures from Points
                             GetPaveStructs(selAlignment, selSurface, stat, existEOPPavePoints, existLanePavePoints, pavementStructs)
 
-                            ' pavementStructs is created once before the station loop, so
-                            ' GetPaveStructs adds to the same collection at every station, and
-                            ' every ELS_Station receives that collection.
+                            ' Each station gets its own collection of the structures found there.
                             Dim elsStation As New ELS_Station(stat, pavementStructs)
                             elsStations.Add(elsStation)
 

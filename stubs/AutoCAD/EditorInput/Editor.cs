@@ -36,6 +36,32 @@ namespace Autodesk.AutoCAD.EditorInput
         /// <summary>Raised while the cursor moves in a point prompt; the stand-in has no cursor and never raises it.</summary>
         public event PointMonitorEventHandler PointMonitor;
 
+        /// <summary>Raised when an entity prompt has its pick (a plain EventHandler here: the parts name no delegate type).</summary>
+        public event EventHandler<PromptForEntityEndingEventArgs> PromptForEntityEnding;
+
+        /// <summary>The entity inside a block reference (an xref's drawing included) nearest the point, within 1 unit.</summary>
+        public PromptNestedEntityResult GetNestedEntity(PromptNestedEntityOptions options)
+        {
+            Point3d at = options.NonInteractivePickPoint;
+            if (!options.UseNonInteractivePickPoint)
+            {
+                string answer = Ask(options.FullMessage);
+                if (answer == null || !TryPoint(answer, out at)) return new PromptNestedEntityResult(PromptStatus.Cancel, ObjectId.Null, at, Matrix3d.Identity);
+            }
+            foreach (BlockReference reference in SpaceEntities().OfType<BlockReference>())
+            {
+                var block = (BlockTableRecord)reference.BlockTableRecord.Target;
+                BlockTableRecord inside = block.IsFromExternalReference
+                    ? (BlockTableRecord)block.GetXrefDatabase(false).CurrentSpaceId.Target
+                    : block;
+                Point3d local = reference.BlockTransform.Inverse() * at;
+                Entity found = inside.Select(id => (Entity)id.Target).Select(e => new { e, d = DistanceTo(e, local) })
+                    .Where(x => x.d <= 1).OrderBy(x => x.d).FirstOrDefault()?.e;
+                if (found != null) return new PromptNestedEntityResult(PromptStatus.OK, found.ObjectId, at, reference.BlockTransform);
+            }
+            return new PromptNestedEntityResult(PromptStatus.Error, ObjectId.Null, at, Matrix3d.Identity);
+        }
+
         private ViewTableRecord currentView = new ViewTableRecord();
 
         /// <summary>A copy of the current view (the stand-in has no screen: the view is only kept).</summary>

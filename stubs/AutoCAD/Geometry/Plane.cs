@@ -3,6 +3,9 @@ namespace Autodesk.AutoCAD.Geometry
 {
     public class Plane
     {
+        /// <summary>The XY plane through the origin.</summary>
+        public Plane() : this(Point3d.Origin, Vector3d.ZAxis) { }
+
         public Plane(Point3d origin, Vector3d normal)
         {
             PointOnPlane = origin;

@@ -31,6 +31,7 @@ namespace Autodesk.AutoCAD.Geometry
         public Point3d DivideBy(double divisor) => new Point3d(X / divisor, Y / divisor, Z / divisor);
         public Point3d TransformBy(Matrix3d matrix) => matrix * this;
         public Point2d Convert2d() => new Point2d(X, Y);
+        public Point2d Convert2d(Plane plane) => new Point2d(X - plane.PointOnPlane.X, Y - plane.PointOnPlane.Y);
         public Vector3d GetAsVector() => new Vector3d(X, Y, Z);
         public double[] ToArray() => new[] { X, Y, Z };
 
