@@ -119,7 +119,7 @@ Public Class BoreHoleData
                                         tmpBore.boreOffset = Convert.ToDouble(strBoreData(offset_index))
                                     End If
                                     If Not elevation_index < 0 Then
-                                        tmpBore.boreElevationType = strBoreData(elevation_index)
+                                        tmpBore.boreElevation = strBoreData(elevation_index)
                                     End If
                                     If Not water_elev_Index < 0 Then
                                         ' The number ends up in a String field. Non-numeric,
@@ -134,24 +134,24 @@ Public Class BoreHoleData
                                         End If
                                     End If
                                     If Not water_elev_24_index < 0 Then
-                                        If water_elev_24_index < strBoreData.Length - 1 Then
+                                        If water_elev_24_index < strBoreData.Length Then
                                             If IsNumeric(strBoreData(water_elev_24_index)) Then
                                                 tmpBore.bore24Water = Convert.ToDouble(strBoreData(water_elev_24_index))
                                             End If
                                         End If
                                     End If
                                     If Not chain_name_index < 0 Then
-                                        If chain_name_index < strBoreData.Length - 1 Then
+                                        If chain_name_index < strBoreData.Length Then
                                             tmpBore.boreAlignName = strBoreData(chain_name_index)
                                         End If
                                     End If
                                     If Not water_elev_0_date_index < 0 Then
-                                        If water_elev_0_date_index < strBoreData.Length - 1 Then
+                                        If water_elev_0_date_index < strBoreData.Length Then
                                             tmpBore.boreDate = strBoreData(water_elev_0_date_index)
                                         End If
                                     End If
                                     If Not water_elev_24_date_index < 0 Then
-                                        If water_elev_24_date_index < strBoreData.Length - 1 Then
+                                        If water_elev_24_date_index < strBoreData.Length Then
                                             tmpBore.bore24WaterDate = strBoreData(water_elev_24_date_index)
                                         End If
                                     End If
@@ -192,7 +192,7 @@ Public Class BoreHoleData
                         Dim record_percentage_index As Integer = -1
                         Dim required_percentage_index As Integer = -1
 
-                        Dim tmpSoilbox As New soilbox
+                        Dim tmpSoilbox As soilbox
 
                         Dim sr As New StreamReader(materialFilename)
                         Dim line As String
@@ -210,6 +210,7 @@ Public Class BoreHoleData
                                 If Not line = "" Then
                                     'attempt to parse line:
                                     Try
+                                        tmpSoilbox = New soilbox
                                         Dim strSoilData = line.Split(",")
 
                                         If Not borehole_name_index < 0 Then
@@ -287,7 +288,7 @@ Public Class BoreHoleData
                 Dim lithKey As String
                 sheetIsValid = True
                 lithKey = curWorksheet.Name
-                Dim curSheets As IEnumerable(Of Sheet) = tmpDoc.WorkbookPart.Workbook.GetFirstChild(Of Sheets).Elements(Of Sheet).Where(Of Sheet)(Function(s) s.Name = lithKey)
+                Dim curSheets As IEnumerable(Of Sheet) = tmpDoc.WorkbookPart.Workbook.GetFirstChild(Of Sheets).Elements(Of Sheet).Where(Function(s) s.Name = lithKey)
                 Dim curRelationshipID As String = curSheets.First.Id.Value
                 Dim curWorksheetPart As WorksheetPart = CType(tmpDoc.WorkbookPart.GetPartById(curRelationshipID), WorksheetPart)
                 Dim sdata As SheetData = curWorksheetPart.Worksheet.GetFirstChild(Of SheetData)
@@ -581,7 +582,7 @@ Public Class boreHole
     Public bore24Water As String
     Public bore24WaterDate As String
     Public boreAlignName As String
-    Public boreBoxes As List(Of soilbox)
+    Public Property boreBoxes As List(Of soilbox)
     Public boreDate As String
     Public boreHeaderTest As String
 

@@ -981,7 +981,7 @@ Public Class PELTELINBoreHoles
                     ' height.
                     Dim textLoc As Point3d = New Point3d(insertPt.X, insertPt.Y - boreHoleText.Height / 2, insertPt.Z)
                     boreHoleText.Location = textLoc
-                    boreHoleText.Color = Color.FromColorIndex(ColorMethod.ByAci, 256)
+                    boreHoleText.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByAci, 256)
                     boreHoleText.LineWeight = LineWeight.ByLineWeightDefault
                     boreHoleText.Linetype = "ByLayer"
 
@@ -1003,7 +1003,7 @@ Public Class PELTELINBoreHoles
 
                     Dim textLoc As Point3d = New Point3d(headerPt.X, headerPt.Y + boreHoleHeaderText.ActualHeight / 2, headerPt.Z)
                     boreHoleHeaderText.Location = textLoc
-                    boreHoleHeaderText.Color = Color.FromColorIndex(ColorMethod.ByAci, 256)
+                    boreHoleHeaderText.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByAci, 256)
                     boreHoleHeaderText.LineWeight = LineWeight.ByLineWeightDefault
                     boreHoleHeaderText.Linetype = "ByLayer"
                     msId.AppendEntity(boreHoleHeaderText)

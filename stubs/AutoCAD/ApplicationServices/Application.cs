@@ -8,6 +8,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
     {
         public static DocumentCollection DocumentManager => Core.Application.DocumentManager;
 
+        /// <summary>AutoCAD's COM application object (see Interop.AcadApplication).</summary>
+        public static object AcadApplication { get; } = new Interop.AcadApplication();
+
         public static event System.EventHandler Idle
         {
             add => Core.Application.Idle += value;

@@ -29,8 +29,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Scale3d ScaleFactors { get; set; } = new Scale3d(1);
         public Vector3d Normal => Vector3d.ZAxis;
         public AttributeCollection AttributeCollection { get; }
-        public bool IsDynamicBlock => false;
+        public bool IsDynamicBlock => Definition?.DynamicPropertyNames.Count > 0;
         public ObjectId DynamicBlockTableRecord => BlockTableRecord;
+
+        /// <summary>The values of the definition's dynamic parameters (in the drawing file: dynamic="name=value ...").</summary>
+        internal Dictionary<string, double> DynamicValues { get; private set; } = new Dictionary<string, double>();
+
+        public DynamicBlockReferencePropertyCollection DynamicBlockReferencePropertyCollection =>
+            new DynamicBlockReferencePropertyCollection((Definition?.DynamicPropertyNames ?? new List<string>())
+                .Select(name => new DynamicBlockReferenceProperty(this, name)).ToList());
 
         public ObjectId BlockTableRecord
         {
@@ -86,6 +93,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             var copy = (BlockReference)base.Clone();
             copy.blockId = blockId;
+            copy.DynamicValues = new Dictionary<string, double>(DynamicValues);
             return copy;
         }
 
@@ -104,6 +112,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (Rotation != 0) filer.Write("rotation", Rotation);
             if (ScaleFactors.X != 1 || ScaleFactors.Y != 1 || ScaleFactors.Z != 1)
                 filer.Write("scale", new Point3d(ScaleFactors.X, ScaleFactors.Y, ScaleFactors.Z));
+            if (DynamicValues.Count > 0) filer.Write("dynamic", string.Join(" ", DynamicValues.Select(v => v.Key + "=" + DrawingFiler.Format(v.Value))));
         }
 
         protected internal override void ReadFrom(DrawingFiler filer)
@@ -115,6 +124,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Rotation = filer.ReadDouble("rotation");
             Point3d scale = filer.Has("scale") ? filer.ReadPoint3d("scale") : new Point3d(1, 1, 1);
             ScaleFactors = new Scale3d(scale.X, scale.Y, scale.Z);
+            DynamicValues = filer.ReadString("dynamic", "").Split(new[] { ' ' }, System.StringSplitOptions.RemoveEmptyEntries)
+                .Select(v => v.Split('=')).ToDictionary(v => v[0], v => double.Parse(v[1], System.Globalization.CultureInfo.InvariantCulture));
         }
     }
 }

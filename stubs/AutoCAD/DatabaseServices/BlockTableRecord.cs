@@ -18,6 +18,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Point3d Origin { get; set; }
         public string Comments { get; set; } = "";
+        public AnnotativeStates Annotative { get; set; }
+
+        /// <summary>The dynamic parameters the block declares (in the drawing file: dynamic="name name ...").</summary>
+        internal List<string> DynamicPropertyNames { get; private set; } = new List<string>();
 
         public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
@@ -58,6 +62,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.WriteTo(filer);
             if (Origin != Point3d.Origin) filer.Write("origin", Origin);
             if (Comments != "") filer.Write("comments", Comments);
+            if (DynamicPropertyNames.Count > 0) filer.Write("dynamic", string.Join(" ", DynamicPropertyNames));
         }
 
         protected internal override void ReadFrom(DrawingFiler filer)
@@ -65,6 +70,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.ReadFrom(filer);
             Origin = filer.ReadPoint3d("origin");
             Comments = filer.ReadString("comments", "");
+            DynamicPropertyNames = filer.ReadString("dynamic", "").Split(new[] { ' ' }, System.StringSplitOptions.RemoveEmptyEntries).ToList();
         }
     }
 }

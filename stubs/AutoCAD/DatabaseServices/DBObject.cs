@@ -24,6 +24,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId OwnerId { get; internal set; }
         public ObjectId ExtensionDictionary { get; internal set; }
         public bool IsErased { get; internal set; }
+
+        private readonly List<ObjectContext> contexts = new List<ObjectContext>();
+
+        /// <summary>Adds an annotation scale (or other context) the object supports; kept in memory, not in the drawing file.</summary>
+        public void AddContext(ObjectContext context)
+        {
+            if (!contexts.Contains(context)) contexts.Add(context);
+        }
         public bool IsNewObject => Database == null;
         public bool IsWriteEnabled => true;
         public bool IsReadEnabled => true;

@@ -38,6 +38,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
+        /// <summary>The drawing's object contexts (annotation scales); kept in memory, not in the drawing file.</summary>
+        public ObjectContextManager ObjectContextManager { get; } = new ObjectContextManager();
+
         /// <summary>The layout dictionary (ACAD_LAYOUT in the named-objects dictionary, made when first asked for).</summary>
         public ObjectId LayoutDictionaryId => NamedDictionary("ACAD_LAYOUT");
 

@@ -15,6 +15,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string Contents { get; set; } = "";
         public double TextHeight { get; set; } = 0.2;
         public double Width { get; set; }
+        public double Height { get; set; }
+
+        /// <summary>The height the text takes: its lines at TextHeight, 2/3 of it between them (no font metrics here).</summary>
+        public double ActualHeight => TextHeight * (Text.Split('\n').Length * 5 - 2) / 3.0;
         public double Rotation { get; set; }
         public AttachmentPoint Attachment { get; set; } = AttachmentPoint.TopLeft;
         public Vector3d Normal => Vector3d.ZAxis;

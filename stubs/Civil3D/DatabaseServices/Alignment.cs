@@ -30,6 +30,14 @@ namespace Autodesk.Civil.DatabaseServices
         public double Length => Pieces().Sum(p => p[3]);
         public double EndingStation => StartingStation + Length;
 
+        private List<StationEquation> stationEquations = new List<StationEquation>();
+
+        public StationEquationCollection StationEquations => new StationEquationCollection(stationEquations);
+
+        /// <summary>The end's station as numbered after the last station equation.</summary>
+        public double EndingStationWithEquations =>
+            stationEquations.Count == 0 ? EndingStation : stationEquations[stationEquations.Count - 1].StationAhead + EndingStation - stationEquations[stationEquations.Count - 1].RawStationBack;
+
         /// <summary>The station as text, hundreds before the '+' (1050.5 gives "10+50.50"); the stand-in's alignments hold
         /// no station equations, so the station is the distance along from StartingStation.</summary>
         public string GetStationStringWithEquations(double rawStation)
@@ -198,6 +206,9 @@ namespace Autodesk.Civil.DatabaseServices
             filer.Write("direction", Direction);
             filer.Write("startStation", StartingStation);
             foreach (XElement e in elements) filer.Element.Add(new XElement(e));
+            foreach (StationEquation e in stationEquations)
+                filer.Element.Add(new XElement("stationEquation", new XAttribute("rawStationBack", DrawingFiler.Format(e.RawStationBack)),
+                    new XAttribute("stationBack", DrawingFiler.Format(e.StationBack)), new XAttribute("stationAhead", DrawingFiler.Format(e.StationAhead))));
             foreach (var s in superelevation)
                 filer.Element.Add(new XElement("superelevation", new XAttribute("station", DrawingFiler.Format(s.Key)),
                     s.Value.Select(v => new XAttribute(v.Key.ToString(), DrawingFiler.Format(v.Value)))));
@@ -212,6 +223,12 @@ namespace Autodesk.Civil.DatabaseServices
             StartingStation = filer.ReadDouble("startStation");
             elements.Clear();
             elements.AddRange(filer.Element.Elements().Where(e => e.Name == "tangent" || e.Name == "curve").Select(e => new XElement(e)));
+            stationEquations = filer.Element.Elements("stationEquation").Select(e => new StationEquation
+            {
+                RawStationBack = (double)e.Attribute("rawStationBack"),
+                StationBack = (double)e.Attribute("stationBack"),
+                StationAhead = (double)e.Attribute("stationAhead")
+            }).OrderBy(e => e.RawStationBack).ToList();
             superelevation.Clear();
             foreach (XElement s in filer.Element.Elements("superelevation"))
                 superelevation.Add(new KeyValuePair<double, Dictionary<SuperelevationCrossSegmentType, double>>(

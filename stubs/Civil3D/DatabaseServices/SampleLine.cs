@@ -20,6 +20,15 @@ namespace Autodesk.Civil.DatabaseServices
         public double Station { get; private set; }
         public ObjectId GroupId => Refs.Find(Database, group);
 
+        /// <summary>The section views drawn for this sample line.</summary>
+        public ObjectIdCollection GetSectionViewIds()
+        {
+            var ids = new ObjectIdCollection();
+            foreach (SectionView view in Refs.ModelSpace<SectionView>(Database))
+                if (view.SampleLineId == ObjectId) ids.Add(view.ObjectId);
+            return ids;
+        }
+
         public ObjectId StyleId
         {
             get => Refs.Find(Database, style);
