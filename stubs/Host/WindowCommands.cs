@@ -1,5 +1,6 @@
 // The host's commands that act on the open windows (palettes, dialogs) as a user would, so that a script can drive them:
 //   UICLICK  <control or menu item name>             clicks it (a button, tool strip item or menu item)
+//   UITEXT   <control name> <text>                  types the text into it (a text box)
 //   UISELECT <control name> <text[|text...]>        selects: a combo box item, the grid rows with a cell of that text,
 //                                                     or the tree node of that path (Parent\Child)
 // Names are the controls' own (their designer field names), looked up in every open form and its controls.
@@ -30,6 +31,8 @@ namespace Host
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UICLICK", "UICLICK", 0, Click);
             Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UISELECT", "UISELECT", 0, Select);
             CommandLine.WindowActions.UnionWith(new[] { "UICLICK", "UISELECT" });
+            Autodesk.AutoCAD.Internal.Utils.AddCommand("HOST", "UITEXT", "UITEXT", 0, TypeText);
+            CommandLine.WindowActions.Add("UITEXT");
         }
 
         private static void Click()
@@ -60,6 +63,15 @@ namespace Host
                     break;
                 default: CommandLine.Write("\n" + target.GetType().Name + " can't select items."); break;
             }
+        }
+
+        /// <summary>Puts the text in a control (a text box), as if typed.</summary>
+        private static void TypeText()
+        {
+            object target = Ask("Control to type in:");
+            if (!(target is Control control)) return;
+            PromptResult answer = Editor.GetString(new PromptStringOptions("Text:") { AllowSpaces = true });
+            if (answer.Status == PromptStatus.OK) control.Text = answer.StringResult;
         }
 
         private static void CloseMessageBoxes()

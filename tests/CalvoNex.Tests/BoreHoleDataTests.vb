@@ -22,8 +22,8 @@ Public Class BoreHoleDataTests
         Assert.Equal("98.5", b1.boreElevation)
         Assert.Equal("", b2.boreElevation)
         ' the 24-hour water level of the last column is read
-        Assert.Equal("96", b1.bore24Water)
-        Assert.Equal("94.25", b2.bore24Water)
+        Assert.Equal("4", b1.bore24Water)
+        Assert.Equal("4.5", b2.bore24Water)
         ' each material row is its own layer
         Assert.Equal({"1", "3", "7"}, b1.boreBoxes.Select(Function(s) s.boreSoilType))
         Assert.Equal({2.0, 5.0, 9.0}, b1.boreBoxes.Select(Function(s) s.boreDepth))

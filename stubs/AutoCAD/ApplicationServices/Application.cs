@@ -31,7 +31,16 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public static void ShowAlertDialog(string message) => Core.Application.ShowAlertDialog(message);
 
-        public static DialogResult ShowModalDialog(Form formToShow) => formToShow.ShowDialog();
+        /// <summary>Shows the dialog; while it is open the script's window actions (UICLICK, ...) act on it, as a user would.</summary>
+        public static DialogResult ShowModalDialog(Form formToShow)
+        {
+            using (var script = new Timer { Interval = 50 })
+            {
+                script.Tick += (sender, e) => StandIn.CommandLine.RunWindowAction();
+                script.Start();
+                return formToShow.ShowDialog();
+            }
+        }
 
         public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow, bool persist) => formToShow.ShowDialog(owner);
 

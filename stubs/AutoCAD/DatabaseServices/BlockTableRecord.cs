@@ -23,6 +23,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>The dynamic parameters the block declares (in the drawing file: dynamic="name name ...").</summary>
         internal List<string> DynamicPropertyNames { get; private set; } = new List<string>();
 
+        internal void CopyDynamicPropertyNames(BlockTableRecord source) => DynamicPropertyNames = new List<string>(source.DynamicPropertyNames);
+
         public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
         public bool IsFromExternalReference => false;

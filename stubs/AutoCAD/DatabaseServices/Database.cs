@@ -155,6 +155,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     blocks[source.Name].Target.Erase();
                 }
                 var copy = new BlockTableRecord { Name = source.Name, Origin = source.Origin, Comments = source.Comments };
+                copy.CopyDynamicPropertyNames(source);
                 blocks.Add(copy);
                 foreach (ObjectId entityId in source) copy.AppendEntity((Entity)entityId.Target.Clone());
                 mapping.Add(new IdPair(sourceId, copy.ObjectId, true));

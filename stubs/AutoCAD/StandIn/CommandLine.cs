@@ -78,6 +78,12 @@ namespace StandIn
             if (System.Windows.Forms.Application.OpenForms.Count > 0) System.Windows.Forms.Application.DoEvents();
         }
 
+        /// <summary>While a modal dialog is open: the script's next line runs if it acts on a window (UICLICK, ...).</summary>
+        internal static void RunWindowAction()
+        {
+            if (input.Count > 0 && WindowActions.Contains(input.First.Value.Trim())) Execute(Read().Trim());
+        }
+
         /// <summary>The next script line, or null when the script has ended.</summary>
         internal static string Read()
         {
