@@ -46,4 +46,26 @@ Public Class BoreHoleCommandTests
         Assert.Contains("block=BoreSection position=1030,325,0 dynamic=stratum_1=40 stratum_2=0", listed)
         Assert.Contains("B-2" & vbLf & "2+50.00 -20", listed.Replace(vbCr, ""))
     End Sub
+    <Fact>
+    Public Sub StationsAheadOfAStationEquation_BecomeRawStations()
+        Dim drawing As String = Path.Combine(Path.GetTempPath(), "equation-" & Guid.NewGuid().ToString("N") & ".xml")
+        File.WriteAllText(drawing, "<Drawing><BlockTable><BlockTableRecord name=""*Model_Space"">" &
+            "<Alignment handle=""1A"" name=""EQ"" start=""0,0"" direction=""0"" startStation=""0""><tangent length=""2000"" />" &
+            "<stationEquation rawStationBack=""1050"" stationBack=""1050"" stationAhead=""1100"" /></Alignment>" &
+            "</BlockTableRecord></BlockTable></Drawing>")
+        Dim borings As String = Path.Combine(Path.GetTempPath(), "equation-" & Guid.NewGuid().ToString("N") & ".brh")
+        File.WriteAllText(borings, "borehole_name,station,offset" & vbLf & "B-1,5+00,0" & vbLf & "B-2,11+20,0" & vbLf)
+        session.Open(drawing)
+        Dim data As New CalvoNex.BoreHoleData(borings, "", New List(Of String))
+        File.Delete(drawing)
+        File.Delete(borings)
+
+        Using tr = session.Document.Database.TransactionManager.StartTransaction()
+            Dim alignment = CType(tr.GetObject(Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument.GetAlignmentIds()(0), Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead), Autodesk.Civil.DatabaseServices.Alignment)
+            Call New CalvoNex.PELTELINBoreHoles().ConvertStationsToRawStations(alignment, data)
+        End Using
+
+        ' back of the equation: unchanged; ahead: raw back 1050 plus 20 past the ahead station 1100
+        Assert.Equal({500.0, 1070.0}, data.boreHoleList.Select(Function(b) b.boreStation))
+    End Sub
 End Class
