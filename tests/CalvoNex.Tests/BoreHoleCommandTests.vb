@@ -68,4 +68,30 @@ Public Class BoreHoleCommandTests
         ' back of the equation: unchanged; ahead: raw back 1050 plus 20 past the ahead station 1100
         Assert.Equal({500.0, 1070.0}, data.boreHoleList.Select(Function(b) b.boreStation))
     End Sub
+
+    <Fact>
+    Public Sub DataErrorsAreListed_AndNoPlacesNothing()
+        Dim material As String = Path.Combine(Path.GetTempPath(), "orphan-" & Guid.NewGuid().ToString("N") & ".mtl")
+        File.WriteAllText(material, File.ReadAllText(Path.Combine(folder, "borings.mtl")) & "B-9,1,depth,2" & vbLf)
+        Dim rows As New List(Of String)
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick,
+            Sub()
+                Dim errors As CalvoNex.frmErrors = Application.OpenForms.OfType(Of CalvoNex.frmErrors)().FirstOrDefault()
+                If errors Is Nothing Then Return
+                answer.Stop()
+                For Each row As DataGridViewRow In errors.dataGridErrors.Rows
+                    rows.Add(row.Cells(0).Value & " | " & row.Cells(1).Value)
+                Next
+                errors.btnNo.PerformClick()
+            End Sub
+        answer.Start()
+        session.Open(Path.Combine(folder, "bores.xml"))
+        Dim printed As String = session.Run("PELTELINBoreHole", "UITEXT", "_txtFilename", Path.Combine(folder, "borings.brh"),
+                                            "UITEXT", "_txtMaterialFilename", material, "UICLICK", "_btnRun", "LIST", "ALL", "")
+        File.Delete(material)
+
+        Assert.Equal({"Orphaned material entry: no matching bore hole entry | B-9"}, rows)
+        Assert.DoesNotContain("BlockReference", printed)
+    End Sub
 End Class
