@@ -38,9 +38,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
-        /// <summary>The drawing's object contexts (annotation scales); kept in memory, not in the drawing file.</summary>
-        public ObjectContextManager ObjectContextManager { get; } = new ObjectContextManager();
-
         /// <summary>The layout dictionary (ACAD_LAYOUT in the named-objects dictionary, made when first asked for).</summary>
         public ObjectId LayoutDictionaryId => NamedDictionary("ACAD_LAYOUT");
 
@@ -66,6 +63,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     : throw new Runtime.Exception(ErrorStatus.NotInDatabase, "the drawing has no geographic location");
             }
         }
+
+        /// <summary>The drawing's object contexts (annotation scales); kept in memory, not in the drawing file.</summary>
+        public ObjectContextManager ObjectContextManager { get; } = new ObjectContextManager();
 
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
 
