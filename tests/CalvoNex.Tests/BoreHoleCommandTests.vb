@@ -19,8 +19,8 @@ Public Class BoreHoleCommandTests
         CalvoNex.My.MySettings.Default.GeotechBlockLibrary = Path.Combine(blocks, "GeotechBlocks.dwg")
         session.Load(GetType(CalvoNex.PELTELINBoreHoles).Assembly)
         session.Open(Path.Combine(folder, "bores.xml"))
-        listed = session.Run("PELTELINBoreHole", "UITEXT", "_txtFilename", Path.Combine(folder, "borings.brh"),
-                             "UITEXT", "_txtMaterialFilename", Path.Combine(folder, "borings.mtl"), "UICLICK", "_btnRun", "LIST", "ALL", "")
+        listed = session.Run("PELTELINBoreHole", "UITYPE", "txtFilename", Path.Combine(folder, "borings.brh"),
+                             "UITYPE", "txtMaterialFilename", Path.Combine(folder, "borings.mtl"), "UICLICK", "btnRun", "LIST", "ALL", "")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -87,8 +87,8 @@ Public Class BoreHoleCommandTests
             End Sub
         answer.Start()
         session.Open(Path.Combine(folder, "bores.xml"))
-        Dim printed As String = session.Run("PELTELINBoreHole", "UITEXT", "_txtFilename", Path.Combine(folder, "borings.brh"),
-                                            "UITEXT", "_txtMaterialFilename", material, "UICLICK", "_btnRun", "LIST", "ALL", "")
+        Dim printed As String = session.Run("PELTELINBoreHole", "UITYPE", "txtFilename", Path.Combine(folder, "borings.brh"),
+                                            "UITYPE", "txtMaterialFilename", material, "UICLICK", "btnRun", "LIST", "ALL", "")
         File.Delete(material)
 
         Assert.Equal({"Orphaned material entry: no matching bore hole entry | B-9"}, rows)

@@ -35,7 +35,7 @@ Public Class ElsTests
                 dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Save").PerformClick()
             End Sub
         answer.Start()
-        session.Run("ELS", "UICLICK", "_ButtonCreate")
+        session.Run("ELS", "UICLICK", "ButtonCreate")
         Dim lines As String() = File.ReadAllLines(csv)
         File.Delete(csv)
         Return lines

@@ -22,8 +22,12 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public event DocumentCollectionEventHandler DocumentCreated;
         public event DocumentCollectionEventHandler DocumentActivated;
         public event DocumentCollectionEventHandler DocumentToBeDestroyed;
+        public event DocumentCollectionEventHandler DocumentToBeDeactivated;
 
         public IEnumerator GetEnumerator() => documents.GetEnumerator();
+
+        /// <summary>The open document whose database this is, or null.</summary>
+        public Document GetDocument(Database database) => documents.Find(d => d.Database == database);
 
         /// <summary>A new drawing (the template is not read: the stand-in's default drawing is used).</summary>
         internal Document New()
@@ -71,6 +75,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         private void Activate(Document document)
         {
+            if (MdiActiveDocument != null && MdiActiveDocument != document)
+                DocumentToBeDeactivated?.Invoke(this, new DocumentCollectionEventArgs(MdiActiveDocument));
             MdiActiveDocument = document;
             HostApplicationServices.WorkingDatabase = document?.Database;
             if (document != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(document));

@@ -19,6 +19,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d Origin { get; set; }
         public string Comments { get; set; } = "";
         public AnnotativeStates Annotative { get; set; }
+        public BlockScaling BlockScaling { get; set; }
+        public bool IsDynamicBlock => DynamicPropertyNames.Count > 0;
+
+        /// <summary>The icon BLOCKICON makes (kept in memory, not saved).</summary>
+        public System.Drawing.Bitmap PreviewIcon { get; set; }
 
         /// <summary>The dynamic parameters the block declares (in the drawing file: dynamic="name name ...").</summary>
         internal List<string> DynamicPropertyNames { get; private set; } = new List<string>();
@@ -64,6 +69,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.WriteTo(filer);
             if (Origin != Point3d.Origin) filer.Write("origin", Origin);
             if (Comments != "") filer.Write("comments", Comments);
+            if (Annotative == AnnotativeStates.True) filer.Write("annotative", true);
+            if (BlockScaling != BlockScaling.Any) filer.Write("scaling", BlockScaling.ToString());
             if (DynamicPropertyNames.Count > 0) filer.Write("dynamic", string.Join(" ", DynamicPropertyNames));
         }
 
@@ -72,6 +79,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.ReadFrom(filer);
             Origin = filer.ReadPoint3d("origin");
             Comments = filer.ReadString("comments", "");
+            Annotative = filer.ReadBool("annotative", false) ? AnnotativeStates.True : AnnotativeStates.False;
+            BlockScaling = filer.ReadString("scaling", "Any") == "Uniform" ? BlockScaling.Uniform : BlockScaling.Any;
             DynamicPropertyNames = filer.ReadString("dynamic", "").Split(new[] { ' ' }, System.StringSplitOptions.RemoveEmptyEntries).ToList();
         }
     }
