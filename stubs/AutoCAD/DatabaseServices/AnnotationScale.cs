@@ -1,4 +1,4 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.AnnotationScale (see stubs/AutoCAD): a scale, paper units to
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.AnnotationScale (see stubs/AutoCAD): Scale is paper units over
 // drawing units.
 namespace Autodesk.AutoCAD.DatabaseServices
 {
@@ -6,5 +6,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public double PaperUnits { get; set; } = 1;
         public double DrawingUnits { get; set; } = 1;
+        public double Scale => PaperUnits / DrawingUnits;
     }
 }

@@ -20,10 +20,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string Comments { get; set; } = "";
         public AnnotativeStates Annotative { get; set; }
         public BlockScaling BlockScaling { get; set; }
-        public bool IsDynamicBlock => false;
+        public bool IsDynamicBlock => DynamicPropertyNames.Count > 0;
 
         /// <summary>The icon BLOCKICON makes (kept in memory, not saved).</summary>
         public System.Drawing.Bitmap PreviewIcon { get; set; }
+
+        /// <summary>The dynamic parameters the block declares (in the drawing file: dynamic="name name ...").</summary>
+        internal List<string> DynamicPropertyNames { get; private set; } = new List<string>();
+
+        internal void CopyDynamicPropertyNames(BlockTableRecord source) => DynamicPropertyNames = new List<string>(source.DynamicPropertyNames);
 
         public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
@@ -87,6 +92,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (Comments != "") filer.Write("comments", Comments);
             if (Annotative == AnnotativeStates.True) filer.Write("annotative", true);
             if (BlockScaling != BlockScaling.Any) filer.Write("scaling", BlockScaling.ToString());
+            if (DynamicPropertyNames.Count > 0) filer.Write("dynamic", string.Join(" ", DynamicPropertyNames));
         }
 
         protected internal override void ReadFrom(DrawingFiler filer)
@@ -96,6 +102,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Comments = filer.ReadString("comments", "");
             Annotative = filer.ReadBool("annotative", false) ? AnnotativeStates.True : AnnotativeStates.False;
             BlockScaling = filer.ReadString("scaling", "Any") == "Uniform" ? BlockScaling.Uniform : BlockScaling.Any;
+            DynamicPropertyNames = filer.ReadString("dynamic", "").Split(new[] { ' ' }, System.StringSplitOptions.RemoveEmptyEntries).ToList();
         }
     }
 }

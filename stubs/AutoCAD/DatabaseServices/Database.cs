@@ -68,6 +68,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
         }
 
+
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
 
         public ObjectId Clayer
@@ -204,6 +205,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 mapping.Add(new IdPair(source.ObjectId, copy.ObjectId, true));
             }
             copy.Origin = source.Origin;
+            copy.CopyDynamicPropertyNames(source);
             copy.Comments = source.Comments;
             copy.Annotative = source.Annotative;
             copy.BlockScaling = source.BlockScaling;

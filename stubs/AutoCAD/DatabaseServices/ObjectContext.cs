@@ -6,7 +6,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public abstract class ObjectContext
     {
-        public string Name { get; set; } = "";
+        public virtual string Name { get; set; } = "";
 
         public IntPtr UniqueIdentifier { get; internal set; }
     }

@@ -7,7 +7,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class ObjectContextManager
     {
         private readonly Database database;
-        private readonly Dictionary<string, ObjectContextCollection> collections = new Dictionary<string, ObjectContextCollection>();
+        private readonly Dictionary<string, ObjectContextCollection> collections = new Dictionary<string, ObjectContextCollection>(System.StringComparer.OrdinalIgnoreCase);
 
         internal ObjectContextManager(Database database)
         {
@@ -18,8 +18,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             if (!collections.TryGetValue(collectionName, out ObjectContextCollection collection))
             {
-                collection = new ObjectContextCollection();
-                if (collectionName == "ACDB_ANNOTATIONSCALES") collection.AddContext(database.Cannoscale);
+                collection = new ObjectContextCollection(collectionName);
+                if (string.Equals(collectionName, "ACDB_ANNOTATIONSCALES", System.StringComparison.OrdinalIgnoreCase)) collection.AddContext(database.Cannoscale);
                 collections[collectionName] = collection;
             }
             return collection;

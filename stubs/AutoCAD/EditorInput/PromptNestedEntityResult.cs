@@ -1,4 +1,5 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.PromptNestedEntityResult (see stubs/AutoCAD).
+// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.PromptNestedEntityResult (see stubs/AutoCAD): the entity inside a
+// block reference and the reference's transform.
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 
@@ -6,7 +7,11 @@ namespace Autodesk.AutoCAD.EditorInput
 {
     public class PromptNestedEntityResult : PromptEntityResult
     {
-        internal PromptNestedEntityResult(PromptStatus status, string stringResult, ObjectId id, Point3d pickedPoint)
-            : base(status, stringResult, id, pickedPoint) { }
+        internal PromptNestedEntityResult(PromptStatus status, ObjectId id, Point3d pickedPoint, Matrix3d transform) : base(status, null, id, pickedPoint)
+        {
+            Transform = transform;
+        }
+
+        public Matrix3d Transform { get; }
     }
 }
