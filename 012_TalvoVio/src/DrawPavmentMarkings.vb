@@ -380,7 +380,7 @@ Public Class DrawPavmentMarkings
         ' Vertices are taken in the XY plane, so Z values are dropped.
         Dim plane As New Plane(New Point3d(0, 0, 0), Vector3d.ZAxis)
         Dim pline As New Polyline
-        pline.AddVertexAt(pline.NumberOfVertices, firstLine.StartPoint.Convert2d(plane), Pline.BulgeFromCurve(firstLine, False), 0, 0)
+        pline.AddVertexAt(pline.NumberOfVertices, firstLine.StartPoint.Convert2d(plane), TalvoVio.Pline.BulgeFromCurve(firstLine, False), 0, 0)
         pline.AddVertexAt(pline.NumberOfVertices, firstLine.EndPoint.Convert2d(plane), 0, 0, 0)
         coll.Remove(firstLine)
         Dim origCount As Integer = coll.Count + 1
@@ -393,7 +393,7 @@ Public Class DrawPavmentMarkings
             origCount = coll.Count
             For Each seg As Curve In coll
                 If seg.StartPoint = curPoint Or seg.EndPoint = curPoint Then
-                    Dim bulge As Double = Pline.BulgeFromCurve(seg, seg.EndPoint = curPoint)
+                    Dim bulge As Double = TalvoVio.Pline.BulgeFromCurve(seg, seg.EndPoint = curPoint)
                     ' A bulge belongs to the vertex that starts its segment, so it is set on the
                     ' current last vertex before the next vertex is added. The second argument
                     ' passes whether the segment is walked from its end point.

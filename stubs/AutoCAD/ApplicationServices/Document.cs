@@ -18,6 +18,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public Editor Editor { get; }
         public TransactionManager TransactionManager => Database.TransactionManager;
         public bool IsReadOnly => false;
+
+        /// <summary>The stand-in's documents are always open for writing.</summary>
+        public void UpgradeDocOpen() { }
         public Hashtable UserData { get; } = new Hashtable();
 
         /// <summary>The drawing's full path, or DrawingN.dwg before it is saved.</summary>

@@ -43,6 +43,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override bool Extendable => true;
         internal override double ParamOf(int i, double t) => StartAngle + t * TotalAngle;
 
+        internal override Curve WithSegments(IList<Segment> segments) => Chain.ToCurve(segments[0]);
+
         public override void TransformBy(Matrix3d transform)
         {
             Point3d start = transform * StartPoint, end = transform * EndPoint;

@@ -21,7 +21,27 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
-        public bool IsFromExternalReference => false;
+        /// <summary>An external reference's drawing file (relative to the referencing drawing's folder); empty for a block.</summary>
+        public string PathName { get; set; } = "";
+        public bool IsFromExternalReference => PathName != "";
+        private Database xrefDatabase;
+
+        /// <summary>The block's preview image; the stand-in renders none.</summary>
+        public System.Drawing.Bitmap PreviewIcon => null;
+
+        /// <summary>The referenced drawing, read on first use.</summary>
+        public Database GetXrefDatabase(bool incrementUserCount)
+        {
+            if (!IsFromExternalReference) return null;
+            if (xrefDatabase == null)
+            {
+                string folder = System.IO.Path.GetDirectoryName(Database.Filename);
+                var xref = new Database(false, true);
+                xref.ReadDwgFile(System.IO.Path.Combine(string.IsNullOrEmpty(folder) ? "." : folder, PathName), System.IO.FileShare.Read, true, "");
+                xrefDatabase = xref;
+            }
+            return xrefDatabase;
+        }
         public bool HasAttributeDefinitions => entities.Any(e => e is AttributeDefinition && !e.IsErased);
 
         public ObjectId AppendEntity(Entity entity)
@@ -55,6 +75,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.WriteTo(filer);
             if (Origin != Point3d.Origin) filer.Write("origin", Origin);
             if (Comments != "") filer.Write("comments", Comments);
+            if (PathName != "") filer.Write("path", PathName);
         }
 
         protected internal override void ReadFrom(DrawingFiler filer)
@@ -62,6 +83,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.ReadFrom(filer);
             Origin = filer.ReadPoint3d("origin");
             Comments = filer.ReadString("comments", "");
+            PathName = filer.ReadString("path", "");
         }
     }
 }

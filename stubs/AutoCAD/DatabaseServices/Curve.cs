@@ -2,6 +2,7 @@
 // points, computed from the curve's segments. Segment i covers the parameters ParamOf(i, 0) .. ParamOf(i, 1).
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Runtime;
 using StandIn;
@@ -10,6 +11,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public abstract class Curve : Entity
     {
+        /// <summary>The stand-in's own, for curves of other stand-ins (Civil 3D): a curve whose geometry this curve takes.</summary>
+        protected virtual Curve StandInPath => null;
+
+        internal override IList<Segment> Segments() => StandInPath?.Segments() ?? base.Segments();
+
         /// <summary>Parameter at fraction t of segment i (polylines: i + t).</summary>
         internal virtual double ParamOf(int i, double t) => i + t;
 
@@ -94,6 +100,50 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public Vector3d GetFirstDerivative(Point3d point) => GetFirstDerivative(GetParameterAtPoint(point));
+
+        /// <summary>A new curve of this kind through the segments (offsets and split pieces).</summary>
+        internal virtual Curve WithSegments(IList<Segment> segments) =>
+            throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be offset or split in the stand-in");
+
+        private Curve Copy(IList<Segment> segments)
+        {
+            Curve curve = WithSegments(segments);
+            curve.Layer = Layer;
+            curve.Color = Color;
+            curve.Linetype = Linetype;
+            return curve;
+        }
+
+        /// <summary>The curve moved offsetDist to the right of its direction (negative: to the left; arcs: larger radius).</summary>
+        public virtual DBObjectCollection GetOffsetCurves(double offsetDist)
+        {
+            var result = new DBObjectCollection();
+            List<Segment> moved = Chain.Offset(Segments(), offsetDist);
+            if (moved.Count > 0) result.Add(Copy(moved));
+            return result;
+        }
+
+        /// <summary>The pieces between the given points (each projected onto the curve), in order along it.</summary>
+        public virtual DBObjectCollection GetSplitCurves(Point3dCollection points)
+        {
+            IList<Segment> segments = Segments();
+            double length = GetDistanceAtParameter(EndParam);
+            var cuts = new List<double> { 0 };
+            foreach (Point3d p in points)
+            {
+                double d = GetDistAtPoint(GetClosestPointTo(p, false));
+                if (d > 1e-9 && d < length - 1e-9 && cuts.All(c => Math.Abs(c - d) > 1e-9)) cuts.Add(d);
+            }
+            cuts.Add(length);
+            cuts.Sort();
+            var result = new DBObjectCollection();
+            for (int i = 0; i + 1 < cuts.Count; i++) result.Add(Copy(Chain.Between(segments, cuts[i], cuts[i + 1])));
+            return result;
+        }
+
+        /// <summary>Lengthens the curve so that it reaches the parameter (before its start or past its end).</summary>
+        public virtual void Extend(double newParameter) =>
+            throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be extended in the stand-in");
 
         private void Closest(Point3d point, bool extend, out int index, out double t, out double distance)
         {

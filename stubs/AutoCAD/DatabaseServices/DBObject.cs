@@ -19,6 +19,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal long HandleValue { get; set; }
 
         public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(this);
+        public ObjectId Id => ObjectId;
         public Handle Handle => new Handle(HandleValue);
         public ObjectId OwnerId { get; internal set; }
         public ObjectId ExtensionDictionary { get; internal set; }

@@ -18,7 +18,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             ["INSUNITS"] = (short)0,
             ["CLAYER"] = "0",
-            ["TEXTSIZE"] = 0.2
+            ["TEXTSIZE"] = 0.2,
+            ["PLINEWID"] = 0.0,
+            ["CANNOSCALE"] = "1:1"
         };
 
         public Database(bool buildDefaultDrawing, bool noDocument)
@@ -36,6 +38,25 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId TextStyleTableId { get; internal set; }
         public ObjectId RegAppTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
+
+        public double Plinewid
+        {
+            get => (double)Variables["PLINEWID"];
+            set => Variables["PLINEWID"] = value;
+        }
+
+        /// <summary>The ACAD_GROUP dictionary of the named-objects dictionary (added when first asked for).</summary>
+        public ObjectId GroupDictionaryId
+        {
+            get
+            {
+                var named = Table<DBDictionary>(NamedObjectsDictionaryId);
+                return named.Contains("ACAD_GROUP") ? named.GetAt("ACAD_GROUP") : named.SetAt("ACAD_GROUP", new DBDictionary());
+            }
+        }
+
+        /// <summary>The drawing's object contexts (annotation scales); kept in memory, not in the drawing file.</summary>
+        public ObjectContextManager ObjectContextManager { get; } = new ObjectContextManager();
 
         public ObjectId CurrentSpaceId => Table<BlockTable>(BlockTableId)[BlockTableRecord.ModelSpace];
 

@@ -19,6 +19,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string Linetype { get; set; } = "ByLayer";
         public double LinetypeScale { get; set; } = 1;
         public bool Visible { get; set; } = true;
+        public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
 
         public int ColorIndex
         {
@@ -107,8 +108,26 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         if (!points.Any(q => q.IsEqualTo(p))) points.Add(p);
         }
 
+        /// <summary>The stand-in's geometry lies in planes parallel to XY, so the projection plane changes nothing.</summary>
+        public void IntersectWith(Entity entityPointer, Intersect intersectType, Plane projectionPlane, Point3dCollection points, IntPtr thisGraphicSystemMarker, IntPtr otherGraphicSystemMarker) =>
+            IntersectWith(entityPointer, intersectType, points, thisGraphicSystemMarker, otherGraphicSystemMarker);
+
         public void IntersectWith(Entity entityPointer, Intersect intersectType, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
             IntersectWith(entityPointer, intersectType, points, IntPtr.Zero, IntPtr.Zero);
+
+        /// <summary>A polyline's segments as Lines and Arcs; other entities can't be exploded in the stand-in.</summary>
+        public void Explode(DBObjectCollection entitySet)
+        {
+            if (!(this is Polyline || this is Polyline2d)) throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be exploded");
+            foreach (Segment s in Segments())
+            {
+                Curve piece = Chain.ToCurve(s);
+                piece.Layer = Layer;
+                piece.Color = Color;
+                piece.Linetype = Linetype;
+                entitySet.Add(piece);
+            }
+        }
 
         internal override short TraitColor(short inherited) => Color.IsByColor ? inherited : Color.ColorIndex;
 
@@ -128,6 +147,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (Linetype != "ByLayer") filer.Write("linetype", Linetype);
             if (LinetypeScale != 1) filer.Write("linetypeScale", LinetypeScale);
             if (!Visible) filer.Write("visible", false);
+            if (LineWeight != LineWeight.ByLayer) filer.Write("lineWeight", LineWeight.ToString());
             base.WriteTo(filer);
         }
 
@@ -138,6 +158,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Linetype = filer.ReadString("linetype", "ByLayer");
             LinetypeScale = filer.ReadDouble("linetypeScale", 1);
             Visible = filer.ReadBool("visible", true);
+            LineWeight = filer.ReadEnum("lineWeight", LineWeight.ByLayer);
             base.ReadFrom(filer);
         }
     }

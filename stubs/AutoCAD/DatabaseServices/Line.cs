@@ -38,6 +38,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override bool Extendable => true;
         internal override double ParamOf(int i, double t) => t * Length;
 
+        internal override Curve WithSegments(IList<Segment> segments) =>
+            new Line(segments[0].PointAt(0), segments[segments.Count - 1].PointAt(1));
+
+        public override void Extend(double newParameter)
+        {
+            Vector3d direction = (end - start).GetNormal();
+            if (newParameter > Length) end = start + direction * newParameter;
+            else if (newParameter < 0) start += direction * newParameter;
+        }
+
         public override void TransformBy(Matrix3d transform)
         {
             start = transform * start;

@@ -28,6 +28,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public double Elevation { get; set; }
         public Vector3d Normal => Vector3d.ZAxis;
         public new bool Closed { get; set; }
+        /// <summary>Linetype generation along the whole polyline (kept; the stand-in draws no linetypes).</summary>
+        public bool Plinegen { get; set; }
         public int NumberOfVertices => vertices.Count;
 
         public double Length => Segments().Sum(s => s.Length);
@@ -98,6 +100,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return new ArcSegment(center, center.DistanceTo(a), Math.Atan2(a.Y - center.Y, a.X - center.X), sweep);
         }
 
+        internal override Curve WithSegments(IList<Segment> segments)
+        {
+            var polyline = new Polyline { Elevation = Elevation };
+            List<Point3d> points = Chain.Points(segments);
+            DoubleCollection bulges = Chain.Bulges(segments);
+            for (int i = 0; i < points.Count; i++) polyline.AddVertexAt(i, new Point2d(points[i].X, points[i].Y), bulges[i], 0, 0);
+            return polyline;
+        }
+
         public override void TransformBy(Matrix3d transform)
         {
             bool mirrored = transform[0, 0] * transform[1, 1] - transform[0, 1] * transform[1, 0] < 0;
@@ -125,6 +136,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.WriteTo(filer);
             if (Elevation != 0) filer.Write("elevation", Elevation);
             if (Closed) filer.Write("closed", true);
+            if (Plinegen) filer.Write("plinegen", true);
             foreach (Vertex v in vertices)
             {
                 var e = new XElement("vertex");
@@ -142,6 +154,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.ReadFrom(filer);
             Elevation = filer.ReadDouble("elevation");
             Closed = filer.ReadBool("closed");
+            Plinegen = filer.ReadBool("plinegen");
             vertices = filer.Element.Elements("vertex").Select(e => new DrawingFiler(e)).Select(f => new Vertex
             {
                 Point = f.ReadPoint2d("at"),

@@ -21,6 +21,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public TypedValue[] AsArray() => values.ToArray();
 
-        public IEnumerator GetEnumerator() => values.GetEnumerator();
+        public ResultBufferEnumerator GetEnumerator() => new ResultBufferEnumerator(values);
+
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 }

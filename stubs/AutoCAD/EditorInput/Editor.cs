@@ -78,7 +78,11 @@ namespace Autodesk.AutoCAD.EditorInput
                     return options.Keywords.Default != null
                         ? new PromptPointResult(PromptStatus.Keyword, options.Keywords.Default, Point3d.Origin)
                         : new PromptPointResult(PromptStatus.None, null, Point3d.Origin);
-                if (TryPoint(answer, out Point3d point)) return new PromptPointResult(PromptStatus.OK, null, point);
+                if (TryPoint(answer, out Point3d point))
+                {
+                    MoveCursor(point);
+                    return new PromptPointResult(PromptStatus.OK, null, point);
+                }
                 if (IsKeyword(options, answer, out Keyword k)) return new PromptPointResult(PromptStatus.Keyword, k.GlobalName, Point3d.Origin);
                 CommandLine.Write("\nPoint or option keyword required.");
             }
@@ -183,7 +187,7 @@ namespace Autodesk.AutoCAD.EditorInput
                 Entity picked = Pick(answer, out Point3d at);
                 if (picked == null) CommandLine.Write("\nNothing selected.");
                 else if (!options.Allows(picked.GetType())) CommandLine.Write("\n" + options.RejectMessage.TrimStart('\n'));
-                else return new PromptEntityResult(PromptStatus.OK, null, picked.ObjectId, at);
+                else return PickEnding(new PromptEntityResult(PromptStatus.OK, null, picked.ObjectId, at));
             }
         }
 
@@ -201,7 +205,7 @@ namespace Autodesk.AutoCAD.EditorInput
 
         private static double DistanceTo(Entity e, Point3d p)
         {
-            if (e is Curve c) return c.GetClosestPointTo(p, false).DistanceTo(p);
+            if (e is Curve c && c.Segments().Count > 0) return c.GetClosestPointTo(p, false).DistanceTo(p);
             Extents3d? box = e.Bounds;
             if (box == null) return double.MaxValue;
             Point3d min = box.Value.MinPoint, max = box.Value.MaxPoint;
@@ -211,6 +215,83 @@ namespace Autodesk.AutoCAD.EditorInput
 
         private List<Entity> SpaceEntities() =>
             ((BlockTableRecord)Document.Database.CurrentSpaceId.Target).Select(id => (Entity)id.Target).ToList();
+
+        /// <summary>Raised while a point prompt is open; the stand-in's cursor moves only to the point that answers it.</summary>
+        public event PointMonitorEventHandler PointMonitor;
+
+        /// <summary>Raised when an entity prompt has its pick (a plain EventHandler here: the parts name no delegate type).</summary>
+        public event EventHandler<PromptForEntityEndingEventArgs> PromptForEntityEnding;
+
+        /// <summary>The entity inside a block reference (an xref's drawing included) nearest the point, within 1 unit.</summary>
+        public PromptNestedEntityResult GetNestedEntity(PromptNestedEntityOptions options)
+        {
+            Point3d at = options.NonInteractivePickPoint;
+            if (!options.UseNonInteractivePickPoint)
+            {
+                string answer = Ask(options.FullMessage);
+                if (answer == null || !TryPoint(answer, out at)) return new PromptNestedEntityResult(PromptStatus.Cancel, ObjectId.Null, at, Matrix3d.Identity);
+            }
+            foreach (BlockReference reference in SpaceEntities().OfType<BlockReference>())
+            {
+                var block = (BlockTableRecord)reference.BlockTableRecord.Target;
+                BlockTableRecord inside = block.IsFromExternalReference
+                    ? (BlockTableRecord)block.GetXrefDatabase(false).CurrentSpaceId.Target
+                    : block;
+                Point3d local = reference.BlockTransform.Inverse() * at;
+                Entity found = inside.Select(id => (Entity)id.Target).Select(e => new { e, d = DistanceTo(e, local) })
+                    .Where(x => x.d <= 1).OrderBy(x => x.d).FirstOrDefault()?.e;
+                if (found != null) return new PromptNestedEntityResult(PromptStatus.OK, found.ObjectId, at, reference.BlockTransform);
+            }
+            return new PromptNestedEntityResult(PromptStatus.Error, ObjectId.Null, at, Matrix3d.Identity);
+        }
+
+        /// <summary>The smallest closed curve of the current space around the point (a copy, not in the drawing) and, with
+        /// islands, copies of the closed curves inside it; the stand-in finds no areas bounded by several open curves.</summary>
+        public DBObjectCollection TraceBoundary(Point3d seedPoint, bool detectIslands)
+        {
+            var result = new DBObjectCollection();
+            List<Curve> closed = SpaceEntities().OfType<Curve>().Where(c => c.Segments().Count > 0 && c.Closed).ToList();
+            Curve outer = closed.Where(c => Chain.Encloses(c.Segments(), seedPoint)).OrderBy(c => Chain.Area(c.Segments())).FirstOrDefault();
+            if (outer == null) return result;
+            result.Add((DBObject)outer.Clone());
+            if (detectIslands)
+                foreach (Curve island in closed.Where(c => c != outer && !Chain.Encloses(c.Segments(), seedPoint) &&
+                                                           Chain.Points(c.Segments()).All(p => Chain.Encloses(outer.Segments(), p))))
+                    result.Add((DBObject)island.Clone());
+            return result;
+        }
+
+        /// <summary>Runs the point monitors at the point and prints what they draw as the preview.</summary>
+        private void MoveCursor(Point3d point)
+        {
+            if (PointMonitor == null) return;
+            var draw = new GraphicsInterface.ViewportDraw();
+            PointMonitor(this, new PointMonitorEventArgs(new InputPointContext(point, draw)));
+            foreach (string drawn in draw.Geometry.Drawn) CommandLine.Write("\nPreview: " + drawn);
+        }
+
+        private PromptEntityResult PickEnding(PromptEntityResult result)
+        {
+            if (PromptForEntityEnding == null) return result;
+            var e = new PromptForEntityEndingEventArgs(result);
+            PromptForEntityEnding(this, e);
+            return e.Replacement == null ? result : new PromptEntityResult(result.Status, null, e.Replacement.ObjectId, result.PickedPoint);
+        }
+
+        /// <summary>Each input goes to the jig's Sampler, then its WorldDraw is printed as the preview; the result has the
+        /// input's status (OK for a point, None for Enter, Cancel at the end of the script).</summary>
+        public PromptResult Drag(Jig jig)
+        {
+            var prompts = new JigPrompts(this);
+            if (jig.Sampler(prompts) == SamplerStatus.Cancel) return new PromptResult(PromptStatus.Cancel, null);
+            if (prompts.Status == PromptStatus.OK && jig is DrawJig drawJig)
+            {
+                var draw = new GraphicsInterface.WorldDraw();
+                drawJig.WorldDraw(draw);
+                foreach (string drawn in draw.Geometry.Drawn) CommandLine.Write("\nPreview: " + drawn);
+            }
+            return new PromptResult(prompts.Status, null);
+        }
 
         public PromptSelectionResult GetSelection() => GetSelection(new PromptSelectionOptions(), null);
 

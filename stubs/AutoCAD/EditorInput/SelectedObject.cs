@@ -10,6 +10,8 @@ namespace Autodesk.AutoCAD.EditorInput
             ObjectId = id;
         }
 
+        public SelectedObject(ObjectId id, SelectionMethod method, System.IntPtr gsMarker) : this(id) { }
+
         public ObjectId ObjectId { get; }
     }
 }

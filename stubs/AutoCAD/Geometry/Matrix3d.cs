@@ -16,6 +16,8 @@ namespace Autodesk.AutoCAD.Geometry
 
         public double this[int row, int column] => m == null ? (row == column ? 1 : 0) : m[row * 4 + column];
 
+        public CoordinateSystem3d CoordinateSystem3d => new CoordinateSystem3d(this * Point3d.Origin, this * Vector3d.XAxis, this * Vector3d.YAxis);
+
         public Vector3d Translation => new Vector3d(this[0, 3], this[1, 3], this[2, 3]);
 
         public static Matrix3d Displacement(Vector3d v) =>

@@ -31,6 +31,7 @@ namespace Autodesk.AutoCAD.Geometry
         public Point3d DivideBy(double divisor) => new Point3d(X / divisor, Y / divisor, Z / divisor);
         public Point3d TransformBy(Matrix3d matrix) => matrix * this;
         public Point2d Convert2d() => new Point2d(X, Y);
+        public Point2d Convert2d(Plane plane) => new Point2d(X - plane.Origin.X, Y - plane.Origin.Y);
         public Vector3d GetAsVector() => new Vector3d(X, Y, Z);
         public double[] ToArray() => new[] { X, Y, Z };
 
@@ -43,8 +44,9 @@ namespace Autodesk.AutoCAD.Geometry
         public static Point3d operator *(double factor, Point3d p) => p.MultiplyBy(factor);
         public static Point3d operator *(Point3d p, double factor) => p.MultiplyBy(factor);
         public static Point3d operator /(Point3d p, double divisor) => p.DivideBy(divisor);
-        public static bool operator ==(Point3d a, Point3d b) => a.Equals(b);
-        public static bool operator !=(Point3d a, Point3d b) => !a.Equals(b);
+        // as in AutoCAD, == and != compare within Tolerance.Global (Equals is exact)
+        public static bool operator ==(Point3d a, Point3d b) => a.IsEqualTo(b);
+        public static bool operator !=(Point3d a, Point3d b) => !a.IsEqualTo(b);
 
         public bool Equals(Point3d other) => X == other.X && Y == other.Y && Z == other.Z;
         public override bool Equals(object obj) => obj is Point3d p && Equals(p);

@@ -1,4 +1,5 @@
 // Stand-in for AutoCAD's Autodesk.AutoCAD.Geometry.Point3dCollection (see stubs/AutoCAD).
+using System.Collections;
 using System.Collections.ObjectModel;
 
 namespace Autodesk.AutoCAD.Geometry
@@ -11,5 +12,8 @@ namespace Autodesk.AutoCAD.Geometry
         {
             foreach (Point3d p in points) Add(p);
         }
+
+        /// <summary>As in AutoCAD, For Each without a type gives Object items.</summary>
+        public new IEnumerator GetEnumerator() => base.GetEnumerator();
     }
 }

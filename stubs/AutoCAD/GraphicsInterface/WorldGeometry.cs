@@ -29,7 +29,22 @@ namespace Autodesk.AutoCAD.GraphicsInterface
 
         public bool Polyline(Point3dCollection points, Vector3d normal, System.IntPtr subEntityMarker)
         {
-            Record("polyline " + string.Join(" ", points.Select(p => p.ToString())));
+            Record("polyline " + string.Join(" ", points.Select(p => (transforms.Count == 0 ? p : transforms.Peek() * p).ToString())));
+            return true;
+        }
+
+        private readonly Stack<Matrix3d> transforms = new Stack<Matrix3d>();
+
+        /// <summary>Later primitives are drawn through the transform (applied to Polyline's points).</summary>
+        public bool PushModelTransform(Matrix3d matrix)
+        {
+            transforms.Push(transforms.Count == 0 ? matrix : transforms.Peek() * matrix);
+            return true;
+        }
+
+        public bool PopModelTransform()
+        {
+            transforms.Pop();
             return true;
         }
 

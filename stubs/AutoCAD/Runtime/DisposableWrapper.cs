@@ -14,5 +14,11 @@ namespace Autodesk.AutoCAD.Runtime
         }
 
         protected virtual void Dispose(bool disposing) { }
+
+        // as in AutoCAD: = and <> compare wrappers (here by reference)
+        public static bool operator ==(DisposableWrapper a, DisposableWrapper b) => ReferenceEquals(a, b);
+        public static bool operator !=(DisposableWrapper a, DisposableWrapper b) => !ReferenceEquals(a, b);
+        public override bool Equals(object obj) => ReferenceEquals(this, obj);
+        public override int GetHashCode() => base.GetHashCode();
     }
 }

@@ -18,7 +18,8 @@ namespace Autodesk.AutoCAD.Runtime
 
         public string Name => (Type.Namespace ?? "").StartsWith("Autodesk.AutoCAD") ? "AcDb" + Type.Name : Type.Name;
 
-        public string DxfName => Type.Name.ToUpperInvariant();
+        /// <summary>Civil 3D classes have AECC_ names.</summary>
+        public string DxfName => ((Type.Namespace ?? "").StartsWith("Autodesk.Civil") ? "AECC_" : "") + Type.Name.ToUpperInvariant();
 
         public RXClass MyParent => Type.BaseType == null ? null : For(Type.BaseType);
 

@@ -11,7 +11,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         private static readonly Dictionary<string, object> sessionVariables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
         {
             ["CMDECHO"] = (short)1,
-            ["FILEDIA"] = (short)1
+            ["FILEDIA"] = (short)1,
+            ["OSMODE"] = (short)4133
         };
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
@@ -36,6 +37,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             if (drawing != null && drawing.ContainsKey(name)) return drawing;
             return sessionVariables.ContainsKey(name) ? sessionVariables : null;
         }
+
+        /// <summary>The stand-in has no screen to refresh.</summary>
+        public static void UpdateScreen() { }
 
         /// <summary>AutoCAD's alert box; the stand-in prints it on the command line so that a script never waits on it.</summary>
         public static void ShowAlertDialog(string message) => StandIn.CommandLine.Write("\n[Alert] " + message);

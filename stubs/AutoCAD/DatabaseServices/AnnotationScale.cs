@@ -1,0 +1,11 @@
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.AnnotationScale (see stubs/AutoCAD): Scale is paper units over
+// drawing units.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class AnnotationScale : ObjectContext
+    {
+        public double PaperUnits { get; set; } = 1;
+        public double DrawingUnits { get; set; } = 1;
+        public double Scale => PaperUnits / DrawingUnits;
+    }
+}
