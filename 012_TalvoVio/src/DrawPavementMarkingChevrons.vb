@@ -191,21 +191,6 @@ Public Class DrawPavementMarkingChevrons
                     Dim breakLinePoint As Point3dCollection = CreateBreakLine()
 
                     Try
-                        'Draw points
-                        Dim circle1 As New Circle(
-                            DivergeMergePoint, Vector3d.ZAxis, 0.5)
-
-                        circle1.Color = Color.FromColor(System.Drawing.Color.Yellow)
-
-                        btr.AppendEntity(circle1)
-                        tr.AddNewlyCreatedDBObject(circle1, True)
-                        Dim circle2 As New Circle(
-                            BreakingLinePoint, Vector3d.ZAxis, 0.5)
-
-                        circle2.Color = Color.FromColor(System.Drawing.Color.Red)
-
-                        btr.AppendEntity(circle2)
-                        tr.AddNewlyCreatedDBObject(circle2, True)
 
                         ' Nothing means CreateBreakLine failed. An empty collection still passes
                         ' this check.
@@ -488,21 +473,6 @@ Public Class DrawPavementMarkingChevrons
                         side1Inter = GetIntersectPoint(Side1, reverseLine)
                         side2Inter = GetIntersectPoint(Side2, reverseLine)
 
-                        'Draw reverse breakline intersections
-                        Dim circle1 As New Circle(
-                            side1Inter, Vector3d.ZAxis, 0.5)
-
-                        circle1.Color = Color.FromColor(System.Drawing.Color.Red)
-
-                        btr.AppendEntity(circle1)
-                        tr.AddNewlyCreatedDBObject(circle1, True)
-                        Dim circle2 As New Circle(
-                            side2Inter, Vector3d.ZAxis, 0.5)
-
-                        circle2.Color = Color.FromColor(System.Drawing.Color.Red)
-
-                        btr.AppendEntity(circle2)
-                        tr.AddNewlyCreatedDBObject(circle2, True)
 
                         'Distance between side1 and side2
                         side1Distance = side1Inter.DistanceTo(side2Inter)
@@ -556,13 +526,6 @@ Public Class DrawPavementMarkingChevrons
                                 ' sides met at that final section, side1Distance is 0 and the
                                 ' ratio is not finite.
                                 Dim oLine As New Line(side1Inter, side2Inter)
-                                ' Each sampled cross section stays in model space as an AliceBlue
-                                ' construction line, and each placed point is marked with a green
-                                ' circle. None of these are grouped.
-                                oLine.Color = Color.FromColor(System.Drawing.Color.AliceBlue)
-
-                                btr.AppendEntity(oLine)
-                                tr.AddNewlyCreatedDBObject(oLine, True)
 
                                 'Distance between breakline inteersections 
                                 side2Distance = side1Inter.DistanceTo(side2Inter)
@@ -573,21 +536,9 @@ Public Class DrawPavementMarkingChevrons
                                 'Get point at offset distance
                                 If oLine.GetDistAtPoint(side1Inter) < oLine.GetDistAtPoint(side2Inter) Then
                                     pts.Add(oLine.GetPointAtDist(oLine.GetDistAtPoint(side1Inter) + rSide2AveDistance))
-                                    ' Draw the circle where point is placed
-                                    Dim circle5 As New Circle(
-                                        oLine.GetPointAtDist(oLine.GetDistAtPoint(side1Inter) + rSide2AveDistance), Vector3d.ZAxis, 0.5)
-                                    circle5.Color = Color.FromColor(System.Drawing.Color.Green)
-                                    btr.AppendEntity(circle5)
-                                    tr.AddNewlyCreatedDBObject(circle5, True)
 
                                 Else
                                     pts.Add(oLine.GetPointAtDist(oLine.GetDistAtPoint(side1Inter) - rSide2AveDistance))
-                                    ' Draw the circle where point is placed
-                                    Dim circle5 As New Circle(
-                                        oLine.GetPointAtDist(oLine.GetDistAtPoint(side1Inter) + rSide2AveDistance), Vector3d.ZAxis, 0.5)
-                                    circle5.Color = Color.FromColor(System.Drawing.Color.Green)
-                                    btr.AppendEntity(circle5)
-                                    tr.AddNewlyCreatedDBObject(circle5, True)
 
 
                                 End If
@@ -642,8 +593,8 @@ Public Class DrawPavementMarkingChevrons
                     End If
                 End Try
 
-                ' This transaction is nested inside the one in DrawChevrons, so the circles and
-                ' lines drawn here persist only if that outer transaction commits.
+                ' This transaction is nested inside the one in DrawChevrons, so what it adds
+                ' persists only if that outer transaction commits.
                 tr.Commit()
 
             End Using
@@ -745,15 +696,6 @@ Public Class DrawPavementMarkingChevrons
                         newChevLineOne.Extend(1)
                         newChevLineTwo.Extend(1)
 
-                        ' The rays are appended in red as construction geometry. They are not
-                        ' added to ids, so they are left out of the group.
-                        newChevLineOne.Color = Color.FromColor(System.Drawing.Color.Red)
-                        btr.AppendEntity(newChevLineOne)
-                        tr.AddNewlyCreatedDBObject(newChevLineOne, True)
-
-                        newChevLineTwo.Color = Color.FromColor(System.Drawing.Color.Red)
-                        btr.AppendEntity(newChevLineTwo)
-                        tr.AddNewlyCreatedDBObject(newChevLineTwo, True)
 
                         ' Runs on every pass while either choice is still 0, until both sides have
                         ' a ray picked. measurement holds Side1's choice and offsetDist holds
@@ -819,7 +761,7 @@ Public Class DrawPavementMarkingChevrons
                                     measurement = 45
                                 Else
                                     'Use line2
-                                    offsetDist = 135
+                                    measurement = 135
                                 End If
 
                                 If s2oneIntersect < s2twoIntersect Then
@@ -1389,7 +1331,7 @@ Public Class DrawPavementMarkingChevrons
                     Else
                         'Use line2
                         side1Point = s1twoInter
-                        offsetDist = 135
+                        measurement = 135
                     End If
 
                     If s2oneIntersect < s2twoIntersect Then

@@ -659,27 +659,6 @@ Public Class DrawPavementMarkingSeparation
 
                 ''  Find the intersect point of original curve and rotated line.
                 Dim side2SlashPoint As Point3d = GetIntersectPoint(Side2, reverseSide1Line)
-                Dim someCircle As New Circle(tempPoint, Vector3d.ZAxis, 0.25)
-                someCircle.Color = Color.FromColor(System.Drawing.Color.Green)
-                acBlkTblRec.AppendEntity(someCircle)
-                civilTran.AddNewlyCreatedDBObject(someCircle, True)
-                Dim someCircle2 As New Circle(tempPoint2, Vector3d.ZAxis, 0.25)
-                someCircle2.Color = Color.FromColor(System.Drawing.Color.Red)
-                acBlkTblRec.AppendEntity(someCircle2)
-                civilTran.AddNewlyCreatedDBObject(someCircle2, True)
-                Dim side2Circle As New Circle(side2SlashPoint, Vector3d.ZAxis, 0.25)
-                side2Circle.Color = Color.FromColor(System.Drawing.Color.Green)
-                acBlkTblRec.AppendEntity(side2Circle)
-                civilTran.AddNewlyCreatedDBObject(side2Circle, True)
-
-                cLine.Color = Color.FromColor(System.Drawing.Color.LimeGreen)
-                acBlkTblRec.AppendEntity(cLine)
-                civilTran.AddNewlyCreatedDBObject(cLine, True)
-
-                reverseSide1Line.Color = Color.FromColor(System.Drawing.Color.Magenta)
-                acBlkTblRec.AppendEntity(reverseSide1Line)
-                civilTran.AddNewlyCreatedDBObject(reverseSide1Line, True)
-
                 ''  Make polyline points
                 Dim apoint3Col As Point3dCollection = New Point3dCollection
                 If side2SlashPoint <> New Point3d Then

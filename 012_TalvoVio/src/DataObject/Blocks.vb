@@ -69,7 +69,7 @@ Public Class Blocks
                     End Using
                 Next
             End Using
-            Return List
+            Return Me
 
         Catch ex As Exception
             Throw New Exception("Error retrieving blocks.")

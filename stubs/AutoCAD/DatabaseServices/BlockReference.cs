@@ -54,10 +54,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
         }
 
-        /// <summary>The block's entities (not its attribute definitions) as placed by this reference.</summary>
+        /// <summary>The block's entities (not its attribute definitions; an xref's: its drawing's) as placed by this reference.</summary>
         private IEnumerable<Entity> PlacedEntities() =>
             Definition == null ? Enumerable.Empty<Entity>() :
-            Definition.Cast<ObjectId>().Select(id => (Entity)id.Target).Where(e => !(e is AttributeDefinition))
+            (Definition.IsFromExternalReference ? (BlockTableRecord)Definition.GetXrefDatabase(false).CurrentSpaceId.Target : Definition).Cast<ObjectId>().Select(id => (Entity)id.Target).Where(e => !(e is AttributeDefinition))
                 .Select(e => e.GetTransformedCopy(BlockTransform));
 
         internal override IEnumerable<Point3d> ExtentPoints() =>

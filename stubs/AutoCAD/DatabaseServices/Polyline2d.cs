@@ -33,6 +33,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal override IList<Segment> Segments() => Chain.Of(points, bulges, Closed);
 
+        /// <summary>A one-segment polyline extends like its line or arc.</summary>
+        internal override bool Extendable => Segments().Count == 1;
+
         internal override Curve WithSegments(IList<Segment> segments) =>
             new Polyline2d(PolyType, new Point3dCollection(Chain.Points(segments).ToArray()), Elevation, false, 0, 0, Chain.Bulges(segments));
 
