@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.AutoCAD.Runtime;
 using StandIn;
 
@@ -97,6 +98,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             Locate(value, out int i, out double t);
             return Segments()[i].DerivativeAt(t) / (ParamOf(i, 1) - ParamOf(i, 0));
+        }
+
+        protected internal override bool SubWorldDraw(WorldDraw wd)
+        {
+            foreach (Segment s in Segments()) s.Draw(wd.Geometry);
+            return true;
         }
 
         public Vector3d GetFirstDerivative(Point3d point) => GetFirstDerivative(GetParameterAtPoint(point));

@@ -1,4 +1,4 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Poly3dType (see stubs/AutoCAD).
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Poly3dType (see stubs/AutoCAD); the stand-in keeps simple polylines.
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum Poly3dType

@@ -1,5 +1,4 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.PolylineVertex3d (see stubs/AutoCAD): one vertex of a Polyline3d,
-// made resident (owned by the polyline) when the polyline's vertex ids are enumerated.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.PolylineVertex3d (see stubs/AutoCAD).
 using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
@@ -8,11 +7,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public PolylineVertex3d() { }
 
-        public PolylineVertex3d(Point3d position)
+        public PolylineVertex3d(Point3d point)
         {
-            Position = position;
+            Position = point;
         }
-
-        public Point3d Position { get; set; }
     }
 }
