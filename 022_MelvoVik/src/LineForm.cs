@@ -244,6 +244,8 @@ namespace MelvoVik
         {
             // Clear grid first
             DataGridTotals.DataSource = null;
+            // The length column of the previous refresh goes too, or it would take the Length property's binding.
+            if (DataGridTotals.Columns.Contains("LengthInUnit")) DataGridTotals.Columns.Remove("LengthInUnit");
             double Total = 0.00;
 
             // The grid binds to a copy of the list, so changes to entCollection only show after
@@ -257,6 +259,7 @@ namespace MelvoVik
             DataGridTotals.Columns["Length"].Visible = false;
 
             DataGridViewTextBoxColumn column0 = new DataGridViewTextBoxColumn();
+            column0.Name = "LengthInUnit";
             // Same caption rule as during selection. The header and number format follow the unit
             // the lengths are currently held in.
             if (ButtonConverter.Text.Contains("Miles"))

@@ -66,6 +66,21 @@ namespace Host
             CommandLine.RunScript(lines);
         });
 
+        /// <summary>Does what a form's button does (click) with the lines answering the prompts it shows (a prompt left
+        /// without a line is cancelled) and returns what was printed.</summary>
+        public string Click(Action click, params string[] answers) => Capture(() =>
+        {
+            int pending = CommandLine.Answer(answers);
+            try
+            {
+                click();
+            }
+            finally
+            {
+                CommandLine.DropAnswers(pending);
+            }
+        });
+
         private string Capture(Action action)
         {
             TextWriter old = CommandLine.Output;

@@ -42,6 +42,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId BlockId => OwnerId;
         public string BlockName => (OwnerId.Target as BlockTableRecord)?.Name;
 
+        /// <summary>Highlighting shows on screen only; the stand-in has none.</summary>
+        public void Highlight() { }
+
+        public void Unhighlight() { }
+
         public void SetDatabaseDefaults() => SetDatabaseDefaults(HostApplicationServices.WorkingDatabase);
 
         public void SetDatabaseDefaults(Database database)

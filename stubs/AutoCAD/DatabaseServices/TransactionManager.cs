@@ -47,5 +47,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public void QueueForGraphicsFlush() { }
         public void FlushGraphics() { }
+        public void EnableGraphicsFlush(bool doEnable) { }
     }
 }

@@ -71,6 +71,21 @@ namespace StandIn
             if (System.Windows.Forms.Application.OpenForms.Count > 0) System.Windows.Forms.Application.DoEvents();
         }
 
+        /// <summary>Puts lines ahead of the script's to answer the prompts of what runs outside a command (a form's button);
+        /// returns how many lines were pending before.</summary>
+        internal static int Answer(IEnumerable<string> lines)
+        {
+            int before = input.Count;
+            foreach (string line in lines.Reverse()) input.AddFirst(line);
+            return before;
+        }
+
+        /// <summary>Drops answers that were not asked for, down to the given count of pending lines.</summary>
+        internal static void DropAnswers(int keep)
+        {
+            while (input.Count > keep) input.RemoveFirst();
+        }
+
         /// <summary>The next script line, or null when the script has ended.</summary>
         internal static string Read()
         {
