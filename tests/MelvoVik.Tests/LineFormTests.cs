@@ -1,6 +1,8 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Diagnostics;
+using System.Threading.Tasks;
 using System.Windows.Forms;
 using Autodesk.AutoCAD.DatabaseServices;
 using Host;
@@ -20,8 +22,8 @@ namespace MelvoVik.Tests
         {
             session.Load(typeof(Commands).Assembly);
             session.Open(Path.Combine(Session.RepositoryRoot, "tests", "MelvoVik.Tests", "lines.xml"));
-            session.Run("MelvoVik");
-            form = Application.OpenForms.OfType<LineForm>().Single();
+            string printed = session.Run("MelvoVik");
+            form = Application.OpenForms.OfType<LineForm>().SingleOrDefault() ?? throw new InvalidOperationException("no line calculator: " + printed);
         }
 
         public void Dispose() => form.Close();
@@ -112,6 +114,23 @@ namespace MelvoVik.Tests
 
             Assert.False(form.Visible);
             Assert.Single(Application.OpenForms.OfType<LineForm>()).Close();
+        }
+
+        [Fact]
+        public void SaveWritesLayerLinetypeAndLengthOfEachCurveAndTheTotalToTheChosenCsv()
+        {
+            Pick("A1", "A2");
+            string csv = Path.Combine(Path.GetTempPath(), "line-calculator-" + Guid.NewGuid().ToString("N") + ".csv");
+            // the file dialog is answered as a user would: type the path, press Enter
+            Task answering = Task.Run(() =>
+                Process.Start("bash", "-c \"xdotool search --sync --onlyvisible --name 'Save' | head -1 | xargs -I{} xdotool windowfocus --sync {} type --delay 20 '" + csv + "' && xdotool key Return\"").WaitForExit());
+
+            Exception opening = Record.Exception(() => session.Click(form.ButtonSave.PerformClick));
+            answering.Wait();
+
+            Assert.Equal(new[] { "Layer,LineType,Length,", "EDGE,Continuous,5280,", "CENTER,DASHED,2640,", ",", "Total,7920.000" }, File.ReadAllLines(csv));
+            Assert.True(opening == null || opening is System.ComponentModel.Win32Exception, "" + opening);
+            File.Delete(csv);
         }
     }
 }
