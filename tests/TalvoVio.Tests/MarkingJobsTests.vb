@@ -96,6 +96,17 @@ Public Class MarkingJobsTests
     End Sub
 
     <Fact>
+    Public Sub CenteredPairSitsHalfTheSpacingEachSideOfTheOffsetWithTheInsideMarkingNearerTheEdge()
+        session.Run("TVSTRIPING", "104", "120,500", "380,500", "6", "4", "1", "1", "Skip", "PM-DASH (10-30)", "Yes", "2", "Solid 6""", "PM-AREA", "200,510")
+
+        Dim inside As Polyline = Assert.Single(Drawn(Of Polyline)("PM-DASH (10-30)"))
+        Dim outside As Polyline = Assert.Single(Drawn(Of Polyline)("PM-AREA"))
+        Assert.Equal(New Point3d(370, 504, 0), inside.EndPoint)
+        Assert.Equal(New Point3d(120, 508, 0), outside.StartPoint)
+        Assert.Equal(New Point3d(380, 508, 0), outside.EndPoint)
+    End Sub
+
+    <Fact>
     Public Sub ShapeHatchesTheClosedAreaAroundThePointLeavingTheIslandOut()
         session.Run("TVSHAPE", "0711 16 201", "Area marking", "PM-AREA", "Yes", "120,720")
 
