@@ -251,7 +251,7 @@ namespace Autodesk.AutoCAD.EditorInput
         {
             var result = new DBObjectCollection();
             List<Curve> closed = SpaceEntities().OfType<Curve>().Where(c => c.Segments().Count > 0 && c.Closed).ToList();
-            Curve outer = closed.Where(c => Chain.Encloses(c.Segments(), seedPoint)).OrderBy(c => Chain.Area(c.Segments())).FirstOrDefault();
+            Curve outer = closed.Where(c => Chain.Encloses(c.Segments(), seedPoint)).OrderBy(c => Math.Abs(Segment.Area(c.Segments()))).FirstOrDefault();
             if (outer == null) return result;
             result.Add((DBObject)outer.Clone());
             if (detectIslands)

@@ -5,36 +5,11 @@ using System.Collections.Generic;
 using System.Linq;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
-using Autodesk.AutoCAD.GraphicsInterface;
 
 namespace StandIn
 {
     internal static class Chain
     {
-        /// <summary>The segments through the points; bulge i (tan of a quarter of the sweep) bends the segment after point i.</summary>
-        public static List<Segment> Of(IList<Point3d> points, IList<double> bulges, bool closed)
-        {
-            var segments = new List<Segment>();
-            int count = closed ? points.Count : points.Count - 1;
-            for (int i = 0; i < count; i++)
-            {
-                Point3d a = points[i], b = points[(i + 1) % points.Count];
-                double bulge = i < bulges.Count ? bulges[i] : 0;
-                if (bulge == 0 || a.IsEqualTo(b))
-                {
-                    segments.Add(new LineSegment(a, b));
-                    continue;
-                }
-                double sweep = 4 * Math.Atan(bulge);
-                Vector3d chord = b - a;
-                var left = new Vector3d(-chord.Y, chord.X, 0) / chord.Length;
-                Point3d center = a + chord / 2 + left * (chord.Length / 2 * (1 - bulge * bulge) / (2 * bulge));
-                segments.Add(new ArcSegment(center, center.DistanceTo(a), Math.Atan2(a.Y - center.Y, a.X - center.X), sweep));
-            }
-            if (segments.Count == 0 && points.Count == 1) segments.Add(new LineSegment(points[0], points[0]));
-            return segments;
-        }
-
         public static List<Point3d> Points(IList<Segment> segments)
         {
             List<Point3d> points = segments.Select(s => s.PointAt(0)).ToList();
@@ -48,29 +23,6 @@ namespace StandIn
             foreach (Segment s in segments) bulges.Add(s is ArcSegment arc ? Math.Tan(arc.Sweep / 4) : 0);
             bulges.Add(0);
             return bulges;
-        }
-
-        public static bool Draw(WorldDraw wd, IList<Segment> segments)
-        {
-            foreach (Segment s in segments)
-                if (s is ArcSegment arc)
-                    wd.Geometry.Record("arc center " + arc.Center + " radius " + Point3d.Format(arc.Radius) + " from " + arc.PointAt(0) + " to " + arc.PointAt(1));
-                else
-                    wd.Geometry.WorldLine(s.PointAt(0), s.PointAt(1));
-            return true;
-        }
-
-        /// <summary>The area a closed chain encloses (shoelace plus each arc's circular segment).</summary>
-        public static double Area(IList<Segment> segments)
-        {
-            double area = 0;
-            foreach (Segment s in segments)
-            {
-                Point3d a = s.PointAt(0), b = s.PointAt(1);
-                area += (a.X * b.Y - b.X * a.Y) / 2;
-                if (s is ArcSegment arc) area += Math.Sign(arc.Sweep) * arc.Radius * arc.Radius * (Math.Abs(arc.Sweep) - Math.Sin(Math.Abs(arc.Sweep))) / 2;
-            }
-            return Math.Abs(area);
         }
 
         /// <summary>Does the closed chain enclose the point (XY; arcs taken as 64 chords each)?</summary>
