@@ -1,8 +1,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Diagnostics;
-using System.Threading.Tasks;
 using System.Windows.Forms;
 using Autodesk.AutoCAD.DatabaseServices;
 using Host;
@@ -121,12 +119,18 @@ namespace MelvoVik.Tests
         {
             Pick("A1", "A2");
             string csv = Path.Combine(Path.GetTempPath(), "line-calculator-" + Guid.NewGuid().ToString("N") + ".csv");
-            // the file dialog is answered as a user would: type the path, press Enter
-            Task answering = Task.Run(() =>
-                Process.Start("bash", "-c \"xdotool search --sync --onlyvisible --name 'Save' | head -1 | xargs -I{} xdotool windowfocus --sync {} type --delay 20 '" + csv + "' && xdotool key Return\"").WaitForExit());
-
+            // the save dialog is answered as a user would: the file name typed in, Save pressed
+            var answer = new Timer { Interval = 200 };
+            answer.Tick += (o, e) =>
+            {
+                Form dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Text == "Save As");
+                if (dialog == null) return;
+                answer.Stop();
+                dialog.Controls.OfType<ComboBox>().Single(c => c.Text == "Output.csv").Text = csv;
+                dialog.Controls.OfType<Button>().Single(b => b.Text == "Save").PerformClick();
+            };
+            answer.Start();
             Exception opening = Record.Exception(() => session.Click(form.ButtonSave.PerformClick));
-            answering.Wait();
 
             Assert.Equal(new[] { "Layer,LineType,Length,", "EDGE,Continuous,5280,", "CENTER,DASHED,2640,", ",", "Total,7920.000" }, File.ReadAllLines(csv));
             Assert.True(opening == null || opening is System.ComponentModel.Win32Exception, "" + opening);

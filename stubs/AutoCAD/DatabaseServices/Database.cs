@@ -37,6 +37,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId LinetypeTableId { get; internal set; }
         public ObjectId TextStyleTableId { get; internal set; }
         public ObjectId RegAppTableId { get; internal set; }
+        public ObjectId ViewTableId { get; internal set; }
         public ObjectId NamedObjectsDictionaryId { get; internal set; }
 
         public double Plinewid
@@ -92,7 +93,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (!File.Exists(fileName)) throw new Runtime.Exception(ErrorStatus.FileNotFound, fileName);
             Objects.Clear();
             handSeed = 1;
-            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = NamedObjectsDictionaryId = ObjectId.Null;
+            BlockTableId = LayerTableId = LinetypeTableId = TextStyleTableId = RegAppTableId = ViewTableId = NamedObjectsDictionaryId = ObjectId.Null;
             DrawingFile.Read(this, fileName);
             Filename = Path.GetFullPath(fileName);
         }
@@ -104,6 +105,33 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             DrawingFile.Write(this, fileName);
             Filename = Path.GetFullPath(fileName);
+        }
+
+        /// <summary>
+        /// Copies the block definitions (with their entities) of another drawing into the block table of this one;
+        /// a name already here is kept as it is with Ignore, replaced with Replace.
+        /// </summary>
+        public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
+        {
+            var blocks = (BlockTable)id.Target;
+            foreach (ObjectId sourceId in identifiers)
+            {
+                if (!(sourceId.Target is BlockTableRecord source))
+                    throw new Runtime.Exception(ErrorStatus.NotApplicable, "the stand-in clones block definitions only");
+                if (blocks.Has(source.Name))
+                {
+                    if (cloning != DuplicateRecordCloning.Replace)
+                    {
+                        mapping.Add(new IdPair(sourceId, blocks[source.Name], false));
+                        continue;
+                    }
+                    blocks[source.Name].Target.Erase();
+                }
+                var copy = new BlockTableRecord { Name = source.Name, Origin = source.Origin, Comments = source.Comments };
+                blocks.Add(copy);
+                foreach (ObjectId entityId in source) copy.AppendEntity((Entity)entityId.Target.Clone());
+                mapping.Add(new IdPair(sourceId, copy.ObjectId, true));
+            }
         }
 
         internal T Table<T>(ObjectId id) where T : DBObject => (T)id.Target;
@@ -145,6 +173,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             LinetypeTableId = Ensure(LinetypeTableId, () => new LinetypeTable());
             TextStyleTableId = Ensure(TextStyleTableId, () => new TextStyleTable());
             RegAppTableId = Ensure(RegAppTableId, () => new RegAppTable());
+            ViewTableId = Ensure(ViewTableId, () => new ViewTable());
             NamedObjectsDictionaryId = Ensure(NamedObjectsDictionaryId, () => new DBDictionary());
             EnsureRecord(LinetypeTableId, "ByBlock", () => new LinetypeTableRecord());
             EnsureRecord(LinetypeTableId, "ByLayer", () => new LinetypeTableRecord());

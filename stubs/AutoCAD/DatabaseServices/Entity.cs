@@ -40,12 +40,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public ObjectId BlockId => OwnerId;
+        public ObjectId Id => ObjectId;
         public string BlockName => (OwnerId.Target as BlockTableRecord)?.Name;
 
-        /// <summary>Highlighting shows on screen only; the stand-in has none.</summary>
-        public void Highlight() { }
+        /// <summary>Shows the entity highlighted (display only: not saved; LIST says so).</summary>
+        public void Highlight() => Display.Highlighted.Add(this);
 
-        public void Unhighlight() { }
+        public void Unhighlight() => Display.Highlighted.Remove(this);
 
         public void SetDatabaseDefaults() => SetDatabaseDefaults(HostApplicationServices.WorkingDatabase);
 
@@ -90,6 +91,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public virtual void TransformBy(Matrix3d transform) =>
             throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be transformed in the stand-in yet");
 
+        /// <summary>The simpler entities this one is made of, not in a database (an insert: its block's entities, placed).</summary>
+        public void Explode(DBObjectCollection entitySet)
+        {
+            foreach (Entity part in ExplodedParts()) entitySet.Add(part);
+        }
+
+        internal virtual IEnumerable<Entity> ExplodedParts() =>
+            throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be exploded in the stand-in yet");
+
         public Entity GetTransformedCopy(Matrix3d transform)
         {
             var copy = (Entity)Clone();
@@ -113,26 +123,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         if (!points.Any(q => q.IsEqualTo(p))) points.Add(p);
         }
 
-        /// <summary>The stand-in's geometry lies in planes parallel to XY, so the projection plane changes nothing.</summary>
+        /// <summary>Crossings seen in a plane: the stand-in's curves lie in planes parallel to XY, so this is the plain
+        /// intersection in plan.</summary>
         public void IntersectWith(Entity entityPointer, Intersect intersectType, Plane projectionPlane, Point3dCollection points, IntPtr thisGraphicSystemMarker, IntPtr otherGraphicSystemMarker) =>
             IntersectWith(entityPointer, intersectType, points, thisGraphicSystemMarker, otherGraphicSystemMarker);
 
         public void IntersectWith(Entity entityPointer, Intersect intersectType, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
             IntersectWith(entityPointer, intersectType, points, IntPtr.Zero, IntPtr.Zero);
-
-        /// <summary>A polyline's segments as Lines and Arcs; other entities can't be exploded in the stand-in.</summary>
-        public void Explode(DBObjectCollection entitySet)
-        {
-            if (!(this is Polyline || this is Polyline2d)) throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be exploded");
-            foreach (Segment s in Segments())
-            {
-                Curve piece = Chain.ToCurve(s);
-                piece.Layer = Layer;
-                piece.Color = Color;
-                piece.Linetype = Linetype;
-                entitySet.Add(piece);
-            }
-        }
 
         internal override short TraitColor(short inherited) => Color.IsByColor ? inherited : Color.ColorIndex;
 

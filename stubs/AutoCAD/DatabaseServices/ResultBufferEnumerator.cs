@@ -1,4 +1,5 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.ResultBufferEnumerator (see stubs/AutoCAD).
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.ResultBufferEnumerator (see stubs/AutoCAD): walks a ResultBuffer's
+// TypedValues.
 using System.Collections;
 using System.Collections.Generic;
 
@@ -15,8 +16,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public TypedValue Current => values[index];
+
         object IEnumerator.Current => Current;
+
         public bool MoveNext() => ++index < values.Count;
+
         public void Reset() => index = -1;
     }
 }

@@ -18,8 +18,16 @@ namespace Autodesk.AutoCAD.Runtime
 
         public string Name => (Type.Namespace ?? "").StartsWith("Autodesk.AutoCAD") ? "AcDb" + Type.Name : Type.Name;
 
-        /// <summary>Civil 3D classes have AECC_ names.</summary>
-        public string DxfName => ((Type.Namespace ?? "").StartsWith("Autodesk.Civil") ? "AECC_" : "") + Type.Name.ToUpperInvariant();
+        /// <summary>The kind's DXF name (LINE, LWPOLYLINE, INSERT, ...; Civil 3D's start AECC_).</summary>
+        public string DxfName => DxfNames.TryGetValue(Type.Name, out string name) ? name :
+            ((Type.Namespace ?? "").StartsWith("Autodesk.Civil") ? "AECC_" : "") + Type.Name.ToUpperInvariant();
+
+        private static readonly Dictionary<string, string> DxfNames = new Dictionary<string, string>
+        {
+            ["Polyline"] = "LWPOLYLINE", ["Polyline2d"] = "POLYLINE", ["Polyline3d"] = "POLYLINE", ["BlockReference"] = "INSERT",
+            ["AttributeReference"] = "ATTRIB", ["AttributeDefinition"] = "ATTDEF", ["DBText"] = "TEXT", ["DBPoint"] = "POINT",
+            ["Alignment"] = "AECC_ALIGNMENT"
+        };
 
         public RXClass MyParent => Type.BaseType == null ? null : For(Type.BaseType);
 
@@ -33,6 +41,12 @@ namespace Autodesk.AutoCAD.Runtime
                 return c;
             }
         }
+
+        /// <summary>One RXClass per type, so equal classes are the same object.</summary>
+        public static bool operator ==(RXClass a, RXClass b) => ReferenceEquals(a, b);
+        public static bool operator !=(RXClass a, RXClass b) => !ReferenceEquals(a, b);
+        public override bool Equals(object obj) => ReferenceEquals(this, obj);
+        public override int GetHashCode() => Type.GetHashCode();
 
         public override string ToString() => Name;
     }

@@ -39,6 +39,17 @@ namespace StandIn
             return inside;
         }
 
+        /// <summary>The curve's segments as Lines and Arcs with its layer, colour and linetype (what exploding a polyline gives).</summary>
+        public static IEnumerable<Entity> Pieces(Curve curve) =>
+            curve.Segments().Select(s =>
+            {
+                Curve piece = ToCurve(s);
+                piece.Layer = curve.Layer;
+                piece.Color = curve.Color;
+                piece.Linetype = curve.Linetype;
+                return (Entity)piece;
+            }).ToList();
+
         /// <summary>A Line or an Arc (counter-clockwise, so a clockwise segment's arc starts at the segment's end).</summary>
         public static Curve ToCurve(Segment s)
         {

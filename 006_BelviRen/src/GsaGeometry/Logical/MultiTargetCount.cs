@@ -5,12 +5,11 @@ using System.Windows;
 using SybeTraAppUtils.Conversion;
 using BelviRen.Autodesk.Civil.Runtime;
 using BelviRen.Enumerations;
-using BelviRen.Helpers;
 using BelviRen.Parameters;
 using BelviRen.Properties;
 using BelviRen.SaGeometryBase;
 
-using GsaGeometryHelper;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace BelviRen.GsaGeometry.Logical
 {

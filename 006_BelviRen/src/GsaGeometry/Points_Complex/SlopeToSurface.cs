@@ -2,10 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using BelviRen.SaGeometryBase;
-using GsaGeometryHelper.Geometry;
+using static BelviRen.GsaGeometry.GsaGeometryHelper;
 using System.Windows;
 using BelviRen.Properties;
-using BelviRen.Geometry.Extensions;
 using BelviRen.Enumerations;
 
 namespace BelviRen.GsaGeometry.Points_Complex

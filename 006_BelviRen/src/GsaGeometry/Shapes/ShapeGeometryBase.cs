@@ -2,10 +2,9 @@ namespace BelviRen.GsaGeometry.Shapes {
 	using System;
 
 	using BelviRen.Enumerations;
-	using BelviRen.GsaGeometry.Math;
 	using BelviRen.SaGeometryBase;
 
-	using GsaGeometryHelper;
+	using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 	[Serializable]
 	public abstract class ShapeGeometryBase : GsaGeometryBase, IShapeComponent {
