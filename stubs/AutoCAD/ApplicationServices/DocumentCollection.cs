@@ -14,11 +14,15 @@ namespace Autodesk.AutoCAD.ApplicationServices
         internal DocumentCollection() { }
 
         public Document MdiActiveDocument { get; set; }
+
+        /// <summary>The document that has the focus: the active one.</summary>
+        public Document CurrentDocument => MdiActiveDocument;
         public int Count => documents.Count;
 
         public event DocumentCollectionEventHandler DocumentCreated;
         public event DocumentCollectionEventHandler DocumentActivated;
         public event DocumentCollectionEventHandler DocumentToBeDestroyed;
+        public event DocumentCollectionEventHandler DocumentToBeDeactivated;
 
         public IEnumerator GetEnumerator() => documents.GetEnumerator();
 
@@ -37,6 +41,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         internal void Close(Document document)
         {
+            if (!document.OnBeginClose()) return;
             DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(document));
             documents.Remove(document);
             if (MdiActiveDocument == document) Activate(documents.Count == 0 ? null : documents[documents.Count - 1]);
@@ -45,16 +50,43 @@ namespace Autodesk.AutoCAD.ApplicationServices
         private Document Added(Document document)
         {
             documents.Add(document);
-            DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(document));
+            // the new drawing is current (active, working database) while DocumentCreated runs, then activation is told
+            MdiActiveDocument = document;
+            HostApplicationServices.WorkingDatabase = document.Database;
+            // a handler that throws is reported and the others still run, as AutoCAD's unhandled-exception box lets the
+            // session go on
+            foreach (DocumentCollectionEventHandler handler in DocumentCreated?.GetInvocationList() ?? new System.Delegate[0])
+            {
+                try
+                {
+                    handler(this, new DocumentCollectionEventArgs(document));
+                }
+                catch (System.Exception e)
+                {
+                    StandIn.CommandLine.Write("\n[Unhandled exception in a DocumentCreated handler] " + e.GetType().Name + ": " + e.Message);
+                }
+            }
             Activate(document);
             return document;
         }
 
         private void Activate(Document document)
         {
+            if (MdiActiveDocument != null && MdiActiveDocument != document)
+                DocumentToBeDeactivated?.Invoke(this, new DocumentCollectionEventArgs(MdiActiveDocument));
             MdiActiveDocument = document;
             HostApplicationServices.WorkingDatabase = document?.Database;
             if (document != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(document));
         }
+    
+        /// <summary>The document of the drawing; a side database (which AutoCAD gives no document) gets the active one, so
+        /// locking it works.</summary>
+        public Document GetDocument(Database db)
+        {
+            foreach (Document doc in documents)
+                if (doc.Database == db) return doc;
+            return MdiActiveDocument;
+        }
+
     }
 }

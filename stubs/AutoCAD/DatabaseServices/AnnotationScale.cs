@@ -1,4 +1,4 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.AnnotationScale (see stubs/AutoCAD): Scale is paper units over
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.AnnotationScale (see stubs/AutoCAD): a scale, paper units to
 // drawing units.
 namespace Autodesk.AutoCAD.DatabaseServices
 {

@@ -18,6 +18,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Point3d Origin { get; set; }
         public string Comments { get; set; } = "";
+        public AnnotativeStates Annotative { get; set; }
+        public BlockScaling BlockScaling { get; set; }
+        public bool IsDynamicBlock => false;
+
+        /// <summary>The icon BLOCKICON makes (kept in memory, not saved).</summary>
+        public System.Drawing.Bitmap PreviewIcon { get; set; }
 
         public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
@@ -25,9 +31,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string PathName { get; set; } = "";
         public bool IsFromExternalReference => PathName != "";
         private Database xrefDatabase;
-
-        /// <summary>The block's preview image; the stand-in renders none.</summary>
-        public System.Drawing.Bitmap PreviewIcon => null;
 
         /// <summary>The referenced drawing, read on first use.</summary>
         public Database GetXrefDatabase(bool incrementUserCount)
@@ -76,6 +79,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (Origin != Point3d.Origin) filer.Write("origin", Origin);
             if (Comments != "") filer.Write("comments", Comments);
             if (PathName != "") filer.Write("path", PathName);
+            if (Annotative == AnnotativeStates.True) filer.Write("annotative", true);
+            if (BlockScaling != BlockScaling.Any) filer.Write("scaling", BlockScaling.ToString());
         }
 
         protected internal override void ReadFrom(DrawingFiler filer)
@@ -84,6 +89,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Origin = filer.ReadPoint3d("origin");
             Comments = filer.ReadString("comments", "");
             PathName = filer.ReadString("path", "");
+            Annotative = filer.ReadBool("annotative", false) ? AnnotativeStates.True : AnnotativeStates.False;
+            BlockScaling = filer.ReadString("scaling", "Any") == "Uniform" ? BlockScaling.Uniform : BlockScaling.Any;
         }
     }
 }

@@ -12,10 +12,45 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public abstract class Curve : Entity
     {
-        /// <summary>The stand-in's own, for curves of other stand-ins (Civil 3D): a curve whose geometry this curve takes.</summary>
-        protected virtual Curve StandInPath => null;
+        /// <summary>The part of the curve between two distances along it as a polyline (arcs as bulges), in no database.</summary>
+        internal Polyline Piece(double from, double to)
+        {
+            var piece = new Polyline { Elevation = StartPoint.Z };
+            double at = 0;
+            foreach (Segment s in Segments())
+            {
+                double a = Math.Max(from, at), b = Math.Min(to, at + s.Length);
+                if (b > a + 1e-9)
+                {
+                    double t0 = (a - at) / s.Length, t1 = (b - at) / s.Length;
+                    Point3d p = s.PointAt(t0);
+                    piece.AddVertexAt(piece.NumberOfVertices, new Point2d(p.X, p.Y), s is ArcSegment arc ? Math.Tan(arc.Sweep * (t1 - t0) / 4) : 0, 0, 0);
+                }
+                at += s.Length;
+            }
+            Point3d end = GetPointAtDist(Math.Min(to, at));
+            piece.AddVertexAt(piece.NumberOfVertices, new Point2d(end.X, end.Y), 0, 0, 0);
+            return piece;
+        }
 
-        internal override IList<Segment> Segments() => StandInPath?.Segments() ?? base.Segments();
+        private double TotalLength()
+        {
+            double length = 0;
+            foreach (Segment s in Segments()) length += s.Length;
+            return length;
+        }
+
+        /// <summary>The pieces between the points (each taken at its closest point on the curve), as polylines in order.</summary>
+        public DBObjectCollection GetSplitCurves(Point3dCollection points)
+        {
+            var at = new List<double> { 0, TotalLength() };
+            foreach (Point3d p in points) at.Add(GetDistAtPoint(GetClosestPointTo(p, false)));
+            at.Sort();
+            var pieces = new DBObjectCollection();
+            for (int i = 1; i < at.Count; i++)
+                if (at[i] - at[i - 1] > 1e-9) pieces.Add(Piece(at[i - 1], at[i]));
+            return pieces;
+        }
 
         /// <summary>Parameter at fraction t of segment i (polylines: i + t).</summary>
         internal virtual double ParamOf(int i, double t) => i + t;
@@ -94,6 +129,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return Segments()[i].PointAt(t);
         }
 
+        /// <summary>The closest point seen along direction (in plan: direction Z).</summary>
+        public Point3d GetClosestPointTo(Point3d givenPoint, Vector3d direction, bool extend)
+        {
+            if (!direction.IsParallelTo(Vector3d.ZAxis)) throw new Runtime.Exception(ErrorStatus.NotApplicable, "only projection along Z");
+            Closest(new Point3d(givenPoint.X, givenPoint.Y, StartPoint.Z), extend && Extendable, out int i, out double t, out double _);
+            return Segments()[i].PointAt(t);
+        }
+
         public Vector3d GetFirstDerivative(double value)
         {
             Locate(value, out int i, out double t);
@@ -108,6 +151,71 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Vector3d GetFirstDerivative(Point3d point) => GetFirstDerivative(GetParameterAtPoint(point));
 
+        /// <summary>The curve moved square to itself by offsetDist: positive to the left of its direction (an arc, which
+        /// runs counter-clockwise, towards its centre). Lines, arcs, circles and polylines; one curve of the same kind, or
+        /// none when an arc or circle would shrink to nothing.</summary>
+        public virtual DBObjectCollection GetOffsetCurves(double offsetDist)
+        {
+            var result = new DBObjectCollection();
+            switch (this)
+            {
+                case Line line:
+                    Vector3d left = Left(line.EndPoint - line.StartPoint) * offsetDist;
+                    result.Add(new Line(line.StartPoint + left, line.EndPoint + left));
+                    break;
+                case Arc arc:
+                    if (arc.Radius - offsetDist > 1e-9) result.Add(new Arc(arc.Center, arc.Radius - offsetDist, arc.StartAngle, arc.EndAngle));
+                    break;
+                case Circle circle:
+                    if (circle.Radius - offsetDist > 1e-9) result.Add(new Circle(circle.Center, Vector3d.ZAxis, circle.Radius - offsetDist));
+                    break;
+                case Polyline pline:
+                    result.Add(OffsetPolyline(pline, offsetDist));
+                    break;
+                case Polyline2d _:
+                    result.Add(Copy(Chain.Offset(Segments(), -offsetDist)));
+                    break;
+                case Curve path when Segments().Count > 0:
+                    // a curve with a path of its own (Civil 3D's alignment): as the polyline of that path
+                    result.Add(OffsetPolyline(path.Piece(0, TotalLength()), offsetDist));
+                    break;
+                default:
+                    throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be offset");
+            }
+            return result;
+        }
+
+        private static Vector3d Left(Vector3d direction) => new Vector3d(-direction.Y, direction.X, 0).GetNormal();
+
+        /// <summary>Each vertex moves square to the piece leaving it (arcs keep their bulge); between two straight pieces
+        /// it moves to where the two moved lines meet.</summary>
+        private static Polyline OffsetPolyline(Polyline pline, double d)
+        {
+            IList<Segment> pieces = pline.Segments();
+            var copy = new Polyline { Elevation = pline.Elevation, Closed = pline.Closed };
+            int n = pline.NumberOfVertices;
+            for (int i = 0; i < n; i++)
+            {
+                Segment outgoing = i < pieces.Count ? pieces[i] : null;
+                Segment incoming = i > 0 ? pieces[i - 1] : (pline.Closed && pieces.Count == n ? pieces[n - 1] : null);
+                Point3d p = pline.GetPoint3dAt(i);
+                Point3d moved = p + Left((outgoing ?? incoming).DerivativeAt(outgoing != null ? 0 : 1)) * d;
+                if (outgoing is LineSegment a && incoming is LineSegment b)
+                {
+                    Vector3d da = a.DerivativeAt(0), db = b.DerivativeAt(0);
+                    double cross = db.X * da.Y - db.Y * da.X;
+                    if (Math.Abs(cross) > 1e-12)
+                    {
+                        Point3d pa = p + Left(da) * d, pb = p + Left(db) * d;
+                        double t = ((pa.X - pb.X) * da.Y - (pa.Y - pb.Y) * da.X) / cross;
+                        moved = pb + db * t;
+                    }
+                }
+                copy.AddVertexAt(i, new Point2d(moved.X, moved.Y), pline.GetBulgeAt(i), 0, 0);
+            }
+            return copy;
+        }
+
         /// <summary>A new curve of this kind through the segments (offsets and split pieces).</summary>
         internal virtual Curve WithSegments(IList<Segment> segments) =>
             throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be offset or split in the stand-in");
@@ -119,33 +227,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             curve.Color = Color;
             curve.Linetype = Linetype;
             return curve;
-        }
-
-        /// <summary>The curve moved offsetDist to the right of its direction (negative: to the left; arcs: larger radius).</summary>
-        public virtual DBObjectCollection GetOffsetCurves(double offsetDist)
-        {
-            var result = new DBObjectCollection();
-            List<Segment> moved = Chain.Offset(Segments(), offsetDist);
-            if (moved.Count > 0) result.Add(Copy(moved));
-            return result;
-        }
-
-        /// <summary>The pieces between the given points (each projected onto the curve), in order along it.</summary>
-        public virtual DBObjectCollection GetSplitCurves(Point3dCollection points)
-        {
-            IList<Segment> segments = Segments();
-            double length = GetDistanceAtParameter(EndParam);
-            var cuts = new List<double> { 0 };
-            foreach (Point3d p in points)
-            {
-                double d = GetDistAtPoint(GetClosestPointTo(p, false));
-                if (d > 1e-9 && d < length - 1e-9 && cuts.All(c => Math.Abs(c - d) > 1e-9)) cuts.Add(d);
-            }
-            cuts.Add(length);
-            cuts.Sort();
-            var result = new DBObjectCollection();
-            for (int i = 0; i + 1 < cuts.Count; i++) result.Add(Copy(Chain.Between(segments, cuts[i], cuts[i + 1])));
-            return result;
         }
 
         /// <summary>Lengthens the curve so that it reaches the parameter (before its start or past its end).</summary>

@@ -19,8 +19,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal long HandleValue { get; set; }
 
         public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(this);
-        public ObjectId Id => ObjectId;
         public Handle Handle => new Handle(HandleValue);
+        public ObjectId Id => ObjectId;
         public ObjectId OwnerId { get; internal set; }
         public ObjectId ExtensionDictionary { get; internal set; }
         public bool IsErased { get; internal set; }
@@ -31,13 +31,31 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void UpgradeOpen() { }
         public void DowngradeOpen() { }
 
+        /// <summary>Whether the top transaction has changed the object; throws once the object has left its database.</summary>
+        public bool IsModified => Database == null ? throw new Runtime.Exception(ErrorStatus.WasErased) :
+            Database.TransactionManager.TopTransaction?.Modified(this) ?? false;
+
         public void Erase() => Erase(true);
 
         public void Erase(bool erasing)
         {
             if (Database == null) throw new Runtime.Exception(ErrorStatus.NotInDatabase);
+            bool changed = IsErased != erasing;
             IsErased = erasing;
+            if (changed) Erased?.Invoke(this, new ObjectErasedEventArgs(this, erasing));
         }
+
+        /// <summary>Raised when a transaction that changed the object is committed.</summary>
+        public event EventHandler Modified;
+
+        public event ObjectErasedEventHandler Erased;
+
+        /// <summary>Raised when a transaction that changed the object is aborted (its changes undone).</summary>
+        public event EventHandler ModifyUndone;
+
+        internal void OnModified() => Modified?.Invoke(this, EventArgs.Empty);
+
+        internal void OnModifyUndone() => ModifyUndone?.Invoke(this, EventArgs.Empty);
 
         /// <summary>All XData; setting it replaces the data of each application it names (a lone 1001 removes that application's; null changes nothing).</summary>
         public ResultBuffer XData

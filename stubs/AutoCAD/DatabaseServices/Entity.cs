@@ -56,6 +56,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Color = Color.FromColorIndex(ColorMethod.ByLayer, 256);
             Linetype = "ByLayer";
             LinetypeScale = 1;
+            LineWeight = LineWeight.ByLayer;
         }
 
         /// <summary>Points whose box is the entity's extents (empty: no extents).</summary>
@@ -108,7 +109,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>The straight and circular pieces of a curve (none for other entities).</summary>
-        internal virtual IList<Segment> Segments() => new Segment[0];
+        internal virtual IList<Segment> Segments() => PathCurve?.Segments() ?? new Segment[0];
+
+        /// <summary>For kinds outside this assembly (Civil 3D's alignments): a curve whose pieces this entity has.</summary>
+        protected virtual Curve PathCurve => null;
 
         /// <summary>May the segments be extended (a line to an infinite line, an arc to its circle)?</summary>
         internal virtual bool Extendable => false;
@@ -131,6 +135,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void IntersectWith(Entity entityPointer, Intersect intersectType, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
             IntersectWith(entityPointer, intersectType, points, IntPtr.Zero, IntPtr.Zero);
 
+        public void IntersectWith(Entity entityPointer, Intersect intersectType, Plane projectionPlane, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
+            IntersectWith(entityPointer, intersectType, points, IntPtr.Zero, IntPtr.Zero);
+
         internal override short TraitColor(short inherited) => Color.IsByColor ? inherited : Color.ColorIndex;
 
         public override object Clone()
@@ -149,7 +156,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (Linetype != "ByLayer") filer.Write("linetype", Linetype);
             if (LinetypeScale != 1) filer.Write("linetypeScale", LinetypeScale);
             if (!Visible) filer.Write("visible", false);
-            if (LineWeight != LineWeight.ByLayer) filer.Write("lineWeight", LineWeight.ToString());
+            if (LineWeight != LineWeight.ByLayer) filer.Write("lineweight", (int)LineWeight);
             base.WriteTo(filer);
         }
 
@@ -160,7 +167,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Linetype = filer.ReadString("linetype", "ByLayer");
             LinetypeScale = filer.ReadDouble("linetypeScale", 1);
             Visible = filer.ReadBool("visible", true);
-            LineWeight = filer.ReadEnum("lineWeight", LineWeight.ByLayer);
+            LineWeight = (LineWeight)filer.ReadInt("lineweight", (int)LineWeight.ByLayer);
             base.ReadFrom(filer);
         }
     }

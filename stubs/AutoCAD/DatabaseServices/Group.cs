@@ -1,16 +1,16 @@
 // Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.Group (see stubs/AutoCAD): a named set of entities, kept in the
-// ACAD_GROUP dictionary; the drawing file keeps its entities as handles.
-using System;
+// drawing's ACAD_GROUP dictionary. In the drawing file: <Group description="..." selectable="true" entities="1F 20"/>.
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
-using Autodesk.AutoCAD.Runtime;
 using StandIn;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public class Group : DBObject
     {
-        private List<ObjectId> entities = new List<ObjectId>();
+        private readonly List<ObjectId> entities = new List<ObjectId>();
+        private string[] pendingHandles = new string[0];
 
         public Group() { }
 
@@ -21,25 +21,44 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public string Description { get; set; } = "";
-        public bool Selectable { get; set; } = true;
-        public int NumEntities => entities.Count;
 
-        public ObjectId[] GetAllEntityIds() => entities.ToArray();
-
-        public void InsertAt(int index, ObjectIdCollection ids)
+        /// <summary>The group's key in the group dictionary.</summary>
+        public string Name
         {
-            if (index < 0 || index > entities.Count) throw new Runtime.Exception(ErrorStatus.InvalidIndex);
-            entities.InsertRange(index, ids);
+            get
+            {
+                if (OwnerId.Target is DBDictionary groups)
+                    foreach (DBDictionaryEntry entry in groups)
+                        if (entry.Value == ObjectId) return entry.Key;
+                return "";
+            }
         }
+        public bool Selectable { get; set; } = true;
+        public int NumEntities => GetAllEntityIds().Length;
+
+        public void InsertAt(int index, ObjectIdCollection ids) => entities.InsertRange(index, ids.Cast<ObjectId>());
 
         public void Append(ObjectId id) => entities.Add(id);
+
+        public void Append(ObjectIdCollection ids) => entities.AddRange(ids.Cast<ObjectId>());
+
+        public ObjectId[] GetAllEntityIds()
+        {
+            if (pendingHandles.Length > 0 && Database != null)
+            {
+                foreach (string h in pendingHandles)
+                    if (Database.TryGetObjectId(new Handle(long.Parse(h, NumberStyles.HexNumber)), out ObjectId id)) entities.Add(id);
+                pendingHandles = new string[0];
+            }
+            return entities.Where(id => !id.IsErased).ToArray();
+        }
 
         protected internal override void WriteTo(DrawingFiler filer)
         {
             base.WriteTo(filer);
             filer.Write("description", Description);
-            if (!Selectable) filer.Write("selectable", false);
-            filer.Write("entities", string.Join(" ", entities.Select(id => id.Handle.ToString())));
+            filer.Write("selectable", Selectable);
+            filer.Write("entities", string.Join(" ", GetAllEntityIds().Select(id => id.Handle.ToString())));
         }
 
         protected internal override void ReadFrom(DrawingFiler filer)
@@ -47,8 +66,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.ReadFrom(filer);
             Description = filer.ReadString("description", "");
             Selectable = filer.ReadBool("selectable", true);
-            entities = filer.ReadString("entities", "").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)
-                .Select(h => Database.GetObjectId(false, new Handle(Convert.ToInt64(h, 16)), 0)).ToList();
+            entities.Clear();
+            pendingHandles = filer.ReadString("entities", "").Split(new[] { ' ' }, System.StringSplitOptions.RemoveEmptyEntries);
         }
     }
 }

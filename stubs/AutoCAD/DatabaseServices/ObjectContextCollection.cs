@@ -1,34 +1,24 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.ObjectContextCollection (see stubs/AutoCAD): contexts by name.
-using System;
+// Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.ObjectContextCollection (see stubs/AutoCAD): the contexts of
+// one kind a drawing knows, told apart by name.
 using System.Collections;
 using System.Collections.Generic;
-using System.Linq;
-using Autodesk.AutoCAD.Runtime;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class ObjectContextCollection : IEnumerable
+    public class ObjectContextCollection : IEnumerable<ObjectContext>
     {
         private readonly List<ObjectContext> contexts = new List<ObjectContext>();
 
-        internal ObjectContextCollection(string name)
-        {
-            Name = name;
-        }
-
-        public string Name { get; }
-
-        public bool HasContext(string contextName) => contexts.Any(c => string.Equals(c.Name, contextName, StringComparison.OrdinalIgnoreCase));
-
         public void AddContext(ObjectContext context)
         {
-            if (HasContext(context.Name)) throw new Runtime.Exception(ErrorStatus.DuplicateKey, context.Name);
+            if (HasContext(context.Name)) return;
             contexts.Add(context);
         }
 
-        public ObjectContext GetContext(string contextName) =>
-            contexts.FirstOrDefault(c => string.Equals(c.Name, contextName, StringComparison.OrdinalIgnoreCase));
+        public bool HasContext(string name) => contexts.Exists(c => c.Name == name);
 
-        public IEnumerator GetEnumerator() => contexts.GetEnumerator();
+        public IEnumerator<ObjectContext> GetEnumerator() => contexts.GetEnumerator();
+
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 }

@@ -1,22 +1,28 @@
 // Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices.ObjectContextManager (see stubs/AutoCAD): a drawing's context
-// collections; ACDB_ANNOTATIONSCALES starts with the 1:1 scale, as a new drawing does.
-using System;
+// collections by name; the annotation scales ("ACDB_ANNOTATIONSCALES") start with the drawing's current scale.
 using System.Collections.Generic;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public class ObjectContextManager
     {
-        private readonly Dictionary<string, ObjectContextCollection> collections = new Dictionary<string, ObjectContextCollection>(StringComparer.OrdinalIgnoreCase);
+        private readonly Database database;
+        private readonly Dictionary<string, ObjectContextCollection> collections = new Dictionary<string, ObjectContextCollection>();
 
-        internal ObjectContextManager()
+        internal ObjectContextManager(Database database)
         {
-            var scales = new ObjectContextCollection("ACDB_ANNOTATIONSCALES");
-            scales.AddContext(new AnnotationScale { Name = "1:1" });
-            collections.Add(scales.Name, scales);
+            this.database = database;
         }
 
-        public ObjectContextCollection GetContextCollection(string collectionName) =>
-            collections.TryGetValue(collectionName, out ObjectContextCollection found) ? found : null;
+        public ObjectContextCollection GetContextCollection(string collectionName)
+        {
+            if (!collections.TryGetValue(collectionName, out ObjectContextCollection collection))
+            {
+                collection = new ObjectContextCollection();
+                if (collectionName == "ACDB_ANNOTATIONSCALES") collection.AddContext(database.Cannoscale);
+                collections[collectionName] = collection;
+            }
+            return collection;
+        }
     }
 }

@@ -11,6 +11,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Target = target;
         }
 
+        /// <summary>The object of the working drawing whose old id (its handle, see OldIdPtr) is given; null when there is none.</summary>
+        public ObjectId(IntPtr oldId)
+        {
+            HostApplicationServices.WorkingDatabase.TryGetObjectId(new Handle(oldId.ToInt64()), out ObjectId id);
+            Target = id.Target;
+        }
+
         internal DBObject Target { get; }
 
         public static ObjectId Null => default(ObjectId);
@@ -22,6 +29,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsResident => IsValid;
         public Handle Handle => Target == null ? new Handle(0) : Target.Handle;
         public Database Database => Target?.Database;
+        /// <summary>A number for the object, fixed for the session (there are no native objects here: its handle).</summary>
+        public IntPtr OldIdPtr => new IntPtr(Handle.Value);
         public RXClass ObjectClass => Target == null ? null : RXObject.GetClass(Target.GetType());
 
         /// <summary>Opens the object in the database's top transaction.</summary>

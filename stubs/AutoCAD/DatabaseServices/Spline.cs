@@ -46,6 +46,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal override double ParamOf(int i, double t) => (i + t) / ChordsPerSpan;
 
+        /// <summary>A polyline through the ends of the spline's chords (at the first fit point's elevation).</summary>
+        public Curve ToPolyline()
+        {
+            var pline = new Polyline { Elevation = fitPoints.Count > 0 ? fitPoints[0].Z : 0 };
+            IList<Segment> chords = Segments();
+            foreach (Point3d p in chords.Select(c => c.PointAt(0)).Concat(chords.Skip(chords.Count - 1).Select(c => c.PointAt(1))))
+                pline.AddVertexAt(pline.NumberOfVertices, new Point2d(p.X, p.Y), 0, 0, 0);
+            return pline;
+        }
+
         public override void TransformBy(Matrix3d transform) => fitPoints = fitPoints.Select(p => transform * p).ToList();
 
         protected internal override bool SubWorldDraw(WorldDraw wd)

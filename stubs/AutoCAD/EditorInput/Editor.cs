@@ -33,6 +33,9 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public void UpdateScreen() { }
 
+        /// <summary>Raised while the cursor moves in a point prompt; the stand-in has no cursor: it raises it on each point answered.</summary>
+        public event PointMonitorEventHandler PointMonitor;
+
         private ViewTableRecord currentView = new ViewTableRecord();
 
         /// <summary>A copy of the current view (the stand-in has no screen: the view is only kept).</summary>
@@ -59,10 +62,11 @@ namespace Autodesk.AutoCAD.EditorInput
             }
         }
 
-        /// <summary>Shows the prompt and takes the script's next line (null: cancelled).</summary>
+        /// <summary>Shows the prompt and takes the script's next line (null: cancelled, also by a line *Cancel*, the Esc key).</summary>
         private static string Ask(string message)
         {
             string answer = CommandLine.Read();
+            if (answer?.Trim() == "*Cancel*") answer = null;
             CommandLine.Write("\n" + message.TrimStart('\n') + " " + (answer ?? "*Cancel*"));
             return answer?.Trim();
         }
@@ -87,12 +91,23 @@ namespace Autodesk.AutoCAD.EditorInput
                         : new PromptPointResult(PromptStatus.None, null, Point3d.Origin);
                 if (TryPoint(answer, out Point3d point))
                 {
-                    MoveCursor(point);
+                    Monitor(point);
                     return new PromptPointResult(PromptStatus.OK, null, point);
                 }
                 if (IsKeyword(options, answer, out Keyword k)) return new PromptPointResult(PromptStatus.Keyword, k.GlobalName, Point3d.Origin);
                 CommandLine.Write("\nPoint or option keyword required.");
             }
+        }
+
+        /// <summary>Raises PointMonitor for the point and prints the tool tip and what the handlers draw (the stand-in's screen).</summary>
+        private void Monitor(Point3d point)
+        {
+            if (PointMonitor == null) return;
+            var draw = new GraphicsInterface.ViewportDraw();
+            var e = new PointMonitorEventArgs(new InputPointContext(point, point, draw));
+            PointMonitor(this, e);
+            if (e.ToolTip.Length > 0) CommandLine.Write("\n[tool tip] " + e.ToolTip);
+            foreach (string drawn in draw.Geometry.Drawn) CommandLine.Write("\nPreview: " + drawn);
         }
 
         internal static bool TryPoint(string text, out Point3d point)
@@ -223,9 +238,6 @@ namespace Autodesk.AutoCAD.EditorInput
         private List<Entity> SpaceEntities() =>
             ((BlockTableRecord)Document.Database.CurrentSpaceId.Target).Select(id => (Entity)id.Target).ToList();
 
-        /// <summary>Raised while a point prompt is open; the stand-in's cursor moves only to the point that answers it.</summary>
-        public event PointMonitorEventHandler PointMonitor;
-
         /// <summary>Raised when an entity prompt has its pick (a plain EventHandler here: the parts name no delegate type).</summary>
         public event EventHandler<PromptForEntityEndingEventArgs> PromptForEntityEnding;
 
@@ -266,15 +278,6 @@ namespace Autodesk.AutoCAD.EditorInput
                                                            Chain.Points(c.Segments()).All(p => Chain.Encloses(outer.Segments(), p))))
                     result.Add((DBObject)island.Clone());
             return result;
-        }
-
-        /// <summary>Runs the point monitors at the point and prints what they draw as the preview.</summary>
-        private void MoveCursor(Point3d point)
-        {
-            if (PointMonitor == null) return;
-            var draw = new GraphicsInterface.ViewportDraw();
-            PointMonitor(this, new PointMonitorEventArgs(new InputPointContext(point, draw)));
-            foreach (string drawn in draw.Geometry.Drawn) CommandLine.Write("\nPreview: " + drawn);
         }
 
         private PromptEntityResult PickEnding(PromptEntityResult result)
@@ -320,6 +323,7 @@ namespace Autodesk.AutoCAD.EditorInput
                 else CommandLine.Write("\nNothing selected.");
                 if (options.SingleOnly && chosen.Count > 0) break;
             }
+            if (options.RejectObjectsOnLockedLayers) chosen.RemoveAll(e => e.LayerId.Target is LayerTableRecord layer && layer.IsLocked);
             return Selected(chosen.Distinct().Where(e => filter == null || filter.Matches(e)));
         }
 
@@ -328,8 +332,13 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptSelectionResult SelectAll(SelectionFilter filter) =>
             Selected(SpaceEntities().Where(e => filter == null || filter.Matches(e)));
 
-        /// <summary>No entities are picked ahead of a command in a script.</summary>
-        public PromptSelectionResult SelectImplied() => new PromptSelectionResult(PromptStatus.Error, null, null);
+        private ObjectId[] implied = new ObjectId[0];
+
+        /// <summary>What SetImpliedSelection left picked (a script picks nothing ahead of a command).</summary>
+        public PromptSelectionResult SelectImplied() =>
+            implied.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null, null) : new PromptSelectionResult(PromptStatus.OK, null, new SelectionSet(implied.ToList()));
+
+        public void SetImpliedSelection(ObjectId[] selectedObjects) => implied = selectedObjects.Where(id => !id.IsNull && !id.IsErased).ToArray();
 
         private static PromptSelectionResult Selected(IEnumerable<Entity> entities)
         {

@@ -1,5 +1,5 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.InputPointContext (see stubs/AutoCAD): the cursor point (no object
-// snaps, so the computed point is the raw one) and the viewport to draw a preview in.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.InputPointContext (see stubs/AutoCAD): the cursor point and the
+// transient drawing context of a point monitor.
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.GraphicsInterface;
 
@@ -7,10 +7,10 @@ namespace Autodesk.AutoCAD.EditorInput
 {
     public class InputPointContext
     {
-        internal InputPointContext(Point3d point, ViewportDraw drawContext)
+        public InputPointContext(Point3d rawPoint, Point3d computedPoint, ViewportDraw drawContext)
         {
-            RawPoint = point;
-            ComputedPoint = point;
+            RawPoint = rawPoint;
+            ComputedPoint = computedPoint;
             DrawContext = drawContext;
         }
 

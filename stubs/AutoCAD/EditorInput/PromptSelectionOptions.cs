@@ -1,4 +1,6 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.PromptSelectionOptions (see stubs/AutoCAD).
+// Stand-in for AutoCAD's Autodesk.AutoCAD.EditorInput.PromptSelectionOptions (see stubs/AutoCAD). The stand-in's picks are
+// always in the current space, it has no paper space viewports and no window selection, so the Reject...Space,
+// ...PaperspaceViewport and SinglePickInSpace options change nothing; entities on locked layers are rejected when asked.
 namespace Autodesk.AutoCAD.EditorInput
 {
     public class PromptSelectionOptions

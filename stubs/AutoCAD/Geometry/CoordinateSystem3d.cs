@@ -1,4 +1,4 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.Geometry.CoordinateSystem3d (see stubs/AutoCAD).
+// Stand-in for AutoCAD's Autodesk.AutoCAD.Geometry.CoordinateSystem3d (see stubs/AutoCAD): an origin and three axes.
 namespace Autodesk.AutoCAD.Geometry
 {
     public struct CoordinateSystem3d

@@ -1,11 +1,13 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.GraphicsInterface.Viewport (see stubs/AutoCAD): the stand-in's screen shows one
-// drawing unit as one pixel.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.GraphicsInterface.Viewport (see stubs/AutoCAD): the stand-in's one view shows one
+// drawing unit per pixel unless PixelsPerUnit is set.
 using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.GraphicsInterface
 {
     public class Viewport
     {
-        public Point2d GetNumPixelsInUnitSquare(Point3d givenWorldpoint) => new Point2d(1, 1);
+        public double PixelsPerUnit { get; set; } = 1;
+
+        public Point2d GetNumPixelsInUnitSquare(Point3d givenWorldpoint) => new Point2d(PixelsPerUnit, PixelsPerUnit);
     }
 }

@@ -1,4 +1,5 @@
-// Stand-in for AutoCAD's Autodesk.AutoCAD.GraphicsInterface.ViewportDraw (see stubs/AutoCAD): the stand-in's one viewport.
+// Stand-in for AutoCAD's Autodesk.AutoCAD.GraphicsInterface.ViewportDraw (see stubs/AutoCAD): a display context for one
+// viewport; what is drawn is kept as text, like WorldDraw.
 namespace Autodesk.AutoCAD.GraphicsInterface
 {
     public class ViewportDraw : WorldDraw

@@ -26,6 +26,12 @@ namespace Autodesk.AutoCAD.Internal
             return last?.ObjectId ?? ObjectId.Null;
         }
 
+        /// <summary>Nothing to flush: the stand-in draws nothing on screen.</summary>
+        public static void FlushGraphics() { }
+
         public static bool IsCommandDefined(string cmdName) => CommandLine.Commands.ContainsKey(cmdName.TrimStart('_', '.'));
+    
+        /// <summary>No drawing window here: the command line has the focus already.</summary>
+        public static void SetFocusToDwgView() { }
     }
 }

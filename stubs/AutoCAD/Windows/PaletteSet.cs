@@ -18,7 +18,23 @@ namespace Autodesk.AutoCAD.Windows
             window.Controls.Add(tabs);
         }
 
+        public PaletteSet(string name, Guid toolID) : this(name, null, toolID) { }
+
         public string Name { get; set; }
+
+        public PaletteSetStyles Style { get; set; }
+
+        public Size MinimumSize
+        {
+            get => window.MinimumSize;
+            set => window.MinimumSize = value;
+        }
+
+        public Point Location
+        {
+            get => window.Location;
+            set => window.Location = value;
+        }
 
         public Size Size
         {
@@ -39,6 +55,19 @@ namespace Autodesk.AutoCAD.Windows
             control.Dock = DockStyle.Fill;
             page.Controls.Add(control);
             tabs.TabPages.Add(page);
+        }
+    
+        public DockSides DockEnabled { get; set; }
+
+        /// <summary>Adds a WPF element as a palette; Mono has no WPF, so this is where a run stops.</summary>
+        public void AddVisual(string name, System.Windows.Media.Visual control) =>
+            Add(name, new Panel());
+
+        /// <summary>Brings the palette (tab) at that index to the front.</summary>
+        public void Activate(int index)
+        {
+            tabs.SelectedIndex = index;
+            Visible = true;
         }
     }
 }

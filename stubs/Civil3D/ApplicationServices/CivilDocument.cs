@@ -11,13 +11,26 @@ namespace Autodesk.Civil.ApplicationServices
         internal CivilDocument(Database database)
         {
             Database = database;
+            Styles.LabelStyles.GeneralNoteLabelStyles.Database = database;
+            Styles.LabelStyles.GeneralNoteLabelStyles.DictionaryName = "AECC_GENERAL_NOTE_LABEL_STYLES";
         }
 
         internal Database Database { get; }
 
+        public Autodesk.Civil.DatabaseServices.Styles.StylesRoot Styles { get; } = new Autodesk.Civil.DatabaseServices.Styles.StylesRoot();
+
         public CorridorState CorridorState { get; internal set; } = new CorridorState();
 
+        /// <summary>The state of the pipe-network rules running (Network.ApplyRules).</summary>
+        public PipeNetworkState NetworkState { get; internal set; } = new PipeNetworkState();
+
+        /// <summary>The drawing's settings (drawing units from INSUNITS).</summary>
+        public Autodesk.Civil.Settings.SettingsRoot Settings => new Autodesk.Civil.Settings.SettingsRoot(Database);
+
         public ObjectIdCollection GetAlignmentIds() => IdsOf<Autodesk.Civil.DatabaseServices.Alignment>();
+
+        /// <summary>The alignments in no site: every alignment here.</summary>
+        public ObjectIdCollection GetSitelessAlignmentIds() => GetAlignmentIds();
 
         public ObjectIdCollection GetSurfaceIds() => IdsOf<Autodesk.Civil.DatabaseServices.Surface>();
 

@@ -24,12 +24,21 @@ namespace Autodesk.Civil.DatabaseServices
         private readonly List<KeyValuePair<double, Dictionary<SuperelevationCrossSegmentType, double>>> superelevation =
             new List<KeyValuePair<double, Dictionary<SuperelevationCrossSegmentType, double>>>();
 
-        public string Name { get; set; } = "";
         public Point3d Start { get; set; }
         public double Direction { get; set; }
         public double StartingStation { get; set; }
         public double Length => Pieces().Sum(p => p[3]);
         public double EndingStation => StartingStation + Length;
+
+        /// <summary>The station as text, hundreds before the '+' (1050.5 gives "10+50.50"); the stand-in's alignments hold
+        /// no station equations, so the station is the distance along from StartingStation.</summary>
+        public string GetStationStringWithEquations(double rawStation)
+        {
+            double rounded = Math.Round(Math.Abs(rawStation), 2);
+            double hundreds = Math.Floor(rounded / 100);
+            return (rawStation < 0 ? "-" : "") + hundreds.ToString("0", CultureInfo.InvariantCulture) + "+" +
+                   (rounded - hundreds * 100).ToString("00.00", CultureInfo.InvariantCulture);
+        }
 
         /// <summary>Each tangent or curve: start point, start heading (radians), length, and signed curvature (1/radius,
         /// positive turning left).</summary>
@@ -83,11 +92,23 @@ namespace Autodesk.Civil.DatabaseServices
             }
         }
 
-        /// <summary>As above, with the z of the plan alignment (0).</summary>
-        public void PointLocation(double station, double offset, double tolerance, ref double easting, ref double northing, ref double z)
+        /// <summary>As above, with the alignment's bearing there (radians clockwise from north, 0 to 2 pi).</summary>
+        public void PointLocation(double station, double offset, double tolerance, ref double easting, ref double northing, ref double bearing)
         {
             PointLocation(station, offset, ref easting, ref northing);
-            z = 0;
+            double along = station - StartingStation;
+            List<double[]> pieces = Pieces();
+            foreach (double[] piece in pieces)
+            {
+                if (along <= piece[3] + 1e-9 || piece == pieces[pieces.Count - 1])
+                {
+                    Along(piece, Math.Max(0, Math.Min(piece[3], along)), out double _, out double _, out double heading);
+                    bearing = Math.PI / 2 - heading;
+                    bearing -= 2 * Math.PI * Math.Floor(bearing / (2 * Math.PI));
+                    return;
+                }
+                along -= piece[3];
+            }
         }
 
         /// <summary>Station and offset of a plan point; it must lie square to the alignment between its ends.</summary>
@@ -124,14 +145,29 @@ namespace Autodesk.Civil.DatabaseServices
             if (!found) throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.InvalidInput, "point " + easting + "," + northing + " is beyond alignment " + Name);
         }
 
+        /// <summary>The sample line groups on this alignment.</summary>
+        public ObjectIdCollection GetSampleLineGroupIds() =>
+            new ObjectIdCollection(Refs.ModelSpace<SampleLineGroup>(Database).Where(g => g.AlignmentId == ObjectId).Select(g => g.ObjectId).ToArray());
+
         public void StationOffset(double easting, double northing, double tolerance, ref double station, ref double offset) =>
             StationOffset(easting, northing, ref station, ref offset);
 
-        /// <summary>The path as a new polyline, not in the drawing.</summary>
+        /// <summary>A polyline of the alignment's path added to the drawing's current space; its id.</summary>
+        public ObjectId GetPolyline()
+        {
+            Polyline pline = ToPolyline();
+            pline.Layer = Layer;
+            return ((BlockTableRecord)Database.CurrentSpaceId.GetObject(OpenMode.ForWrite)).AppendEntity(pline);
+        }
+
+        /// <summary>The plane of the plan alignment (z 0).</summary>
+        public Plane GetPlane() => new Plane(Point3d.Origin, Vector3d.ZAxis);
+
+        /// <summary>The path as a polyline, not in the drawing.</summary>
         public override Curve BaseCurve => ToPolyline();
 
-        /// <summary>As in Civil 3D, the alignment is a curve: its path.</summary>
-        protected override Curve StandInPath => ToPolyline();
+        /// <summary>The curve measures (GetPointAtDist, GetDistAtPoint, ...) run along the path.</summary>
+        protected override Curve PathCurve => ToPolyline();
 
         /// <summary>The same path as a polyline (tangents and arcs), for crossings with other curves.</summary>
         internal Polyline ToPolyline()
