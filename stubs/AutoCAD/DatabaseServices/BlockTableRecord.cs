@@ -32,10 +32,24 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public bool IsLayout => Name.StartsWith("*Model_Space") || Name.StartsWith("*Paper_Space");
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
-        public bool IsFromExternalReference => false;
+        /// <summary>An external reference's drawing file (relative to the referencing drawing's folder); empty for a block.</summary>
+        public string PathName { get; set; } = "";
+        public bool IsFromExternalReference => PathName != "";
+        private Database xrefDatabase;
 
-        /// <summary>The stand-in holds no external references: there is no database to give.</summary>
-        public Database GetXrefDatabase(bool incrementalXrefs) => null;
+        /// <summary>The referenced drawing, read on first use.</summary>
+        public Database GetXrefDatabase(bool incrementUserCount)
+        {
+            if (!IsFromExternalReference) return null;
+            if (xrefDatabase == null)
+            {
+                string folder = System.IO.Path.GetDirectoryName(Database.Filename);
+                var xref = new Database(false, true);
+                xref.ReadDwgFile(System.IO.Path.Combine(string.IsNullOrEmpty(folder) ? "." : folder, PathName), System.IO.FileShare.Read, true, "");
+                xrefDatabase = xref;
+            }
+            return xrefDatabase;
+        }
         public bool HasAttributeDefinitions => entities.Any(e => e is AttributeDefinition && !e.IsErased);
 
         public ObjectId AppendEntity(Entity entity)
@@ -90,6 +104,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.WriteTo(filer);
             if (Origin != Point3d.Origin) filer.Write("origin", Origin);
             if (Comments != "") filer.Write("comments", Comments);
+            if (PathName != "") filer.Write("path", PathName);
             if (Annotative == AnnotativeStates.True) filer.Write("annotative", true);
             if (BlockScaling != BlockScaling.Any) filer.Write("scaling", BlockScaling.ToString());
             if (DynamicPropertyNames.Count > 0) filer.Write("dynamic", string.Join(" ", DynamicPropertyNames));
@@ -100,6 +115,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.ReadFrom(filer);
             Origin = filer.ReadPoint3d("origin");
             Comments = filer.ReadString("comments", "");
+            PathName = filer.ReadString("path", "");
             Annotative = filer.ReadBool("annotative", false) ? AnnotativeStates.True : AnnotativeStates.False;
             BlockScaling = filer.ReadString("scaling", "Any") == "Uniform" ? BlockScaling.Uniform : BlockScaling.Any;
             DynamicPropertyNames = filer.ReadString("dynamic", "").Split(new[] { ' ' }, System.StringSplitOptions.RemoveEmptyEntries).ToList();

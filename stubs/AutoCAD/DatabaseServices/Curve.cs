@@ -2,6 +2,7 @@
 // points, computed from the curve's segments. Segment i covers the parameters ParamOf(i, 0) .. ParamOf(i, 1).
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.AutoCAD.Runtime;
@@ -153,7 +154,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>The curve moved square to itself by offsetDist: positive to the left of its direction (an arc, which
         /// runs counter-clockwise, towards its centre). Lines, arcs, circles and polylines; one curve of the same kind, or
         /// none when an arc or circle would shrink to nothing.</summary>
-        public DBObjectCollection GetOffsetCurves(double offsetDist)
+        public virtual DBObjectCollection GetOffsetCurves(double offsetDist)
         {
             var result = new DBObjectCollection();
             switch (this)
@@ -170,6 +171,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     break;
                 case Polyline pline:
                     result.Add(OffsetPolyline(pline, offsetDist));
+                    break;
+                case Polyline2d _:
+                    result.Add(Copy(Chain.Offset(Segments(), -offsetDist)));
                     break;
                 case Curve path when Segments().Count > 0:
                     // a curve with a path of its own (Civil 3D's alignment): as the polyline of that path
@@ -211,6 +215,23 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
             return copy;
         }
+
+        /// <summary>A new curve of this kind through the segments (offsets and split pieces).</summary>
+        internal virtual Curve WithSegments(IList<Segment> segments) =>
+            throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be offset or split in the stand-in");
+
+        private Curve Copy(IList<Segment> segments)
+        {
+            Curve curve = WithSegments(segments);
+            curve.Layer = Layer;
+            curve.Color = Color;
+            curve.Linetype = Linetype;
+            return curve;
+        }
+
+        /// <summary>Lengthens the curve so that it reaches the parameter (before its start or past its end).</summary>
+        public virtual void Extend(double newParameter) =>
+            throw new Runtime.Exception(ErrorStatus.NotApplicable, GetType().Name + " can't be extended in the stand-in");
 
         private void Closest(Point3d point, bool extend, out int index, out double t, out double distance)
         {

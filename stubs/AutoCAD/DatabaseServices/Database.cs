@@ -18,7 +18,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             ["INSUNITS"] = (short)0,
             ["CLAYER"] = "0",
-            ["TEXTSIZE"] = 0.2
+            ["TEXTSIZE"] = 0.2,
+            ["PLINEWID"] = 0.0,
+            ["CANNOSCALE"] = "1:1"
         };
 
         public Database(bool buildDefaultDrawing, bool noDocument)
@@ -66,6 +68,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 return named.Contains("ACAD_GEOGRAPHICDATA") ? named.GetAt("ACAD_GEOGRAPHICDATA")
                     : throw new Runtime.Exception(ErrorStatus.NotInDatabase, "the drawing has no geographic location");
             }
+        }
+
+        public double Plinewid
+        {
+            get => (double)Variables["PLINEWID"];
+            set => Variables["PLINEWID"] = value;
         }
 
 

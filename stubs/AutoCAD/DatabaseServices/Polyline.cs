@@ -28,6 +28,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>Polylines lie in planes parallel to XY here: a normal that is set is not kept.</summary>
         public Vector3d Normal { get => Vector3d.ZAxis; set { } }
         public new bool Closed { get; set; }
+        /// <summary>Linetype generation along the whole polyline (kept; the stand-in draws no linetypes).</summary>
+        public bool Plinegen { get; set; }
         public int NumberOfVertices => vertices.Count;
 
         public double Length => Segments().Sum(s => s.Length);
@@ -85,7 +87,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// negative to the left. Each piece is moved square to itself (arcs keep their centre and bulge); two straight
         /// pieces meet again where their moved lines cross. One new polyline, in no database.
         /// </summary>
-        public DBObjectCollection GetOffsetCurves(double offsetDist)
+        public override DBObjectCollection GetOffsetCurves(double offsetDist)
         {
             IList<Segment> segments = Segments();
             var result = new Polyline { Elevation = Elevation, Closed = Closed };
@@ -114,6 +116,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private Segment SegmentFrom(Vertex from, Vertex to) =>
             Segment.FromBulge(new Point3d(from.Point.X, from.Point.Y, Elevation), new Point3d(to.Point.X, to.Point.Y, Elevation), from.Bulge);
 
+        internal override IEnumerable<Entity> ExplodedParts() => Chain.Pieces(this);
+
+        internal override Curve WithSegments(IList<Segment> segments)
+        {
+            var polyline = new Polyline { Elevation = Elevation };
+            List<Point3d> points = Chain.Points(segments);
+            DoubleCollection bulges = Chain.Bulges(segments);
+            for (int i = 0; i < points.Count; i++) polyline.AddVertexAt(i, new Point2d(points[i].X, points[i].Y), bulges[i], 0, 0);
+            return polyline;
+        }
+
         public override void TransformBy(Matrix3d transform)
         {
             bool mirrored = transform[0, 0] * transform[1, 1] - transform[0, 1] * transform[1, 0] < 0;
@@ -131,6 +144,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.WriteTo(filer);
             if (Elevation != 0) filer.Write("elevation", Elevation);
             if (Closed) filer.Write("closed", true);
+            if (Plinegen) filer.Write("plinegen", true);
             foreach (Vertex v in vertices)
             {
                 var e = new XElement("vertex");
@@ -148,6 +162,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             base.ReadFrom(filer);
             Elevation = filer.ReadDouble("elevation");
             Closed = filer.ReadBool("closed");
+            Plinegen = filer.ReadBool("plinegen");
             vertices = filer.Element.Elements("vertex").Select(e => new DrawingFiler(e)).Select(f => new Vertex
             {
                 Point = f.ReadPoint2d("at"),

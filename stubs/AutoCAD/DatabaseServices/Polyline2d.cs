@@ -26,6 +26,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override Segment SegmentFrom(Vertex2d from, Vertex2d to) =>
             Segment.FromBulge(new Point3d(from.Position.X, from.Position.Y, Elevation), new Point3d(to.Position.X, to.Position.Y, Elevation), from.Bulge);
 
+        internal override System.Collections.Generic.IEnumerable<Entity> ExplodedParts() => Chain.Pieces(this);
+
+        internal override Curve WithSegments(System.Collections.Generic.IList<Segment> segments) =>
+            new Polyline2d(PolyType, new Point3dCollection(Chain.Points(segments).ToArray()), Elevation, false, 0, 0, Chain.Bulges(segments));
+
+        /// <summary>A one-segment polyline extends like its line or arc.</summary>
+        internal override bool Extendable => Segments().Count == 1;
+
         protected internal override void WriteTo(DrawingFiler filer)
         {
             base.WriteTo(filer);

@@ -8,6 +8,12 @@ namespace Autodesk.AutoCAD.EditorInput
     {
         protected abstract bool WorldDraw(WorldDraw draw);
 
-        internal override void RunUpdate() => WorldDraw(new WorldDraw());
+        /// <summary>The jig's preview, printed on the command line (the stand-in has no screen).</summary>
+        internal override void RunUpdate()
+        {
+            var draw = new WorldDraw();
+            WorldDraw(draw);
+            foreach (string drawn in draw.Geometry.Drawn) StandIn.CommandLine.Write("\nPreview: " + drawn);
+        }
     }
 }

@@ -122,13 +122,15 @@ namespace Autodesk.AutoCAD.EditorInput
             }
         }
 
-        /// <summary>Raises PointMonitor for the point and prints the tool tip the handlers add (the stand-in's screen).</summary>
+        /// <summary>Raises PointMonitor for the point and prints the tool tip and what the handlers draw (the stand-in's screen).</summary>
         private void Monitor(Point3d point)
         {
             if (PointMonitor == null) return;
-            var e = new PointMonitorEventArgs(new InputPointContext(point, point, null));
+            var draw = new GraphicsInterface.ViewportDraw();
+            var e = new PointMonitorEventArgs(new InputPointContext(point, point, draw));
             PointMonitor(this, e);
             if (e.ToolTip.Length > 0) CommandLine.Write("\n[tool tip] " + e.ToolTip);
+            foreach (string drawn in draw.Geometry.Drawn) CommandLine.Write("\nPreview: " + drawn);
         }
 
         internal static bool TryPoint(string text, out Point3d point)
@@ -234,8 +236,9 @@ namespace Autodesk.AutoCAD.EditorInput
             }
         }
 
-        /// <summary>Raised as an entity prompt ends; a handler may put another object in the result.</summary>
-        public event PromptForEntityEndingEventHandler PromptForEntityEnding;
+        /// <summary>Raised as an entity prompt ends; a handler may put another object in the result (a plain EventHandler:
+        /// the parts' own classes named PromptForEntityEndingEventHandler would clash with AutoCAD's delegate of that name).</summary>
+        public event EventHandler<PromptForEntityEndingEventArgs> PromptForEntityEnding;
 
         private PromptEntityResult EntityEnding(PromptEntityResult result)
         {
@@ -280,6 +283,22 @@ namespace Autodesk.AutoCAD.EditorInput
 
         private List<Entity> SpaceEntities() =>
             ((BlockTableRecord)Document.Database.CurrentSpaceId.Target).Select(id => (Entity)id.Target).ToList();
+
+        /// <summary>The smallest closed curve of the current space around the point (a copy, not in the drawing) and, with
+        /// islands, copies of the closed curves inside it; the stand-in finds no areas bounded by several open curves.</summary>
+        public DBObjectCollection TraceBoundary(Point3d seedPoint, bool detectIslands)
+        {
+            var result = new DBObjectCollection();
+            List<Curve> closed = SpaceEntities().OfType<Curve>().Where(c => c.Segments().Count > 0 && c.Closed).ToList();
+            Curve outer = closed.Where(c => Chain.Encloses(c.Segments(), seedPoint)).OrderBy(c => Math.Abs(Segment.Area(c.Segments()))).FirstOrDefault();
+            if (outer == null) return result;
+            result.Add((DBObject)outer.Clone());
+            if (detectIslands)
+                foreach (Curve island in closed.Where(c => c != outer && !Chain.Encloses(c.Segments(), seedPoint) &&
+                                                           Chain.Points(c.Segments()).All(p => Chain.Encloses(outer.Segments(), p))))
+                    result.Add((DBObject)island.Clone());
+            return result;
+        }
 
         public PromptSelectionResult GetSelection() => GetSelection(new PromptSelectionOptions(), null);
 

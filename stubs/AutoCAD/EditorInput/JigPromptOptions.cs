@@ -5,6 +5,8 @@ namespace Autodesk.AutoCAD.EditorInput
     {
         protected JigPromptOptions() : base("") { }
 
+        protected JigPromptOptions(string message) : base(message) { }
+
         public UserInputControls UserInputControls { get; set; }
         public CursorType Cursor { get; set; }
     }

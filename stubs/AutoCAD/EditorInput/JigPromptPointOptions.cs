@@ -7,6 +7,8 @@ namespace Autodesk.AutoCAD.EditorInput
     {
         public JigPromptPointOptions() { }
 
+        public JigPromptPointOptions(string message) : base(message) { }
+
         public Point3d BasePoint { get; set; }
         public bool UseBasePoint { get; set; }
     }

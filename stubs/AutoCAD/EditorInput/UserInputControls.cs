@@ -5,6 +5,7 @@ namespace Autodesk.AutoCAD.EditorInput
     [System.Flags]
     public enum UserInputControls
     {
+        Default = 0,
         GovernedByOrthoMode = 1,
         NullResponseAccepted = 2,
         DontEchoCancelForCtrlC = 4,
@@ -12,6 +13,9 @@ namespace Autodesk.AutoCAD.EditorInput
         NoDwgLimitsChecking = 16,
         NoZeroResponseAccepted = 32,
         NoNegativeResponseAccepted = 64,
-        Accept3dCoordinates = 128
+        Accept3dCoordinates = 128,
+        AcceptMouseUpAsPoint = 256,
+        AnyBlankTerminatesInput = 512,
+        GovernedByUCSDetect = 4096
     }
 }

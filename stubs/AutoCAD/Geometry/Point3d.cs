@@ -56,8 +56,9 @@ namespace Autodesk.AutoCAD.Geometry
         public static Point3d operator *(double factor, Point3d p) => p.MultiplyBy(factor);
         public static Point3d operator *(Point3d p, double factor) => p.MultiplyBy(factor);
         public static Point3d operator /(Point3d p, double divisor) => p.DivideBy(divisor);
-        public static bool operator ==(Point3d a, Point3d b) => a.Equals(b);
-        public static bool operator !=(Point3d a, Point3d b) => !a.Equals(b);
+        // as in AutoCAD, == and != compare within Tolerance.Global (Equals is exact)
+        public static bool operator ==(Point3d a, Point3d b) => a.IsEqualTo(b);
+        public static bool operator !=(Point3d a, Point3d b) => !a.IsEqualTo(b);
 
         public bool Equals(Point3d other) => X == other.X && Y == other.Y && Z == other.Z;
         public override bool Equals(object obj) => obj is Point3d p && Equals(p);

@@ -18,8 +18,9 @@ namespace Autodesk.AutoCAD.Runtime
 
         public string Name => (Type.Namespace ?? "").StartsWith("Autodesk.AutoCAD") ? "AcDb" + Type.Name : Type.Name;
 
-        /// <summary>The kind's DXF name (LINE, LWPOLYLINE, INSERT, ...).</summary>
-        public string DxfName => DxfNames.TryGetValue(Type.Name, out string name) ? name : Type.Name.ToUpperInvariant();
+        /// <summary>The kind's DXF name (LINE, LWPOLYLINE, INSERT, ...; Civil 3D's start AECC_).</summary>
+        public string DxfName => DxfNames.TryGetValue(Type.Name, out string name) ? name :
+            ((Type.Namespace ?? "").StartsWith("Autodesk.Civil") ? "AECC_" : "") + Type.Name.ToUpperInvariant();
 
         private static readonly Dictionary<string, string> DxfNames = new Dictionary<string, string>
         {

@@ -7,6 +7,9 @@ namespace Autodesk.Civil.DatabaseServices
 {
     public abstract class Entity : Autodesk.AutoCAD.DatabaseServices.Curve
     {
+        /// <summary>The curve the object is laid out along (a new curve, not in the drawing); null for objects without one.</summary>
+        public virtual Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve => null;
+
         public string Name { get; set; } = "";
         public string StyleName { get; set; } = "";
 
@@ -22,7 +25,5 @@ namespace Autodesk.Civil.DatabaseServices
             StyleName = filer.ReadString("style", "");
         }
 
-        /// <summary>The plan curve the object follows (an alignment's path; none for the others).</summary>
-        public virtual Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve => null;
     }
 }

@@ -71,6 +71,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             return sessionVariables.ContainsKey(name) ? sessionVariables : null;
         }
 
+        /// <summary>The stand-in has no screen to refresh.</summary>
         public static void UpdateScreen() { }
 
         /// <summary>AutoCAD's alert box; the stand-in prints it on the command line so that a script never waits on it.</summary>
