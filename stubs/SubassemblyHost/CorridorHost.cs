@@ -2,9 +2,9 @@
 // "Stand-ins"): it runs a subassembly at a station of a baseline (an alignment and its profile in a drawing of the Civil 3D
 // stand-in) and answers the host callbacks of SubassemblyRuntimeUtilities: station, baseline and region, TIN surfaces,
 // superelevation, marked points, XRecords (in the drawing's named-objects dictionary, through 007's GenericXRecordUtilities),
-// messages. The licence check always refuses.
+// messages, and runs the subassemblies that a subassembly invokes. The licence check always refuses.
 // The subassembly's origin sits on the baseline at the profile's elevation: offsets are from the baseline, elevations
-// from the profile at the station.
+// from the profile at the station; an invoked subassembly's origin sits where its invoker puts it.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -16,8 +16,11 @@ using Autodesk.Civil;
 using Autodesk.Civil.DatabaseServices;
 using BelviRen;
 using BelviRen.Enumerations;
+using BelviRen.Parameters;
+using BelviRen.SaGeometryBase;
 using BelviRen.SaUtils;
 using NorbeNex;
+using SybeTraAppUtils.Cloning;
 using static BelviRen.GsaGeometry.GsaGeometryHelper;
 
 namespace SubassemblyHost
@@ -30,6 +33,9 @@ namespace SubassemblyHost
         private readonly Dictionary<string, Point> MyMarkedPoints = new Dictionary<string, Point>();
         private readonly Database MyDatabase;
         private Subassembly MyActive;
+        // the running subassembly's origin from the baseline's (an invoked one's sits off it), and the side of the run
+        private Vector MyOrigin;
+        private double MySide;
 
         /// <summary>Reads the drawing (the Civil 3D stand-in's format) and takes the named alignment and profile as the baseline.</summary>
         public CorridorHost(string drawingFile, string alignmentName, string profileName)
@@ -75,6 +81,8 @@ namespace SubassemblyHost
         {
             Station = station;
             MyActive = subassembly;
+            MyOrigin = new Vector(0, 0);
+            MySide = side;
             HostApplicationServices.WorkingDatabase = MyDatabase;
             SubassemblyRunner runner = new SubassemblyRunner(subassembly, MakeHostUtilities());
             runner.Run(SaMode.Runtime, side);
@@ -99,8 +107,8 @@ namespace SubassemblyHost
             double x = 0, y = 0;
             try
             {
-                MyAlignment.PointLocation(Station, offset, ref x, ref y);
-                return surface.FindElevationAtXY(x, y) - OriginElevation;
+                MyAlignment.PointLocation(Station, MyOrigin.X + offset, ref x, ref y);
+                return surface.FindElevationAtXY(x, y) - OriginElevation - MyOrigin.Y;
             }
             catch (Autodesk.AutoCAD.Runtime.Exception)
             {
@@ -190,11 +198,83 @@ namespace SubassemblyHost
 
         private static string MarkedPointKey(string name, double station) => name + "@" + station.ToString("R");
 
-        private bool GetMarkedPoint(string name, double station, out Point LocalPointCoords) =>
-            MyMarkedPoints.TryGetValue(MarkedPointKey(name, station), out LocalPointCoords);
+        private bool GetMarkedPoint(string name, double station, out Point LocalPointCoords)
+        {
+            bool found = MyMarkedPoints.TryGetValue(MarkedPointKey(name, station), out LocalPointCoords);
+            LocalPointCoords -= MyOrigin;
+            return found;
+        }
 
         private void SetMarkedPoint(string name, double station, Point LocalPointCoords) =>
-            MyMarkedPoints[MarkedPointKey(name, station)] = LocalPointCoords;
+            MyMarkedPoints[MarkedPointKey(name, station)] = LocalPointCoords + MyOrigin;
+
+        /// <summary>
+        /// Runs the catalog's subassembly of the name (a copy) on the same side, its origin at OffsetToOrigin from the
+        /// running one's and its parameters set from the overrides (output parameters name the invoker's variables and
+        /// stay), then hands its parameters to the invoker's postbacks. It hands back what it made, moved to the origin
+        /// and marked as invoked by the invoking component, the vectors from its origin to the asked end points, and the
+        /// vector to its attachment point (the last existing point marked so, else the last existing point, else the
+        /// origin); a NaN vector, and nothing made, where the name is not in the catalog or the run ended early.
+        /// </summary>
+        private Vector InvokeSubassembly(string name, Vector OffsetToOrigin, IEnumerable<NameValuePair> ParamOverrides,
+            IEnumerable<string> SpecialVectorEndPointIds, SubassemblyCatalog Catalog, HandlePostbackMappingsDelegate HandlePostbackMappingsMethod,
+            out List<IdVectorPair> SpecialVectors, out IEnumerable<ISaPointBase> PointsOut, out IEnumerable<ISaLinkBase> LinksOut,
+            out IEnumerable<ISaShapeBase> ShapesOut)
+        {
+            SpecialVectors = new List<IdVectorPair>();
+            PointsOut = null;
+            LinksOut = null;
+            ShapesOut = null;
+            Subassembly source = Catalog?.GetItemsSource().FirstOrDefault(item => item.Name == name);
+            if (source == null) return new Vector(double.NaN, double.NaN);
+            Subassembly sa = ObjectCloner.Clone(source, ObjectCloner.CloneOptionEnum.Alpha);
+            sa.SetCatalog(Catalog);
+            foreach (NameValuePair o in ParamOverrides ?? new NameValuePair[0])
+            {
+                ParameterBase p = sa.ExternalParameters.GetParameter(o.Name);
+                if (p != null && p.ParamType != SaParamTypeEnum.Output && o.Value != null) p.Value = o.Value.ToString();
+            }
+
+            Subassembly invoker = MyActive;
+            Vector invokerOrigin = MyOrigin;
+            int geomId = invoker.GetCurrentExecutingGeom()?.GeometryId ?? -1;
+            MyActive = sa;
+            MyOrigin = invokerOrigin + OffsetToOrigin;
+            SubassemblyRunner runner = new SubassemblyRunner(sa, MakeHostUtilities());
+            try
+            {
+                if (!runner.Run(SaMode.Runtime, MySide)) return new Vector(double.NaN, double.NaN);
+            }
+            finally
+            {
+                MyActive = invoker;
+                MyOrigin = invokerOrigin;
+            }
+            HandlePostbackMappingsMethod?.Invoke(sa.GetExternalParametersSrc(), sa.InternalParameters, runner.RuntimeUtilities);
+
+            List<ISaPointBase> made = sa.GetPointsCollection().Where(p => p.Exists && p.Id > 0 && !p.IsVirtual && !p.IsDeferred).ToList();
+            ISaPointBase attachment = made.LastOrDefault(p => p.IsAttachment) ?? made.LastOrDefault();
+            foreach (string id in SpecialVectorEndPointIds ?? new string[0])
+            {
+                ISaPointBase end = made.LastOrDefault(p => p.Id.ToString() == id);
+                if (end != null) SpecialVectors.Add(new IdVectorPair(id, end.ToVector()));
+            }
+            Vector toAttachment = attachment == null ? new Vector(0, 0) : attachment.ToVector();
+
+            foreach (ISaPointBase p in sa.GetPointsCollection().Concat(sa.GetLinksCollection().SelectMany(l => l.GetAllPoints()))
+                .Where(p => p != null).Distinct().ToList())
+            {
+                p.Translate(OffsetToOrigin);
+            }
+            foreach (ISaGeometryBase g in sa.GetPointsCollection().Cast<ISaGeometryBase>().Concat(sa.GetLinksCollection()).Concat(sa.GetShapesCollection()))
+            {
+                g.ConvertToInvoked(name, -1, geomId);
+            }
+            PointsOut = sa.GetPointsCollection();
+            LinksOut = sa.GetLinksCollection();
+            ShapesOut = sa.GetShapesCollection();
+            return toAttachment;
+        }
 
         private bool GetBaselineProperties(ref string AlignmentName, ref double AlignmentStartStation, ref double AlignmentEndStation,
             ref string ProfileName, ref double ProfileStartStation, ref double ProfileEndStation,
@@ -232,9 +312,10 @@ namespace SubassemblyHost
                 GetPipeRadius: null,
                 ResolveSuper: ResolveSuper,
                 PostStopConditionalError: msg => Messages.Add("stopped: " + msg),
-                GetOriginRelativeToBaseline: () => new Vector(0, 0),
+                GetOriginRelativeToBaseline: () => MyOrigin,
                 GetCurrentStation: () => Station,
-                GetCurrentBaselineRadius: null, InvokeSubassembly: null,
+                GetCurrentBaselineRadius: null,
+                InvokeSubassembly: InvokeSubassembly,
                 GetMarkedPoint: GetMarkedPoint,
                 SetMarkedPoint: SetMarkedPoint,
                 GetXRecord: (path, keys, station) => GenericXRecordUtilities.GetXRecords(path, keys, null, station),

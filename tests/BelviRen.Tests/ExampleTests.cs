@@ -2,6 +2,10 @@ using System.IO;
 using System.Linq;
 using System.Xml.Serialization;
 using BelviRen;
+using BelviRen.GsaGeometry.Links;
+using BelviRen.GsaGeometry.Logical;
+using BelviRen.GsaGeometry.Points_Complex;
+using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;
 using SubassemblyHost;
 using Xunit;
@@ -54,5 +58,51 @@ public class ExampleTests
         Assert.False(Point(sa, 7).Exists);
         Assert.Equal(-8, Point(sa, 8).Offset, 9);
         Assert.Equal(92, host.OriginElevation + Point(sa, 8).Elevation, 9);
+    }
+
+    // Lane: point 2 Width along slope 0.75 from its origin, link 1-2 Top. Road: point 2 five along 0.75 (4 across, 3 up),
+    // then the invoker (point 3) at point 2, Width 10, or with Repeat the invoker repeated twice, each pass at the last one's end
+    static Subassembly MakeRoad(bool repeat)
+    {
+        Subassembly lane = new Subassembly { Name = "Lane" };
+        lane.ExternalParameters.AddParameter(new InputParameter { Name = "Width", Value = "1" });
+        lane.AddGeometry(new SlopeDistance { GeometryId = 1, PointId = "2", RefPoint = "1", Distance = @"\\XPWidth", Slope = "0.75" });
+        lane.AddGeometry(new Link { GeometryId = 2, LinkId = "1", StartPointId = "1", EndPointId = "2", LinkCodes = "Top" });
+        Subassembly road = new Subassembly { Name = "Road" };
+        road.AddGeometry(new SlopeDistance { GeometryId = 1, PointId = "2", RefPoint = "1", Distance = "5", Slope = "0.75" });
+        InvokeSubassemblyBase invoker = repeat ? new RepeatNTimes { n = "2" } : (InvokeSubassemblyBase)new InvokeSubassembly();
+        invoker.GeometryId = 2;
+        invoker.PointId = "3";
+        invoker.RefPoint = "2";
+        invoker.SubassemblyName = "Lane";
+        road.AddGeometry(invoker);
+        new SubassemblyCatalog { Items = new[] { lane, road } };
+        invoker.GetDynamicProperties();
+        invoker.SetProperty("Width", "10");
+        return road;
+    }
+
+    [Fact]
+    public void InvokedSubassemblyRunsAtItsInvokersPoint()
+    {
+        Subassembly road = MakeRoad(false);
+        Assert.Null(new CorridorHost(ExampleFile("road.xml"), "CL", "FG").Run(road, 50, 1.0).AbortMessage);
+        // the lane, Width 10 (8 across, 6 up), runs from point 2; its end is the invoker's point
+        Assert.Equal(12, Point(road, 3).Offset, 9);
+        Assert.Equal(9, Point(road, 3).Elevation, 9);
+        ISaLinkBase top = road.GetLinksCollection().Single(l => l.Codes == "Top");
+        Assert.Equal("Lane", top.InvokedSaName);
+        Assert.Equal(4, top.GetAllPoints().First().Offset, 9);
+        Assert.Equal(12, top.GetAllPoints().Last().Offset, 9);
+    }
+
+    [Fact]
+    public void RepeaterChainsEachPassFromTheLastOnesEnd()
+    {
+        Subassembly road = MakeRoad(true);
+        new CorridorHost(ExampleFile("road.xml"), "CL", "FG").Run(road, 50, 1.0);
+        Assert.Equal(20, Point(road, 3).Offset, 9);
+        Assert.Equal(15, Point(road, 3).Elevation, 9);
+        Assert.Equal(new[] { 12.0, 20.0 }, road.GetLinksCollection().Where(l => l.Codes == "Top").Select(l => l.GetAllPoints().Last().Offset));
     }
 }
