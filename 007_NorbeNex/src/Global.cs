@@ -809,6 +809,9 @@ namespace NorbeNex
 
         static void _ti_MouseDown(object sender, StatusBarMouseDownEventArgs e)
         {
+            MakeContextMenu();
+            Control main = Control.FromHandle(AcAp.MainWindow.Handle);
+            _TrayItemContextMenu.Show(main, main.PointToClient(new System.Drawing.Point(e.X, e.Y)));
         }
 
 

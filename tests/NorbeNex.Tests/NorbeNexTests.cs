@@ -61,5 +61,15 @@ namespace NorbeNex.Tests
             session.Open(again);
             Assert.Contains("<Station>130</Station>", session.Run("DumpIassyXRecToEditor"));
         }
+
+        [Fact]
+        public void TrayItemMenuSendsTheChosenCommand()
+        {
+            session.Open(CopyOfDrawing());
+            // opening a drawing put the tray item (its icon made from the bundled bitmap); pressing it opens the menu
+            string run = session.Run("TRAYCLICK", "Civil Power Tools Intellassembly", "Dump IDR to Editor");
+            Assert.Contains("Edit Code Map File", run);
+            Assert.Contains("The drawing has no Intellassembly record.", run);
+        }
     }
 }

@@ -24,6 +24,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public static Windows.StatusBar StatusBar => Core.Application.StatusBar;
 
+        public static Windows.Window MainWindow { get; } = new Windows.Window();
+
         public static object GetSystemVariable(string name) => Core.Application.GetSystemVariable(name);
 
         public static void SetSystemVariable(string name, object value) => Core.Application.SetSystemVariable(name, value);

@@ -1,5 +1,5 @@
 // Stand-in for AutoCAD's Autodesk.AutoCAD.Windows.TrayItem (see stubs/AutoCAD): an icon in the status bar tray. A bubble
-// window it shows is printed on the command line. Nothing presses it here (MouseDown is never raised).
+// window it shows is printed on the command line. The host's TRAYCLICK presses it (OnMouseDown).
 using System.Drawing;
 using StandIn;
 
@@ -13,6 +13,8 @@ namespace Autodesk.AutoCAD.Windows
         public bool Enabled { get; set; }
 
         public event StatusBarMouseDownEventHandler MouseDown;
+
+        public void OnMouseDown(StatusBarMouseDownEventArgs e) => MouseDown?.Invoke(this, e);
 
         public void ShowBubbleWindow(TrayItemBubbleWindow bubble)
         {
