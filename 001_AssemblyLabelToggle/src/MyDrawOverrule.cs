@@ -27,7 +27,8 @@ namespace AssemblyLabelToggle
                     string myText = asm.Name;
 
                     // Create the Text that we want to show
-                    MText text = new MText();
+                    using (MText text = new MText())
+                    {
                     Document doc = AppServices.DocumentManager.MdiActiveDocument;
                     object o = AppServices.GetSystemVariable("INSUNITS");
                     // Only an INSUNITS value of "2" gets the larger height of 6; every other unit
@@ -56,6 +57,7 @@ namespace AssemblyLabelToggle
                     // to ensure this gets displayed before the
                     // following call to our base class
                     text.WorldDraw(wd);
+                    }
                 }
             }
             catch
