@@ -35,7 +35,8 @@ namespace AssemblyLabelToggle
                         var myName = assembly.Name;
 
                         // You can create MText on the fly
-                        MText myText = new Autodesk.AutoCAD.DatabaseServices.MText();
+                        using (MText myText = new Autodesk.AutoCAD.DatabaseServices.MText())
+                        {
 
                         Document doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
 
@@ -63,6 +64,7 @@ namespace AssemblyLabelToggle
                         // The MText is never added to the database; it is only drawn into this
                         // graphics context, so nothing is saved with the drawing.
                         myText.WorldDraw(wd);
+                        }
                     }
                 }
                 catch
