@@ -119,13 +119,18 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
                 {
                     StringBuilder sb = new StringBuilder();
                     char c;
+                    string sep = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator;
                     char[] s = this.textHeightTextBox.Text.ToCharArray();
                     for (int i = 0; i < s.Length; i++)
                     {
                         c = s[i];
-                        if (char.IsNumber(c) || c == '.')
+                        if (char.IsNumber(c))
                         {
                             sb.Append(c);
+                        }
+                        else if (c == '.' || c.ToString() == sep)
+                        {
+                            sb.Append(sep);
                         }
                     }
                     double x = Convert.ToDouble(sb.ToString());
@@ -140,9 +145,9 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
 
         public double TextRotation
         {
-            // Parsed with the current culture, so non-numeric text throws FormatException. The
-            // default "0.00" is set in LoadDropDowns.
-            get { return double.Parse(this.textRotationTextBox.Text); }
+            // Parsed with the current culture, a '.' taken as its decimal mark as in TextHeight, so
+            // non-numeric text throws FormatException. The default "0.00" is set in LoadDropDowns.
+            get { return double.Parse(this.textRotationTextBox.Text.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)); }
         }
 
         public ObjectId TextStyleId
@@ -321,6 +326,7 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
             {
                 Program.ShowErrorMessage(Resources.LinearBackupReportAddLabels_NoAlignmentsFound_ErrorMessage_Text);
                 this.Close();
+                return;
             }
 
             LabelSettings ls = new LabelSettings();
@@ -341,27 +347,27 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
         private void GetTextHeight()
         {
             double magnitude = 0;
-            // The dialog is hidden so the user can pick in the drawing. It is shown again only
-            // when a distance was returned.
+            // The dialog is hidden so the user can pick in the drawing. It is shown again when
+            // the prompt ends.
             this.Hide();
             if (AcadUtils.GetDistanceValue(ref magnitude, Resources.LinearBackupReportAddLabels_TextHeight_Prompt_Text))
             {
                 this.textHeightTextBox.Text = AcadUtils.FormatDistanceValue(magnitude);
-                this.Show();
             }
+            this.Show();
         }
 
         private void GetTextRotation()
         {
             double rotation = 0;
-            // The dialog is hidden for the drawing prompt and shown again only when a rotation was
-            // returned.
+            // The dialog is hidden for the drawing prompt and shown again when the prompt
+            // ends.
             this.Hide();
             if (AcadUtils.GetRotationValue(ref rotation))
             {
                 this.textRotationTextBox.Text = AcadUtils.FormatAngleValue(rotation);
-                this.Show();
             }
+            this.Show();
         }
 
         private void textHeightButton_Click(object sender, EventArgs e)
