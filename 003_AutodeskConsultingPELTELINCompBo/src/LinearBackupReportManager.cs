@@ -453,7 +453,7 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
                             }
                         }
                     }
-                    dbText.Dispose();
+                    if (dbText != null) { dbText.Dispose(); }
                 }
             }
             return result;
