@@ -268,7 +268,7 @@ namespace BelviRen.DebugRT
 				// Pushing the list back reverses order; a stack enumerates top first, so
 				// re-pushing puts the previous top at the bottom.
 				var l = _breakpointOptionQueue.ToList();
-				l.OrderBy(tup => tup.Item2);
+				l = l.OrderByDescending(tup => tup.Item2).ToList();
 				_breakpointOptionQueue.Clear();
 				foreach (var tup in l)
 				{
