@@ -105,7 +105,7 @@ namespace BelviRen.Equations
             var myCompponents = new Stack<Component>(MyComponents);
 
             //first-in first-out order
-            return new Stack<Component>(myCompponents.Reverse());
+            return new Stack<Component>(myCompponents);
         }
 
         public double Eval(Subassembly ActiveSubassembly, GsaGeometryHelper.GetParamValueDelegate GetParamValueMethod)
