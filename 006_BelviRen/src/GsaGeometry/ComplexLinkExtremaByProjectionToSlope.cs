@@ -285,7 +285,7 @@ namespace BelviRen.GsaGeometry
             double bVal = -1;
             double cVal = PtOnLine.Y - (dydx * PtOnLine.X);
 
-            double topPortion = (aVal * PtToProject.X) + (PtToProject.Y) + cVal;
+            double topPortion = (aVal * PtToProject.X) + (bVal * PtToProject.Y) + cVal;
             double denom = Math.Sqrt((aVal * aVal) + (bVal * bVal));
 
             return -topPortion / denom;
