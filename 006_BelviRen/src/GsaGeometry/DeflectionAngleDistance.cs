@@ -40,7 +40,7 @@ namespace BelviRen.GsaGeometry
 
         protected override GeometryTypeCodeEnum GetMyGeometryTypeCode()
         {
-            return GeometryTypeCodeEnum.DeltaAngleDistance;
+            return GeometryTypeCodeEnum.DeflectionAngleDistance;
         }
 
         #endregion // GetMyGeometryTypeCode
