@@ -1773,13 +1773,13 @@ namespace BelviRen.GsaGeometry
                 case PipeCrossSectionShapeEnum.Rectangular:
                     ptstrc = new List<GsaGeometryHelper.RadialPoint>();
                     ptstrc.Add(new GsaGeometryHelper.RadialPoint(0, radix));
-                    ptstrc.Add(new GsaGeometryHelper.RadialPoint(Math.Atan2(radiy, radix), radix));
+                    ptstrc.Add(new GsaGeometryHelper.RadialPoint(Math.Atan2(radiy, radix), Math.Sqrt(radix * radix + radiy * radiy)));
                     ptstrc.Add(new GsaGeometryHelper.RadialPoint((Math.PI / 2), radiy));
-                    ptstrc.Add(new GsaGeometryHelper.RadialPoint(Math.Atan2(radiy, -radix), radix));
+                    ptstrc.Add(new GsaGeometryHelper.RadialPoint(Math.Atan2(radiy, -radix), Math.Sqrt(radix * radix + radiy * radiy)));
                     ptstrc.Add(new GsaGeometryHelper.RadialPoint(Math.PI, radix));
-                    ptstrc.Add(new GsaGeometryHelper.RadialPoint(Math.Atan2(-radiy, -radix), radix));
+                    ptstrc.Add(new GsaGeometryHelper.RadialPoint(Math.Atan2(-radiy, -radix), Math.Sqrt(radix * radix + radiy * radiy)));
                     ptstrc.Add(new GsaGeometryHelper.RadialPoint((Math.PI * 3) / 2, radiy));
-                    ptstrc.Add(new GsaGeometryHelper.RadialPoint(Math.Atan2(-radiy, radix), radix));
+                    ptstrc.Add(new GsaGeometryHelper.RadialPoint(Math.Atan2(-radiy, radix), Math.Sqrt(radix * radix + radiy * radiy)));
                     break;
 
                 case PipeCrossSectionShapeEnum.CustomShape:
@@ -2094,11 +2094,11 @@ namespace BelviRen.GsaGeometry
             {
 
                 // Only interior points are produced. The loop starts one step past theta0 and
-                // stops once the remaining angle is no more than one step, so neither tangent
+                // stops once the remaining angle is no more than half a step, so neither tangent
                 // point is included and callers add them themselves. Example: 90 degrees with 3
                 // divisions gives points at 30 and 60 degrees.
                 for (double theta = theta0 + sweep;
-                    Math.Abs(theta1 - theta) > Math.Abs(sweep);
+                    Math.Abs(theta1 - theta) > Math.Abs(sweep) / 2;
                     theta += sweep)
                 {
                     Point p = new Point();
