@@ -151,12 +151,12 @@ namespace BelviRen.GsaGeometry.Links
                     // The first and last surface points are dropped because the link's own end
                     // points take those places; points equal in value to an end are dropped too.
                     var MyPoints =
-                        from p in SurfacePoints
+                        (from p in SurfacePoints
                         where p != SurfacePoints.First() &&
                               p != SurfacePoints.Last()
-                        select CreateSurfacePoint(p, MyLink);
+                        select CreateSurfacePoint(p, MyLink)).ToArray();
 
-                    // The query is lazy, so every use runs CreateSurfacePoint again and makes new
+                    // The query is run once, so the link and the returned points share the same
                     // point objects.
                     if (MyPoints != null && MyPoints.Count() > 0)
                     {
