@@ -223,9 +223,16 @@ namespace BelviRen.GsaGeometry.Links
             if (polygons.HasItems())
             {
                 var clipper = new Clipper();
-                // All inputs are added as subject with no clip polygons; non-zero filling merges
-                // overlaps whatever each input's orientation.
-                clipper.AddPolygons(polygons.ToClipperPolygons(), PolyType.ptSubject);
+                // All inputs are added as subject with no clip polygons, each given the same
+                // orientation first, so non-zero filling merges overlaps.
+                foreach (var input in polygons.ToClipperPolygons())
+                {
+                    if (Clipper.Area(input) < 0)
+                    {
+                        input.Reverse();
+                    }
+                    clipper.AddPolygon(input, PolyType.ptSubject);
+                }
 
                 var solution = new List<List<IntPoint>>();
                 clipper.Execute(ClipType.ctUnion, solution,
