@@ -247,8 +247,8 @@ namespace BelviRen.GsaGeometry.Links
         /// MakePath does a depth-first search through the links whose ends touch startPt, and
         /// appends the vectors of each link it walks to Path. When a branch fails, Path is rolled
         /// back to the snapshot taken before that link. The search finishes on the link with
-        /// EndLinkId, where only the part up to endPt is added. The loop keeps going after a
-        /// success, so later branches that touch startPt can append more vectors.
+        /// EndLinkId, where only the part up to endPt is added. The loop stops at the first
+        /// success, so only one route is appended.
         /// </summary>
         public static bool MakePath(Point startPt, Point endPt, int EndLinkId, IEnumerable<SaLinkBase> LinksRemaining, List<Vector> Path)
         {
@@ -278,7 +278,10 @@ namespace BelviRen.GsaGeometry.Links
                     bool hasPath = MakePath(newStartPt, endPt, EndLinkId, LinksRemaining.Except(new SaLinkBase[] { link }).ToArray(), Path);
 
                     if (hasPath)
+                    {
                         success = true;
+                        break;
+                    }
                     else
                     {
                         Path.Clear();
@@ -312,7 +315,7 @@ namespace BelviRen.GsaGeometry.Links
                 // need to set the starting point 
                 if (originOffset.Length > 0)
                 {
-                    path = (new Vector[] { originOffset }).Union(path).ToArray();
+                    path = (new Vector[] { originOffset }).Concat(path).ToArray();
                     gsalist.GetItemsSource().RemoveAt(0);
 
                 }
@@ -366,7 +369,7 @@ namespace BelviRen.GsaGeometry.Links
                 {
                     // The middle ids are every id after the start, less the end one. For example,
                     // with start 2 and ids 1..5 the result is 3,4.
-                    var midIDs = pointIDs.Where(pid => pid > StartPointId).Take(pointIDs.Count - 2).ToArray();
+                    var midIDs = pointIDs.Where(pid => pid > StartPointId && pid < pointIDs.Last()).Take(pointIDs.Count - 2).ToArray();
                     mpLink.MidPointIds = (midIDs).AsDelimited(",");
                 }
 
