@@ -91,9 +91,8 @@ namespace BelviRen.GsaGeometry.Links
             {
                 if (GetArc(SaRtUtils.GetPoint(), out Ctr, out r))
                 {
-                    // Angles lie in [0, 2π), so the sweep always goes by increasing angle from the
-                    // smaller to the larger value and may take the long way round the circle, not
-                    // necessarily through the curve point.
+                    // Angles lie in [0, 2π); the sweep goes by increasing angle and wraps past 2π
+                    // when needed so that it passes through the curve point.
                     double theta_start = CalcTheta(Ctr, StartPoint.ToPoint());
                     double theta_curve = CalcTheta(Ctr, CurvePt.ToPoint());
                     double theta_end = CalcTheta(Ctr, EndPoint.ToPoint());
@@ -117,6 +116,15 @@ namespace BelviRen.GsaGeometry.Links
                         double temp = theta_start;
                         theta_start = theta_end;
                         theta_end = temp;
+                    }
+
+                    if (theta_curve < theta_start || theta_curve > theta_end)
+                    {
+                        double temp = theta_start;
+                        theta_start = theta_end;
+                        theta_end = temp + 2 * Math.PI;
+                        flipIntermediatePts = !flipIntermediatePts;
+                        delta_theta = Math.Abs((theta_end - theta_start)/ConversionUtils.ParseDouble(NumSegs));
                     }
 
                     if (delta_theta != 0)
