@@ -48,7 +48,7 @@ namespace BelviRen.GsaGeometry.Links
         /// </summary>
         protected override MyEnums.GeometryTypeCodeEnum GetMyGeometryTypeCode()
         {
-            return MyEnums.GeometryTypeCodeEnum.TwoPointHeightArcLink;
+            return MyEnums.GeometryTypeCodeEnum.TwoPointRadiusArcLink;
         }
 
         ////////////////////////////////////
