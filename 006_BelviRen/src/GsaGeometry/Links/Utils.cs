@@ -249,7 +249,14 @@ namespace BelviRen.Utilities.BaseGeometry
                     return;
                 }
 
-                // loc 0 (a distance at or before the first vertex) would index loc-1 = -1 here.
+                if(loc == 0)
+                {
+                    // Distances at or before the first vertex are clamped to the first vertex.
+                    ret.Add(poly.ElementAt(0));
+                    return;
+                }
+
+                // loc is at least 1 here, so loc-1 is a valid index.
                 GMVector3d dir = GMVector3d.FromPoints(poly.ElementAt(loc-1), poly.ElementAt(loc));
                 dir.Normalize();
 
