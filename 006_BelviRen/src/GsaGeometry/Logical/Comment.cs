@@ -62,10 +62,10 @@ namespace BelviRen.GsaGeometry.Logical
                 // int.Parse throws when RefPoint is not an integer.
                 SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue()(LayoutDeltaOffset, this.GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(this.RefPoint), side), out dOffset);
                 SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue()(LayoutDeltaElevation, this.GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(this.RefPoint), side), out dElevation);
-                // Offset and elevation deltas are both scaled by side, so a side of -1 mirrors the
-                // note. Example: ref offset 2, delta 0.5, side -1 gives 1.5.
+                // Only the offset delta is scaled by side, so a side of -1 mirrors the note
+                // horizontally. Example: ref offset 2, delta 0.5, side -1 gives 1.5.
                 point.Offset = CommentRef.Offset + side * dOffset;
-                point.Elevation = CommentRef.Elevation + side * dElevation;
+                point.Elevation = CommentRef.Elevation + dElevation;
 
                 point.IsVirtual = true;
                 // Id -1 marks the point as unnumbered. Being virtual, it takes no slot in the
