@@ -356,9 +356,9 @@ namespace BelviRen.GsaGeometry.Logical
                     point.FromPoint(new Point(HTDCOffst_orig, HTDCElevn_noVert - i * LayoutVert));
                     // Hosted layouts show every branch. Otherwise only the chosen one shows, or
                     // all of them when there is no choice.
-                    point.Exists = (isSaS || (chainbroken && ((LayoutModeDefaultPathIdx < 0) || (i == LayoutModeDefaultPathIdx))));
+                    point.Exists = (isSaS || (chainbroken && ((LayoutModeDefaultPathIdx < 0) || (ConditionalChoice ? (i == LayoutModeDefaultPathIdx) : (int.Parse(IdsList[i]) == LayoutModeDefaultPathIdx)))));
                     // Note that an index from the default-path parameter is matched against a
-                    // point id here, while Exists above matches it against the loop position.
+                    // point id here, while Exists above matches such an index against the loop position.
                     point.SetActualExistsForCalcInSaS(((chainbroken || (isSaS && Origin.ActualExistsForCalcInSaS())) && ((int.Parse(IdsList[i]) == LayoutModeDefaultPathIdx) || ((LayoutModeDefaultPathIdx < 0) && (ConditionalChoice || IsLast)))));
                     var tempPoint = new SaPointBase();
                     tempPoint.FromPoint(new Point(tPoint.Offset, point.Elevation));
