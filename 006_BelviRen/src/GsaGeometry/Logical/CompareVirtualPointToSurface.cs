@@ -382,11 +382,11 @@ namespace BelviRen.GsaGeometry.Logical
 			visualChecker_SurfaceAbove.IsVirtual = true;
 			visualChecker_SurfaceAbove.IsDeferred = true;
 			visualChecker_SurfaceAbove.Id = -1;
-			visualChecker_Iao.GeometryId = this.GeometryId;
-			visualChecker_Iao.SetGeom(this);
-			visualChecker_Iao.IsVirtual = true;
+			visualChecker_SurfaceBelow.GeometryId = this.GeometryId;
+			visualChecker_SurfaceBelow.SetGeom(this);
+			visualChecker_SurfaceBelow.IsVirtual = true;
 			visualChecker_SurfaceBelow.IsDeferred = true;
-			visualChecker_Iao.Id = -1;
+			visualChecker_SurfaceBelow.Id = -1;
 
 			double OSPointElev = 0;
 			double elev = RefPoint.Elevation;
