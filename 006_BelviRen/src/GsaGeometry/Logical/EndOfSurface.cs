@@ -129,10 +129,13 @@ using System.Diagnostics.Contracts;
                             eosPt = surfacePts.Last();
                         }
                     }
-                    catch (Exception) { }
-                    // The offset is multiplied by side again before it is stored.
-                    SaRtUtils.SetVariableValue()(this.OffsetVar, eosPt.X * SaRtUtils.GetSide()(), this.GetParentSubassembly());
-                    SaRtUtils.SetVariableValue()(this.ElevationVar, eosPt.Y, this.GetParentSubassembly());
+                    catch (Exception) { hasValidSPoint = false; }
+                    if (hasValidSPoint)
+                    {
+                        // The offset is multiplied by side again before it is stored.
+                        SaRtUtils.SetVariableValue()(this.OffsetVar, eosPt.X * SaRtUtils.GetSide()(), this.GetParentSubassembly());
+                        SaRtUtils.SetVariableValue()(this.ElevationVar, eosPt.Y, this.GetParentSubassembly());
+                    }
                 }
             }
             return hasValidSPoint;
