@@ -107,8 +107,9 @@ namespace BelviRen.GsaGeometry.Logical
             var errors = new List<string>();
 
             var baseErrors = base.FindErrors();
+            errors.AddRange(baseErrors);
 
-            // At least one target variable is required. Base errors are computed but left out of
+            // At least one target variable is required. Base errors are included in
             // the returned list.
             if (GetModifiedVariablesImplement().Count() == 0)
                 errors.Add(Resources.RequiredVariablesNotSpecified);
