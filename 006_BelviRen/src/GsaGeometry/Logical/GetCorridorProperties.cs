@@ -57,8 +57,9 @@ namespace BelviRen.GsaGeometry.Logical
             var errors = new List<string>();
 
             var baseErrors = base.FindErrors();
+            errors.AddRange(baseErrors);
 
-            // Needs at least one target variable. Base errors are not included in the result.
+            // Needs at least one target variable. Base errors are included in the result.
             if (GetModifiedVariablesImplement().Count() == 0)
                 errors.Add(Resources.RequiredVariablesNotSpecified);
 
