@@ -91,10 +91,10 @@ namespace BelviRen.GsaGeometry.Logical
             }
             if (refPointExists)
             {
-                // Outside runtime the coordinates are always read; at runtime only when
+                // At runtime the coordinates are always read; outside runtime only when
                 // ApplyInLayoutMode starts with "y" after trimming and lowercasing, so "Yes", "
                 // yes" and "y" all enable it.
-                if (Mode != SaMode.Runtime ||
+                if (Mode == SaMode.Runtime ||
                     ApplyInLayoutMode.Trim().ToLowerInvariant().StartsWith("y"))
                 {
                     Point markedPointCoordinates = new Point();
