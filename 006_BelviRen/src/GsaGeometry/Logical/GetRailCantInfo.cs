@@ -135,6 +135,8 @@ namespace BelviRen.GsaGeometry.Logical
             var errors = new List<string>();
 
             var baseErrors = base.FindErrors();
+            if (baseErrors != null)
+                errors.AddRange(baseErrors);
 
             // Only the seven value targets count here. Setting just the retrieved flag still
             // raises this error.
