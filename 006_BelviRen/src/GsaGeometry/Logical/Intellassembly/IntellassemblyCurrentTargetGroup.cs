@@ -278,13 +278,13 @@ namespace BelviRen.GsaGeometry.Logical.Intellassembly
                 {
                     // Prediction names in the chosen group are group keys. They become positions
                     // in the key order, and names that match no key give -1 and are dropped. The
-                    // new indices are added after the existing list rather than replacing it, and
-                    // the list is stored back for the next call.
+                    // new indices replace the existing list, and the list is stored back for the
+                    // next call.
                     var KeysList = _CodeGroupData.Keys.ToList();
-                    PathPredictions.AddRange(NextPredictions.Select(s =>
+                    PathPredictions = NextPredictions.Select(s =>
                     {
                         return KeysList.IndexOf(s);
-                    }).Where(idx=>idx >= 0).ToArray());
+                    }).Where(idx=>idx >= 0).Distinct().ToList();
                     
                     GetParentSubassembly().SetIassyCurrentTargetGroupPathPredictions(this.GeometryId, PathPredictions);
                 }
