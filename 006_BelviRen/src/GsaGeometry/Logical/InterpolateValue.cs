@@ -107,7 +107,7 @@ namespace BelviRen.GsaGeometry.Logical
 
                     if (ConversionUtils.TryParseDouble(pairDat[ct1Ind], out ct1) && ConversionUtils.TryParseDouble(pairDat[ct2Ind], out ct2))
                     {
-                        retTable.Add(ct1, ct2);
+                        retTable[ct1] = ct2;
                     }
                 }
             }
