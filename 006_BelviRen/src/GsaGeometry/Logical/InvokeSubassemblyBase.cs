@@ -193,7 +193,7 @@ namespace BelviRen.GsaGeometry.Logical
             {
                 val = (tag as ParameterBase).Value;
             }
-            else if (tag.GetType().IsArray && tag.GetType().GetElementType() == typeof(XmlNode))
+            else if (tag != null && tag.GetType().IsArray && tag.GetType().GetElementType() == typeof(XmlNode))
             {
                 var nList = (tag as XmlNode[]).Where(n => n.Name == "Value");
                 if (nList.Count() > 0)
@@ -207,8 +207,8 @@ namespace BelviRen.GsaGeometry.Logical
 		#region IHasProperties Members
         /// <summary>
         /// Builds fresh clones of the catalog component's external parameters and restores values
-        /// the user already set, then reconciles the cache; any failure leaves an empty list, which
-        /// clears the cache.
+        /// the user already set, then reconciles the cache; a failure returns the list without
+        /// reconciling, so the cached values are kept.
         /// </summary>
         public virtual IEnumerable<ParameterBase> GetDynamicProperties()
         {
@@ -251,6 +251,7 @@ namespace BelviRen.GsaGeometry.Logical
             }
             catch (Exception ex)
             {                                
+                return parms;
             }
 
             SynchronizeDynamicPropertyCache(parms); 
@@ -419,7 +420,7 @@ namespace BelviRen.GsaGeometry.Logical
                 var TranslatedPoints = new List<ISaPointBase>();
                 // Links share point objects, so each point is tracked once translated; otherwise a
                 // point shared by two links would be moved twice by the reference vector.
-                foreach (var plink in InvokedSaLinks)
+                foreach (var plink in InvokedSaLinks ?? Enumerable.Empty<ISaLinkBase>())
                 {
                     // Cached invoked links are drawn masked so they display without taking part as
                     // ordinary links of the host.
@@ -602,7 +603,8 @@ namespace BelviRen.GsaGeometry.Logical
 			if (matchSetEntry.Count() > 0)
 			{
 				matchSetEntry.First().Value = value.ToString();
-				matchSetEntry.First().Tag.Value = value.ToString();
+				if (matchSetEntry.First().Tag != null)
+					matchSetEntry.First().Tag.Value = value.ToString();
 			}
 			else
 			{
