@@ -200,14 +200,14 @@ namespace BelviRen.GsaGeometry.Logical
             }
             else
             {
-                // Example with L=10, T=0.00001: K=10.00001 passes when inclusive, K=10.00002 is
-                // needed when not, and K=10 fails either way.
-                if (ltEq) gtTest = ((tGtMinusL >= T));  // NEED NOT STRICTLY EXCEED the Bound. Tolerance applies ONLY to excess
+                // Example with L=10, T=0.00001: K=10 passes when inclusive, while K must exceed
+                // 10.00001 when not.
+                if (ltEq) gtTest = ((tGtMinusL >= -T));  // NEED NOT STRICTLY EXCEED the Bound. Tolerance applies ONLY to excess
                 else gtTest = (tGtMinusL > T)          ;  // STRICTLY exceed the Bound. Tolerance applies ONLY to excess
 
-                // Example with U=20, T=0.00001: K=19.99999 passes when inclusive; the test value
-                // must sit T below the upper bound.
-                if (gtEq) ltTest = ((tLtMinusU <= -T)); // NEED NOT STRICTLY BE SMALLER than the Bound. Tolerance applies ONLY to excess
+                // Example with U=20, T=0.00001: K=20 passes when inclusive; when not, the test
+                // value must sit more than T below the upper bound.
+                if (gtEq) ltTest = ((tLtMinusU <= T)); // NEED NOT STRICTLY BE SMALLER than the Bound. Tolerance applies ONLY to excess
                 else ltTest = ((tLtMinusU < -T))       ; // STRICTLY BE SMALLER than the Bound. Tolerance applies ONLY to excess
 
             }
@@ -414,9 +414,8 @@ namespace BelviRen.GsaGeometry.Logical
                 if (Mode == Enumerations.SaMode.Construction)
                 { 
                     V.FromPoint(new System.Windows.Point(pIsWithinBoundsOffset, pIsWithinBoundsElevation - (i * odeltaY)));
-                    // Here trueId is compared with the loop position i, while the next statement
-                    // compares it with the point id; the two agree only when the seed is 0.
-                    V.Exists = (hostIsSaS || (pRefPointWasFound && ((trueId < 0) || (i == trueId)))); // => Hide Entire Cascade
+                    // Here trueId is compared with the point id, as in the next statement.
+                    V.Exists = (hostIsSaS || (pRefPointWasFound && ((trueId < 0) || (int.Parse(myPointIds[i]) == trueId)))); // => Hide Entire Cascade
                     // Only the chosen path feeds the corridor; with no choice all points qualify
                     // when using the default path, otherwise only the last.
                     V.SetActualExistsForCalcInSaS((pRefPointWasFound || (hostIsSaS && pRefPoint.ActualExistsForCalcInSaS())) 
