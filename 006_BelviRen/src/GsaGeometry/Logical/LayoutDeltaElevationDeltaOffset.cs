@@ -137,7 +137,14 @@ namespace BelviRen.GsaGeometry.Logical
             {
                 // Outside layout mode the deltas are ignored and the point sits exactly on the
                 // reference point.
-                pt.FromPoint(refPt.ToPoint());
+                if (refPt != null)
+                {
+                    pt.FromPoint(refPt.ToPoint());
+                }
+                else
+                {
+                    Points = null;
+                }
 
                 Links = null;
             }
