@@ -112,9 +112,8 @@ namespace BelviRen.GsaGeometry.Logical
                     // Offset delta is mirrored by side; with side -1, an offset of 2 from origin
                     // offset 10 gives 8.
                     saPt.Offset = origin.Offset + (side * dOfs);
-                    // Elevation is also multiplied by side, so a negative side flips the elevation
-                    // delta as well.
-                    saPt.Elevation = origin.Elevation + (side * dElev);
+                    // Elevation is not mirrored by side; the elevation delta applies as given.
+                    saPt.Elevation = origin.Elevation + dElev;
                     saPt.IsVirtual = IsNewPointVirtual();
                     // Id -1 marks a generated point rather than a user-numbered one.
                     saPt.Id = -1;
@@ -209,8 +208,8 @@ namespace BelviRen.GsaGeometry.Logical
         {
             var errors = new List<string>();
 
-            // The base error list is discarded here, so only this element's own check is reported.
-            base.FindErrors();
+            // The base error list is reported first, followed by this element's own check.
+            errors.AddRange(base.FindErrors() ?? Enumerable.Empty<string>());
 
             // At least one of the two target variables must be named.
             if (GetModifiedVariablesImplement().Count() == 0)
