@@ -38,6 +38,7 @@ namespace BelviRen.GsaGeometry.Logical
 
             ISaPointBase Pt1 = SaRtUtils.GetPoint()(Point1);
             ISaPointBase Pt2 = SaRtUtils.GetPoint()(Point2);
+            if (Pt1 == null || Pt2 == null) return false;
 
             double dblTol = 0.0;
 
