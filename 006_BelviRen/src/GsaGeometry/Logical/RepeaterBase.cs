@@ -208,9 +208,9 @@ namespace BelviRen.GsaGeometry.Logical
                                 link.ClearMidpoints();
                                 if (points.Count > 2)
                                 {
-                                    // Entries from index 2 onward go in as midpoints. The last
-                                    // point is already P1, so it also appears in this range.
-                                    link.AddMidpoints(points.GetRange(2, points.Count - 2));
+                                    // Entries between the first and last go in as midpoints. The
+                                    // first and last points are already P0 and P1.
+                                    link.AddMidpoints(points.GetRange(1, points.Count - 2));
                                 }
                                 // Only links are moved to EndPtVector here. Points and shapes are
                                 // added as the base call returned them.
@@ -243,10 +243,9 @@ namespace BelviRen.GsaGeometry.Logical
                     {
                         IEnumerable<IdVectorPair> results = LoopPointVectorPairs.Where(ivp => ivp.Id == LoopPointId.ToString());
 
-                        // This tests the number of graphic elements, not the number of loop-point
-                        // matches, so Delta takes the loop point only when the pass drew exactly
-                        // one element.
-                        if (part.Count() == 1)
+                        // A single loop-point match means the next pass starts there. With no
+                        // match or several matches, the chain falls back to the end point.
+                        if (results.Count() == 1)
                         {
                             Delta = results.First().Vector;
                         }
@@ -651,8 +650,8 @@ namespace BelviRen.GsaGeometry.Logical
             if (RefPointId == this.RefPoint || RefPointId.ToLower() == "n")
             {
                 // On the first pass, or when the parameter's own RefPoint is asked for directly,
-                // the stored point is returned as it is. On later passes "n" returns a clone moved
-                // by EndPtVector, so it follows the chain.
+                // the stored point is returned as it is. On later passes "n" returns a clone placed
+                // at EndPtVector, so it follows the chain.
                 if (this.uj==0 || RefPointId==this.RefPoint)
                     thing = this.MyRefPoint;
                 else
@@ -661,7 +660,7 @@ namespace BelviRen.GsaGeometry.Logical
                     // is called again on the clone so it keeps the original geometry link.
                     thing = ObjectCloner.CloneObject(this.MyRefPoint, ObjectCloner.CloneOptionEnum.CopyAll) as ISaPointBase;
                     thing.SetGeom(this.MyRefPoint.GetGeom());
-                    thing.FromPoint(thing.ToPoint() + this.EndPtVector);
+                    thing.FromPoint(new System.Windows.Point(this.EndPtVector.X, this.EndPtVector.Y));
 
                 }
             }
@@ -691,11 +690,11 @@ namespace BelviRen.GsaGeometry.Logical
                 }
 
                 _ptypes = (tag as XmlNode[]).Where(n => n.Name == "ParamType");
-                // Matches when the ParamType node's Value equals the Target or AutoTarget enum
+                // Matches when the ParamType node's text equals the Target or AutoTarget enum
                 // name; either one marks the parameter as a target for indexing.
                 if (_ptypes.Count() > 0)
-                    IsTarget = (_ptypes.First().Value == SaParamTypeEnum.Target.ToString() ||
-                                _ptypes.First().Value == SaParamTypeEnum.AutoTarget.ToString());
+                    IsTarget = (_ptypes.First().InnerText == SaParamTypeEnum.Target.ToString() ||
+                                _ptypes.First().InnerText == SaParamTypeEnum.AutoTarget.ToString());
             }
             if (IsTarget && pvalue.Contains("\\\\XP"))
             {
