@@ -95,11 +95,10 @@ namespace BelviRen.GsaGeometry.Logical
             // RepeatNTimes.
             var originalStr = SaRtUtils.GetParamValue()(OriginalString, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), side);
             var oldStr = SaRtUtils.GetParamValue()(OldValue, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), side);
-            if (oldStr.StartsWith("'") && oldStr.EndsWith("'"))
+            if (oldStr.Length >= 2 && oldStr.StartsWith("'") && oldStr.EndsWith("'"))
             {
                 // A value of exactly two quotes becomes empty; a lone quote character has Length
-                // 1, starts and ends with a quote, and would reach Substring with a negative
-                // length.
+                // 1, starts and ends with a quote, and is left as it is.
                 if (oldStr.Length == 2)
                     oldStr = string.Empty;
                 else
@@ -107,7 +106,7 @@ namespace BelviRen.GsaGeometry.Logical
             }
 
             var newStr = SaRtUtils.GetParamValue()(NewValue, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), side);
-            if (newStr.StartsWith("'") && newStr.EndsWith("'"))
+            if (newStr.Length >= 2 && newStr.StartsWith("'") && newStr.EndsWith("'"))
             {
                 if (newStr.Length == 2)
                     newStr = string.Empty;
