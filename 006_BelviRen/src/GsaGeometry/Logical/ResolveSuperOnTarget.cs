@@ -72,7 +72,7 @@ namespace BelviRen.GsaGeometry.Logical
             var pt = SaRtUtils.GetRefPoint()(RefPoint, out pntFound);
             // This node has no layout opt-out, so it also runs in layout mode when the point
             // exists.
-            if ((Mode != SaMode.LayoutPoints || (!SaRtUtils.GetHostIsSaS()() || pt.ActualExistsForCalcInSaS())) && pntFound)
+            if (pntFound && (Mode != SaMode.LayoutPoints || (!SaRtUtils.GetHostIsSaS()() || pt.ActualExistsForCalcInSaS())))
             {
                 var corName = GetParentSubassembly().CorridorId;
                 var baselineName = GetParentSubassembly().BaselineId;
