@@ -51,7 +51,8 @@ namespace BelviRen.GsaGeometry.Logical
             if (Min.Trim() == string.Empty && Max.Trim() == string.Empty)
                 result.Add("Either Min, Max, or both should be specified.");
 
-            // baseErrors is collected but never added to the result.
+            // baseErrors is collected and added to the result.
+            result.AddRange(baseErrors);
             return result;
         }
 
