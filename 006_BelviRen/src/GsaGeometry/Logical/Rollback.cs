@@ -169,7 +169,7 @@ namespace BelviRen.GsaGeometry.Logical
 			NewPoint.Id = int.Parse(this.PointId);
 			NewPoint.SetGeom(this);
 			// The new point exists only on the active side and when the target exists.
-			NewPoint.Exists = IsSide && TargetPoint.Exists;
+			NewPoint.Exists = IsSide && TargetPoint != null && TargetPoint.Exists;
 			TempPoints.Add(NewPoint);
 
 			switch (Mode)
@@ -179,7 +179,7 @@ namespace BelviRen.GsaGeometry.Logical
 					Vector ShiftVector = new Vector(
 						ConversionUtils.ParseDouble(SaRtUtils.GetParamValue()(this.LayoutDeltaOffset, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(this.PointId), Side)) * SaRtUtils.GetSide()(),
 						ConversionUtils.ParseDouble(SaRtUtils.GetParamValue()(this.LayoutDeltaElevation, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(this.PointId), Side)));
-					NewPoint.FromPoint(TargetPoint.ToPoint() + ShiftVector);
+					NewPoint.FromPoint((TargetPoint != null ? TargetPoint.ToPoint() : new Point()) + ShiftVector);
 					// 1st Link
 					SaLinkBase NewLink = new SaLinkBase();
 					NewLink.P0 = RefPointPoint;
@@ -229,7 +229,7 @@ namespace BelviRen.GsaGeometry.Logical
 					TempLinks.Add(NewLink);
 
 					// 2nd Link
-					if (ShiftVector.Length > 0)
+					if (ShiftVector.Length > 0 && TargetPoint != null)
 					{
 						NewLink = new SaLinkBase();
 						NewLink.P0 = TargetPoint;
@@ -244,7 +244,7 @@ namespace BelviRen.GsaGeometry.Logical
 					break;
 
 				default:
-					Point TmpPoint = TargetPoint.ToPoint();
+					Point TmpPoint = TargetPoint != null ? TargetPoint.ToPoint() : new Point();
 					NewPoint.FromPoint(TmpPoint);
 
 					Links = null;
