@@ -157,7 +157,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 //   just assigned above.
                 if (Mode == SaMode.Layout && SaRtUtils.GetHostIsSaS().Invoke())
                 {
-                    point.Exists = blnRefPtExists;
+                    point.Exists = true;
                     point.SetActualExistsForCalcInSaS(blnRefPtExists); // for compatibility with 
                     //SaS - since Layout point must always exist IN SaS...we track our actual value 
                     // using this property for use in Logical subassemblies...
