@@ -120,7 +120,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                     // for layout and evaluation
                     if (Mode == SaMode.Layout && SaRtUtils.GetHostIsSaS().Invoke())
                     {
-                        point.Exists = blnRefPtExists;
+                        point.Exists = true;
                         // Under SaS layout, the real existence is kept for logical elements to
                         // read.
                         point.SetActualExistsForCalcInSaS(blnRefPtExists); // for compatibility with 
