@@ -164,9 +164,9 @@ namespace BelviRen.GsaGeometry.Points_Complex
 
         protected override GeometryTypeCodeEnum GetMyGeometryTypeCode()
         {
-            // This returns a different enum member than the GeometryTypeCode attribute on the
+            // This returns the same enum member as the GeometryTypeCode attribute on the
             // class.
-            return GeometryTypeCodeEnum.AngleDeltaOffset;
+            return GeometryTypeCodeEnum.AngleOffset;
         }
 
         #endregion
