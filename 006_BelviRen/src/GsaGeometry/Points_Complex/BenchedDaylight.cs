@@ -458,6 +458,8 @@ namespace BelviRen.GsaGeometry.Points_Complex
 
                                     dayFront.Exists = true;
                                     dayFront.FromPoint(hp);
+                                    cut1ptFront.FromPoint(hp);
+                                    fill1ptFront.FromPoint(hp);
                                 }
                                 else
                                 {
@@ -521,11 +523,10 @@ namespace BelviRen.GsaGeometry.Points_Complex
                                         {
                                             // Each full bench adds two points, the face top and
                                             // the bench end. A tier that ends on the bench adds
-                                            // only one, so the odd count is rounded by
-                                            // Convert.ToInt32 using banker's rounding: 3 points
+                                            // only one, so the odd count is rounded up: 3 points
                                             // give 1.5, which rounds to 2, and 5 give 2.5, which
-                                            // rounds to 2.
-                                            Int32 num = Convert.ToInt32(rslt.Count() / 2.0);
+                                            // rounds to 3.
+                                            Int32 num = Convert.ToInt32(Math.Ceiling(rslt.Count() / 2.0));
                                             SaRtUtils.SetVariableValue()(NumTiersVariableName, num, this.GetParentSubassembly());
                                         }
                                     }
