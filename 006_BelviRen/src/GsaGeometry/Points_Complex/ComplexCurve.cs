@@ -278,10 +278,10 @@ namespace BelviRen.GsaGeometry.Points_Complex
                     bool IsCaseTwoRight = false;
                     var xParam = GetParentSubassembly().InternalParameters.GetParameter(XVariableName) as InputParameter;
                     var yParam = GetParentSubassembly().InternalParameters.GetParameter(YVariableName) as InputParameter;
-                    // Either flag set to "y" means the variable is read as an absolute coordinate,
+                    // Either flag not set to "y" means the variable is read as an absolute coordinate,
                     // and the reference point's offset or elevation is subtracted from it.
-                    bool isDirectOffset = !XVariableIsDeltaOffset.ToLower().StartsWith("y");
-                    bool isAbsElevation = !YVariableIsDeltaElevation.ToLower().StartsWith("y");
+                    bool isDirectOffset = XVariableIsDeltaOffset.ToLower().StartsWith("y");
+                    bool isAbsElevation = YVariableIsDeltaElevation.ToLower().StartsWith("y");
                     // NaN means no limit. A blank or unparseable min/max leaves that bound
                     // switched off.
                     double aMaxOffset = double.NaN;
