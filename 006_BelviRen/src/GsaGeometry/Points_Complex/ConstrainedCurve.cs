@@ -144,11 +144,11 @@ namespace BelviRen.GsaGeometry.Points_Complex
                     vnorm_out *= -1;
                 }
 
-                // When the slope grows steeper in the same direction as it already runs, the curve
-                // bends the other way, so both normals are turned round to keep the center on the
-                // inner side of the bend.
-                if ((inslope > 0 && outslope > inslope) ||
-                    (inslope < 0 && outslope < inslope))
+                // When the out slope is greater than the in slope, as the side sees it, the curve
+                // bends upward, so both normals are turned round to keep the center on the inner
+                // side of the bend.
+                if ((sign > 0 && outslope > inslope) ||
+                    (sign < 0 && outslope < inslope))
                 {
                     vnorm_in *= -1;
                     vnorm_out *= -1;
