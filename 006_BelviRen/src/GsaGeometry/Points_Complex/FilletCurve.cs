@@ -196,6 +196,7 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 				theta1 *= side; // take side into account on grade
 				theta2 *= side;
 
+				r = double.NaN;
 				if (ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue()(Radius, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), side), out val)) {
 					r = val;
 				}
@@ -319,11 +320,12 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 
 							// Avoid Divide By Zero value for dTheta.
 							if (dTh != 0d) {
-								// This emits interior points only and stops at least one step
+								var arcR = (double.IsNaN(r) || double.IsInfinity(r)) ? (Pt0.ToPoint() - CtrPnt).Length : r;
+								// This emits interior points only and stops half a step
 								// before the end, so the tangent points are never duplicated.
-								for (double angle = ThetaStart + dTh; Math.Abs(ThetaEnd - angle) > Math.Abs(dTh); angle += dTh) {
-									var cornerX = CtrPnt.X + r * Math.Cos(angle);
-									var cornerY = CtrPnt.Y + r * Math.Sin(angle);
+								for (double angle = ThetaStart + dTh; Math.Abs(ThetaEnd - angle) > Math.Abs(dTh) / 2; angle += dTh) {
+									var cornerX = CtrPnt.X + arcR * Math.Cos(angle);
+									var cornerY = CtrPnt.Y + arcR * Math.Sin(angle);
 									var point = new SaPointBase();
 									point.Offset = cornerX;
 									point.Elevation = cornerY;
