@@ -49,9 +49,9 @@ using static BelviRen.GsaGeometry.GsaGeometryHelper;
             return NewDisplayName != string.Empty;
         }
         /// <summary>
-        /// Reports the MidPoint type code, not InterpolatedPoint.
+        /// Reports the InterpolatedPoint type code.
         /// </summary>
-        protected override GeometryTypeCodeEnum GetMyGeometryTypeCode() { return GeometryTypeCodeEnum.MidPoint; }
+        protected override GeometryTypeCodeEnum GetMyGeometryTypeCode() { return GeometryTypeCodeEnum.InterpolatedPoint; }
 
         public override bool IsGetGeometryImplemented() { return true; }
 
