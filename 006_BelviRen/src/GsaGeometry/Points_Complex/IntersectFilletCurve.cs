@@ -408,13 +408,12 @@ namespace BelviRen.GsaGeometry.Points_Complex
             Vector tanp1v = _TanP1.ToPoint() - CtrPnt;
             Vector ptv = p - CtrPnt;
 
-            // Adding 2π shifts all three angles by the same amount, so ordering between them is
-            // unchanged. The test therefore treats the arc as the angular range between the
-            // tangent directions that does not cross the ±π cut. An arc that spans that cut is
-            // measured the other way round.
-            double atan0 = Math.Atan2(tanp0v.Y, tanp0v.X) + (2.0 * Math.PI);
-            double atan1 = Math.Atan2(tanp1v.Y, tanp1v.X) + (2.0 * Math.PI);
-            double atanp = Math.Atan2(ptv.Y, ptv.X) + (2.0 * Math.PI);
+            // Angles are signed and measured in degrees from the first tangent direction, within
+            // ±180°. The test therefore treats the arc as the shorter angular range between the
+            // tangent directions, wherever it lies relative to the ±π cut.
+            double atan0 = 0.0;
+            double atan1 = Vector.AngleBetween(tanp0v, tanp1v);
+            double atanp = Vector.AngleBetween(tanp0v, ptv);
 
             bool retVal = IsOnOrBetween(atan0, atanp, atan1);
 
