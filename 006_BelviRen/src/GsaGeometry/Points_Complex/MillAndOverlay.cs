@@ -1706,9 +1706,10 @@ namespace BelviRen.GsaGeometry.Points_Complex
                         // The slope still missing after milling is made up by an overbuild wedge.
                         // Its height difference across the width is abs(width times dSlopeDiff).
                         var dSlopeDiff = dNewDeltaSlope - desiredSlope;
-                        // This test differs from the one used for depth selection: any negative
-                        // width takes the first branch, whatever the slope.
-                        if ((dDeltaSlope < dMySlopeLowerBound) || (dWidth < 0))
+                        // This test matches the one used for depth selection, so the thicker end
+                        // of the wedge follows the side that still needs raising.
+                        if ((dWidth > 0 && dDeltaSlope < dMySlopeLowerBound) ||
+                            (dWidth < 0 && dDeltaSlope > dMySlopeLowerBound))
                         {
                             dExtraLow = dMinimumOverbuildDepth;
                             dExtraHigh = dMinimumOverbuildDepth + Math.Abs(dWidth * dSlopeDiff);
@@ -1751,7 +1752,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                         pntUpperOutside.FromPoint(pntLowerOutside.ToPoint() + overlayVct);
                         // Only the thicker end of the wedge is checked against the maximum
                         // overbuild. When this fails, the computed geometry is hidden below.
-                        if (dExtraHigh > dMaximumOverbuildDepth)
+                        if (Math.Max(dExtraLow, dExtraHigh) > dMaximumOverbuildDepth)
                         {
                             IsSolutionFound = FailureReasons.MaxOverbuildNotAchievable;
                         }
