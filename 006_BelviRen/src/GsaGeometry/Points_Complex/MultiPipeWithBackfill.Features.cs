@@ -642,10 +642,13 @@ namespace BelviRen.GsaGeometry.Points_Complex
                             }
 
                             // apply the extents to the low, left, right and high points
-                            p0.FromPoint(ptP0);
-                            p1.FromPoint(ptP1);
-                            p2.FromPoint(ptP2);
-                            p3.FromPoint(ptP3);
+                            if (!isFirstPoint)
+                            {
+                                p0.FromPoint(ptP0);
+                                p1.FromPoint(ptP1);
+                                p2.FromPoint(ptP2);
+                                p3.FromPoint(ptP3);
+                            }
                         }
                     }
                     else
