@@ -170,8 +170,8 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 // Braces are removed and the text is split on ';'. Each entry starting with '[' is
                 // relative to the previous point; any other entry is absolute. For example,
                 // "{[1,0];[2,-1]}" with the reference point at (10,5) and a side factor of 1 gives
-                // (11,5) and then (13,4). The '[' test runs on the untrimmed entry, so " [1,0]"
-                // counts as absolute.
+                // (11,5) and then (13,4). The '[' test ignores leading spaces, so " [1,0]"
+                // counts as relative.
                 string[] locations = geomParam.Replace("{", string.Empty).Replace("}", string.Empty).Split(";".ToCharArray()); // parse the locations
                 // With fewer than two entries nothing is parsed, pts stays empty, and the check
                 // below marks both points and the link as not existing.
@@ -187,7 +187,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                         // chains from the last good point.
                         if (coords.HasNItems(2))
                         {
-                            if (loc.StartsWith("["))
+                            if (loc.TrimStart().StartsWith("["))
                             {
                                 // relative coords
                                 double coordX = double.NaN; double coordY = double.NaN;
