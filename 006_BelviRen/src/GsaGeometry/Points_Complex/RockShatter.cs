@@ -531,7 +531,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
 									#endregion
 
 									//Set the points here
-									bool RightHandOrigin = (UpperLeft.X > UpperRight.X);
+									bool RightHandOrigin = (dSide < 0.0);
 	
 									TopPt.FromPoint(RightHandOrigin ? UpperRight : UpperLeft);
 									InBottomPt.FromPoint(RightHandOrigin ? LowerRight : LowerLeft);
