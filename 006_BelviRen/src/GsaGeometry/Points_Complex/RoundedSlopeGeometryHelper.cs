@@ -50,9 +50,9 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 // Parabola y = a*x^2 + b*x + c tangent to both slopes
                 double a = (m1 - m0) / (2.0 * (PtOnTarget.X - PtOnSlope.X));
                 double b = m0 - 2.0 * a * PtOnSlope.X;
-                // The 2a term makes this c differ from the c that would put the curve through
+                // This c puts the curve through
                 // PtOnSlope.
-                double c = PtOnSlope.Y - 2.0 * a * Math.Pow(PtOnSlope.X, 2) - b * PtOnSlope.X;
+                double c = PtOnSlope.Y - a * Math.Pow(PtOnSlope.X, 2) - b * PtOnSlope.X;
 
                 Point Pt = PtOnSlope;
 
@@ -101,7 +101,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 {
                     double mSeg = GetSlope(tgtPts.ElementAt(i + 1) - tgtPts.ElementAt(i));
 
-                    if (GsaGeometryHelper.IntersectLines(tgtPts.ElementAt(i), tgtPts.ElementAt(i + 1), m0, mSeg, out IntPt)
+                    if (GsaGeometryHelper.IntersectLines(OriginPt, tgtPts.ElementAt(i + 1), m0, mSeg, out IntPt)
                         && IsOnSegment(IntPt, tgtPts.ElementAt(i + 1), tgtPts.ElementAt(i)))
                     {
                         PI = IntPt;
