@@ -390,7 +390,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                                     // exist.
                                     aPoint.Exists = MyLink.P0.Exists && MyLink.P1.Exists && MyLink.Exists;
                                     return aPoint;
-                                });
+                                }).ToArray();
                         if ((MyPoints != null) && (MyPoints.Count() > 0))
                         {
                             MyLink.AddMidpoints(MyPoints.ToArray());
