@@ -321,7 +321,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
           double minOffset = Math.Min(MyPt0.Offset, MyPt1.Offset);
           double maxOffset = Math.Max(MyPt0.Offset, MyPt1.Offset);
           //Actually get rid of points outside the range now that this should be handled...
-          IEnumerable<Point> IncrementalPoints = SurfacePoints.Where(p => (minOffset < p.X) && (p.X < maxOffset));
+          IEnumerable<Point> IncrementalPoints = (SurfacePoints ?? Enumerable.Empty<Point>()).Where(p => (minOffset < p.X) && (p.X < maxOffset));
 
           //8. Apply the midpoints from the link.
           Func<Point, SaPointBase> CreatePoint = (p) =>
@@ -341,9 +341,9 @@ namespace BelviRen.GsaGeometry.Points_Complex
                                                                 return GenPt;
                                                           };
 
-          // NewPoints is a lazy query, so each Count, Cast or ToArray below builds a new set of
-          // SaPointBase objects; the link and Points therefore hold different instances.
-          var NewPoints = IncrementalPoints.Select(CreatePoint);
+          // NewPoints is built once, so the link and Points hold the same SaPointBase
+          // instances.
+          var NewPoints = IncrementalPoints.Select(CreatePoint).ToArray();
           if (NewPoints != null && NewPoints.Count() > 0)
           {
             MyLink.AddMidpoints(NewPoints.Cast<ISaPointBase>().ToArray());
