@@ -959,7 +959,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                                                         firstSideForLarge.Insert(0, forFirstSetNegOffset);
                                                     }
 
-                                                    Boolean cond1 = IsLeftOriented ? startFromNeg : endFromNeg;
+                                                    Boolean cond1 = IsLeftOriented ? endFromNeg : startFromNeg;
                                                     Boolean cond2 = !cond1;
 
                                                     Comps.Add(new Tuple<Boolean, IEnumerable<Point>, IEnumerable<Point>>(cond1, firstSideForSurface, firstSideForLarge));
@@ -1091,7 +1091,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
 
                                                 {
                                                     List<ISaLinkBase> shapeLinks = new List<ISaLinkBase>();
-                                                    var midpoints = firstCollection.Select(p => LineStringUtilities.ToMidPoint(p, this, true));
+                                                    var midpoints = firstCollection.Select(p => LineStringUtilities.ToMidPoint(p, this, true)).ToArray();
 
                                                     if (midpoints.HasItems())
                                                     {
@@ -1132,7 +1132,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
 
                                                     midpoints = null;
 
-                                                    var arbitraryMidpt = reorderedsecondCollection.Select(p => LineStringUtilities.ToMidPoint(p, this, true));
+                                                    var arbitraryMidpt = reorderedsecondCollection.Select(p => LineStringUtilities.ToMidPoint(p, this, true)).ToArray();
 
                                                     for (int i = 1; i < arbitraryMidpt.Count(); i++)
                                                     {
