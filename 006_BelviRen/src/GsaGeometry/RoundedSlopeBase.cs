@@ -371,7 +371,29 @@ namespace BelviRen.GsaGeometry
                 PointOnTarget2.SetGeom(this);
                 PointOnTarget2.Exists = false;
 
-                this.GetAlternateLinkIdSet(out wIntOutParam, out wIntOutParam2);
+                AlternatePoints.Add(RefPt2);
+                AlternatePoints.Add(PointOnTarget2);
+
+                if (this.GetAlternateLinkIdSet(out wIntOutParam, out wIntOutParam2))
+                {
+                    var SlLk2 = new SaLinkBase();
+                    var LkFl2 = new SaLinkBase();
+
+                    SlLk2.Id = wIntOutParam;
+                    SlLk2.GeometryId = this.GeometryId;
+                    SlLk2.P0 = RefPt;
+                    SlLk2.P1 = RefPt2;
+                    SlLk2.Exists = false;
+
+                    LkFl2.Id = wIntOutParam2;
+                    LkFl2.GeometryId = this.GeometryId;
+                    LkFl2.P0 = RefPt2;
+                    LkFl2.P1 = PointOnTarget2;
+                    LkFl2.Exists = false;
+
+                    AlternateLinks.Add(SlLk2);
+                    AlternateLinks.Add(LkFl2);
+                }
             }
 
             // Union removes duplicate references. The order is the PI, the tangent points, then
