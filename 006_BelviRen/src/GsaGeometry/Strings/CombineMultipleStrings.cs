@@ -121,16 +121,18 @@ namespace BelviRen.GsaGeometry.Strings
             var side = SaRtUtils.GetSide()();
 
             var strBuilder = new System.Text.StringBuilder();
+            var isFirst = true;
             var delim = SaRtUtils.GetParamValue()(Delimiter, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), side);
             // Values is a list split on a vertical bar. Empty pieces still resolve and can add
             // empty entries between delimiters.
             foreach (var val in Values.Split("|".ToCharArray()))
             {
                 // The delimiter goes only between items, e.g. a, b, c with ", " gives "a, b, c".
-                if (strBuilder.Length > 0)
+                if (!isFirst)
                 {
                     strBuilder.Append(delim);
                 }
+                isFirst = false;
                 strBuilder.Append(SaRtUtils.GetParamValue()(val, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), side));
             }
 
