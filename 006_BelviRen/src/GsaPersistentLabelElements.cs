@@ -126,13 +126,13 @@ namespace BelviRen
         }
         public void AddNoteLabel(PersistentLabelProperties label)
         {
-            AddLabel(-1, -1, label, PersistentLabelProperties.SrcElementTypeEnum.pureLogical);
+            AddLabel(-1, -1, label, PersistentLabelProperties.SrcElementTypeEnum.note);
         }
 
 
         /// <summary>
         /// Overwrites the caller's label with the source fields, so the passed instance is changed
-        /// in place. Only a non-negative id is stored. At most one label is kept per id and type:
+        /// in place. Only a non-negative id, or a note, is stored. At most one label is kept per id and type:
         /// an older one is replaced.
         /// </summary>
         private void AddLabel(int id, int GeomId, PersistentLabelProperties label, PersistentLabelProperties.SrcElementTypeEnum LabelType)
@@ -140,11 +140,11 @@ namespace BelviRen
             label.SrcElementId = id;
             label.SrcGeomId = GeomId;
             label.SrcElementType = LabelType;
-            // Comments are reset here, so the blank-check below always passes. Any non-blank
-            // comments on a replaced label carry over to the new one.
-            label.Comments = string.Empty;
+            // Null comments are treated as blank here. Any non-blank comments on a replaced label
+            // carry over to the new one when its own comments are blank.
+            label.Comments = label.Comments ?? string.Empty;
 
-            if (id >= 0)
+            if (id >= 0 || LabelType == PersistentLabelProperties.SrcElementTypeEnum.note)
             {
                 PersistentLabelProperties existingLabel = GetLabel(id, LabelType);
 
