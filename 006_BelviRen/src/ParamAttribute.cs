@@ -431,6 +431,7 @@ namespace BelviRen
                 case ParamTypeEnum.Ignore:
                     break;
                 case ParamTypeEnum.Filename:
+                    SetValues(DisplayName, IsReadOnly, false, false, false, null, null);
                     break;
                 case ParamTypeEnum.NullableLinkIdList:
                     SetValues(DisplayName, IsReadOnly, false, false, false, ParamDataTypeHelper.AllString(), null);
