@@ -465,12 +465,12 @@ namespace BelviRen.Parameters {
       }
     }
     public int NonNullCount() {
-      // This throws if RuntimeValue is not a sequence, for example the empty string left by the
+      // This returns 0 if RuntimeValue is not a sequence, for example the empty string left by the
       // constructor, until SetRuntimeValueAtIndex has run.
-      return (RuntimeValue as IEnumerable<object>).Where(o => o != null).Count();
+      return ((RuntimeValue as IEnumerable<object>) ?? Enumerable.Empty<object>()).Where(o => o != null).Count();
     }
     public int RawCount() {
-      return (RuntimeValue as IEnumerable<object>).Count();
+      return ((RuntimeValue as IEnumerable<object>) ?? Enumerable.Empty<object>()).Count();
     }
   }
   #endregion class MultiTargetParameter
