@@ -43,6 +43,7 @@ namespace BelviRen.Parameters.Runtime {
 						}
 					}
 				}
+				ret = val;
 			}
 
 			return ret;
