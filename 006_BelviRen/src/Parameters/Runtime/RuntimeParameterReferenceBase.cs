@@ -19,6 +19,7 @@ namespace BelviRen.Parameters.Runtime {
 		}
 
 		public RuntimeParameterReferenceBase(string key) {
+			_Key = key;
 		}
 
 		public IConvertible GetValue() {
