@@ -42,6 +42,8 @@ namespace BelviRen.RpnCalc.Operations
                 // Both setters become no-ops while the write operation is evaluated, so looking up
                 // a value never stores it. The originals are restored after the loop.
                 SaRtUtils.OverrideSetValueMethods((st, val, sa) => { }, (st, val, sa) => { });
+                try
+                {
                 #region while unfound
 
 
@@ -68,8 +70,12 @@ namespace BelviRen.RpnCalc.Operations
                     }
                 } while (!foundResult);
                 #endregion
+                }
+                finally
+                {
                 // restore set value delegates to original references
                 SaRtUtils.OverrideSetValueMethods(overrideParam, overrideVar);
+                }
             }
             #endregion
 
