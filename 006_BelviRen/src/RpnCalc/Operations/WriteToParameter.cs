@@ -6,6 +6,7 @@ namespace BelviRen.RpnCalc.Operations
     /// <summary>
     /// Stores the operand in the named parameter and passes the value on.
     /// </summary>
+    [System.Serializable]
     public class WriteToParameter : RpnOperationBase
     {
         public override double Eval(Stack<RpnOperationBase> stack, 
