@@ -148,7 +148,10 @@ namespace BelviRen.RpnCalc {
         // Items are split on "||", so an operation whose ToString contains "||" would not read
         // back as one item.
         string[] sa = wkstr.SplitByRegex("||");
-        var enumerable = from item in sa select RpnUtils.ToOperationBase(item, RefPtId, Units);
+        var enumerable = from item in sa
+                         let op = RpnUtils.ToOperationBase(item, RefPtId, Units)
+                         where op != null
+                         select op;
         // Going through StackElements applies the same reversal, so the text order and the stack
         // order match.
         this.StackElements = enumerable.ToArray();
