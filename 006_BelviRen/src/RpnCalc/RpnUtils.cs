@@ -228,6 +228,7 @@ namespace BelviRen.RpnCalc
 
                                     if (ex != null) { throw ex; }
                                 }
+                                KeepCalcing = (work.Count != 0);
                             }
                             else
                             {
