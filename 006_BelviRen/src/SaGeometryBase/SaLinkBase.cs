@@ -133,6 +133,7 @@ namespace BelviRen.SaGeometryBase
         {
             if (points != null && points.Count() > 0)
             {
+                points = points.ToList();
                 foreach (var p in points)
                 {
                     p.IsLinkMidpoint = true;
