@@ -182,9 +182,9 @@ namespace BelviRen.SaUtils {
 
         // let's clear depending on concurrency requirements
         if(!_ConcurrentModeEnabled && baselineDict.Count > 0) {
-         // Outside concurrent mode, asking for a station below the first stored key is taken as a
+         // Outside concurrent mode, asking for a station below the lowest stored key is taken as a
          // restart along the baseline, and every cached station for that baseline is dropped.
-         if(Station < baselineDict.First().Key) {
+         if(Station < baselineDict.Keys.Min()) {
             // clear
             baselineDict.Clear();
           }
@@ -195,11 +195,11 @@ namespace BelviRen.SaUtils {
         } else if(CreateIfNull) {
           // add it
           stationDict = new Dictionary<bool, Dictionary<string, Dictionary<string, string>>>();
-          // With more than one station already stored, the first one is removed before the new one
+          // With more than one station already stored, the lowest one is removed before the new one
           // is added, so at most two stations stay per baseline; for example stations 10 and 20
           // stored and 30 requested leave 20 and 30.
           if(!_ConcurrentModeEnabled && baselineDict.Count > 1) {
-            baselineDict.Remove(baselineDict.First().Key);
+            baselineDict.Remove(baselineDict.Keys.Min());
           }
           baselineDict.Add(Station, stationDict);
         }
