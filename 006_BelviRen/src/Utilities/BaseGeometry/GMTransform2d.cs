@@ -35,8 +35,8 @@ namespace BelviRen.Utilities.BaseGeometry
             var wx = pt.X - Origin.X;
             var wy = pt.Y - Origin.Y;
 
-            var tx = (wx * ScaleBy.X * cos) - (wy * sin) + TranslateBy.X;
-            var ty = (wx * sin) + (wy * ScaleBy.Y * cos) + TranslateBy.Y;
+            var tx = (wx * ScaleBy.X * cos) - (wy * ScaleBy.Y * sin) + TranslateBy.X;
+            var ty = (wx * ScaleBy.X * sin) + (wy * ScaleBy.Y * cos) + TranslateBy.Y;
 
             return new GMPoint2d(tx, ty);
         }
@@ -51,8 +51,8 @@ namespace BelviRen.Utilities.BaseGeometry
             double sin = xformIsNull ? 0 : Math.Sin(RotateBy);
             double cos = xformIsNull ? 1 : Math.Cos(RotateBy);
 
-            var tx = (vec.I * ScaleBy.X * cos) - (vec.J * sin);
-            var ty = (vec.I * sin) + (vec.J * ScaleBy.Y * cos);
+            var tx = (vec.I * ScaleBy.X * cos) - (vec.J * ScaleBy.Y * sin);
+            var ty = (vec.I * ScaleBy.X * sin) + (vec.J * ScaleBy.Y * cos);
 
             return new GMVector2d(tx, ty);
         }
