@@ -153,7 +153,8 @@ namespace BelviRen.Utilities.BaseGeometry
 
             public int GetHashCode(double d)
             {
-                return d.GetHashCode();
+                // Fuzzy equality is not transitive, so only a constant hash is consistent with it.
+                return 0;
             }
         }
 
