@@ -272,8 +272,8 @@ namespace BelviRen.Utilities.Geometry.Polygons
     }
 
     /// <summary>
-    /// Without a parse function the aux data's ToString is compared exactly, which fails on null
-    /// aux data.
+    /// Without a parse function the aux data's ToString is compared exactly; null aux data is
+    /// compared as an empty string.
     /// </summary>
     public static bool Matches( this GMLineGrid2d.GridLine line, string code, GMEndAreasCalculator.ParseLineCodesFunction parseFn = null )
     {
@@ -284,7 +284,7 @@ namespace BelviRen.Utilities.Geometry.Polygons
         return codes.Contains( code );
       }
       else
-        return code == auxData.ToString();
+        return code == ( auxData.IsNull() ? string.Empty : auxData.ToString() );
     }
 
   }
