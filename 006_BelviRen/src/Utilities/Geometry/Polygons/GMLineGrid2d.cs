@@ -762,11 +762,11 @@ namespace BelviRen.Utilities.Geometry.Polygons
 					// now let's try to snap the horizontal line ends to intersections with vertical grid points with same Y move the vertical offset to extend a little - should not be necessary as bounds will be exp-eded outside
 					if (gridBounds.minX < this.Bounds.minX)
 					{
-						potentialLinePoints.Add( new GMPoint2d( gridBounds.minX, MathUtils.ClosestLowerMultiple( this.Bounds.minX, gridTI.Y ) ) );
+						potentialLinePoints.Add( new GMPoint2d( gridBounds.minX, MathUtils.ClosestLowerMultiple( this.Bounds.minX, gridTI.X ) ) );
 					}
 					if (gridBounds.maxX > this.Bounds.maxX)
 					{
-						potentialLinePoints.Add( new GMPoint2d( MathUtils.ClosestHigherMultiple( this.Bounds.maxX, gridTI.Y ), gridBounds.maxX ) );
+						potentialLinePoints.Add( new GMPoint2d( MathUtils.ClosestHigherMultiple( this.Bounds.maxX, gridTI.X ), gridBounds.maxX ) );
 					}
 				}
 				// Else simply add whole gridded line in adaptive grid
