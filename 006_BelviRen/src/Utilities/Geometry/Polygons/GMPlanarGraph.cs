@@ -640,6 +640,7 @@ namespace BelviRen.Utilities.Geometry.Polygons
                         else if (retval.HasItems())
                         {
                             yield return retval;
+                            retval = new List<GMPointGrid2d.GridPoint>();
                         }
                     }
 
