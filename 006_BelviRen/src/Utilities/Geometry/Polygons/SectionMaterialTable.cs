@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Windows;
 using System.Collections;
+using System.Globalization;
 using MideLia;
 namespace BelviRen.Utilities.Geometry.Polygons
 {
@@ -86,11 +87,11 @@ namespace BelviRen.Utilities.Geometry.Polygons
 									var m = new SectionMaterial();
 									m.Name = toks[0];
 									m.MaterialType = toks[1].ToSectionMaterialType();
-									m.ScaleFactor = double.Parse(toks[2]);
+									m.ScaleFactor = double.Parse(toks[2],CultureInfo.InvariantCulture);
 									m.ShapeStyle = (((toks.Count())>((_lineCodes.Count)+(3)))) ? (toks[(_lineCodes.Count)+(3)]) : (string.Empty);
 									var matRow = Enumerable.Repeat(AreaClassificationType.Any,_lineCodes.Count).ToArray();
-									var inputItems = toks.Where((s,i) => (((((i) > (2)) && ((i) < ((_lineCodes.Count)+(3))))) && (!((s).IsEmpty()))));
-									var inputRow = inputItems.Select(s => s.ToAreaClassificationType()).ToArray();
+									var inputItems = toks.Where((s,i) => (((i) > (2)) && ((i) < ((_lineCodes.Count)+(3)))));
+									var inputRow = inputItems.Select(s => ((s).IsEmpty()) ? (AreaClassificationType.Any) : (s.ToAreaClassificationType())).ToArray();
 									Enumerable.Range(0,_lineCodes.Count).ToList().ForEach(i => matRow[i] = inputRow[i]);
 									_matTable[m] = matRow;
 								}
