@@ -1,4 +1,5 @@
 using System;
+using System.Runtime.InteropServices;
 using System.Windows;
 using System.Windows.Interop;
 using System.Windows.Media.Imaging;
@@ -14,14 +15,30 @@ namespace BelviRen.Utilities
     {
 
 
+        [DllImport("gdi32.dll")]
+        private static extern bool DeleteObject(IntPtr hObject);
+
+        private static BitmapSource ToBitmapSource(System.Drawing.Bitmap bmp)
+        {
+            var hBitmap = bmp.GetHbitmap();
+            try
+            {
+                return Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions());
+            }
+            finally
+            {
+                DeleteObject(hBitmap);
+            }
+        }
+
         public static Image GetIntellassemblyIconImage()
         {
-            return new Image { Source = Imaging.CreateBitmapSourceFromHBitmap(Properties.Resources.Intellassembly.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions()) };
+            return new Image { Source = ToBitmapSource(Properties.Resources.Intellassembly) };
         }
 
         public static Image GetWarningIconImage()
         {
-            return new Image { Source = Imaging.CreateBitmapSourceFromHBitmap(Properties.Resources.WarningIcon.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions()) };
+            return new Image { Source = ToBitmapSource(Properties.Resources.WarningIcon) };
         }
 
         /// <summary>
@@ -39,7 +56,7 @@ namespace BelviRen.Utilities
                 if (myImg != null)
                 {
                     image = new Image();
-                    image.Source = Imaging.CreateBitmapSourceFromHBitmap(myImg.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions());
+                    image.Source = ToBitmapSource(myImg);
                 }
             }
             catch (Exception)
@@ -67,7 +84,7 @@ namespace BelviRen.Utilities
             // This reduces to the same ratio as adjustedScale. With a PictureBox width of 100, a
             // 200x50 source scales by 0.5 on both axes and becomes 100x25.
             var adjustedScaleY = (double)(picbox.Width * src.PixelHeight) / (double)src.PixelWidth / src.PixelHeight;
-            BitmapSource bmpCopy = new TransformedBitmap(src, new System.Windows.Media.ScaleTransform(adjustedScale, adjustedScaleY));
+            BitmapSource bmpCopy = new FormatConvertedBitmap(new TransformedBitmap(src, new System.Windows.Media.ScaleTransform(adjustedScale, adjustedScaleY)), System.Windows.Media.PixelFormats.Pbgra32, null, 0);
             var w = bmpCopy.PixelWidth;
             var h = bmpCopy.PixelHeight;
 
@@ -83,8 +100,10 @@ namespace BelviRen.Utilities
                 fixed (byte* pixels = pixelBuffer)
                 {
                     var intPtr = new IntPtr(pixels);
-                    var bitmap = new System.Drawing.Bitmap(w, h, stride, System.Drawing.Imaging.PixelFormat.Format32bppPArgb, intPtr);
-                    picbox.Image = bitmap;
+                    using (var bitmap = new System.Drawing.Bitmap(w, h, stride, System.Drawing.Imaging.PixelFormat.Format32bppPArgb, intPtr))
+                    {
+                        picbox.Image = new System.Drawing.Bitmap(bitmap);
+                    }
                 }
             }
             return picbox.Image;
