@@ -398,7 +398,7 @@ namespace NorbeNex
 
 									pcKp = string.Format("{0}/{1}/", keyParts1[0], keyParts1[1]);
 								}
-								else if (keyParts1.Count() > 0)
+								else if (keyParts1.Count() > 0 && keyParts1[0] != string.Empty)
 								{
 									CompanyDictionaryName = LookupCollectionNameMethod (keyParts1[0], station);
 									AppDictionaryName = string.Empty;
@@ -459,14 +459,16 @@ namespace NorbeNex
 
 											CurrentParentDictionaryOid = dictAddition.ObjectId;
 										}
+										else
+										{
+											CurrentParentDictionaryOid = ObjectId.Null;
+										}
 
-										// Drops the segment just resolved, plus its "/" when more
-										// segments follow. For "sec/sub", that leaves "sub".
-										int pcKeyLen = ((keyParts2.Count() > 1)
-											? keyParts2[0].Length + 1
-											: keyParts2[0].Length);
+										// Drops the segment just resolved and the "/" separators
+										// around it. For "sec/sub", that leaves "sub".
+										int pcKeyLen = pcKeyPath.IndexOf(keyParts2[0]) + keyParts2[0].Length;
 
-										pcKeyPath = pcKeyPath.Substring(pcKeyLen);
+										pcKeyPath = pcKeyPath.Substring(pcKeyLen).TrimStart('/');
 									}
 
 									trns.Commit();
@@ -476,7 +478,7 @@ namespace NorbeNex
 							}
 						}
 					}
-					if (pcKeyPath != string.Empty)
+					if (pcKeyPath != string.Empty && !CurrentParentDictionaryOid.IsNull)
 					{
 						objId = GetXRecordParentCollection(pcKeyPath, CurrentParentDictionaryOid, LookupCollectionNameMethod, Write, station);
 					}
