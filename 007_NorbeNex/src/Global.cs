@@ -1004,7 +1004,7 @@ namespace NorbeNex
                     // The object is opened only to read IsErased. Any failure, such as an object
                     // that cannot be opened, leaves IsErased false, and the edit is then handled
                     // as an ordinary modification.
-                    dbo = trans.GetObject(oid, OpenMode.ForWrite);
+                    dbo = trans.GetObject(oid, OpenMode.ForRead, true);
                     IsErased = dbo.IsErased;
                 } // end try
                 catch (Exception exc)
@@ -1194,7 +1194,7 @@ namespace NorbeNex
             {
                 try
                 {
-                    dbo = trans.GetObject(oid, OpenMode.ForWrite);
+                    dbo = trans.GetObject(oid, OpenMode.ForRead, true);
                     IsErased = dbo.IsErased;
                 } // end try
                 catch (Exception exc)
@@ -1238,7 +1238,7 @@ namespace NorbeNex
                     {
                         // remove this corridor from the Baselinerecord, but save it
                         // it if it is the corridor that has been deleted
-                        if (CurrentBr.CorridorHandles.Count() > 0)
+                        if (CurrentBr.CorridorHandles.Contains(modifiedObjectHandle))
                         {
                             Dictionary<long, List<long>> bcs = null;
                             if (_CachedBaselineCorridors.Keys.Contains(DwgName))
@@ -1452,12 +1452,12 @@ namespace NorbeNex
 
         public static void RegisterRebuildOnCompleteEventHandler(IntellassemblyDataRecord idr, List<BaselineRecord> BrList, long CorrHandle)
         {
-            // _RebuildOnCompleteEventIsRegistered is never set to true in the shown code. As a
-            // result, each call adds another Idle subscription, and
-            // UnregisterRebuildOnCompleteEventHandler never removes one.
+            // _RebuildOnCompleteEventIsRegistered ensures only one Idle subscription exists
+            // until UnregisterRebuildOnCompleteEventHandler removes it.
             if (!_RebuildOnCompleteEventIsRegistered)
             {
                 AcAp.Idle += new EventHandler(AcApplication_Idle);
+                _RebuildOnCompleteEventIsRegistered = true;
             }
 
             // The first registration for a corridor handle wins. Later calls with the same handle
@@ -1486,6 +1486,7 @@ namespace NorbeNex
             if (_RebuildOnCompleteEventIsRegistered)
             {
                 AcAp.Idle -= new EventHandler(AcApplication_Idle);
+                _RebuildOnCompleteEventIsRegistered = false;
             }
         } // end UnregisterRebuildOnCompleteEventHandler()
 
@@ -1494,12 +1495,12 @@ namespace NorbeNex
             // we assume we can only get here after a regionate events completes,
             // we disconnect the event first
             UnregisterRebuildOnCompleteEventHandler();
-            // _CorridorsToRebuild is not cleared here, so the queued corridors stay in it after
-            // they are processed.
+            // _CorridorsToRebuild is cleared after the queued corridors are processed.
             foreach (CorrInfo ci in _CorridorsToRebuild.Values)
             {
                 TriggerCorridorUpdate(ci.idr, ci.BrList, ci.CorrHandle, true);
             }
+            _CorridorsToRebuild.Clear();
         }
 
         #endregion
