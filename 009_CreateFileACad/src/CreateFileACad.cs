@@ -240,12 +240,12 @@ namespace CreateFileACad
             
                 
             }
-            catch (System.Exception)
-            { }
+            catch (System.Exception ex)
+            { MessageBox.Show(ex.Message); }
             finally
             {
                 // The finally block restores the cursor on every path, including the early return
-                // and swallowed exceptions.
+                // and caught exceptions.
                 Cursor.Current = Cursors.Default;
             }
 
