@@ -32,9 +32,13 @@ namespace WeldaNia
             string dir = projectIdXmlFilePath.Remove(projectIdXmlFilePath.LastIndexOf("\\") + 1);
             string tempXMLFile = "ProjectId40";
             string fileExt = "xml";
-            // Uses the fixed name ProjectId40.xml in that directory, so concurrent calls on the
-            // same directory share one file.
+            // Uses the fixed name ProjectId40.xml in that directory (ProjectId40_temp.xml when the
+            // source itself has that name), so concurrent calls on the same directory share one file.
             string tempXmlFilePath = dir + tempXMLFile + "." + fileExt;
+            if (string.Equals(Path.GetFullPath(tempXmlFilePath), Path.GetFullPath(projectIdXmlFilePath), StringComparison.OrdinalIgnoreCase))
+            {
+                tempXmlFilePath = dir + tempXMLFile + "_temp." + fileExt;
+            }
 
             // Convert an older project id XML format to the 4.0 format
             if (!IsProjectId40XMLFormat(projectIdXmlFilePath))
@@ -82,6 +86,10 @@ namespace WeldaNia
             string tempXMLFile = "ProjectId40";
             string fileExt = "xml";
             string tempXmlFilePath = dir + tempXMLFile + "." + fileExt;
+            if (string.Equals(Path.GetFullPath(tempXmlFilePath), Path.GetFullPath(projectIdXmlFilePath), StringComparison.OrdinalIgnoreCase))
+            {
+                tempXmlFilePath = dir + tempXMLFile + "_temp." + fileExt;
+            }
 
             // Create an XmlSerializer for the type.
             XmlSerializer serializer = new XmlSerializer(typeof(ProjectIdXMLData));
