@@ -30,7 +30,7 @@ namespace WeldaNia
 
             ProjectIndexXMLData projectIndexXmlData = null;
 
-            using (FileStream fileStream = new FileStream(projectIndexXmlFilePath, FileMode.Open))
+            using (FileStream fileStream = new FileStream(projectIndexXmlFilePath, FileMode.Open, FileAccess.Read))
             {
                 projectIndexXmlData = (ProjectIndexXMLData)serializer.Deserialize(fileStream);
             }
