@@ -216,11 +216,11 @@ namespace WeldaNia
             }
 
             /// <summary>
-            /// Returns value, not anything derived from URL.
+            /// Derived from URL in the same way Equals compares it.
             /// </summary>
             public override int GetHashCode()
             {
-                return value;
+                return this.URL.ToUpper().GetHashCode();
             }
         }
         #endregion
