@@ -32,7 +32,7 @@ namespace WeldaNia
 
             SignatoryXMLData signatoryXmlData = null;
 
-            using (FileStream fileStream = new FileStream(signatoryXmlFilePath, FileMode.Open))
+            using (FileStream fileStream = new FileStream(signatoryXmlFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
             {
                 signatoryXmlData = (SignatoryXMLData)serializer.Deserialize(fileStream);
             }
@@ -91,17 +91,18 @@ namespace WeldaNia
 
                         //get only date in YYYYMMDD format
                         idx = dateAndTime.IndexOf("_");
-                        // If no further underscore follows, IndexOf returns -1 and Remove throws
-                        // ArgumentOutOfRangeException, which ends the whole scan.
+                        // If no further underscore follows, the file is skipped.
+                        if (idx < 0) continue;
                         string date = dateAndTime.Remove(idx);
 
                         //check if date is in correct YYYYMMDD format
-                        int year = int.Parse(date.Substring(0, 4));
-                        // int.Parse throws on non-digits, and Substring throws when the date part
-                        // is shorter than 8 characters. Either way, one such file stops the
-                        // listing.
-                        int month = int.Parse(date.Substring(4, 2));
-                        int day = int.Parse(date.Substring(6, 2));
+                        if (date.Length < 8) continue;
+                        int year, month, day;
+                        if (!int.TryParse(date.Substring(0, 4), out year)) continue;
+                        // A file whose date part is shorter than 8 characters or not numeric
+                        // is skipped, and the listing goes on.
+                        if (!int.TryParse(date.Substring(4, 2), out month)) continue;
+                        if (!int.TryParse(date.Substring(6, 2), out day)) continue;
                         // This is a range check only: year 1901 to 2050, month 1 to 12, and day 1
                         // to 31 for every month.
                         if (year > 1900 && year <= 2050 && month > 0 && month <= 12 && day > 0 && day <= 31)
