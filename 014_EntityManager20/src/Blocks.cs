@@ -57,7 +57,8 @@ namespace EntityManager20
         {
             // The first argument false builds an empty database instead of a default drawing,
             // which ReadDwgFile then fills; true marks it as having no document.
-            Database sourceDb = new Database(false, true);
+            using (Database sourceDb = new Database(false, true))
+            {
             ObjectIdCollection ids = new ObjectIdCollection();
 
             string foundName = HostApplicationServices.Current.FindFile(
@@ -96,10 +97,11 @@ namespace EntityManager20
                         // Clones only when the source file held the block.
                         // DuplicateRecordCloning.Ignore keeps an existing definition of the same
                         // name in the open drawing untouched, so a re-import never updates it.
-                        destDb.WblockCloneObjects(ids, destDb.BlockTableId, map, DuplicateRecordCloning.Ignore, false);
+                        sourceDb.WblockCloneObjects(ids, destDb.BlockTableId, map, DuplicateRecordCloning.Ignore, false);
                         acTrans.Commit();
                     }
                 }
+            }
             }
         }
 
