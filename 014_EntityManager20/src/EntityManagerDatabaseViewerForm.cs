@@ -143,7 +143,7 @@ namespace EntityManager20
             foreach(DataGridViewRow row in dataGridViewPayItems.Rows)
             {
                 // The first row that matches wins, and the comparison ignores case on both sides.
-                if(row.Cells["itemDescriptionDataGridViewTextBoxColumn1"].Value.ToString().ToUpper() == selectedNode.FullPath.ToUpper() )
+                if(Convert.ToString(row.Cells["itemDescriptionDataGridViewTextBoxColumn1"].Value).ToUpper() == selectedNode.FullPath.ToUpper() )
                 {
                     selectedIndex = row.Index;
                     break;
