@@ -97,11 +97,11 @@ namespace EntityManager20
                 LayerTable? acLyrTbl;
                 acLyrTbl = Tx.GetObject(acCurDb.LayerTableId, OpenMode.ForRead) as LayerTable;
 
-                // Reporting does not stop the loop, so a missing layer name still reaches the
-                // Layer setter.
+                // A missing layer name is reported and no entity is changed.
                 if (!acLyrTbl.Has(layerName))
                 {
                     acDocEd.WriteMessage("\nLayer Not Found: " + layerName);
+                    return;
                 }
 
                 foreach (ObjectId objectId in objectIds)
