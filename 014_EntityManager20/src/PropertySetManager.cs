@@ -143,9 +143,10 @@ namespace EntityManager20
                             // If there is an existing value, append the new value to the end
                             if (existingValue != null)
                             {
-                                // Contains is a substring test, so a new value that is part of an
-                                // existing one (for example "12" inside "123") is not appended.
-                                if (!existingValue.Contains(value))
+                                // The new value is looked for as whole comma separated entries, so a
+                                // value that is only part of an entry (for example "12" in "123") is
+                                // appended; an empty value adds nothing.
+                                if (!string.IsNullOrEmpty(value) && !("," + existingValue + ",").Contains("," + value + ","))
                                 {
                                     value = existingValue + "," + value;
                                 }
@@ -245,36 +246,36 @@ namespace EntityManager20
                 nameValueCollection.Add("Item Name", itemXmlData.ItemName);
                 nameValueCollection.Add("PayItem Id", itemXmlData.PayItemId);
 
-                // Each field is added only if its current joined text does not already contain the
-                // value; this is a substring check.
-                if (nameValueCollection.Get("Compute Method") == null || !nameValueCollection.Get("Compute Method").Contains(itemXmlData.ComputeMethod))
+                // Each field is added when it has no value yet, or when the value is not empty and
+                // its current values do not already include it; each value is compared whole.
+                if (nameValueCollection.Get("Compute Method") == null || (!string.IsNullOrEmpty(itemXmlData.ComputeMethod) && !nameValueCollection.GetValues("Compute Method").Contains(itemXmlData.ComputeMethod)))
                 {
                     nameValueCollection.Add("Compute Method", itemXmlData.ComputeMethod);
                 }
 
-                if (nameValueCollection.Get("Unit Of Measure") == null || !nameValueCollection.Get("Unit Of Measure").Contains(itemXmlData.UnitOfMeasure))
+                if (nameValueCollection.Get("Unit Of Measure") == null || (!string.IsNullOrEmpty(itemXmlData.UnitOfMeasure) && !nameValueCollection.GetValues("Unit Of Measure").Contains(itemXmlData.UnitOfMeasure)))
                 {
                     nameValueCollection.Add("Unit Of Measure", itemXmlData.UnitOfMeasure);
                 }
 
-                if (nameValueCollection.Get("Block") == null || !nameValueCollection.Get("Block").Contains(itemXmlData.Block))
+                if (nameValueCollection.Get("Block") == null || (!string.IsNullOrEmpty(itemXmlData.Block) && !nameValueCollection.GetValues("Block").Contains(itemXmlData.Block)))
                 {
                     nameValueCollection.Add("Block", itemXmlData.Block);
                 }
 
-                if (nameValueCollection.Get("Layer") == null || !nameValueCollection.Get("Layer").Contains(itemXmlData.Layer))
+                if (nameValueCollection.Get("Layer") == null || (!string.IsNullOrEmpty(itemXmlData.Layer) && !nameValueCollection.GetValues("Layer").Contains(itemXmlData.Layer)))
                 {
                     nameValueCollection.Add("Layer", itemXmlData.Layer);
                 }
 
-                if (nameValueCollection.Get("Alignment Name") == null || !nameValueCollection.Get("Alignment Name").Contains(alignmentName))
+                if (nameValueCollection.Get("Alignment Name") == null || !nameValueCollection.GetValues("Alignment Name").Contains(alignmentName))
                 {
                     nameValueCollection.Add("Alignment Name", alignmentName);
                 }
 
                 foreach (var x in itemXmlData.Adhocs)
                 {
-                    if (nameValueCollection.Get("Adhoc") == null || !nameValueCollection.Get("Adhoc").Contains(x.Adhoc))
+                    if (nameValueCollection.Get("Adhoc") == null || (!string.IsNullOrEmpty(x.Adhoc) && !nameValueCollection.GetValues("Adhoc").Contains(x.Adhoc)))
                     {
                         nameValueCollection.Add("Adhoc", x.Adhoc);
                     }
