@@ -144,9 +144,10 @@ namespace AlvoLio
                 {
                     if (pipeLowest == null)
                         pipeLowest = pipe;
-                    else if (GetPipeTop(pipe, pipe.StartPoint.Z) < GetPipeTop(pipeLowest, pipeLowest.StartPoint.Z))
+                    else if (GetPipeTop(pipe, Math.Min(pipe.StartPoint.Z, pipe.EndPoint.Z)) < GetPipeTop(pipeLowest, Math.Min(pipeLowest.StartPoint.Z, pipeLowest.EndPoint.Z)))
                         pipeLowest = pipe;
-                    else if (GetPipeTop(pipe, pipe.EndPoint.Z) < GetPipeTop(pipeLowest, pipeLowest.EndPoint.Z))
+                    else if (GetPipeTop(pipe, Math.Min(pipe.StartPoint.Z, pipe.EndPoint.Z)) == GetPipeTop(pipeLowest, Math.Min(pipeLowest.StartPoint.Z, pipeLowest.EndPoint.Z))
+                        && GetPipeTop(pipe, Math.Max(pipe.StartPoint.Z, pipe.EndPoint.Z)) < GetPipeTop(pipeLowest, Math.Max(pipeLowest.StartPoint.Z, pipeLowest.EndPoint.Z)))
                         pipeLowest = pipe;
                 }
             }
@@ -170,9 +171,10 @@ namespace AlvoLio
                 {
                     if (pipeHighest == null)
                         pipeHighest = pipe;
-                    else if (GetPipeTop(pipe, pipe.StartPoint.Z) > GetPipeTop(pipeHighest, pipeHighest.StartPoint.Z))
+                    else if (GetPipeTop(pipe, Math.Max(pipe.StartPoint.Z, pipe.EndPoint.Z)) > GetPipeTop(pipeHighest, Math.Max(pipeHighest.StartPoint.Z, pipeHighest.EndPoint.Z)))
                         pipeHighest = pipe;
-                    else if (GetPipeTop(pipe, pipe.EndPoint.Z) > GetPipeTop(pipeHighest, pipeHighest.EndPoint.Z))
+                    else if (GetPipeTop(pipe, Math.Max(pipe.StartPoint.Z, pipe.EndPoint.Z)) == GetPipeTop(pipeHighest, Math.Max(pipeHighest.StartPoint.Z, pipeHighest.EndPoint.Z))
+                        && GetPipeTop(pipe, Math.Min(pipe.StartPoint.Z, pipe.EndPoint.Z)) > GetPipeTop(pipeHighest, Math.Min(pipeHighest.StartPoint.Z, pipeHighest.EndPoint.Z)))
                         pipeHighest = pipe;
                 }
             }
