@@ -33,7 +33,7 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
             {
                 // Throws if the drawing has no parts list named "Full Catalog".
                 ObjectId FCatId = doc.Styles.PartsListSet["Full Catalog"];
-                PartsList oPartsList = TR.GetObject(FCatId, OpenMode.ForRead) as PartsList;
+                PartsList oPartsList = TR.GetObject(FCatId, OpenMode.ForWrite) as PartsList;
                 //Get all of the Structure Part Family List
                 ObjectIdCollection idCollection = oPartsList.GetPartFamilyIdsByDomain(DomainType.Structure);
                 ObjectIdCollection idDelCollection = new ObjectIdCollection();
@@ -213,9 +213,13 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
             Editor ed = AC.DocumentManager.MdiActiveDocument.Editor;
 
             PromptEntityResult prInputEntity = ed.GetEntity("\nSelect first network part:");
+            if (prInputEntity.Status != PromptStatus.OK)
+                return;
             using (Transaction TR = ed.Document.Database.TransactionManager.StartTransaction())
             {
                 Structure oStructure = TR.GetObject(prInputEntity.ObjectId, OpenMode.ForRead) as Structure;
+                if (oStructure == null)
+                    return;
                 DBText text = new DBText();
                 text.TextString = oStructure.Description;
 
@@ -281,18 +285,24 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
             Editor ed = AC.DocumentManager.MdiActiveDocument.Editor;
 
             PromptEntityResult prInputEntity1 = ed.GetEntity("\nSelect first network part:");
+            if (prInputEntity1.Status != PromptStatus.OK)
+                return;
             PromptEntityResult prInputEntity2 = ed.GetEntity("\nSelect second network part:");
+            if (prInputEntity2.Status != PromptStatus.OK)
+                return;
             Transaction TR = ed.Document.Database.TransactionManager.StartTransaction();
             using (TR)
             {
                 Part Part1 = TR.GetObject(prInputEntity1.ObjectId, OpenMode.ForRead) as Part;
                 Part Part2 = TR.GetObject(prInputEntity2.ObjectId, OpenMode.ForRead) as Part;
+                if (Part1 == null || Part2 == null)
+                    return;
 
                 IDictionary<string, string> PartVals1 = new Dictionary<string, string>();
                 IDictionary<string, string> PartVals2 = new Dictionary<string, string>();
                 foreach ( PartDataField field in Part1.PartData.GetAllDataFields())
                 {
-                    string fieldVal = field.Value.ToString();
+                    string fieldVal = field.Value == null ? null : field.Value.ToString();
 
                     if (fieldVal != null)
                     {
@@ -308,7 +318,7 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
 
                 foreach (PartDataField field in Part2.PartData.GetAllDataFields())
                 {
-                    string fieldVal = field.Value.ToString();
+                    string fieldVal = field.Value == null ? null : field.Value.ToString();
 
                     // Fields found only on the first part are not reported, because only the
                     // second part's fields are walked.
