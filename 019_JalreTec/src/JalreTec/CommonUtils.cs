@@ -44,14 +44,14 @@ namespace JalreTec
                     }
                     else
                     {
-                        // A candidate wins if its top is higher at the start point, or failing
-                        // that at the end point. Each end is compared only with the same end of
-                        // the current best, so this is not a single maximum over both ends.
-                        if (Utilities.FuzzyGreaterThan(GetPipeTop(pipe, pipe.StartPoint.Z), GetPipeTop(highestPipe, highestPipe.StartPoint.Z)))
+                        // A candidate wins if its top at the start point, or failing that at the
+                        // end point, is higher than the higher end top of the current best, so
+                        // this is a single maximum over both ends.
+                        if (Utilities.FuzzyGreaterThan(GetPipeTop(pipe, pipe.StartPoint.Z), System.Math.Max(GetPipeTop(highestPipe, highestPipe.StartPoint.Z), GetPipeTop(highestPipe, highestPipe.EndPoint.Z))))
                         {
                             highestPipe = pipe;
                         }
-                        else if (Utilities.FuzzyGreaterThan(GetPipeTop(pipe, pipe.EndPoint.Z), GetPipeTop(highestPipe, highestPipe.EndPoint.Z)))
+                        else if (Utilities.FuzzyGreaterThan(GetPipeTop(pipe, pipe.EndPoint.Z), System.Math.Max(GetPipeTop(highestPipe, highestPipe.StartPoint.Z), GetPipeTop(highestPipe, highestPipe.EndPoint.Z))))
                         {
                             highestPipe = pipe;
                         }
@@ -89,13 +89,13 @@ namespace JalreTec
                     }
                     else
                     {
-                        // Same end-by-end test as GetHighestPipe: start bottoms first, then end
-                        // bottoms.
-                        if (Utilities.FuzzyLessThan(GetPipeBottom(pipe, pipe.StartPoint.Z), GetPipeBottom(lowestPipe, lowestPipe.StartPoint.Z)))
+                        // Same test as GetHighestPipe: start bottom first, then end bottom, each
+                        // against the lower end bottom of the current best.
+                        if (Utilities.FuzzyLessThan(GetPipeBottom(pipe, pipe.StartPoint.Z), System.Math.Min(GetPipeBottom(lowestPipe, lowestPipe.StartPoint.Z), GetPipeBottom(lowestPipe, lowestPipe.EndPoint.Z))))
                         {
                             lowestPipe = pipe;
                         }
-                        else if (Utilities.FuzzyLessThan(GetPipeBottom(pipe, pipe.EndPoint.Z), GetPipeBottom(lowestPipe, lowestPipe.EndPoint.Z)))
+                        else if (Utilities.FuzzyLessThan(GetPipeBottom(pipe, pipe.EndPoint.Z), System.Math.Min(GetPipeBottom(lowestPipe, lowestPipe.StartPoint.Z), GetPipeBottom(lowestPipe, lowestPipe.EndPoint.Z))))
                         {
                             lowestPipe = pipe;
                         }
@@ -140,21 +140,21 @@ namespace JalreTec
             RoundingType roundingValue = pipeNetworkSettings.Distance.Rounding.Value;
             SignType signTypeValue = pipeNetworkSettings.Distance.Sign.Value;
 
+            // Converts distance in place; the sign checks below test the converted value.
+            string unitsStr = UnitsString(ref distance, pipeNetworkSettings.Distance.Unit.Value);
+
             // Test for rounding
             if (roundingValue == RoundingType.RoundFromZero)
             {
-                // Rounding is applied to the value in feet, before unit conversion, so the
-                // precision counts digits of feet.
+                // Rounding is applied to the converted value, so the precision counts digits
+                // of the display unit.
                 distance = System.Math.Round(distance, precisionValue);
             }
             else if (roundingValue == RoundingType.TruncateTowardZero)
             {
-                // Truncation drops every decimal regardless of the precision setting.
-                distance = System.Math.Truncate(distance);
+                // Truncation drops the decimals beyond the precision setting.
+                distance = (double)(System.Math.Truncate((decimal)distance * (decimal)System.Math.Pow(10, precisionValue)) / (decimal)System.Math.Pow(10, precisionValue));
             }
-
-            // Converts distance in place; the sign checks below test the converted value.
-            string unitsStr = UnitsString(ref distance, pipeNetworkSettings.Distance.Unit.Value);
 
             returnValue = distance.ToString("F" + precisionValue.ToString()) + unitsStr;
 
