@@ -34,6 +34,11 @@ namespace JalreTec
                 return;
             using (C3DStructure structure = Utilities.CreateWritableEntity(networkState.CurrentStructureId) as C3DStructure)
             {
+                if (!IsStructureValid(structure))
+                {
+                    return;
+                }
+
                 var flows = ValidateBottomOfSlab(structure, networkState);
                 foreach (var flow in flows)
                 {
@@ -98,8 +103,10 @@ namespace JalreTec
                     return;
                 }
 
-                ValidateBottomOfSlab(structure, networkState);
-                ValidateTopOfFloor(structure, networkState);
+                foreach (var flow in ValidateBottomOfSlab(structure, networkState))
+                    flow.Pipe.Dispose();
+                foreach (var flow in ValidateTopOfFloor(structure, networkState))
+                    flow.Pipe.Dispose();
             }
         }
 
@@ -169,7 +176,7 @@ namespace JalreTec
 
             // The merged thickness is used only when its field is a fixed value; if that leaves
             // zero, FloorThickness is used instead.
-            if (!(mergedSlabThicknessField.IsFromList || mergedSlabThicknessField.IsFromRange))
+            if (mergedSlabThicknessField != null && !(mergedSlabThicknessField.IsFromList || mergedSlabThicknessField.IsFromRange))
                 slabThickness = (double)mergedSlabThicknessField.Value;
             if (slabThickness == 0.0)
                 slabThickness = structure.FloorThickness;
@@ -177,7 +184,7 @@ namespace JalreTec
             var z = 0.0;
             // Example: rim 110.0, rim-to-sump 10.0, slab field 6, thickness 8: 110 - 10 + 0.5 -
             // 0.667 = 99.833.
-            z = structure.Location.Z - structure.RimToSumpHeight + (double)sumpDepthField.Value / 12.0 - (slabThickness / 12.0);
+            z = structure.Location.Z - structure.RimToSumpHeight + (sumpDepthField != null ? (double)sumpDepthField.Value : 0.0) / 12.0 - (slabThickness / 12.0);
             return z;
         }
 
