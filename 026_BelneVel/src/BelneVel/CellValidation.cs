@@ -71,7 +71,7 @@ namespace BelneVel
 
                     try
                     {
-                        using (acDocLib.LockDocument())
+                        using (acDocLib?.LockDocument())
                         {
                             guideDatabase.ReadDwgFile(Properties.Settings.Default.userCustomGuide, FileOpenMode.OpenForReadAndReadShare, true, null);
                             // The guide file is added first, so a class that uses the guide sign
@@ -141,7 +141,7 @@ namespace BelneVel
 
                             try
                             {
-                                using (acDocLib.LockDocument())
+                                using (acDocLib?.LockDocument())
                                 {
                                     blockDatabase.ReadDwgFile(libraryPath, FileOpenMode.OpenForReadAndReadShare, true, null);
                                     Databases.Add(blockDatabase);
@@ -259,7 +259,7 @@ namespace BelneVel
 
                     try
                     {
-                        using (acDocLib.LockDocument())
+                        using (acDocLib?.LockDocument())
                         {
                             blockDatabase.ReadDwgFile(Properties.Settings.Default.userPostBlockLib, FileOpenMode.OpenForReadAndReadShare, true, null);
                             Databases.Add(blockDatabase);
