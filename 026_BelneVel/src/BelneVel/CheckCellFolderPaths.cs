@@ -171,11 +171,11 @@ namespace BelneVel
             try
             {
                 Database tmpDb = new Database(false, false);
-                // Locking the document that GetDocument returns for the temporary database is
-                // required before ReadDwgFile is called.
+                // The document that GetDocument returns for the temporary database is locked when
+                // there is one; a side database has none, so no lock is taken then.
                 Autodesk.AutoCAD.ApplicationServices.Document isolatedDocument = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.GetDocument(tmpDb);
 
-                using (isolatedDocument.LockDocument())
+                using (isolatedDocument != null ? isolatedDocument.LockDocument() : null)
                 {
                     Autodesk.AutoCAD.DatabaseServices.TransactionManager tm = tmpDb.TransactionManager;
 
