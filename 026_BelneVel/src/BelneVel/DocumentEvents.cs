@@ -129,6 +129,7 @@ namespace BelneVel
                     }
 					// Remove the document from documents list
 					docs.Remove(e.Document.Name);
+					if (e.Document.Name == lastDoc) lastDoc = String.Empty;
 				}
 			}
 			catch (Exception ex)
