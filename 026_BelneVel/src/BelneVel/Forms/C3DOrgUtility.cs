@@ -24,17 +24,20 @@ namespace BelneVel.Forms
                 return peltelinOrg;
             }
             // The unversioned registry key is checked before the versioned one, the reverse of the
-            // environment order, and a present key returns its value even if that value is missing
-            // or not a string.
+            // environment order, and a key whose value is missing or not a string is passed over.
             RegistryKey registryKey = Registry.LocalMachine.OpenSubKey("Software\\PELTELIN\\PELTELIN_CONNECT");
             if (registryKey != null)
             {
-                return registryKey.GetValue("PELTELIN_ORGANIZATION") as string;
+                peltelinOrg = registryKey.GetValue("PELTELIN_ORGANIZATION") as string;
+                if (!string.IsNullOrEmpty(peltelinOrg))
+                {
+                    return peltelinOrg;
+                }
             }
             registryKey = Registry.LocalMachine.OpenSubKey("Software\\PELTELIN\\PELTELIN_CONNECT_10.10");
             if (registryKey != null)
             {
-                return registryKey.GetValue("PELTELIN_ORGANIZATION") as string;
+                return registryKey.GetValue("PELTELIN_ORGANIZATION") as string ?? string.Empty;
             }
             return string.Empty;
         }
