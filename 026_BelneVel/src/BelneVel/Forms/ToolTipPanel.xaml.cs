@@ -21,7 +21,7 @@ namespace BelneVel.Forms
 
                 // Clearing first leaves a single theme dictionary instead of stacking both.
                 Resources.MergedDictionaries.Clear();
-                Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary() { Source = new System.Uri("pack://application:,,/BelneVel;component/Forms/" + sTheme, System.UriKind.Absolute) });
+                Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary() { Source = new System.Uri("pack://application:,,,/BelneVel;component/Forms/" + sTheme, System.UriKind.Absolute) });
             }
             catch (Exception ex)
             {
