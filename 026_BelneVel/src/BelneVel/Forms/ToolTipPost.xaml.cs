@@ -26,7 +26,7 @@ namespace BelneVel.Forms
                 // The pack URI must match the assembly name BelneVel and the Forms folder, or
                 // loading throws and the tooltip keeps default styles.
                 Resources.MergedDictionaries.Clear();
-                Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary() { Source = new System.Uri("pack://application:,,/BelneVel;component/Forms/" + sTheme, System.UriKind.Absolute) });
+                Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary() { Source = new System.Uri("pack://application:,,,/BelneVel;component/Forms/" + sTheme, System.UriKind.Absolute) });
             }
             catch (Exception ex)
             {
