@@ -996,14 +996,13 @@ namespace BelneVel.Forms
                     // Defaults are forced in while panels are being confirmed, or when the
                     // filtered definitions offer no mounting for this installation. The default is
                     // inserted if missing so that SelectedItem can be set to it.
-                    if (!IsAssemblyConfirmed || cbMounting.Items.Count == 0)
+                    if ((!IsAssemblyConfirmed || cbMounting.Items.Count == 0) && PeltelinSigns.CurAssembly.Panels.Count > 0)
                     {
                         
                         List<PostDefaults> PostDefaultsConfig = PeltelinSignsXmlPosts.GetPostDefaults;
-                        // This match uses exact equality on state. The other default lookups use a
-                        // case-insensitive Contains on the first panel's state, so a state that
-                        // differs only in case finds a default in those lookups but not here.
-                        string mounting = PostDefaultsConfig.FirstOrDefault(x => x.state == PeltelinSigns.CurAssembly.Panels[0].State).mounting;
+                        // Like the other default lookups, this match uses a case-insensitive
+                        // Contains on the first panel's state.
+                        string mounting = PostDefaultsConfig.FirstOrDefault(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).mounting;
                         if (!cbMounting.Items.Contains(mounting))
                             cbMounting.Items.Add(mounting);
                         cbMounting.SelectedItem = mounting;
@@ -1275,7 +1274,7 @@ namespace BelneVel.Forms
                 button.ClearValue(System.Windows.Controls.Control.BorderBrushProperty);
                 // Whether the removed slot is the one being edited has to be read before the panel
                 // is removed.
-                bool flag = tbLocation.Text == PeltelinSigns.CurPanel.Location;
+                bool flag = button.Content.ToString() == PeltelinSigns.CurPanel.Location;
                 string location = button.Content.ToString();
                 if (PeltelinSigns.CurAssembly.Panels.Any(a => a.Location == location))
                     PeltelinSigns.CurAssembly.Panels.Remove(PeltelinSigns.CurAssembly.Panels.First(a => a.Location == location));
@@ -1842,7 +1841,7 @@ namespace BelneVel.Forms
                     // The flag is left over from the last post cascade and was not computed for
                     // this assembly. In this branch the combo lists keep their current items, and
                     // missing default values are appended instead of the lists being rebuilt.
-                    if (usingDefaultPostSettings)
+                    if (usingDefaultPostSettings && PeltelinSigns.CurAssembly.Panels.Count > 0)
                     {
                         List<PostDefaults> PostDefaultsConfig = PeltelinSignsXmlPosts.GetPostDefaults;
                         // These lookups read Panels[0].State, so this branch needs the selected
@@ -2618,7 +2617,7 @@ namespace BelneVel.Forms
                     }
                    
                     entMessage = selectedEntity.Message;
-                    curve = (Curve)selectedEntity.SelectedObject;
+                    curve = selectedEntity.SelectedObject as Curve;
                     if (curve == (Curve)null)
                     {
                         Active.InfoMessage("Selected entity could not be converted to curve.");
