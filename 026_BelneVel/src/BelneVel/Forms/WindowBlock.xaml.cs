@@ -21,7 +21,7 @@ namespace BelneVel.Forms
 
                 Resources.MergedDictionaries.Clear();
                 // Any failure here is only logged, so the window still opens, unthemed but usable.
-                Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary() { Source = new System.Uri("pack://application:,,/BelneVel;component/Forms/" + sTheme, System.UriKind.Absolute) });
+                Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary() { Source = new System.Uri("pack://application:,,,/BelneVel;component/Forms/" + sTheme, System.UriKind.Absolute) });
             }
             catch (Exception ex)
             {
