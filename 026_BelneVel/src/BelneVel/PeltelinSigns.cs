@@ -2315,7 +2315,7 @@ namespace BelneVel
 						double width = 0;
 
 						foreach (SignPanel panel in RowPanels(row, false))
-							width += 2 * panel.BlockExtents.MaxPoint.X;
+							width += panel.BlockExtents.MaxPoint.X - panel.BlockExtents.MinPoint.X;
 
 						if (maxWidth < width)
 							maxWidth = width;
@@ -2323,7 +2323,7 @@ namespace BelneVel
 						width = 0;
 
 						foreach (SignPanel panel in RowPanels(row, true))
-							width += 2 * panel.BlockExtents.MaxPoint.X;
+							width += panel.BlockExtents.MaxPoint.X - panel.BlockExtents.MinPoint.X;
 
 						if (maxWidth < width)
 							maxWidth = width;
@@ -2630,10 +2630,10 @@ namespace BelneVel
 		{
 			try
 			{
-				using (Transaction trans = Active.Database.TransactionManager.StartOpenCloseTransaction())
+				using (Transaction trans = db.TransactionManager.StartOpenCloseTransaction())
 				{
 					List<string> res = new List<string>();
-					BlockTable table = (BlockTable)trans.GetObject(Active.Database.BlockTableId, OpenMode.ForRead);
+					BlockTable table = (BlockTable)trans.GetObject(db.BlockTableId, OpenMode.ForRead);
 					BlockTableRecord record = (BlockTableRecord)trans.GetObject(table[BlockTableRecord.ModelSpace], OpenMode.ForRead);
 
 					foreach (ObjectId id in record)
