@@ -74,13 +74,15 @@ internal static class Upgrade
 
                 // Xdata is cleared only after the xrecord is written, so it is never lost before
                 // conversion.
-                ClearXData(id);
+                if (PeltelinSigns.GetXrecordValues(id, "Panel") != null)
+                    ClearXData(id);
             }
             else if (xdata_parsed.Length > 11 && xdata_parsed[11].ToLower() == "post")
             {
                 Upgrade2016_2017PostXData(id, xdata_parsed);
 
-                ClearXData(id);
+                if (PeltelinSigns.GetXrecordValues(id, "Post") != null)
+                    ClearXData(id);
             }
 
             // Runs for every block, including those with no sign xdata, since a block can carry
@@ -444,7 +446,7 @@ internal static class Upgrade
             else
                 refl = false;
 
-            reflect = reflect.Substring(2);
+            reflect = reflect.Substring(2).TrimStart('(');
             int height = int.Parse(reflect.Substring(0, reflect.IndexOf(',')));
             reflect = reflect.Substring(reflect.IndexOf(',') + 1);
             int width = int.Parse(reflect.Substring(0, reflect.IndexOf(')')));
