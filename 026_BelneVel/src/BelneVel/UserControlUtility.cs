@@ -20,7 +20,7 @@ public static class UserControlUtility
             window.Resources.MergedDictionaries.Clear();
             window.Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary
             {
-                Source = new Uri($"pack://application:,,/{assemblyName};component/Forms/{theme}", UriKind.Absolute),
+                Source = new Uri($"pack://application:,,,/{assemblyName};component/Forms/{theme}", UriKind.Absolute),
             });
         }
         catch (Exception err)
@@ -41,7 +41,7 @@ public static class UserControlUtility
             userControl.Resources.MergedDictionaries.Clear();
             userControl.Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary
             {
-                Source = new Uri($"pack://application:,,/{assemblyName};component/Forms/{theme}", UriKind.Absolute),      
+                Source = new Uri($"pack://application:,,,/{assemblyName};component/Forms/{theme}", UriKind.Absolute),      
             });
         }
         catch (Exception err)
