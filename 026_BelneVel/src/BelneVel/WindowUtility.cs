@@ -29,7 +29,7 @@ public static class WindowUtility
             window.Resources.MergedDictionaries.Clear();
             window.Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary
             {
-                Source = new Uri($"pack://application:,,/{assemblyName};component/Forms/{theme}", UriKind.Absolute)
+                Source = new Uri($"pack://application:,,,/{assemblyName};component/Forms/{theme}", UriKind.Absolute)
             });
         }
         catch (Exception err)
