@@ -622,9 +622,8 @@ namespace BelneVel
                 // to the group name.
                 AddPostLabelCountXrecord(noteId, groupName);
 
-                // Old labels are erased before the placement prompt, in their own committed
+                // Old labels are erased after a successful placement, in their own committed
                 // transaction.
-                RemoveLabels(labelIds);
 
                 Point3d insertPoint = new Point3d();
                 LabelPlaceJig aJig = new LabelPlaceJig(noteId);
@@ -634,8 +633,10 @@ namespace BelneVel
                 {
                     //escape was pressed
                     if (!string.IsNullOrWhiteSpace(messageJig)) PeltelinSigns.DisplayMessage(messageJig, false);
+                    RemoveLabels(new List<ObjectId> { noteId });
                     return false;
                 }
+                RemoveLabels(labelIds);
                 if (!string.IsNullOrWhiteSpace(groupName) && BelneVel.Properties.Settings.Default.userGroupPanels) 
                     AddLabelToGroup(groupName, noteId);
                 
@@ -712,8 +713,6 @@ namespace BelneVel
                 OverrideText(csb, labelObjId);
                 AddLabelXrecord(labelObjId, signId, isXref, xrefId);
 
-                RemoveLabels(labelIds);
-
                 Point3d insertPoint = new Point3d();
                 LabelPlaceJig aJig = new LabelPlaceJig(labelObjId);
                 string messageJig = aJig.Run(ref insertPoint);
@@ -722,8 +721,10 @@ namespace BelneVel
                 {
                     //escape was pressed
                     if (!string.IsNullOrWhiteSpace(messageJig)) PeltelinSigns.DisplayMessage(messageJig, false);
+                    RemoveLabels(new List<ObjectId> { labelObjId });
                     return false;
                 }
+                RemoveLabels(labelIds);
                 // Labels for xref signs are never added to a group.
                 if (!string.IsNullOrWhiteSpace(groupName) && !isXref && BelneVel.Properties.Settings.Default.userGroupPanels)
                     AddLabelToGroup(groupName, labelObjId);
