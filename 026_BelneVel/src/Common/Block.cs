@@ -351,7 +351,7 @@ namespace Common
                 if (TryAddRegAppTableRecord(BlockUtility.AECPayItemFormula))
                 {
                     rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, BlockUtility.AECPayItemFormula));
-                    rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "1"));
+                    rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)1));
                     rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, this.payitem.attributes.Id));
                 }
 
@@ -359,7 +359,7 @@ namespace Common
                 if (TryAddRegAppTableRecord(BlockUtility.AECPayItemData))
                 {
                     rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, BlockUtility.AECPayItemData));
-                    rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "2"));
+                    rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)2));
                     rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, this.payitem.attributes.Id));
                 }
 
