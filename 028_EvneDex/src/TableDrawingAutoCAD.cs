@@ -182,7 +182,8 @@ namespace EvneDex
             using (Transaction myT = db.TransactionManager.StartTransaction())
             {
                 //Open the viewport defined in the current layout
-                Viewport aVp = myT.GetObject(l.GetViewports()[1], OpenMode.ForWrite, false) as Viewport;
+                Autodesk.AutoCAD.DatabaseServices.Layout openLayout = (Autodesk.AutoCAD.DatabaseServices.Layout)myT.GetObject(l.ObjectId, OpenMode.ForRead);
+                Viewport aVp = myT.GetObject(openLayout.GetViewports()[1], OpenMode.ForWrite, false) as Viewport;
 
                 //Turn on the viewport
                 aVp.On = true;
@@ -298,11 +299,13 @@ namespace EvneDex
             AcSmSubset acSubSet = null;
             AcSmSheet acsSheet = null;
             AcSmAcDbLayoutReference acLayRef = null;
+            bool locked = false;
             try
             {
                 // The sheet set database must be locked before components are imported or
                 // inserted.
                 ssm.db.LockDb(db);
+                locked = true;
 
                 acSubSet = ((AutoCADSettings)(this.TableSettings)).SelectedSubset;
                 acLayRef = new AcSmAcDbLayoutReference();
@@ -321,11 +324,13 @@ namespace EvneDex
                 // insert the sheet into the subset
                 acSubSet.InsertComponent(acsSheet, null);
 
-                // Unlock runs only on success; if an earlier call throws, the catch below swallows
-                // it and the unlock is skipped.
-                ssm.db.UnlockDb(db, true);
+                // Unlock runs in the finally block, whether or not an earlier call throws.
             }
             catch { }
+            finally
+            {
+                if (locked) ssm.db.UnlockDb(db, true);
+            }
 
             
             //Refresh the editor
