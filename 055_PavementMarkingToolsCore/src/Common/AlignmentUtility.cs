@@ -105,9 +105,11 @@ namespace Common
             double b;
 
             // Parse results are ignored; a part that fails to parse counts as 0, and parsing
-            // follows the current culture.
-            double.TryParse(l[0], out a);
-            double.TryParse(l[1], out b);
+            // uses the invariant culture, as ParseStation does.
+            double.TryParse(l[0], System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands,
+                System.Globalization.CultureInfo.InvariantCulture, out a);
+            double.TryParse(l[1], System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands,
+                System.Globalization.CultureInfo.InvariantCulture, out b);
 
             return (a * 100.0) + b;
         }
