@@ -265,7 +265,7 @@ namespace Common
                     {
                         BlockTable acBlkTbl = (BlockTable)acTrans.GetObject(Active.Database.BlockTableId, OpenMode.ForWrite);
 
-                        using (BlockTableRecord acBlkTblRec = (BlockTableRecord)acTrans.GetObject(acBlkTbl[BlockTableRecord.ModelSpace], OpenMode.ForWrite))
+                        using (BlockTableRecord acBlkTblRec = (BlockTableRecord)acTrans.GetObject(acBlkTbl[BlockTableRecord.ModelSpace], OpenMode.ForRead))
                         {
                             // Returning here ends the transaction without a commit, so nothing is
                             // added.
