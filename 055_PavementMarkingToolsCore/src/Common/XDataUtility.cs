@@ -701,7 +701,8 @@ namespace Common
                 customScale.DrawingUnits = Active.Database.Cannoscale.DrawingUnits;
                 customScale.Name = Active.Database.Cannoscale.Name;
                 customScale.PaperUnits = Active.Database.Cannoscale.PaperUnits;
-                occ.AddContext(customScale);
+                if (!occ.HasContext(customScale.Name))
+                    occ.AddContext(customScale);
 
                 List<ObjectId> removeIds = new List<ObjectId>();
                 // Ids are collected before any erase so the collection is not changed while it is
@@ -770,6 +771,7 @@ namespace Common
                 using Transaction transaction = Active.Database.TransactionManager.StartOpenCloseTransaction();
 
                 Extents3d space = new Extents3d();
+                bool hasExtents = false;
 
                 foreach (ObjectId id in ids)
                 {
@@ -778,7 +780,13 @@ namespace Common
                     // Blocks without bounds are skipped, since GeometricExtents would throw for
                     // them.
                     if (ent.Bounds != null)
-                        space.AddExtents(ent.GeometricExtents);
+                    {
+                        if (hasExtents)
+                            space.AddExtents(ent.GeometricExtents);
+                        else
+                            space = ent.GeometricExtents;
+                        hasExtents = true;
+                    }
                 }
 
                 // An inverted box means no extents were taken from any block, so the origin is
