@@ -263,7 +263,7 @@ namespace PavementMarkingToolsCore
                 dirlist.Add(dirs[i]);
             }
 
-            dirlist.Sort();
+            dirlist.Sort(CompareVersionFolders);
 
             // One folder means only the current version's folder just created, so there is nothing
             // to copy.
@@ -274,6 +274,17 @@ namespace PavementMarkingToolsCore
 
             var seconditem = dirlist[dirlist.Count - 2];
             File.Copy(seconditem + "\\" + productname + ".config", NewDirectory() + "\\" + productname + ".config");
+        }
+        private static int CompareVersionFolders(string x, string y)
+        {
+            Version vx, vy;
+            bool px = Version.TryParse(Path.GetFileName(x), out vx);
+            bool py = Version.TryParse(Path.GetFileName(y), out vy);
+            if (px && py)
+                return vx.CompareTo(vy);
+            if (px != py)
+                return px ? 1 : -1;
+            return string.Compare(x, y);
         }
         #endregion
 
