@@ -587,7 +587,8 @@ namespace PavementMarkingToolsCore
 			if (curveEntity1 == null) return;
 
 			// Use the extracted method to read the point
-			startpoint = Drawing.CurveUtility.ReadPointFromCurve(curveEntity1, out var p) ? p : new Autodesk.AutoCAD.Geometry.Point3d(0, 0, 0);
+			if (!Drawing.CurveUtility.ReadPointFromCurve(curveEntity1, out var p)) return;
+			startpoint = p;
 
 			// Update the settings
 			Properties.Settings.Default.userDivergeStartPoint = Drawing.CurveUtility.FormatCurvePoint(startpoint);
@@ -601,7 +602,8 @@ namespace PavementMarkingToolsCore
 			if (curveEntity1 == null) return;
 
 			// Use the extracted method to read the point
-			endpoint = Drawing.CurveUtility.ReadPointFromCurve(curveEntity1, out var p) ? p : new Autodesk.AutoCAD.Geometry.Point3d(0, 0, 0);
+			if (!Drawing.CurveUtility.ReadPointFromCurve(curveEntity1, out var p)) return;
+			endpoint = p;
 
 			// Update the settings
 			Properties.Settings.Default.userDivergeEndPoint = Drawing.CurveUtility.FormatCurvePoint(endpoint);
