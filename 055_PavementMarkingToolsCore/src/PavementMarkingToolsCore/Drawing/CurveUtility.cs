@@ -101,6 +101,7 @@ public static class CurveUtility
 					if (curve.GetType().ToString().ToLower().Contains(".alignment"))
 					{
 						Active.InfoMessage("Selected entity is an alignment, use the alignment controls to select an alignment.");
+						curve = null;
 						return;
 					}
 					curve.Highlight();
