@@ -119,7 +119,7 @@ public static class DivergeStripes
 
             // The station advances at both loop exits, the skip branch and the end of the body, so
             // each path must keep its own increment for the loop to end.
-            for (double currentLengh = Properties.Settings.Default.userDivergeSpacing; currentLengh < pline.Length;)
+            for (double currentLengh = Properties.Settings.Default.userDivergeSpacing; Properties.Settings.Default.userDivergeSpacing > Tolerance.Global.EqualPoint && currentLengh < pline.Length;)
             {
                 Point3d pointOnCenterLine = pline.GetPointAtDist(currentLengh);
                 double deg = 0.7853981633974483; // 45 deg
