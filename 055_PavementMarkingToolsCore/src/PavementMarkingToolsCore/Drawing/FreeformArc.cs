@@ -220,6 +220,7 @@ namespace PavementMarkingToolsCore.Drawing
 
             if (!TryApplyThreePointArc(_startPoint, _pointOnArc, _endPoint))
             {
+                _stage = ArcInputStage.EndPoint;
                 return false;
             }
 
@@ -363,7 +364,7 @@ namespace PavementMarkingToolsCore.Drawing
                         {
                             var res = Active.Editor.Drag(jig);
                             // Each Drag call gathers one point or keyword. The loop continues
-                            // until Enter, cancel or a failed arc.
+                            // until Enter or cancel.
                             switch (res.Status)
                             {
                                 case Autodesk.AutoCAD.EditorInput.PromptStatus.Keyword:
@@ -378,9 +379,9 @@ namespace PavementMarkingToolsCore.Drawing
                                         if (!jig.CompleteArc())
                                         {
                                             Active.Editor.WriteMessage("\nUnable to create an arc. The three points must be distinct and non-collinear.");
-                                            // Returning without Commit disposes the transaction,
-                                            // so nothing from this command is kept.
-                                            return;
+                                            // The jig is back at the endpoint stage, so the
+                                            // user is asked for the endpoint again.
+                                            continue;
                                         }
                                     }
                                     continue;
