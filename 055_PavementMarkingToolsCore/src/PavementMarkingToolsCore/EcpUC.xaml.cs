@@ -201,12 +201,11 @@ namespace PavementMarkingToolsCore
 
                     var centerPointNew = centerPoint;
 
-                    var arc = new Arc(centerPointNew, newRadius, arcStartAngle, arcEndAngle);
+                    var arc = new Arc(centerPointNew, norm, newRadius, arcStartAngle, arcEndAngle);
 
-                    // The arc is built in the XY plane and then rotated to the picked arc's
-                    // normal. For an arc already in plan (normal = Z), the angle is 0 and the
+                    // The arc is built directly in the plane of the picked arc's normal, so the
                     // transform is the identity.
-                    var transform = Matrix3d.Rotation(norm.GetAngleTo(Vector3d.ZAxis), norm, centerPointNew);
+                    var transform = Matrix3d.Identity;
                     arc.TransformBy(transform);
                     ms.AppendEntity(arc);
                     transaction.AddNewlyCreatedDBObject(arc, true);
@@ -375,8 +374,8 @@ namespace PavementMarkingToolsCore
 
             var pm = (PavementMarking)EndCapPaintComboBox.SelectedItem;
 
-            var payItem = pm.PavementPayItem;
-            if (!string.IsNullOrEmpty(EndCapPaintComboBox.Text))
+            var payItem = pm?.PavementPayItem;
+            if (payItem != null && !string.IsNullOrEmpty(EndCapPaintComboBox.Text))
             {
                 // Group code 1000 stores a string. The "PayItem" key must match the one read back
                 // in EndCapMatch_Click.
