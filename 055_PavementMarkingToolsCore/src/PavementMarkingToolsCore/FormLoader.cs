@@ -65,6 +65,12 @@ namespace PavementMarkingToolsCore
             // and its own remembered layout.
             var paletteName = $"PELTELIN Pavement Marking - {versionName}";
             var paletteId = CreateDeterministicGuid(PaletteGuidNamespace, paletteName);
+            if (paletteset is not null)
+            {
+                paletteset.Visible = false;
+                paletteset.Dispose();
+                paletteset = null;
+            }
             paletteset = new PaletteSet(paletteName, paletteId)
             {
                 MinimumSize = new System.Drawing.Size(450, 800),
