@@ -39,7 +39,8 @@ namespace PavementMarkingToolsCore
             PromptPointResult ppr2 = ed.GetPoint(new PromptPointOptions("\nSelect second point: ") { BasePoint = ppr1.Value, UseBasePoint = true });
             if (ppr2.Status != PromptStatus.OK) return;
 
-            DrawBikeLane(ppr1.Value, ppr2.Value);
+            Matrix3d ucs = ed.CurrentUserCoordinateSystem;
+            DrawBikeLane(ppr1.Value.TransformBy(ucs), ppr2.Value.TransformBy(ucs));
         }
 
         private void DrawBikeLane(Point3d firstPoint, Point3d secondPoint)
