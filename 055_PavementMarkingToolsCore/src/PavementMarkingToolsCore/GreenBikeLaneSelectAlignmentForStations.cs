@@ -72,15 +72,15 @@ namespace PavementMarkingToolsCore
                 return;
             }
 
-            // The raw input is parsed here, not the normalized text, because normalizing drops
-            // fractional stations in the plain-number form.
-            if (!TryParseStationValue(startStationInput, out double startStation) || !IsValidStation(GreenBikeLaneAlignment, startStation))
+            // The raw input is parsed here, not the normalized text, because normalizing rounds
+            // the part after "+" to two decimals.
+            if (!TryParseStationValue(startStationInput, out double startStation) || !IsValidStationById(alignment.ObjectId, startStation))
             {
                 Active.InfoMessage("Start station is not valid for the selected alignment.");
                 return;
             }
 
-            if (!TryParseStationValue(endStationInput, out double endStation) || !IsValidStation(GreenBikeLaneAlignment, endStation))
+            if (!TryParseStationValue(endStationInput, out double endStation) || !IsValidStationById(alignment.ObjectId, endStation))
             {
                 Active.InfoMessage("End station is not valid for the selected alignment.");
                 return;
@@ -335,8 +335,8 @@ namespace PavementMarkingToolsCore
 
 
         /// <summary>
-        /// Normalizes to "whole+NN[.ff]" text. A plain number loses its fraction: "12.7" becomes
-        /// "12+00". The part after "+" is padded to two digits and rounded to 2 decimals: "3+5"
+        /// Normalizes to "whole+NN[.ff]" text. A plain number is split into hundreds: "1234.5" becomes
+        /// "12+34.5". The part after "+" is padded to two digits and rounded to 2 decimals: "3+5"
         /// becomes "3+05". More than one "+" is rejected.
         /// </summary>
         internal static bool TryNormalize(string input, out string normalized)
@@ -363,9 +363,8 @@ namespace PavementMarkingToolsCore
                 }
 
                 // An int cast of a value outside the int range does not throw.
-                int shortWhole = (int)Math.Truncate(shortStation);
-                normalized = $"{shortWhole}+00";
-                return true;
+                int shortWhole = (int)Math.Truncate(shortStation / 100.0);
+                return TryNormalize($"{shortWhole}+{(shortStation - shortWhole * 100.0).ToString(System.Globalization.CultureInfo.InvariantCulture)}", out normalized);
             }
 
             string[] parts = value.Split('+');
@@ -433,6 +432,14 @@ namespace PavementMarkingToolsCore
 
             station = (whole * 100.0) + fraction;
             return true;
+        }
+
+        private static bool IsValidStationById(ObjectId alignmentId, double station)
+        {
+            using (Transaction tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                return IsValidStation(tr.GetObject(alignmentId, OpenMode.ForRead) as Alignment, station);
+            }
         }
 
         /// <summary>
