@@ -115,8 +115,7 @@ namespace PavementMarkingToolsCore
                         Database xRefDWG = btr.GetXrefDatabase(true);
 
                         // Switches the working database to the xref while its objects are read,
-                        // and switches back after its transaction closes; an exception inside
-                        // skips that restore.
+                        // and switches back after its transaction closes or on an exception.
                         HostApplicationServices.WorkingDatabase = xRefDWG;
                         using (Transaction trSel = xRefDWG.TransactionManager.StartTransaction())
                         {
@@ -164,14 +163,15 @@ namespace PavementMarkingToolsCore
                                 }
                             }
 
-                            // A 3D polyline clone is flattened to a 2D polyline at elevation zero
-                            // before it is added to the host drawing.
+                            // A 3D polyline is flattened to a 2D polyline at elevation zero, which
+                            // replaces its clone before it is added to the host drawing.
                             if (oSel is Polyline3d)
                             {
-                                Polyline3d poly3d = (Polyline3d)newCurve;
+                                Polyline3d poly3d = (Polyline3d)oSel;
 
                                 if (poly3d != null)
                                 {
+                                    if (newCurve != null) newCurve.Dispose();
                                     newCurve = CreatePolylineFromPolyline3d(poly3d);
                                 }
                             }
@@ -215,6 +215,7 @@ namespace PavementMarkingToolsCore
                     }
                     catch
                     {
+                        HostApplicationServices.WorkingDatabase = contextDatabase;
                     }
                 }
                 else
@@ -259,8 +260,9 @@ namespace PavementMarkingToolsCore
 
             using (Transaction tr = Active.Database.TransactionManager.StartTransaction())
             {
-                foreach (PolylineVertex3d pnt3d in poly3d)
+                foreach (ObjectId vertexId in poly3d)
                 {
+                    PolylineVertex3d pnt3d = (PolylineVertex3d)vertexId.GetObject(OpenMode.ForRead);
                     pnts.Add(new Point3d(pnt3d.Position.X, pnt3d.Position.Y, 0.0));
                 }
 
