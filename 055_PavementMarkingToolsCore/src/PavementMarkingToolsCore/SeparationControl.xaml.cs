@@ -626,11 +626,11 @@ namespace PavementMarkingToolsCore
             if (btn == null) return;
 
             // Start and end points are both read on the first curve, so nothing happens until it
-            // is chosen. If the read fails, the origin is stored.
+            // is chosen. If the read fails, the current point is kept.
             if (curveEntity1 == null) return;
 
             Point3d selfRef;
-            startpoint = CurveUtility.ReadPointFromCurve(curveEntity1, out selfRef) ? selfRef : new Point3d(0, 0, 0);
+            startpoint = CurveUtility.ReadPointFromCurve(curveEntity1, out selfRef) ? selfRef : startpoint;
             Settings.Default.userSeparationStartPoint = CurveUtility.FormatCurvePoint(startpoint);
 
         }
@@ -644,7 +644,7 @@ namespace PavementMarkingToolsCore
             if (curveEntity1 == null) return;
 
             Point3d selfRef;
-            endpoint = CurveUtility.ReadPointFromCurve(curveEntity1, out selfRef) ? selfRef : new Point3d(0, 0, 0);
+            endpoint = CurveUtility.ReadPointFromCurve(curveEntity1, out selfRef) ? selfRef : endpoint;
 
             Settings.Default.userSeparationEndPoint = CurveUtility.FormatCurvePoint(endpoint);
 
