@@ -266,13 +266,13 @@ public class Block
             if (TryAddRegAppTableRecord(BlockUtility.AECPayItemFormula))
             {
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, BlockUtility.AECPayItemFormula));
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "1"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, 1));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, payitem.attributes.Id));
             }
             if (TryAddRegAppTableRecord(BlockUtility.AECPayItemData))
             {
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, BlockUtility.AECPayItemData));
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "2"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, 2));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, payitem.attributes.Id));
             }
 
@@ -351,7 +351,7 @@ public class Block
                 using (Transaction myT = Active.Database.TransactionManager.StartTransaction())
                 {
                     var bt = (BlockTable)myT.GetObject(Active.Database.BlockTableId, OpenMode.ForWrite); // https://knowledge.autodesk.com/search-result/caas/CloudHelp/cloudhelp/2019/ENU/AutoCAD-DatabaseServices/files/GUID-8C40C4A8-A205-47F8-934B-75BD1D65717E-htm.html
-                    using (var ms = (BlockTableRecord)myT.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite))  // Goal is to put a block in the calling drawing's block table.
+                    using (var ms = (BlockTableRecord)myT.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForRead))  // Goal is to put a block in the calling drawing's block table.
                     {
                         // The definition must already be in this drawing, normally via
                         // CopyBlockToLocal; otherwise nothing is placed.
@@ -474,13 +474,13 @@ public class Block
             payitem.attributes.Design = refreshedPayItem.attributes.Design ?? string.Empty;
         }
 
-        // Existing adhoc entries are replaced by the database ones; an empty or null list becomes
-        // null.
-        if (payitem.attributes.adhoc != null && payitem.attributes.adhoc.Count() > 0)
+        // Missing or empty adhoc entries are filled from the database ones; existing entries are
+        // kept.
+        if ((payitem.attributes.adhoc == null || payitem.attributes.adhoc.Count() == 0) && refreshedPayItem.attributes.adhoc != null)
         {
             payitem.attributes.adhoc = refreshedPayItem.attributes.adhoc;
         }
-        else
+        else if (payitem.attributes.adhoc == null)
         {
             payitem.attributes.adhoc = new Attributes().adhoc;
         }
