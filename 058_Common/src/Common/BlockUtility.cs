@@ -451,7 +451,7 @@ namespace Common
             {
                 blockLibraryFileName = Path.GetFileName(blockLibrary);
             }
-            else
+            else if (blockLibrary != null)
             {
                 blockLibraryFilePath = Path.Combine(Program.GetStateKitBlocksFolder, blockLibrary);
             }
