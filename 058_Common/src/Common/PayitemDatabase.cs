@@ -111,7 +111,7 @@ namespace Common
         {
             // The lookup matches on the pay item's Id and Block together, compared without regard
             // to case; the first category in depth-first order wins.
-            if (payitem == null) return null;
+            if (payitem?.attributes == null) return null;
             else return MasterListOfCategories.FirstOrDefault(category => category.PayItems?.Any(
                        payItem => PayItemMatchesBlock(payItem, payitem.attributes.Id, payitem.attributes.Block)) == true);
         }
