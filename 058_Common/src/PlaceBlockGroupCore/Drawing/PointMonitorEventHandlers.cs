@@ -71,9 +71,13 @@ public class PointMonitorEventHandlers
         {
             PromptPointResult promptPointResult = Active.Editor.GetPoint("\n Select a point: ");
             Active.Editor.WriteMessage("\n");
-            // PointOnCurve comes from the last monitor event, not from the prompt value, so it is
-            // the projection of the last tracked cursor position.
-            if (promptPointResult.Status == PromptStatus.OK) val = PointOnCurve;
+            // PointOnCurve is recomputed from the prompt value (converted from UCS to WCS), so it is
+            // the projection of the accepted point.
+            if (promptPointResult.Status == PromptStatus.OK)
+            {
+                PointOnCurve = CurveEntity.GetClosestPointTo(promptPointResult.Value.TransformBy(Active.Editor.CurrentUserCoordinateSystem), false);
+                val = PointOnCurve;
+            }
         }
         catch (System.Exception ex)
         {
