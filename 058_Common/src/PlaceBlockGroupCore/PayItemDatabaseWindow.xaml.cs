@@ -308,6 +308,12 @@ namespace PlaceBlockGroupCore
                 }
 
                 SelectedBlock = BlockUtility.BuildPIBlock((PayItem)selectedNode.Tag, Position);
+                if (SelectedBlock == null)
+                {
+                    System.Windows.Forms.MessageBox.Show("The block for the selected payitem could not be built. Please select a payitem with a valid block.",
+                        "No Block Selected", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning);
+                    return;
+                }
 
                 // Pay item nodes are only ever added under a category node, never at the tree
                 // root, so this container is a TreeViewItem.
