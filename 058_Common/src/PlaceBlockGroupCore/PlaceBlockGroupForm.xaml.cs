@@ -700,6 +700,7 @@ namespace PlaceBlockGroupCore
 				DownstreamCellEnableState = false;
 				InitVisibilityPropsAndControlStates();
 				InitFromPayItemNumber(Payitems);
+				SetCollectionsForEnabledState();
 				// Any group loaded by an earlier Edit is dropped, so Update cannot act on it.
 				HasMatch = false;
 			}
@@ -1157,7 +1158,7 @@ namespace PlaceBlockGroupCore
 			CleanUpCurveEntity();
 
             // Init from PayItemNumber / Description if from EMX
-            if (Payitems != null && Payitems.Count > 0) { InitFromPayItemNumber(Payitems); }
+            if (Payitems != null && Payitems.Count > 0) { InitFromPayItemNumber(Payitems); SetCollectionsForEnabledState(); }
 
             HasMatch = false;
 
@@ -2972,9 +2973,14 @@ namespace PlaceBlockGroupCore
 				// is erased.
 				if (curveEntity1 == null)
 				{
-					// Only the first non-null block in this order is consulted for the stored
-					// alignment name or source handle.
-					Common.Block? restoreBlock = LastCenterBlock ?? LastCustomCenterBlock ?? LastUpstreamBlock ?? LastCustomUpstreamBlock ?? LastDownstreamBlock ?? LastCustomDownstreamBlock;
+					// Only the first named block of the current type, in center, upstream,
+					// downstream order, is consulted for the stored alignment name or source handle.
+					Common.Block? restoreBlock = new[]
+					{
+						BlockType.IsCenterStandard ? LastCenterBlock : LastCustomCenterBlock,
+						BlockType.IsUpstreamStandard ? LastUpstreamBlock : LastCustomUpstreamBlock,
+						BlockType.IsDownstreamStandard ? LastDownstreamBlock : LastCustomDownstreamBlock
+					}.FirstOrDefault(b => b != null && !string.IsNullOrWhiteSpace(b.Name));
 					if (!TryRestoreSourceEntityFromBlock(restoreBlock))
 					{
 						Active.InfoMessage("Original entity or alignment not found. Unable to update.");
