@@ -49,7 +49,7 @@ namespace QuantityTakeoffManager20
                         {
                             QuantityTakeoffObjectData quantityTakeoffObjectData = new QuantityTakeoffObjectData();
 
-                            Autodesk.AutoCAD.DatabaseServices.DBObject acBlkTblRec = acTrans.GetObject(objectId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite);
+                            Autodesk.AutoCAD.DatabaseServices.DBObject acBlkTblRec = acTrans.GetObject(objectId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite, false, true);
 
                             quantityTakeoffObjectData.ObjectId = objectId;
                             quantityTakeoffObjectData.ObjectType = acBlkTblRec.GetType();
@@ -207,12 +207,13 @@ namespace QuantityTakeoffManager20
                                     {
                                         // This query is lazy. Each object is opened again when the
                                         // foreach enumerates it, so an exception partway through
-                                        // is swallowed and leaves the list partially filled.
+                                        // leaves the list partially filled; it is reported as a
+                                        // warning.
                                         IEnumerable<Autodesk.AutoCAD.DatabaseServices.ObjectId> quantityTakeoffObjectIds = idsOfEntitiesInBlock.Where(id => id.GetObject(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead).GetXDataForApplication("AeccUiQTOEntityPayItemData") != null);
 
                                         foreach (Autodesk.AutoCAD.DatabaseServices.ObjectId id in quantityTakeoffObjectIds)
                                         {
-                                            Autodesk.AutoCAD.DatabaseServices.Entity entity = (Autodesk.AutoCAD.DatabaseServices.Entity)acDbXRefTrans.GetObject(id, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite);
+                                            Autodesk.AutoCAD.DatabaseServices.Entity entity = (Autodesk.AutoCAD.DatabaseServices.Entity)acDbXRefTrans.GetObject(id, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite, false, true);
 
                                             // Hidden entities are left out of the takeoff.
                                             if (entity.Visible)
@@ -225,10 +226,12 @@ namespace QuantityTakeoffManager20
                                     catch (Autodesk.AutoCAD.Runtime.Exception ex)
                                     {
                                         string message = ex.Message;
+                                        ReportCollectionError("Unable to read all pay item objects in model space: ", message);
                                     }
                                     catch (Exception ex)
                                     {
                                         string message = ex.Message;
+                                        ReportCollectionError("Unable to read all pay item objects in model space: ", message);
                                     }
 
                                     // Explode Inserts to get quantities from objects that are part of blocks.
@@ -244,7 +247,7 @@ namespace QuantityTakeoffManager20
                                         {
                                             Autodesk.AutoCAD.DatabaseServices.DBObjectCollection dbObjectCollection = new Autodesk.AutoCAD.DatabaseServices.DBObjectCollection();
 
-                                            Autodesk.AutoCAD.DatabaseServices.Entity insert = (Autodesk.AutoCAD.DatabaseServices.Entity)acDbXRefTrans.GetObject(id, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite);
+                                            Autodesk.AutoCAD.DatabaseServices.Entity insert = (Autodesk.AutoCAD.DatabaseServices.Entity)acDbXRefTrans.GetObject(id, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite, false, true);
                                             insert.Explode(dbObjectCollection);
 
                                             foreach (Autodesk.AutoCAD.DatabaseServices.Entity insertedEntity in dbObjectCollection)
@@ -264,10 +267,12 @@ namespace QuantityTakeoffManager20
                                     catch (Autodesk.AutoCAD.Runtime.Exception ex)
                                     {
                                         string message = ex.Message;
+                                        ReportCollectionError("Unable to read all pay item objects in blocks: ", message);
                                     }
                                     catch (Exception ex)
                                     {
                                         string message = ex.Message;
+                                        ReportCollectionError("Unable to read all pay item objects in blocks: ", message);
                                     }
 
                                     // The commit keeps the appended exploded entities. Without it,
@@ -285,6 +290,14 @@ namespace QuantityTakeoffManager20
 
             return objectIdCollection;
         } // End GetObjectIdsWithPayItemData method.
+
+        private static void ReportCollectionError(string context, string message)
+        {
+            ErrorsFound = true;
+            EventViewerData eventViewerData = new EventViewerData(Autodesk.AECC.Interop.Land.AeccEventMessageType.aeccEventMessageTypeWarning);
+            eventViewerData.Message = context + message;
+            EventViewerMessageList.Add(eventViewerData);
+        }
 
         /// <summary>
         /// Applies overrides to quantity variables.
