@@ -34,7 +34,18 @@ namespace QuantityTakeoffManager20
         public void Test()
         {
             quantityTakeoffManagerForm = new QuantityTakeoffManagerForm();
+            QuantityTakeoffManagerForm form = quantityTakeoffManagerForm;
+            form.FormClosed += (s, e) =>
+            {
+                if (quantityTakeoffManagerForm == form)
+                {
+                    Core.Application.DocumentManager.DocumentActivated -=
+                        new DocumentCollectionEventHandler(DocumentActivatedEventHandler);
+                }
+            };
             Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(quantityTakeoffManagerForm);
+            Core.Application.DocumentManager.DocumentActivated -=
+                new DocumentCollectionEventHandler(DocumentActivatedEventHandler);
             Core.Application.DocumentManager.DocumentActivated +=
                 new DocumentCollectionEventHandler(DocumentActivatedEventHandler);
         }
