@@ -61,9 +61,9 @@ namespace BelviRen.GsaGeometry.Logical
                 ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue()(LayoutDeltaOffset,GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint),dblSide), out dblOff);
                 ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue()(LayoutDeltaElevation,GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint),dblSide), out dblElev);
                                 
-                // The delta is scaled by the side factor, so the offset mirrors on the other side.
+                // The offset delta is scaled by the side factor, so it mirrors on the other side.
                 // Values that don't parse stay at 0.
-                System.Windows.Vector NewDeltaVector = dblSide * new System.Windows.Vector(dblOff, dblElev);
+                System.Windows.Vector NewDeltaVector = new System.Windows.Vector(dblSide * dblOff, dblElev);
 
                 NewPt.FromPoint(NewPt.ToPoint() + NewDeltaVector);
                 

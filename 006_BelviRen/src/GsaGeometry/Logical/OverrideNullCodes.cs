@@ -61,10 +61,9 @@ namespace BelviRen.GsaGeometry.Logical
                             .Invoke(this.LayoutDeltaElevation, this.GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(this.RefPoint), AtSide),
                     out dElevation);
 
-                // Both deltas are scaled by the side, so with side -1 the elevation delta is also
-                // negated, not just the offset.
+                // Only the offset delta is scaled by the side; the elevation delta applies as given.
                 p.Offset = pRefPoint.Offset + (AtSide * dOffset);
-                p.Elevation = pRefPoint.Elevation + (AtSide * dElevation);
+                p.Elevation = pRefPoint.Elevation + dElevation;
                 p.IsVirtual = true;
                 p.Id = -1;
                 p.SetGeom(this);
