@@ -145,7 +145,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 point.Exists = blnRefPtExists;
                 if (Mode == SaMode.Layout && SaRtUtils.GetHostIsSaS().Invoke())
                 {
-                    point.Exists = blnRefPtExists;
+                    point.Exists = true;
                     // Under SaS layout, the real existence is also stored separately for logical
                     // elements to read.
                     point.SetActualExistsForCalcInSaS(blnRefPtExists); // for compatibility with 

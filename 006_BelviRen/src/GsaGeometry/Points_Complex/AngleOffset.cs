@@ -146,7 +146,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
             pt.Exists = refPointExists;
             if (Mode != SaMode.CalcSection && SaRtUtils.GetHostIsSaS()())
             {
-                pt.Exists = refPointExists;
+                pt.Exists = true;
                 pt.SetActualExistsForCalcInSaS(refPointExists);
             }
 
