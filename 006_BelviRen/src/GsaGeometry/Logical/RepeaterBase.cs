@@ -681,7 +681,7 @@ namespace BelviRen.GsaGeometry.Logical
                 IsTarget = (tag as ParameterBase).IsSingleTarget();
 
             }
-            else if (tag.GetType().IsArray && tag.GetType().GetElementType() == typeof(XmlNode))
+            else if (tag != null && tag.GetType().IsArray && tag.GetType().GetElementType() == typeof(XmlNode))
             {
                 IEnumerable<XmlNode> _ptypes = (tag as XmlNode[]).Where(n => n.Name == "Value");
                 if (_ptypes.Count() > 0)
