@@ -137,4 +137,17 @@ public class RunnerTests
         Assert.Equal("no lane here", runner.AbortMessage);
         Assert.DoesNotContain(sa.GetPointsCollection(), p => p.Id == 9);
     }
+
+    [Theory]
+    [InlineData("10")]
+    [InlineData("20")]
+    public void IsWithinBoundsTakesItsInclusiveBounds(string testValue)
+    {
+        // points 2 to 5 are the within, below, above and NaN paths of the test on [10, 20]
+        Subassembly sa = new Subassembly { Name = "Bounds" };
+        sa.AddGeometry(new IsWithinBounds { GeometryId = 1, RefPoint = "1", IsWithinBoundsPointId = "2", TestValue = testValue, LowerBoundDatumValue = "10", UpperBoundDatumValue = "20" });
+        Assert.True(new SubassemblyRunner(sa, null).Run(SaMode.Runtime, 1.0));
+        Assert.True(Point(sa, 2).Exists);
+        Assert.False(Point(sa, 3).Exists || Point(sa, 4).Exists);
+    }
 }
