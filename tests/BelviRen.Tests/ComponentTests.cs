@@ -1,4 +1,8 @@
 using System;
+using System.Linq;
+using System.Windows;
+using BelviRen.Enumerations;
+using BelviRen.GsaGeometry;
 using BelviRen.GsaGeometry.Points_Complex;
 using BelviRen.SaGeometryBase;
 using Xunit;
@@ -43,5 +47,23 @@ public class ComponentTests
         ISaPointBase p = host.Run(new AngleDistance { PointId = "1", RefPoint = "0", Angle = "30", Distance = "2" });
         Assert.Equal(Math.Sqrt(3), p.Offset, 9);
         Assert.Equal(1, p.Elevation, 9);
+    }
+
+    [Fact]
+    public void RectangularPipeCornersLieOnTheRectangle()
+    {
+        // a 4 wide, 2 high box: the corner between right and top is at (2, 1)
+        var pts = GsaGeometryHelper.CalculatePipeGeometry(4, 2, PipeCrossSectionShapeEnum.Rectangular, 8, out _, out _, out _).ToList();
+        Assert.Equal(2, pts[1].ToVector().X, 9);
+        Assert.Equal(1, pts[1].ToVector().Y, 9);
+    }
+
+    [Fact]
+    public void SweepCurveGivesEveryInteriorPoint()
+    {
+        // a quarter circle of radius 1 in 2 divisions: one point at 45 degrees
+        Point[] pts = GsaGeometryHelper.SweepCurve(1, new Point(0, 0), new Point(1, 0), new Point(0, 1), 2).ToArray();
+        Assert.Single(pts);
+        Assert.Equal(Math.Sqrt(0.5), pts[0].X, 9);
     }
 }
