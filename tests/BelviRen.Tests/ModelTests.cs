@@ -40,4 +40,12 @@ public class ModelTests
         Assert.DoesNotContain(typeof(CombineMultipleStrings), basic);
         Assert.Contains(typeof(CombineMultipleStrings), GeometryTypeCodeHelper.GetAllTypes(FeatureSetEnum.ProfessionalEdition));
     }
+
+    [Fact]
+    public void QuickSerializeRestoresTheSameComponent()
+    {
+        GsaGeometryBase back = GsaGeometryHelper.QuickDeserialize(new AngleOffset { GeometryId = 3 }.QuickSerialize());
+        Assert.IsType<AngleOffset>(back);
+        Assert.Equal(3, back.GeometryId);
+    }
 }
