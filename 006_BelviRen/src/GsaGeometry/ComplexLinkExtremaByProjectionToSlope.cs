@@ -153,8 +153,8 @@ namespace BelviRen.GsaGeometry
                     List<Point> Lows = new List<Point>();
                     List<Point> Highs = new List<Point>();
 
-                    double LowestLowDistance = double.NaN;
                     double HighestHighDistance = double.NaN;
+                    double LowestLowDistance = double.NaN;
 
                     // Distances are measured from a line through the origin, so only their
                     // relative order matters for picking extremes.
@@ -172,42 +172,41 @@ namespace BelviRen.GsaGeometry
                         if (FirstOne == true)
                         {
                             FirstOne = false;
-                            LowestLowDistance = NewPointDistance;
                             HighestHighDistance = NewPointDistance;
+                            LowestLowDistance = NewPointDistance;
                             Highs.Add(p);
                             Lows.Add(p);
                         }
                         else
                         {
-                            // Despite its name this tracks the largest signed distance, the
-                            // highest point above the sloped line; equal values add to the tie
-                            // list.
-                            if (NewPointDistance > LowestLowDistance)
+                            // This tracks the largest signed distance, the highest point above
+                            // the sloped line; equal values add to the tie list.
+                            if (NewPointDistance > HighestHighDistance)
                             {
-                                LowestLowDistance = NewPointDistance;
+                                HighestHighDistance = NewPointDistance;
                                 Highs.Clear();
                                 Highs.Add(p);
                             }
                             else
                             {
-                                if (NewPointDistance == LowestLowDistance)
+                                if (NewPointDistance == HighestHighDistance)
                                 {
                                     Highs.Add(p);
                                 }
                                 // otherwise ignore point...
                             }
 
-                            // Despite its name this tracks the smallest signed distance, the
-                            // lowest point below the sloped line.
-                            if (NewPointDistance < HighestHighDistance)
+                            // This tracks the smallest signed distance, the lowest point below
+                            // the sloped line.
+                            if (NewPointDistance < LowestLowDistance)
                             {
-                                HighestHighDistance = NewPointDistance;
+                                LowestLowDistance = NewPointDistance;
                                 Lows.Clear();
                                 Lows.Add(p);
                             }
                             else
                             {
-                                if (NewPointDistance == HighestHighDistance)
+                                if (NewPointDistance == LowestLowDistance)
                                 {
                                     Lows.Add(p);
                                 }
