@@ -1,10 +1,14 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
+using BelviRen;
 using BelviRen.Enumerations;
 using BelviRen.GsaGeometry;
 using BelviRen.GsaGeometry.Points_Complex;
+using BelviRen.Parameters;
 using BelviRen.SaGeometryBase;
+using BelviRen.SaUtils;
 using Xunit;
 
 public class ComponentTests
@@ -65,5 +69,36 @@ public class ComponentTests
         Point[] pts = GsaGeometryHelper.SweepCurve(1, new Point(0, 0), new Point(1, 0), new Point(0, 1), 2).ToArray();
         Assert.Single(pts);
         Assert.Equal(Math.Sqrt(0.5), pts[0].X, 9);
+    }
+
+    [Fact]
+    public void ConstrainedCurveBendsAwayFromTheBaselineOnEitherSide()
+    {
+        // a sag from slope -0.5 to 0.5 with radius 1 ends level with its start, 2/sqrt(5) out
+        foreach (double side in new[] { 1.0, -1.0 })
+        {
+            Host host = new Host { Side = side };
+            host.AddPoint(0, 0, 0);
+            ConstrainedCurve curve = new ConstrainedCurve { PointId = "1", RefPoint = "0", LinkId = "1", InSlope = "-0.5", OutSlope = "0.5", Radius = "1" };
+            host.Subassembly.AddGeometry(curve);
+            Assert.True(curve.GetGeometry(SaMode.Runtime, host.Utils, out IEnumerable<ISaPointBase> points, out _, out _));
+            Assert.Equal(side * 2 / Math.Sqrt(5), points.First().Offset, 9);
+            Assert.Equal(0, points.First().Elevation, 9);
+        }
+    }
+
+    [Fact]
+    public void ComplexCurveReadsItsVariablesAsCoordinatesByDefault()
+    {
+        // X and Y hold the point to reach, (12, 101); the curve starts at point 2, (4, 3)
+        Subassembly sa = new Subassembly { Name = "Trace" };
+        sa.InternalParameters.AddParameter(new InputParameter { Name = "X", Value = "12" });
+        sa.InternalParameters.AddParameter(new InputParameter { Name = "Y", Value = "101" });
+        sa.AddGeometry(new SlopeDistance { GeometryId = 1, PointId = "2", RefPoint = "1", Distance = "5", Slope = "0.75" });
+        sa.AddGeometry(new ComplexCurve { GeometryId = 2, StartPointId = "3", PointId = "4", RefPoint = "2", XVariableName = "X", YVariableName = "Y", MaxIterations = "1" });
+        Assert.True(new SubassemblyRunner(sa, null).Run(SaMode.Runtime, 1.0));
+        ISaPointBase end = sa.GetPointsCollection().Last(p => p.Id == 4);
+        Assert.Equal(12, end.Offset, 9);
+        Assert.Equal(101, end.Elevation, 9);
     }
 }
