@@ -44,8 +44,11 @@ public class ModelTests
     [Fact]
     public void QuickSerializeRestoresTheSameComponent()
     {
-        GsaGeometryBase back = GsaGeometryHelper.QuickDeserialize(new AngleOffset { GeometryId = 3 }.QuickSerialize());
-        Assert.IsType<AngleOffset>(back);
-        Assert.Equal(3, back.GeometryId);
+        foreach (GsaGeometryBase component in new GsaGeometryBase[] { new AngleOffset { GeometryId = 3 }, new InterpolatedPoint { GeometryId = 3 } })
+        {
+            GsaGeometryBase back = GsaGeometryHelper.QuickDeserialize(component.QuickSerialize());
+            Assert.IsType(component.GetType(), back);
+            Assert.Equal(3, back.GeometryId);
+        }
     }
 }
