@@ -25,10 +25,9 @@ namespace BelviRen.DebugRT
 		static Dispatcher _dispatcher = null;
 
 		/// <summary>
-		/// Despite the name this is a stack, so the top entry, the most recently pushed after
-		/// re-sorting, is the active breakpoint.
+		/// The top entry, the most recently pushed after re-sorting, is the active breakpoint.
 		/// </summary>
-		static Stack<Tuple<BreakPointOptionEnum, int>> _breakpointOptionQueue = new Stack<Tuple<BreakPointOptionEnum, int>>();
+		static Stack<Tuple<BreakPointOptionEnum, int>> _breakpointOptionStack = new Stack<Tuple<BreakPointOptionEnum, int>>();
 
 		/// <summary>
 		/// Two participants: the suspended worker and the UI call to Resume or Step; each
@@ -86,7 +85,7 @@ namespace BelviRen.DebugRT
 		/// </summary>
 		public static void Reset()
 		{
-			_breakpointOptionQueue.Clear();
+			_breakpointOptionStack.Clear();
 			_AbortSubassemblyOnNextGeometryComponent = false;
 			_AbortCorridor = false;
 			if (_IsSuspended)
@@ -101,9 +100,9 @@ namespace BelviRen.DebugRT
 			BreakPointOptionEnum BreakpointOption = BreakPointOptionEnum.None;
 			if (_DebugEnabled)
 			{
-				if (_breakpointOptionQueue.HasItems())
+				if (_breakpointOptionStack.HasItems())
 				{
-					BreakpointOption = _breakpointOptionQueue.Peek().Item1;
+					BreakpointOption = _breakpointOptionStack.Peek().Item1;
 				}
 			}
 			return BreakpointOption;
@@ -117,11 +116,11 @@ namespace BelviRen.DebugRT
 		{
 			get
 			{
-				if (!_breakpointOptionQueue.HasItems())
+				if (!_breakpointOptionStack.HasItems())
 				{
 					return -1;
 				}
-				return _breakpointOptionQueue.Peek().Item2;
+				return _breakpointOptionStack.Peek().Item2;
 			}
 		}
 
@@ -216,11 +215,11 @@ namespace BelviRen.DebugRT
 			if (Started && _bar.IsNotNull() && _IsSuspended)
 			{
 				// once we resume from a breakpoiont option, that breakpoint option is done.
-				if (_breakpointOptionQueue.HasItems())
+				if (_breakpointOptionStack.HasItems())
 				{
 					// The breakpoint just hit is removed so the next one on the stack becomes
 					// active.
-					_breakpointOptionQueue.Pop();
+					_breakpointOptionStack.Pop();
 				}
 
 				// ok gigantomegatron is done, so release the threads
@@ -238,8 +237,8 @@ namespace BelviRen.DebugRT
 			if (Started && _bar.IsNotNull() && _IsSuspended)
 			{
 				// once we resume from a breakpoiont option, that breakpoint option is done.
-				_breakpointOptionQueue.Pop();
-				_breakpointOptionQueue.Push(new Tuple<BreakPointOptionEnum, int>(BreakPointOptionEnum.BeforeNextGeometryComponent, -1));
+				_breakpointOptionStack.Pop();
+				_breakpointOptionStack.Push(new Tuple<BreakPointOptionEnum, int>(BreakPointOptionEnum.BeforeNextGeometryComponent, -1));
 
 
 				// ok gigantomegatron is done, so release the threads
@@ -264,15 +263,15 @@ namespace BelviRen.DebugRT
 				}
 				
 
-				_breakpointOptionQueue.Push(new Tuple<BreakPointOptionEnum, int>(BreakpointOption, targetId));
+				_breakpointOptionStack.Push(new Tuple<BreakPointOptionEnum, int>(BreakpointOption, targetId));
 				// Pushing the list back reverses order; a stack enumerates top first, so
 				// re-pushing puts the previous top at the bottom.
-				var l = _breakpointOptionQueue.ToList();
+				var l = _breakpointOptionStack.ToList();
 				l = l.OrderByDescending(tup => tup.Item2).ToList();
-				_breakpointOptionQueue.Clear();
+				_breakpointOptionStack.Clear();
 				foreach (var tup in l)
 				{
-					_breakpointOptionQueue.Push(tup);
+					_breakpointOptionStack.Push(tup);
 				}
 			}
 		}
