@@ -243,11 +243,11 @@ namespace BelviRen.Utilities.Geometry.Polygons
 		  {
 			  var pt_transverseStart = grid.GetPoint( he.Twin.VertexTo.PointId );
 			  var pt_transverseEnd = grid.GetPoint( he.VertexTo.PointId );
-			  // The name says Y, but this is the x run of the half-edge: a negative run maps to 1,
-			  // a positive run to 2, and a run within tolerance (a vertical edge) to 5.
-			  double ptY_transverseStart = pt_transverseEnd.X - pt_transverseStart.X;
-			  double dir = MathUtils.Sign( ptY_transverseStart, GMPoint2d.PointEqualTol );
-			  AreaClassificationType type = ( AreaClassificationType )( dir < 0 ? 1 : ( dir > 0 ? 2 : 5 ) );
+			  // The x run of the half-edge: a negative run maps to Above, a positive run to Below, and a
+			  // run within tolerance (a vertical edge) to None.
+			  double runX_transverse = pt_transverseEnd.X - pt_transverseStart.X;
+			  double dir = MathUtils.Sign( runX_transverse, GMPoint2d.PointEqualTol );
+			  AreaClassificationType type = dir < 0 ? AreaClassificationType.Above : ( dir > 0 ? AreaClassificationType.Below : AreaClassificationType.None );
 				ret.Add( new AreaClassification( code, type ) );
 		  }
       return ret;

@@ -121,9 +121,9 @@ namespace BelviRen.Utilities.Geometry.Polygons
       if( !double.IsNaN( interpY ) )
       {
         double dir = MathUtils.Sign( pt.Y - interpY, GMPoint2d.PointEqualTol );
-        // The mapping is the reverse of the edge direction mapping: a point below the line gives
-        // 2, above gives 1, on the line gives 3, and no overlap in x gives None.
-        ret = ( AreaClassificationType )( dir < 0 ? 2 : ( dir > 0 ? 1 : 3 ) );
+        // A point below the line gives Below, above gives Above, on the line gives On, and no
+        // overlap in x gives None.
+        ret = dir < 0 ? AreaClassificationType.Below : ( dir > 0 ? AreaClassificationType.Above : AreaClassificationType.On );
       }
       return ret;
     }
