@@ -2706,37 +2706,37 @@ namespace BelneVel
 				if (toolboxAssembly != null)
 				{
 					toolboxAssembly.Resources.MergedDictionaries.Clear();
-					toolboxAssembly.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
+					toolboxAssembly.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
 				}
 
 				if (toolboxLabel != null)
 				{
 					toolboxLabel.Resources.MergedDictionaries.Clear();
-					toolboxLabel.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
+					toolboxLabel.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
 				}
 
 				if (toolboxOther != null)
 				{
 					toolboxOther.Resources.MergedDictionaries.Clear();
-					toolboxOther.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
+					toolboxOther.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
 				}
 
 				if (toolboxSettings != null)
 				{
 					toolboxSettings.Resources.MergedDictionaries.Clear();
-					toolboxSettings.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
+					toolboxSettings.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
 				}
 
 				if (windowCleanup != null)
 				{
 					windowCleanup.Resources.MergedDictionaries.Clear();
-					windowCleanup.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
+					windowCleanup.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
 				}
 
 				if (windowQuick != null)
 				{
 					windowQuick.Resources.MergedDictionaries.Clear();
-					windowQuick.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
+					windowQuick.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/BelneVel;component/Forms/" + res, UriKind.Absolute) });
 				}
 			}
 			catch (System.Exception ex)
@@ -2760,7 +2760,7 @@ namespace BelneVel
 			else
 				resourceName = "ThemeLight.xaml";
 			oa.Resources.MergedDictionaries.Clear();
-			oa.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/BelneVel;component/Forms/" + resourceName, UriKind.Absolute) });
+			oa.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/BelneVel;component/Forms/" + resourceName, UriKind.Absolute) });
 			Application.ShowModalWindow(oa);
 			path = oa.path;
 			loadSettings = oa.chkSettings.IsChecked.Value;
