@@ -399,7 +399,7 @@ namespace BelneVel
 					Database libDb = new Database(false, false);
 					Document libDoc = Application.DocumentManager.GetDocument(libDb);
 
-					using (libDoc.LockDocument())
+					using (libDoc?.LockDocument())
 					{
 						libDb.ReadDwgFile(Settings.Default.userPostBlockLib, FileOpenMode.OpenForReadAndReadShare, true, null);
 
@@ -2352,7 +2352,7 @@ namespace BelneVel
 				{
 					Document doc = Application.DocumentManager.GetDocument(db);
 
-					using (doc.LockDocument())
+					using (doc?.LockDocument())
 					{
 						BlockReference br = (BlockReference)trans.GetObject(id, OpenMode.ForRead);
 
