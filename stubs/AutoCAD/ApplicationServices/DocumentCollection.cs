@@ -79,13 +79,12 @@ namespace Autodesk.AutoCAD.ApplicationServices
             if (document != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(document));
         }
     
-        /// <summary>The document of the drawing; a side database (which AutoCAD gives no document) gets the active one, so
-        /// locking it works.</summary>
+        /// <summary>The document of the drawing; a side database has none (null), as in AutoCAD.</summary>
         public Document GetDocument(Database db)
         {
             foreach (Document doc in documents)
                 if (doc.Database == db) return doc;
-            return MdiActiveDocument;
+            return null;
         }
 
     }
