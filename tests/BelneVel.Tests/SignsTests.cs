@@ -144,6 +144,15 @@ namespace BelneVel.Tests
         }
 
         [Fact]
+        public void PostCellNamesOfTheSettingsAreReadFromThePostLibrary()
+        {
+            Start();
+            Program.EnsureDefaultSettingsFile();
+            Assert.True(CheckCellFolderPaths.GetPostCellNamesFromXml(out var names));
+            Assert.Equal(new[] { "POST" }, names);
+        }
+
+        [Fact]
         public void XDataCommandsPrintTheRecordsValues()
         {
             Session session = Start();
