@@ -180,6 +180,16 @@ namespace BelneVel.Tests
         }
 
         [Fact]
+        public void ALegacyPanelOfThe2017LayoutGetsItsRecord()
+        {
+            Session session = Start();
+            session.Open(Path.Combine(Folder, "legacy.xml"));
+            session.Run("SIGNSPALETTE");
+            Assert.Matches("SA-2017\\|Conventional\\|Regulatory\\|R1-1\\|Stop\\|30x30\\|Proposed\\|true\\|0\\|0\\|\\d+\\|\\|",
+                Record(session.Run("LIST", "ALL", ""), "32", "Panel"));
+        }
+
+        [Fact]
         public void ZoomFramesTheAssemblyScaledByTheSettingAndHighlightsIt()
         {
             Session session = Start();
