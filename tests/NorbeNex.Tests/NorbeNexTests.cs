@@ -1,4 +1,5 @@
 using System.IO;
+using Autodesk.AutoCAD.DatabaseServices;
 using Host;
 using Xunit;
 
@@ -60,6 +61,25 @@ namespace NorbeNex.Tests
             File.Copy(drawing, again);
             session.Open(again);
             Assert.Contains("<Station>130</Station>", session.Run("DumpIassyXRecToEditor"));
+        }
+
+        [Fact]
+        public void ErasingARecordedCorridorTakesItOutOfTheRecord()
+        {
+            string drawing = CopyOfDrawing();
+            session.Open(drawing);
+            session.Run("EditIntellassemblyTargets", "Add", "2A", "Curb", "", "Regionate", "5A", "", "SAVE");
+            string again = Path.ChangeExtension(drawing, ".again.xml");
+            File.Copy(drawing, again);
+            // opened again, the corridors the record names are watched
+            session.Open(again);
+            Database db = HostApplicationServices.WorkingDatabase;
+            using (Transaction tr = db.TransactionManager.StartTransaction())
+            {
+                tr.GetObject(db.GetObjectId(false, new Handle(0x5A), 0), OpenMode.ForWrite).Erase();
+                tr.Commit();
+            }
+            Assert.DoesNotContain("<CorridorHandle>90</CorridorHandle>", session.Run("DumpIassyXRecToEditor"));
         }
 
         [Fact]
