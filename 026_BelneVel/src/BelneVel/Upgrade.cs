@@ -131,21 +131,21 @@ internal static class Upgrade
 
             ResultBuffer rb = new ResultBuffer();
             // Order matters: readers take these values by position.
-            rb.Add(new TypedValue(1, (object)xdata_parsed[14]));
-            rb.Add(new TypedValue(1, (object)roadwayType));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[1]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[2]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[3]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[4]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[5]));
-            rb.Add(new TypedValue(290, (object)refl));
+            rb.Add(new TypedValue(1, xdata_parsed[14]));
+            rb.Add(new TypedValue(1, roadwayType));
+            rb.Add(new TypedValue(1, xdata_parsed[1]));
+            rb.Add(new TypedValue(1, xdata_parsed[2]));
+            rb.Add(new TypedValue(1, xdata_parsed[3]));
+            rb.Add(new TypedValue(1, xdata_parsed[4]));
+            rb.Add(new TypedValue(1, xdata_parsed[5]));
+            rb.Add(new TypedValue(290, refl));
             // The panel reader takes 13 values: 7 front, 8 row, 9 column, 10 creation ticks, 11 pay name,
             // 12 pay item; the old data has no place on the grid, so the panel goes to F(0,0).
-            rb.Add(new TypedValue(90, (object)0));
-            rb.Add(new TypedValue(90, (object)0));
-            rb.Add(new TypedValue(1, (object)DateTime.Now.Ticks.ToString()));
-            rb.Add(new TypedValue(1, (object)string.Empty));
-            rb.Add(new TypedValue(1, (object)string.Empty));
+            rb.Add(new TypedValue(90, 0));
+            rb.Add(new TypedValue(90, 0));
+            rb.Add(new TypedValue(1, DateTime.Now.Ticks.ToString()));
+            rb.Add(new TypedValue(1, string.Empty));
+            rb.Add(new TypedValue(1, string.Empty));
 
             PeltelinSigns.AddXrecord(id, "Panel", rb);
         }
@@ -163,16 +163,16 @@ internal static class Upgrade
         try
         {
             ResultBuffer rb = new ResultBuffer();
-            rb.Add(new TypedValue(1, (object)xdata_parsed[1]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[10]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[2]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[3]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[4]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[5]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[6]));
+            rb.Add(new TypedValue(1, xdata_parsed[1]));
+            rb.Add(new TypedValue(1, xdata_parsed[10]));
+            rb.Add(new TypedValue(1, xdata_parsed[2]));
+            rb.Add(new TypedValue(1, xdata_parsed[3]));
+            rb.Add(new TypedValue(1, xdata_parsed[4]));
+            rb.Add(new TypedValue(1, xdata_parsed[5]));
+            rb.Add(new TypedValue(1, xdata_parsed[6]));
             long longObjectId = 0;
             long.TryParse(xdata_parsed[12], out longObjectId);
-            rb.Add(new TypedValue(160, (object)longObjectId));
+            rb.Add(new TypedValue(160, longObjectId));
 
             PeltelinSigns.AddXrecord(id, "Post", rb);
         }
@@ -230,7 +230,7 @@ internal static class Upgrade
                     Civil.Alignment alignment = (Civil.Alignment)ts.GetObject(objectId, OpenMode.ForRead);
 
                     ResultBuffer rb = new ResultBuffer();
-                    rb.Add(new TypedValue(5, (object)alignment.Handle));
+                    rb.Add(new TypedValue(5, alignment.Handle));
                     alignmentElementRecord.Data = rb;
                 }
                 else
@@ -299,7 +299,7 @@ internal static class Upgrade
                 if (!objectId.IsNull && objectId.IsValid && !objectId.IsErased && !objectId.IsEffectivelyErased)
                 {
                     ResultBuffer rb = new ResultBuffer();
-                    rb.Add(new TypedValue(5, (object)PeltelinSigns.GetHandle(objectId)));
+                    rb.Add(new TypedValue(5, PeltelinSigns.GetHandle(objectId)));
                     PeltelinSigns.AddXrecord(id, "Connector", rb);
                 }
                 else
@@ -348,9 +348,9 @@ internal static class Upgrade
                 // Null handles fill positions 0 and 2 so the panel and post handles land at 1 and
                 // 3.
                 rb.Add(new TypedValue(5, null));
-                rb.Add(new TypedValue(5, (object)PeltelinSigns.GetHandle(panelId)));
+                rb.Add(new TypedValue(5, PeltelinSigns.GetHandle(panelId)));
                 rb.Add(new TypedValue(5, null));
-                rb.Add(new TypedValue(5, (object)PeltelinSigns.GetHandle(postId)));
+                rb.Add(new TypedValue(5, PeltelinSigns.GetHandle(postId)));
                 PeltelinSigns.AddXrecord(id, "Connector", rb);
             }
             else
@@ -413,7 +413,7 @@ internal static class Upgrade
                     BlockReference block = (BlockReference)ts.GetObject(objectId, OpenMode.ForRead);
 
                     ResultBuffer rb = new ResultBuffer();
-                    rb.Add(new TypedValue(5, (object)block.Handle));
+                    rb.Add(new TypedValue(5, block.Handle));
                     signRecord.Data = rb;
                 }
                 else
@@ -452,21 +452,21 @@ internal static class Upgrade
             int width = int.Parse(reflect.Substring(0, reflect.IndexOf(')')));
 
             ResultBuffer rb = new ResultBuffer();
-            rb.Add(new TypedValue(1, (object)xdata_parsed[14]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[0]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[1]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[2]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[3]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[4]));
-            rb.Add(new TypedValue(1, (object)xdata_parsed[5]));
-            rb.Add(new TypedValue(290, (object)refl));
+            rb.Add(new TypedValue(1, xdata_parsed[14]));
+            rb.Add(new TypedValue(1, xdata_parsed[0]));
+            rb.Add(new TypedValue(1, xdata_parsed[1]));
+            rb.Add(new TypedValue(1, xdata_parsed[2]));
+            rb.Add(new TypedValue(1, xdata_parsed[3]));
+            rb.Add(new TypedValue(1, xdata_parsed[4]));
+            rb.Add(new TypedValue(1, xdata_parsed[5]));
+            rb.Add(new TypedValue(290, refl));
             // The panel reader takes 13 values: 7 front, 8 row, 9 column, 10 creation ticks, 11 pay name,
             // 12 pay item; the old data has no place on the grid, so the panel goes to F(0,0).
-            rb.Add(new TypedValue(90, (object)0));
-            rb.Add(new TypedValue(90, (object)0));
-            rb.Add(new TypedValue(1, (object)DateTime.Now.Ticks.ToString()));
-            rb.Add(new TypedValue(1, (object)string.Empty));
-            rb.Add(new TypedValue(1, (object)string.Empty));
+            rb.Add(new TypedValue(90, 0));
+            rb.Add(new TypedValue(90, 0));
+            rb.Add(new TypedValue(1, DateTime.Now.Ticks.ToString()));
+            rb.Add(new TypedValue(1, string.Empty));
+            rb.Add(new TypedValue(1, string.Empty));
 
             PeltelinSigns.AddXrecord(id, "Panel", rb);
 

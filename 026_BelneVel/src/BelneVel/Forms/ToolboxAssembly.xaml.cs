@@ -233,7 +233,7 @@ namespace BelneVel.Forms
                 if (string.IsNullOrWhiteSpace(tbAssemblyName.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblAssemblyName, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblAssemblyName, "Foreground.Color", false);
                 }
                 // Trim removes only leading and trailing spaces, so this rejects names with inner
                 // spaces only.
@@ -241,30 +241,30 @@ namespace BelneVel.Forms
                 {
                     flag = true;
                     str = "Remove spaces from name.";
-                    ToolboxCommon.HighlightStep((UIElement)lblAssemblyName, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblAssemblyName, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbJustification.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblJustification, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblJustification, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbStructure.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblStructure, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblStructure, "Foreground.Color", false);
                 }
                 if (flag)
                 {
                     tbStep.Text = "Set required fields before continuing.";
                     if (str.Trim().Length > 0)
                         tbStep.Text = str;
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
                 }
                 else if (PeltelinSigns.Mode != "Edit" && PeltelinSigns.Assemblies.Any(a => a.Name.ToLower() == tbAssemblyName.Text.ToLower()))
                 {
-                    ToolboxCommon.HighlightStep((UIElement)lblAssemblyName, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblAssemblyName, "Foreground.Color", false);
                     tbStep.Text = "Name already exists.";
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
                 }
                 else
                 {
@@ -279,7 +279,7 @@ namespace BelneVel.Forms
                         buttonPostPlacement.Visibility = Visibility.Visible;
                         cbInstallation.Items.Clear();
                         foreach (string installation in (IEnumerable<string>)postDefFilter.Select<PostDef, string>((Func<PostDef, string>)(a => a.Installation)).Distinct<string>().ToList<string>())
-                            cbInstallation.Items.Add((object)installation);
+                            cbInstallation.Items.Add(installation);
                     }
                     else
                     {
@@ -299,14 +299,14 @@ namespace BelneVel.Forms
                         if (PeltelinSigns.CurAssembly.Panels.Count == 0)
                         {
                             tbStep.Text = "Add first panel.";
-                            buttonAddPanel.Content = (object)"Add First Panel";
+                            buttonAddPanel.Content = "Add First Panel";
                         }
                         else
                         {
                             tbStep.Text = "Add next panel or confirm assembly.";
-                            buttonAddPanel.Content = (object)"Add Next Panel";
+                            buttonAddPanel.Content = "Add Next Panel";
                         }
-                        ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", true);
+                        ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", true);
                     }
                 }
             }
@@ -329,14 +329,14 @@ namespace BelneVel.Forms
                 if (PeltelinSigns.CurAssembly.Panels.Count == 0)
                 {
                     tbStep.Text = "Add at least one panel to assembly.";
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
                     return;
                 }
                 else
                 {
                     AlignmentUtility.SetAlignmentNames(this);
                     tbStep.Text = "Set post options.";
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", true);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", true);
                     // Only post definitions whose area and width ranges include this assembly are
                     // kept. Every later combo in the cascade reads this filter.
                     postDefFilter = xmlPostDefs.Where(a => InRange(PeltelinSigns.CurAssembly.Area, a.AreaMin, a.AreaMax, a.AreaMinType, a.AreaMaxType) && InRange(PeltelinSigns.CurAssembly.Width, a.WidthMin, a.WidthMax, a.WidthMinType, a.WidthMaxType)).ToList<PostDef>();
@@ -348,7 +348,7 @@ namespace BelneVel.Forms
                         // more than once.
                         foreach (PostDef xPostDef in xmlPostDefs)
                         {
-                            cbInstallation.Items.Add((object)xPostDef.Installation);
+                            cbInstallation.Items.Add(xPostDef.Installation);
                         }
 
                         List<PostDefaults> PostDefaultsConfig = PeltelinSignsXmlPosts.GetPostDefaults;
@@ -445,32 +445,32 @@ namespace BelneVel.Forms
                 if (string.IsNullOrWhiteSpace(cbInstallation.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblInstallation, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblInstallation, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbMounting.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblMounting, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblMounting, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbPostState.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblPostState, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblPostState, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbSignType.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblSignType, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblSignType, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbOption.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblOption, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblOption, "Foreground.Color", false);
                 }
                 if (flag)
                 {
                     tbStep.Text = "Set required fields before continuing.";
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
                 }
                 else
                 {
@@ -505,7 +505,7 @@ namespace BelneVel.Forms
                             buttonPostPlacement.Visibility = Visibility.Collapsed;
                         tbStep.Text = "Place panel(s) and post.";
                     }
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", true);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", true);
                 }
             }
             catch (Exception ex)
@@ -525,9 +525,9 @@ namespace BelneVel.Forms
                     tbAngle.Text = "0.0";
                 else if (!double.TryParse(tbAngle.Text, out double _))
                 {
-                    ToolboxCommon.HighlightStep((UIElement)lblAngle, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblAngle, "Foreground.Color", false);
                     tbStep.Text = "Set angle before continuing.";
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
                     return;
                 }
 
@@ -555,9 +555,9 @@ namespace BelneVel.Forms
                     tbAngle.Text = "0.0";
                 else if (!double.TryParse(tbAngle.Text, out double _))
                 {
-                    ToolboxCommon.HighlightStep((UIElement)lblAngle, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblAngle, "Foreground.Color", false);
                     tbStep.Text = "Set angle before continuing.";
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
                     return;
                 }
                 Active.ExecCommand("FDOTDRAWPOSTENT", "buttonPostPlacement_Click");
@@ -688,62 +688,62 @@ namespace BelneVel.Forms
                 if (string.IsNullOrWhiteSpace(tbLocation.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblLocation, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblLocation, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbApp.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblApp, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblApp, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbClass.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblClass, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblClass, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbName.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblName, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblName, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbPanelState.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblPanelState, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblPanelState, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[0] && string.IsNullOrWhiteSpace(tbField1.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblField1, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblField1, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[1] && string.IsNullOrWhiteSpace(tbField2.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblField2, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblField2, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[2] && string.IsNullOrWhiteSpace(tbField3.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblField3, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblField3, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[3] && string.IsNullOrWhiteSpace(tbField4.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblField4, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblField4, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[4] && string.IsNullOrWhiteSpace(tbField5.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblField5, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblField5, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[5] && string.IsNullOrWhiteSpace(tbField6.Text))
                 {
                     flag = true;
-                    ToolboxCommon.HighlightStep((UIElement)lblField6, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(lblField6, "Foreground.Color", false);
                 }
                 if (flag)
                 {
                     tbStep.Text = "Set required fields before continuing.";
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", false);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
                 }
                 else
                 {
@@ -769,14 +769,14 @@ namespace BelneVel.Forms
                     if (PeltelinSigns.CurAssembly.Panels.Count == 0)
                     {
                         tbStep.Text = "Add first panel.";
-                        buttonAddPanel.Content = (object)"Add First Panel";
+                        buttonAddPanel.Content = "Add First Panel";
                     }
                     else
                     {
                         tbStep.Text = "Add next panel or confirm assembly.";
-                        buttonAddPanel.Content = (object)"Add Next Panel";
+                        buttonAddPanel.Content = "Add Next Panel";
                     }
-                    ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", true);
+                    ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", true);
                     RefreshPreviewAssembly();
                 }
             }
@@ -800,8 +800,8 @@ namespace BelneVel.Forms
                 using (Dispatcher.DisableProcessing())
                 {
                     foreach (string item in (IEnumerable<string>)PeltelinSigns.appSettings.GetClasses(cbApp.SelectedItem.ToString()))
-                        cbClass.Items.Add((object)item);
-                    if (!string.IsNullOrEmpty(selClass) && cbClass.Items.Contains((object)selClass))
+                        cbClass.Items.Add(item);
+                    if (!string.IsNullOrEmpty(selClass) && cbClass.Items.Contains(selClass))
                         cbClass.Text = selClass;
                 }
                 // Dependent values are reset only for a user-driven change, meaning focus or an
@@ -839,7 +839,7 @@ namespace BelneVel.Forms
                     // "X10" first.
                     List<string> list = stringList.OrderBy<string, string>((Func<string, string>)(x => x), (IComparer<string>)new Common.Forms.NaturalStringComparer()).ToList<string>();
                     foreach (string item in list)
-                        cbName.Items.Add((object)item);
+                        cbName.Items.Add(item);
                 }
                 if (cbClass.IsFocused || cbClass.IsDropDownOpen)
                 {
@@ -900,11 +900,11 @@ namespace BelneVel.Forms
                         using (Dispatcher.DisableProcessing())
                         {
                             foreach (string size in panelDef.Sizes)
-                                cbSize.Items.Add((object)size);
+                                cbSize.Items.Add(size);
                             // A definition with no sizes still gets one entry, so the size box
                             // never offers an empty list for a known panel.
                             if (cbSize.Items.Count == 0)
-                                cbSize.Items.Add((object)"N/A");
+                                cbSize.Items.Add("N/A");
                         }
                     }
                     if (cbName.IsFocused || cbName.IsDropDownOpen)
@@ -991,7 +991,7 @@ namespace BelneVel.Forms
                 {
                     cbMounting.Items.Clear();
                     foreach (string str in list)
-                        cbMounting.Items.Add((object)str);
+                        cbMounting.Items.Add(str);
                     
                     // Defaults are forced in while panels are being confirmed, or when the
                     // filtered definitions offer no mounting for this installation. The default is
@@ -1075,7 +1075,7 @@ namespace BelneVel.Forms
                 {
                     cbSignType.Items.Clear();
                     foreach (string str in list)
-                        cbSignType.Items.Add((object)str);
+                        cbSignType.Items.Add(str);
 
                     // Same rule as for mounting: during confirmation, or when nothing matched, the
                     // configured default sign type for the first panel's state is selected. It is
@@ -1125,7 +1125,7 @@ namespace BelneVel.Forms
                 {
                     cbOption.Items.Clear();
                     foreach (string str in list)
-                        cbOption.Items.Add((object)str);
+                        cbOption.Items.Add(str);
 
                     // This branch tests list.Count rather than Items.Count. The effect is the same
                     // here because Items was just refilled from list.
@@ -1211,7 +1211,7 @@ namespace BelneVel.Forms
                         // Items.Add returns the new index, which is 0 here because the list was
                         // just cleared. This keeps the definition's block selected after the XML
                         // cell names are appended.
-                        selectedItem = cbPostCellName.Items.Add((object)PeltelinSigns.CurAssembly.Post.BlockName);
+                        selectedItem = cbPostCellName.Items.Add(PeltelinSigns.CurAssembly.Post.BlockName);
                     }
                     else
                     {
@@ -1331,7 +1331,7 @@ namespace BelneVel.Forms
             }
             // A null result means no free slot was found. The caller stores it as the next panel's
             // Location.
-            return (string)null;
+            return null;
         }
 
         private void cbPanelState_SelectionChanged(object sender, SelectionChangedEventArgs e)
@@ -1399,7 +1399,7 @@ namespace BelneVel.Forms
         {
             try
             {
-                if ((object)this.imgPanel == null)
+                if (this.imgPanel == null)
                     return;
 
                 // Previews are square, using the same width for both sides. imageWidth stays 0
@@ -1422,7 +1422,7 @@ namespace BelneVel.Forms
         {
             try
             {
-                if ((object)this.imgAssembly == null)
+                if (this.imgAssembly == null)
                     return;
 
                 this.imgAssembly.Source = (ImageSource)PeltelinSigns.BuildPreview(PeltelinSigns.CurAssembly, this.imageWidth, this.imageWidth);
@@ -1930,7 +1930,7 @@ namespace BelneVel.Forms
                 if (PeltelinSigns.Assemblies.Any(a => a.Name == assemblyName))
                     cbAssemblies.SelectedItem = PeltelinSigns.Assemblies.First(a => a.Name == assemblyName);
                 else
-                    cbAssemblies.SelectedItem = (object)null;
+                    cbAssemblies.SelectedItem = null;
                 ZoomAndHighlight.Enabled = true;
             }
             catch (Exception ex)
@@ -2043,7 +2043,7 @@ namespace BelneVel.Forms
                     string curPostCellName = PeltelinSigns.CurAssembly.Post.BlockName;
                     cbInstallation.Items.Clear();
                     foreach (string item in postDefFilter.Select<PostDef, string>((Func<PostDef, string>)(a => a.Installation)).Distinct<string>().ToList<string>())
-                        cbInstallation.Items.Add((object)item);
+                        cbInstallation.Items.Add(item);
                     AddAndSetToComboBox(curPostInstallation, cbInstallation);
                     AddAndSetToComboBox(curPostMounting, cbMounting);
                     AddAndSetToComboBox(curPostSignType, cbSignType);
@@ -2449,7 +2449,7 @@ namespace BelneVel.Forms
                 // target is picked.
                 lastStep = tbStep.Text;
                 tbStep.Text = "Select relocate location.";
-                ToolboxCommon.HighlightStep((UIElement)tbStep, "Foreground.Color", true);
+                ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", true);
                 panelMode = "Relocate";
                 SetLocationButtons();
             }
@@ -2480,7 +2480,7 @@ namespace BelneVel.Forms
                 }
                 using (Dispatcher.DisableProcessing())
                 {
-                    if (stringList.Contains("Spec") && !cbClass.Items.Contains((object)"Spec"))
+                    if (stringList.Contains("Spec") && !cbClass.Items.Contains("Spec"))
                     {
                         int index = 0;
                         foreach (string item in (IEnumerable)cbClass.Items)
@@ -2492,9 +2492,9 @@ namespace BelneVel.Forms
                                 break;
                             ++index;
                         }
-                        cbClass.Items.Insert(index, (object)"Spec");
+                        cbClass.Items.Insert(index, "Spec");
                     }
-                    else if (!stringList.Contains("Spec") && cbClass.Items.Contains((object)"Spec"))
+                    else if (!stringList.Contains("Spec") && cbClass.Items.Contains("Spec"))
                     {
                         // If "Spec" is removed while selected, the selection and the panel's size
                         // and state are cleared first, so the panel does not keep a value from a
@@ -2505,7 +2505,7 @@ namespace BelneVel.Forms
                             PeltelinSigns.CurPanel.PanelSize = string.Empty;
                             cbPanelState.SelectedItem = null;
                         }
-                        cbClass.Items.Remove((object)"Spec");
+                        cbClass.Items.Remove("Spec");
                     }
                     if (cbClass.SelectedItem != null)
                     {
@@ -2513,7 +2513,7 @@ namespace BelneVel.Forms
                         {
                             cbName.Items.Clear();
                             foreach (string panelName in PeltelinSigns.appSettings.GetPanelNames(cbApp.SelectedItem.ToString(), cbClass.SelectedItem.ToString()))
-                                cbName.Items.Add((object)panelName);
+                                cbName.Items.Add(panelName);
                             PeltelinSigns.CurPanel.PanelSize = string.Empty;
                             cbPanelState.SelectedItem = null;
                         }
@@ -2618,7 +2618,7 @@ namespace BelneVel.Forms
                    
                     entMessage = selectedEntity.Message;
                     curve = selectedEntity.SelectedObject as Curve;
-                    if (curve == (Curve)null)
+                    if (curve == null)
                     {
                         Active.InfoMessage("Selected entity could not be converted to curve.");
                         trans.Dispose();
