@@ -228,36 +228,36 @@ namespace BelneVel.Forms
         {
             try
             {
-                bool flag = false;
-                string str = "";
+                bool missingField = false;
+                string message = "";
                 if (string.IsNullOrWhiteSpace(tbAssemblyName.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblAssemblyName, "Foreground.Color", false);
                 }
                 // Trim removes only leading and trailing spaces, so this rejects names with inner
                 // spaces only.
                 if (tbAssemblyName.Text.Trim().Contains(" "))
                 {
-                    flag = true;
-                    str = "Remove spaces from name.";
+                    missingField = true;
+                    message = "Remove spaces from name.";
                     ToolboxCommon.HighlightStep(lblAssemblyName, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbJustification.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblJustification, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbStructure.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblStructure, "Foreground.Color", false);
                 }
-                if (flag)
+                if (missingField)
                 {
                     tbStep.Text = "Set required fields before continuing.";
-                    if (str.Trim().Length > 0)
-                        tbStep.Text = str;
+                    if (message.Trim().Length > 0)
+                        tbStep.Text = message;
                     ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
                 }
                 else if (PeltelinSigns.Mode != "Edit" && PeltelinSigns.Assemblies.Any(a => a.Name.ToLower() == tbAssemblyName.Text.ToLower()))
@@ -441,33 +441,33 @@ namespace BelneVel.Forms
         {
             try
             {
-                bool flag = false;
+                bool missingField = false;
                 if (string.IsNullOrWhiteSpace(cbInstallation.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblInstallation, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbMounting.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblMounting, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbPostState.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblPostState, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbSignType.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblSignType, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbOption.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblOption, "Foreground.Color", false);
                 }
-                if (flag)
+                if (missingField)
                 {
                     tbStep.Text = "Set required fields before continuing.";
                     ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
@@ -684,63 +684,63 @@ namespace BelneVel.Forms
         {
             try
             {
-                bool flag = false;
+                bool missingField = false;
                 if (string.IsNullOrWhiteSpace(tbLocation.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblLocation, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbApp.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblApp, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbClass.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblClass, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbName.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblName, "Foreground.Color", false);
                 }
                 if (string.IsNullOrWhiteSpace(cbPanelState.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblPanelState, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[0] && string.IsNullOrWhiteSpace(tbField1.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblField1, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[1] && string.IsNullOrWhiteSpace(tbField2.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblField2, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[2] && string.IsNullOrWhiteSpace(tbField3.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblField3, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[3] && string.IsNullOrWhiteSpace(tbField4.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblField4, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[4] && string.IsNullOrWhiteSpace(tbField5.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblField5, "Foreground.Color", false);
                 }
                 if (PeltelinSigns.CurPanel.FieldsUsed[5] && string.IsNullOrWhiteSpace(tbField6.Text))
                 {
-                    flag = true;
+                    missingField = true;
                     ToolboxCommon.HighlightStep(lblField6, "Foreground.Color", false);
                 }
-                if (flag)
+                if (missingField)
                 {
                     tbStep.Text = "Set required fields before continuing.";
                     ToolboxCommon.HighlightStep(tbStep, "Foreground.Color", false);
@@ -1274,13 +1274,13 @@ namespace BelneVel.Forms
                 button.ClearValue(System.Windows.Controls.Control.BorderBrushProperty);
                 // Whether the removed slot is the one being edited has to be read before the panel
                 // is removed.
-                bool flag = button.Content.ToString() == PeltelinSigns.CurPanel.Location;
+                bool removesCurPanel = button.Content.ToString() == PeltelinSigns.CurPanel.Location;
                 string location = button.Content.ToString();
                 if (PeltelinSigns.CurAssembly.Panels.Any(a => a.Location == location))
                     PeltelinSigns.CurAssembly.Panels.Remove(PeltelinSigns.CurAssembly.Panels.First(a => a.Location == location));
                 // If the panel being edited was removed, editing moves to the first remaining
                 // panel, or to a blank one when none are left.
-                if (flag)
+                if (removesCurPanel)
                 {
                     if (PeltelinSigns.CurAssembly.Panels.Count != 0)
                         PeltelinSigns.CurPanel = PeltelinSigns.CurAssembly.Panels[0];
@@ -2588,7 +2588,7 @@ namespace BelneVel.Forms
             Curve curve = null;
             Alignment selAlignment = null;
             string entMessage = "";
-            PomptUserForEntity(ref curve, ref selAlignment, ref entMessage);
+            PromptUserForEntity(ref curve, ref selAlignment, ref entMessage);
             this.selAlignment = selAlignment;
         }
 
@@ -2597,7 +2597,7 @@ namespace BelneVel.Forms
             AlignmentUtility.SetAlignmentNames(this);
         }
 
-        public void PomptUserForEntity(ref Curve curve, ref Alignment selAlignment, ref string entMessage)
+        public void PromptUserForEntity(ref Curve curve, ref Alignment selAlignment, ref string entMessage)
         {
             
             Document doc = Active.Document;
