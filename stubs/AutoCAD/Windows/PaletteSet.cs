@@ -6,7 +6,7 @@ using System.Windows.Forms;
 
 namespace Autodesk.AutoCAD.Windows
 {
-    public class PaletteSet
+    public class PaletteSet : IDisposable
     {
         private readonly Form window = new Form();
         private readonly TabControl tabs = new TabControl { Dock = DockStyle.Fill };
@@ -69,5 +69,8 @@ namespace Autodesk.AutoCAD.Windows
             tabs.SelectedIndex = index;
             Visible = true;
         }
+
+        /// <summary>Closes the window for good.</summary>
+        public void Dispose() => window.Dispose();
     }
 }
