@@ -198,11 +198,11 @@ namespace Common
 
                 //--------------------------------------------
                 rb.Add(new TypedValue(1001, "AeccUiQTOPayItemFormulaParameters"));
-                rb.Add(new TypedValue(1070, "1"));
+                rb.Add(new TypedValue(1070, 1));
                 rb.Add(new TypedValue(1000, this.payitem.attributes.Id));
                 //----------------------------------------
                 rb.Add(new TypedValue(1001, "AeccUiQTOEntityPayItemData"));
-                rb.Add(new TypedValue(1070, "2"));
+                rb.Add(new TypedValue(1070, 2));
                 rb.Add(new TypedValue(1000, this.payitem.attributes.Id));
 
             }
