@@ -93,7 +93,7 @@ namespace PavementMarkingToolsCore
                     return;
                 }
 
-                pickedPoint = pointPromptResult.Value;
+                pickedPoint = pointPromptResult.Value.TransformBy(ed.CurrentUserCoordinateSystem);
             }
 
             // The document is locked because this transaction writes to the current space; the
