@@ -69,7 +69,7 @@ namespace PavementMarkingToolsCore
                 PromptPointResult PPR = Active.Editor.GetPoint("\n Select a point: ");
                 Active.Editor.WriteMessage("\n");
                 if (PPR.Status == PromptStatus.OK)
-                    layoutPnt = PointOnCurve;
+                    layoutPnt = PointOnCurve = CurveEntity.GetClosestPointTo(PPR.Value.TransformBy(Active.Editor.CurrentUserCoordinateSystem), false);
             }
             catch (System.Exception ex)
             {
