@@ -592,6 +592,7 @@ namespace BelneVel
 				{
 					BlockTableRecord btr = (BlockTableRecord)tr.GetObject(db.CurrentSpaceId, OpenMode.ForRead);
 					Extents3d extents = new Extents3d();
+					bool hasExtents = false;
 
 					foreach (ObjectId id in btr)
 					{
@@ -602,7 +603,13 @@ namespace BelneVel
 							BlockReference br = (BlockReference)tr.GetObject(id, OpenMode.ForRead);
 							
 							if (br.Bounds.HasValue) 
-								extents.AddExtents(br.GeometricExtents);
+							{
+								if (hasExtents)
+									extents.AddExtents(br.GeometricExtents);
+								else
+									extents = br.GeometricExtents;
+								hasExtents = true;
+							}
 						}
 					}
 
@@ -1595,7 +1602,8 @@ namespace BelneVel
 				acAnnoScale.DrawingUnits = acApp.DocumentManager.MdiActiveDocument.Database.Cannoscale.DrawingUnits;
 				acAnnoScale.Name = acApp.DocumentManager.MdiActiveDocument.Database.Cannoscale.Name;
 				acAnnoScale.PaperUnits = acApp.DocumentManager.MdiActiveDocument.Database.Cannoscale.PaperUnits;
-				occ.AddContext(acAnnoScale);
+				if (!occ.HasContext(acAnnoScale.Name))
+					occ.AddContext(acAnnoScale);
 				List<ObjectId> ids = new List<ObjectId>();
 
 				foreach (var v in occ)
@@ -1670,13 +1678,20 @@ namespace BelneVel
 				using (Transaction trans = acApp.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartOpenCloseTransaction())
 				{
 					Extents3d extents = new Extents3d();
+					bool hasExtents = false;
 
 					foreach (ObjectId b in ids)
 					{
 						BlockReference br = (BlockReference)trans.GetObject(b, OpenMode.ForRead);
 
 						if (br.Bounds.HasValue) 
-							extents.AddExtents(br.GeometricExtents);
+						{
+							if (hasExtents)
+								extents.AddExtents(br.GeometricExtents);
+							else
+								extents = br.GeometricExtents;
+							hasExtents = true;
+						}
 					}
 
 					if (extents.MaxPoint.X < extents.MinPoint.X)
