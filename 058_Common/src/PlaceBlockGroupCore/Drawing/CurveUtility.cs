@@ -90,8 +90,9 @@ namespace PlaceBlockGroupCore.Drawing
                         if (curve.GetType().ToString().ToLower().Contains(".alignment"))
                         {
                             Active.InfoMessage("Selected entity is an alignment, use the alignment controls to select an alignment.");
-                            // The alignment is left in the ref argument, and the transaction is
-                            // disposed without commit when the using block ends.
+                            // The transaction is disposed without commit when the using block
+                            // ends.
+                            curve = null;
                             return;
                         }
 
