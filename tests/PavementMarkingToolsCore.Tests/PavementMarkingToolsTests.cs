@@ -80,6 +80,15 @@ namespace PavementMarkingToolsCore.Tests
         }
 
         [Fact]
+        public void FreeformArcAsksAgainForAnEndPointThatMakesNoArcAndKeepsTheArcsBefore()
+        {
+            Session session = Start();
+            // 40,180 lies on the line through 20,200 and 30,190: no arc, so the end point is asked for again
+            session.Run("FFARC", "0,200", "10,210", "20,200", "30,190", "40,180", "40,200", "");
+            Assert.Contains("0,200 20,200 40,200", Polylines(session.Run("LIST", "ALL", ""), "0"));
+        }
+
+        [Fact]
         public void StripingDrawsEachStripeAtItsSpacingWithItsPayItemXData()
         {
             Session session = Start();
