@@ -233,6 +233,14 @@ namespace PavementMarkingToolsCore.Tests
             Assert.Matches(@"key=PayItem\s+value code=1000 Bike Lane,Solid,Green", list);
         }
 
+        [Fact]
+        public void APlainBikeLaneStationIsSavedAsTheSameStationInPlusForm()
+        {
+            // the stations are drawn from the typed number, and the saved text is read back the same way on the next draw
+            Assert.True(GreenBikeLaneSelectAlignmentForStations.TryNormalize("1234.5", out string saved));
+            Assert.Equal("12+34.5", saved);
+        }
+
         [Theory]
         [InlineData("Inside", "4 2")]
         [InlineData("Center", "5 3")]
