@@ -189,12 +189,12 @@ namespace PavementMarkingToolsCore
         {
             bool userEdgeOfPavementCheckBox = PavementMarkingToolsCore.Properties.Settings.Default.userEdgeOfPavementCheckBox;
             var markingsToGroup = new List<ObjectId>();
-            // Width of the coloured band in feet, despite the name: lane width minus 22 in when
+            // Width of the coloured band in feet: lane width minus 22 in when
             // the edge-of-pavement option is on, otherwise minus 26 in. A 5 ft lane gives 5 −
             // 26/12 ≈ 2.83 ft without the option and 5 − 22/12 ≈ 3.17 ft with it; widths at or
             // below these deductions draw nothing.
-            double markingHalfWidth = userEdgeOfPavementCheckBox ? Math.Max(0.0, widthFeet - (22.0 / 12.0)) : Math.Max(0.0, widthFeet - (26.0 / 12.0));
-            if (markingHalfWidth <= 1e-6) return;
+            double markingWidth = userEdgeOfPavementCheckBox ? Math.Max(0.0, widthFeet - (22.0 / 12.0)) : Math.Max(0.0, widthFeet - (26.0 / 12.0));
+            if (markingWidth <= 1e-6) return;
 
             Vector3d direction = end - start;
             double lineLength = direction.Length;
@@ -211,7 +211,7 @@ namespace PavementMarkingToolsCore
             double z = 0.0;
             double stripeWidth = 0.5;
             double gapWidth = 2.0 / 3.0;
-            double font = 0.0;
+            double accOffset = 0.0;
             double curbStart = 0.0;
             double curbEnd = 0.0;
 
@@ -222,25 +222,25 @@ namespace PavementMarkingToolsCore
             // end exactly at the lane width.
             if (!userEdgeOfPavementCheckBox)
             {
-                curbStart = font;
-                curbEnd = font + 0.5;
-                font = curbEnd;
+                curbStart = accOffset;
+                curbEnd = accOffset + 0.5;
+                accOffset = curbEnd;
             }
-            if (userEdgeOfPavementCheckBox) font += 2.0 / 12.0;
+            if (userEdgeOfPavementCheckBox) accOffset += 2.0 / 12.0;
 
-            double solidYellowLineStart = font;
-            double solidYellowLineEnd = font + markingHalfWidth;
-            font = solidYellowLineEnd;
+            double greenBandStart = accOffset;
+            double greenBandEnd = accOffset + markingWidth;
+            accOffset = greenBandEnd;
 
-            double whiteLineStart = font;
-            double whiteLineEnd = font + stripeWidth;
-            font = whiteLineEnd;
-            font += gapWidth;
+            double whiteLineStart = accOffset;
+            double whiteLineEnd = accOffset + stripeWidth;
+            accOffset = whiteLineEnd;
+            accOffset += gapWidth;
 
-            double whiteLineStart2 = font;
-            double whiteLineEnd2 = font + stripeWidth;
+            double whiteLineStart2 = accOffset;
+            double whiteLineEnd2 = accOffset + stripeWidth;
 
-            var solidBand = GreenBikeLaneHelpers.CreateBand(start, end, offset, solidYellowLineStart, solidYellowLineEnd, z);
+            var solidBand = GreenBikeLaneHelpers.CreateBand(start, end, offset, greenBandStart, greenBandEnd, z);
             GreenBikeLaneHelpers.ApplyBikeLaneSymbology(solidBand, owner);
             btr.AppendEntity(solidBand);
             tr.AddNewlyCreatedDBObject(solidBand, true);
