@@ -183,8 +183,8 @@ namespace PavementMarkingToolsCore
             // The green band fills the lane width less the white edge bands and gaps. With the
             // edge-of-pavement option, width 6 gives 6 - 5.5/3 ≈ 4.17; without it, 6 - 13/6 ≈
             // 3.83. A lane too narrow for any green draws nothing.
-            double redLength = pavement ? Math.Max(0.0, widthFeet - (5.5 / 3.0)) : Math.Max(0.0, widthFeet - (13.0 / 6.0));
-            if (redLength <= 0.000001) return;
+            double greenWidth = pavement ? Math.Max(0.0, widthFeet - (5.5 / 3.0)) : Math.Max(0.0, widthFeet - (13.0 / 6.0));
+            if (greenWidth <= 0.000001) return;
 
             double justificationShift = GreenBikeLaneHelpers.GetJustificationShift(widthFeet);
             double offset = offsetFeet;
@@ -208,7 +208,7 @@ namespace PavementMarkingToolsCore
                 // that the bands build outward from the line toward the lane side.
                 Vector3d sidePerp = new Vector3d(-unit.Y, unit.X, 0) * sidewalkSign;
 
-                double redOffsetStart = 0.0;
+                double accOffset = 0.0;
                 double hatchOffset1Start = 0.0;
                 double hatchOffset1End = 0.0;
                 // Without the edge-of-pavement option, a 0.5 white band sits at offset 0 to 0.5
@@ -216,32 +216,32 @@ namespace PavementMarkingToolsCore
                 // green starts 2/12 in instead.
                 if (!pavement)
                 {
-                    hatchOffset1Start = redOffsetStart;
-                    hatchOffset1End = redOffsetStart + 0.5;
-                    redOffsetStart = hatchOffset1End;
+                    hatchOffset1Start = accOffset;
+                    hatchOffset1End = accOffset + 0.5;
+                    accOffset = hatchOffset1End;
                 }
-                if (pavement) redOffsetStart += (2.0 / 12.0);
+                if (pavement) accOffset += (2.0 / 12.0);
 
                 // The offsets are built up in order across the lane. Example without the option
                 // and width 6: white 0–0.5, green 0.5–4.33, white 4.33–4.83, an 8/12 gap, then
                 // white 5.5–6.0, which ends at the full lane width.
-                double redStart = redOffsetStart;
-                double redOffsetEnd = redOffsetStart + redLength;
-                redOffsetStart = redOffsetEnd;
-                double hatchOffset2Start = redOffsetStart;
-                double hatchOffset2End = redOffsetStart + 0.5;
-                redOffsetStart = hatchOffset2End;
-                redOffsetStart += 8.0 / 12.0;
+                double greenStart = accOffset;
+                double greenEnd = accOffset + greenWidth;
+                accOffset = greenEnd;
+                double hatchOffset2Start = accOffset;
+                double hatchOffset2End = accOffset + 0.5;
+                accOffset = hatchOffset2End;
+                accOffset += 8.0 / 12.0;
 
-                double hatchOffset3Start = redOffsetStart;
-                double hatchOffset3End = redOffsetStart + 0.5;
+                double hatchOffset3Start = accOffset;
+                double hatchOffset3End = accOffset + 0.5;
 
-                var red = GreenBikeLaneHelpers.CreateBand(p1, p2, sidePerp, redStart, redOffsetEnd, offset);
-                GreenBikeLaneHelpers.ApplyBikeLaneSymbology(red, owner);
-                btr.AppendEntity(red);
-                tr.AddNewlyCreatedDBObject(red, true);
-                GreenBikeLaneHelpers.AddSolidHatch(red, 3, btr, tr, owner);
-                objIds.Add(red.ObjectId);
+                var greenBand = GreenBikeLaneHelpers.CreateBand(p1, p2, sidePerp, greenStart, greenEnd, offset);
+                GreenBikeLaneHelpers.ApplyBikeLaneSymbology(greenBand, owner);
+                btr.AppendEntity(greenBand);
+                tr.AddNewlyCreatedDBObject(greenBand, true);
+                GreenBikeLaneHelpers.AddSolidHatch(greenBand, 3, btr, tr, owner);
+                objIds.Add(greenBand.ObjectId);
                 // The hatch made by AddSolidHatch is taken to be the newest entity in the space,
                 // so its id is grouped with the band.
                 if (btr.Cast<ObjectId>().LastOrDefault() != ObjectId.Null) objIds.Add(btr.Cast<ObjectId>().Last());
