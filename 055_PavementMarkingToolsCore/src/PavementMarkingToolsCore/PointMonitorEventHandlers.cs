@@ -91,14 +91,14 @@ namespace PavementMarkingToolsCore
             {
                 //Check if it's an alignment
                 Alignment alignment = null;
-                bool alignMentent = false;
+                bool isAlignment = false;
                 Autodesk.AutoCAD.Geometry.Point3d Point = new Point3d();
                 // The match on the type name also catches derived alignment types without needing
                 // a reference to each one.
                 if (CurveEntity.GetType().ToString().ToLower().Contains(".alignment"))
                 {
                     alignment = (Alignment)CurveEntity;
-                    alignMentent = true;
+                    isAlignment = true;
                 }
                 //Get the point and the closest point on the polyline for this point
                 try
@@ -117,7 +117,7 @@ namespace PavementMarkingToolsCore
 
                 try
                 {
-                    if (alignMentent)
+                    if (isAlignment)
                     {
                         double sta = 0.0, off = 0.0;
                         alignment.StationOffset(Point.X, Point.Y, ref sta, ref off);

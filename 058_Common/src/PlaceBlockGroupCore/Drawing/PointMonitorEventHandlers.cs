@@ -101,14 +101,14 @@ public class PointMonitorEventHandlers
         using (transaction)
         {
             Alignment? civil3dAlignment = null;
-            bool flag = false;
+            bool isAlignment = false;
             Point3d rawPoint = new Point3d(0.0, 0.0, 0.0);
             // The type is matched by name, so any type whose full name contains ".alignment" is
             // treated as an alignment.
             if (CurveEntity!.GetType().ToString().ToLower().Contains(".alignment"))
             {
                 civil3dAlignment = (Alignment)CurveEntity;
-                flag = true;
+                isAlignment = true;
             }
             // If projection throws, rawPoint stays at the origin and PointOnCurve keeps its
             // previous value, and drawing still goes on with those.
@@ -127,7 +127,7 @@ public class PointMonitorEventHandlers
             double ypix = 10.0 / numPixelsInUnitSquare.Y;
             try
             {
-                if (flag)
+                if (isAlignment)
                 {
                     double x = 0.0;
                     double y = 0.0;
