@@ -562,7 +562,7 @@ namespace FenvaVia
                     IdMapping mapping = new IdMapping();
                     // Ignore keeps any existing definition of the same name. Importing once per
                     // borehole therefore leaves the first definition in place.
-                    destinationDB.WblockCloneObjects(idColl, destinationDB.BlockTableId, mapping, DuplicateRecordCloning.Ignore, false);
+                    sourceDB.WblockCloneObjects(idColl, destinationDB.BlockTableId, mapping, DuplicateRecordCloning.Ignore, false);
                 }
             }
         }
