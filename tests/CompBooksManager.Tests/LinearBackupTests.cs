@@ -58,6 +58,22 @@ namespace CompBooksManager.Tests
             Assert.Single(list.Split('\n'), l => l.Contains("HatchHandle=A3"));   // labelled before: nothing added
         }
 
+        [Fact]
+        public void AddLabelsGoesOnAfterTheHeightPickIsCancelled()
+        {
+            Plugin.Session.Open(Drawing);
+
+            string printed = null;
+            Dialogs.Run(() => printed = Plugin.Session.Run("Peltelin_LinearBackupReport_AddLabels"), form =>
+            {
+                Dialogs.Find<ComboBox>(form, "layerComboBox").SelectedIndex = 1;
+                Dialogs.Click(form, "textHeightButton");   // the script has no distance: the prompt is cancelled
+                Dialogs.Click(form, "okButton");
+            });
+
+            Assert.Contains("Added 3 labels.", printed);
+        }
+
         private static string Handle(string list, string text)
         {
             string line = list.Split('\n').Single(l => l.Contains("text=" + text + " "));
