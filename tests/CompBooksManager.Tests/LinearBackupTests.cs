@@ -74,6 +74,21 @@ namespace CompBooksManager.Tests
             Assert.Contains("Added 3 labels.", printed);
         }
 
+        [Fact]
+        public void AddLabelsReadsTheDefaultHeightInACommaDecimalCulture()
+        {
+            Plugin.Session.Open(Drawing);
+            System.Globalization.CultureInfo culture = System.Globalization.CultureInfo.CurrentCulture;
+            System.Globalization.CultureInfo.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                Run("Peltelin_LinearBackupReport_AddLabels", null);   // the dialog's default height "12.00"
+            }
+            finally { System.Globalization.CultureInfo.CurrentCulture = culture; }
+
+            Assert.Contains("text=ID 5c position=80,25,0 height=12\n", Plugin.Session.Run("LIST", "ALL", ""));
+        }
+
         private static string Handle(string list, string text)
         {
             string line = list.Split('\n').Single(l => l.Contains("text=" + text + " "));
