@@ -66,6 +66,21 @@ namespace WeldaNia.Tests
         }
 
         [Fact]
+        public void AFileNamedLikeTheTempFileIsKeptAfterReading()
+        {
+            string file = TempFolder.Create() + "\\ProjectId40.xml";
+            using (StreamWriter writer = new StreamWriter(file))
+            {
+                new XmlSerializer(typeof(ProjectIdXMLData)).Serialize(writer, NewProjectId());
+            }
+            using (ProjectIdXMLUtilities utilities = new ProjectIdXMLUtilities())
+            {
+                Assert.Equal("123456-1-52-01", utilities.DeserializeProjectIdXMLFile(file).GetFinancialProjectId());
+            }
+            Assert.True(File.Exists(file));
+        }
+
+        [Fact]
         public void A321FileIsTranslatedTo40()
         {
             string file = Path.Combine(TempFolder.Create(), "projectId.xml");
