@@ -77,6 +77,19 @@ namespace WeldaNia.Tests
         }
 
         [Fact]
+        public void SignatoryListingSkipsAPrefixedFileWithoutADate()
+        {
+            string project = TempFolder.Create();
+            string metaInfo = Directory.CreateDirectory(Path.Combine(project, "_meta_info")).FullName;
+            File.WriteAllText(Path.Combine(metaInfo, "SSOManifest.xml"), "<SSOManifest />");
+            File.WriteAllText(Path.Combine(metaInfo, "PE_20240305_090507.xml"), "<Signatory />");
+            using (SignatoryXMLUtilities utilities = new SignatoryXMLUtilities())
+            {
+                Assert.Equal(new[] { Path.Combine(metaInfo, "PE_20240305_090507.xml") }, utilities.GetSignatoryFilesList(project));
+            }
+        }
+
+        [Fact]
         public void SsoManifestKeepsItsCreationTime()
         {
             string file = Path.Combine(TempFolder.Create(), "sso.xml");
