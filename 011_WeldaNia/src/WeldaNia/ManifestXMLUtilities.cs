@@ -26,7 +26,7 @@ namespace WeldaNia
             ser.UnknownElement += new XmlElementEventHandler(serializer_UnknownElement);
             ser.UnknownNode += new XmlNodeEventHandler(serializer_UnknownNode);
             ser.UnreferencedObject += new UnreferencedObjectEventHandler(serializer_UnreferencedObject);
-            FileStream fs = new FileStream(manifestXmlFilePath, FileMode.Open);
+            FileStream fs = new FileStream(manifestXmlFilePath, FileMode.Open, FileAccess.Read);
             ManifestXMLData manifestXMLData = (ManifestXMLData)ser.Deserialize(fs);
             fs.Close();
             return manifestXMLData;

@@ -60,7 +60,7 @@ namespace WeldaNia
 
             ProjectIdXMLData projectIdXmlData = null;
                         
-            using (FileStream fileStream = new FileStream(projectIdXmlFilePath, FileMode.Open))
+            using (FileStream fileStream = new FileStream(projectIdXmlFilePath, FileMode.Open, FileAccess.Read))
             {
                 projectIdXmlData = (ProjectIdXMLData)serializer.Deserialize(fileStream);
             }

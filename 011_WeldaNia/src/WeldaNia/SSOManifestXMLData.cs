@@ -219,7 +219,7 @@ namespace WeldaNia
 
             SSOManifestXMLData ssoManifestXMLData = null;
 
-            using (FileStream fileStream = new FileStream(ssoManifestFilePath, FileMode.Open))
+            using (FileStream fileStream = new FileStream(ssoManifestFilePath, FileMode.Open, FileAccess.Read))
             {
                 ssoManifestXMLData = (SSOManifestXMLData)serializer.Deserialize(fileStream);
             }
