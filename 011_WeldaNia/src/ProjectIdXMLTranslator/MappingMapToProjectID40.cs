@@ -812,7 +812,7 @@ using Altova.Mapforce;
 									var22_filter_elements = new Functions.SequenceCache(Functions.FilterElements(var17_create_qname, var19_filter_elements));
 									
 									// Financial-aid fields are written as FANRoute,
-									// FANImprovement, FANType. Only FANImprovement is transformed.
+									// FANImprovement, FANType. Only FANType is transformed.
 									current = Functions.CreateElement(closure.var23_create_qname, new seq4_seq_(var21_filter_elements, var16_create_qname, var20_filter_elements, var18_create_qname, var22_filter_elements, var17_create_qname));
 									pos++;
 									return true;
@@ -1090,7 +1090,7 @@ using Altova.Mapforce;
 										return false;
 									}
 									
-									// The FANImprovement text is passed through the lookup, and
+									// The FANType text is passed through the lookup, and
 									// the first result is written. Casting that result to string
 									// assumes the lookup yields at least one string.
 									current = Functions.CreateElement(closure.var6_create_qname, Functions.Box((string)Functions.First(vmf.vmf1_inputtoresult.Create(CoreTypes.NodeToString((IMFNode)Functions.First(closure.var5_filter_elements))))));
