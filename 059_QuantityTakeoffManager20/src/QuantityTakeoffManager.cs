@@ -49,16 +49,16 @@ namespace QuantityTakeoffManager20
                         {
                             QuantityTakeoffObjectData quantityTakeoffObjectData = new QuantityTakeoffObjectData();
 
-                            Autodesk.AutoCAD.DatabaseServices.DBObject acBlkTblRec = acTrans.GetObject(objectId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite, false, true);
+                            Autodesk.AutoCAD.DatabaseServices.DBObject payItemObject = acTrans.GetObject(objectId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite, false, true);
 
                             quantityTakeoffObjectData.ObjectId = objectId;
-                            quantityTakeoffObjectData.ObjectType = acBlkTblRec.GetType();
-                            quantityTakeoffObjectData.ObjectTypeName = acBlkTblRec.GetType().Name;
-                            quantityTakeoffObjectData.ObjectHandle = acBlkTblRec.Handle.ToString();
+                            quantityTakeoffObjectData.ObjectType = payItemObject.GetType();
+                            quantityTakeoffObjectData.ObjectTypeName = payItemObject.GetType().Name;
+                            quantityTakeoffObjectData.ObjectHandle = payItemObject.Handle.ToString();
 
-                            QuantityTakeoffObjectDataLoader.LoadEntityManagerXData(acBlkTblRec, quantityTakeoffObjectData.EntityManagerXData);
+                            QuantityTakeoffObjectDataLoader.LoadEntityManagerXData(payItemObject, quantityTakeoffObjectData.EntityManagerXData);
                             EntityManagerDataLoader.LoadEntityManagerXData(quantityTakeoffObjectData);
-                            QuantityTakeoffObjectDataLoader.LoadEntityManager20XData(acBlkTblRec, quantityTakeoffObjectData.EntityManagerXData);
+                            QuantityTakeoffObjectDataLoader.LoadEntityManager20XData(payItemObject, quantityTakeoffObjectData.EntityManagerXData);
                             EntityManagerDataLoader.LoadEntityManager20XData(quantityTakeoffObjectData);
 
                             // Objects whose xdata comes from neither recognised entity manager
@@ -68,7 +68,7 @@ namespace QuantityTakeoffManager20
                                 continue;
                             }
 
-                            QuantityTakeoffObjectDataLoader.LoadGeometryData(acBlkTblRec, quantityTakeoffObjectData);
+                            QuantityTakeoffObjectDataLoader.LoadGeometryData(payItemObject, quantityTakeoffObjectData);
 
                             string alignmentName = quantityTakeoffObjectData.EntityManagerData.AlignmentName;
 
@@ -104,15 +104,15 @@ namespace QuantityTakeoffManager20
                                 }
                             }
 
-                            QuantityTakeoffObjectDataLoader.LoadPayItemFormulaParametersXData(acBlkTblRec, quantityTakeoffObjectData.FormulaParameterXData);
-                            QuantityTakeoffObjectDataLoader.LoadEntityPayItemXData(acBlkTblRec, quantityTakeoffObjectData.PayItemXData);
+                            QuantityTakeoffObjectDataLoader.LoadPayItemFormulaParametersXData(payItemObject, quantityTakeoffObjectData.FormulaParameterXData);
+                            QuantityTakeoffObjectDataLoader.LoadEntityPayItemXData(payItemObject, quantityTakeoffObjectData.PayItemXData);
 
                             // The returned flag is treated as a failure indicator: true means the
                             // pay item XML could not be loaded. In that case the whole run stops,
                             // and objects that have not been processed yet get no quantities.
-                            var successCode = PayItemXmlDataLoader.LoadPayItemData(quantityTakeoffObjectData, aecMergeFilePath);
+                            var loadFailed = PayItemXmlDataLoader.LoadPayItemData(quantityTakeoffObjectData, aecMergeFilePath);
 
-                            if (successCode)
+                            if (loadFailed)
                             {
                                 PELTELIN.CADD.Common.Utilities.WriteToLogFile(LogFilePath, "Unable to Load Pay Item XML File, Aborting Quantity Calculation", null);
                                 ErrorsFound = true;
