@@ -31,7 +31,7 @@ namespace QuantityTakeoffManager20
         /// drawing.
         /// </summary>
         [CommandMethod("QuantityTakeoffManager20")]
-        public void Test()
+        public void ShowQuantityTakeoffManager()
         {
             quantityTakeoffManagerForm = new QuantityTakeoffManagerForm();
             QuantityTakeoffManagerForm form = quantityTakeoffManagerForm;
@@ -51,7 +51,7 @@ namespace QuantityTakeoffManager20
         }
 
         [CommandMethod("GetPSetData")]
-        public void Test2()
+        public void GetPSetData()
         {
 
             EntityManagerDataLoader.GetPropertySetData();
