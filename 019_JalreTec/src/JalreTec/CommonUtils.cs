@@ -33,7 +33,6 @@ namespace JalreTec
                 return null;
             for (int i = 0; i < structure.ConnectedPipesCount; i++)
             {
-                var test = structure.get_PipeOuterTopDepth(i);
                 C3DPipe pipe = null;
                 pipe = Utilities.CreateReadOnlyEntity(structure.get_ConnectedPipe(i)) as C3DPipe;
                 if (pipe != null)
@@ -78,7 +77,6 @@ namespace JalreTec
                 return null;
             for (int i = 0; i < structure.ConnectedPipesCount; i++)
             {
-                var test = structure.get_PipeOuterBottomDepth(i);
                 C3DPipe pipe = null;
                 pipe = Utilities.CreateReadOnlyEntity(structure.get_ConnectedPipe(i)) as C3DPipe;
                 if (pipe != null)

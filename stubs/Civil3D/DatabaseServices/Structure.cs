@@ -52,8 +52,6 @@ namespace Autodesk.Civil.DatabaseServices
         private double EndHere(Pipe pipe) => pipe.EndStructureId == ObjectId ? pipe.EndPoint.Z : pipe.StartPoint.Z;
 
         /// <summary>Depth below the rim of the pipe's outer top (or bottom) at this structure.</summary>
-        public double get_PipeOuterTopDepth(int index) => RimElevation - (EndHere(Pipes()[index]) + Pipes()[index].OuterDiameterOrWidth / 2);
-        public double get_PipeOuterBottomDepth(int index) => RimElevation - (EndHere(Pipes()[index]) - Pipes()[index].OuterDiameterOrWidth / 2);
 
         /// <summary>Sets the sump SumpDepth below the lowest outer pipe bottom at this structure (no pipes: unchanged).</summary>
         public void ResizeByPipeDepths()
