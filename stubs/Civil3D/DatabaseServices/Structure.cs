@@ -51,8 +51,6 @@ namespace Autodesk.Civil.DatabaseServices
         /// <summary>Center elevation of the pipe's end at this structure.</summary>
         private double EndHere(Pipe pipe) => pipe.EndStructureId == ObjectId ? pipe.EndPoint.Z : pipe.StartPoint.Z;
 
-        /// <summary>Depth below the rim of the pipe's outer top (or bottom) at this structure.</summary>
-
         /// <summary>Sets the sump SumpDepth below the lowest outer pipe bottom at this structure (no pipes: unchanged).</summary>
         public void ResizeByPipeDepths()
         {
