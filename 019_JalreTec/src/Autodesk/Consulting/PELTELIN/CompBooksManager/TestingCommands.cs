@@ -279,7 +279,7 @@ namespace Autodesk.Consulting.PELTELIN.CompBooksManager
         /// Matching is by ContextString, using an ordinal string compare.
         /// </summary>
         [CommandMethod("PrintPartFields")]
-        public void PrintField()
+        public void PrintPartFields()
         {
             CivilDocument doc = CivilApplication.ActiveDocument;
             Editor ed = AC.DocumentManager.MdiActiveDocument.Editor;
