@@ -108,27 +108,27 @@ namespace CydaTro;
                 pavementToLaneLineTolerance = 100.0;
                 ProjectData.ClearProjectError();
             }
-            double indentOffset;
+            double rightSearch;
 
             try
             {
-                indentOffset = paramsDouble.Value("RightSearch");
+                rightSearch = paramsDouble.Value("RightSearch");
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                indentOffset = 100.0;
+                rightSearch = 100.0;
                 ProjectData.ClearProjectError();
             }
-            double indentOffset2;
+            double leftSearch;
             try
             {
-                indentOffset2 = paramsDouble.Value("LeftSearch");
+                leftSearch = paramsDouble.Value("LeftSearch");
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                indentOffset2 = 100.0;
+                leftSearch = 100.0;
                 ProjectData.ClearProjectError();
             }
 
@@ -355,42 +355,42 @@ namespace CydaTro;
 
                     // left side search limit
                     sScanText = "";
-                    PELTELINSubAssemblyUtilities.FDOTSAUtilities.Scan(align, corridorState.CurrentStation, indentOffset2, 0.0,
+                    PELTELINSubAssemblyUtilities.FDOTSAUtilities.Scan(align, corridorState.CurrentStation, leftSearch, 0.0,
                         sParamsSearchLimitLayer, SearchLayerArr, excludeLayers, ref searchLimitPts, ref searchLimitObjs,
                         targetXrefs != 0, ref sScanText);
                     if (searchLimitPts != null && searchLimitPts.Count > 0)
                     {
                         sScanText = "left";
-                        if (findClosestPoint(corridorState, ref dOriginAlignmentID, searchLimitPts, indentOffset2,
+                        if (findClosestPoint(corridorState, ref dOriginAlignmentID, searchLimitPts, leftSearch,
                                 ref foundDistance, ref sScanText, true))
-                            indentOffset2 = Math.Abs(foundDistance);
+                            leftSearch = Math.Abs(foundDistance);
                     }
 
                     // right side search limit
                     sScanText = "";
-                    PELTELINSubAssemblyUtilities.FDOTSAUtilities.Scan(align, corridorState.CurrentStation, 0.0, indentOffset,
+                    PELTELINSubAssemblyUtilities.FDOTSAUtilities.Scan(align, corridorState.CurrentStation, 0.0, rightSearch,
                         sParamsSearchLimitLayer, SearchLayerArr, excludeLayers, ref searchLimitPts, ref searchLimitObjs,
                         targetXrefs != 0, ref sScanText);
                     if (searchLimitPts != null && searchLimitPts.Count > 0)
                     {
                         sScanText = "right";
-                        if (findClosestPoint(corridorState, ref dOriginAlignmentID, searchLimitPts, indentOffset,
+                        if (findClosestPoint(corridorState, ref dOriginAlignmentID, searchLimitPts, rightSearch,
                                 ref foundDistance, ref sScanText, true))
-                            indentOffset = foundDistance;
+                            rightSearch = foundDistance;
                     }
                 }
 
                 var ExistingPaveObjs = new ObjectIdCollection();
                 var ExistingPavePts = new Point3dCollection();
                 sScanText = "";
-                PELTELINSubAssemblyUtilities.FDOTSAUtilities.Scan(align, corridorState.CurrentStation, indentOffset2, indentOffset,
+                PELTELINSubAssemblyUtilities.FDOTSAUtilities.Scan(align, corridorState.CurrentStation, leftSearch, rightSearch,
                     ExistingPavementObject, SearchLayerArr, excludeLayers, ref ExistingPavePts, ref ExistingPaveObjs,
                     targetXrefs != 0, ref sScanText);
 
                 var LaneLineObjs = new ObjectIdCollection();
                 var LaneLinePts = new Point3dCollection();
                 sScanText = "";
-                PELTELINSubAssemblyUtilities.FDOTSAUtilities.Scan(align, corridorState.CurrentStation, indentOffset2, indentOffset,
+                PELTELINSubAssemblyUtilities.FDOTSAUtilities.Scan(align, corridorState.CurrentStation, leftSearch, rightSearch,
                     LaneLineObject, SearchLayerArr, excludeLayers, ref LaneLinePts, ref LaneLineObjs,
                     targetXrefs != 0, ref sScanText);
 
