@@ -65,18 +65,18 @@ namespace CydaTro;
             ParamDoubleCollection paramsDouble = corridorState.ParamsDouble;
             ParamLongCollection paramsLong = corridorState.ParamsLong;
             ParamStringCollection paramsString = corridorState.ParamsString;
-            paramsDouble.Add("LeftSearch", 100.0);
-            paramsDouble.Add("RightSearch", 100.0);
-            paramsDouble.Add("PavementToLaneLineTolerance", 1.0);
-            paramsLong.Add("UseSearchLimits", 0);
-            paramsLong.Add("TargetXRefEntities", 1);
-            paramsLong.Add("DrawLinks", 1);
-            paramsLong.Add("RoundingDecimalPoints", 1);
-            paramsLong.Add("TreatInsertionAsLane", 0);
-            paramsString.Add("SearchEntities", "LINE,LWPOLYLINE,POLYLINE,ARC,AEC_SVFIGURE");
-            paramsString.Add("SearchLimitLayer", "SearchLimit");
-            paramsString.Add("OuterStructureLayer", "PavtAsphalt_ep, PavtConcrete_ep");
-            paramsString.Add("LaneLineLayer", "LaneLine_ep");
+            paramsDouble.Add("LeftSearch", LeftSearchDefault);
+            paramsDouble.Add("RightSearch", RightSearchDefault);
+            paramsDouble.Add("PavementToLaneLineTolerance", PavementToLaneLineToleranceDefault);
+            paramsLong.Add("UseSearchLimits", UseSearchLimitsDefault);
+            paramsLong.Add("TargetXRefEntities", TargetXrefsDefault);
+            paramsLong.Add("DrawLinks", DrawLinksDefault);
+            paramsLong.Add("RoundingDecimalPoints", RoundingDecimalPointsDefault);
+            paramsLong.Add("TreatInsertionAsLane", TreatInsertionAsLaneDefault);
+            paramsString.Add("SearchEntities", SearchEntitiesDefault);
+            paramsString.Add("SearchLimitLayer", SearchLimitLayerDefault);
+            paramsString.Add("OuterStructureLayer", ExistPavementLayerDefault);
+            paramsString.Add("LaneLineLayer", LaneLineLayerDefault);
             paramsString.Add("LinkCode", LinkCodeDefault);
             paramsString.Add("GeometryLogFilename", GeometryLogFilenameDefault);
         }
@@ -117,7 +117,7 @@ namespace CydaTro;
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                rightSearch = 100.0;
+                rightSearch = RightSearchDefault;
                 ProjectData.ClearProjectError();
             }
             double leftSearch;
@@ -128,7 +128,7 @@ namespace CydaTro;
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                leftSearch = 100.0;
+                leftSearch = LeftSearchDefault;
                 ProjectData.ClearProjectError();
             }
 
@@ -153,7 +153,7 @@ namespace CydaTro;
             {
                 ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
-                vDrawLinks = 1;
+                vDrawLinks = DrawLinksDefault;
             }
             long vRoundingDecimalPoints;
 
@@ -165,7 +165,7 @@ namespace CydaTro;
             {
                 ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
-                vRoundingDecimalPoints = 1L;
+                vRoundingDecimalPoints = RoundingDecimalPointsDefault;
             }
 
             long targetXrefs;
@@ -178,7 +178,7 @@ namespace CydaTro;
             {
                 ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
-                targetXrefs = 1L;
+                targetXrefs = TargetXrefsDefault;
             }
 
             string vLinkCode;
@@ -204,7 +204,7 @@ namespace CydaTro;
                 ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
                 // The fallback is the pavement layer list rather than the search limit layer name.
-                sParamSearchLimitLayer = "PavtAsphalt_ep, PavtConcrete_ep";
+                sParamSearchLimitLayer = ExistPavementLayerDefault;
             }
 
             var sParamsSearchLimitLayer = new string[0];
@@ -225,7 +225,7 @@ namespace CydaTro;
             {
                 ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
-                useSearchLimits = 0L;
+                useSearchLimits = UseSearchLimitsDefault;
             }
             long vTreatInsertionAsLane;
             try
@@ -235,7 +235,7 @@ namespace CydaTro;
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                vTreatInsertionAsLane = 0L;
+                vTreatInsertionAsLane = TreatInsertionAsLaneDefault;
                 ProjectData.ClearProjectError();
             }
             bool bUseSearchLimits;
@@ -257,7 +257,7 @@ namespace CydaTro;
             {
                 ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
-                sOuterStructureLayer = "PavtAsphalt_ep, PavtConcrete_ep";
+                sOuterStructureLayer = ExistPavementLayerDefault;
             }
 
             string[] ExistingPavementObject;
@@ -280,7 +280,7 @@ namespace CydaTro;
             {
                 ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
-                sLaneLineLayer = "LaneLine_ep";
+                sLaneLineLayer = LaneLineLayerDefault;
             }
 
             string[] LaneLineObject;
@@ -300,7 +300,7 @@ namespace CydaTro;
             {
                 ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
-                sSearchEntities = "LINE,LWPOLYLINE,POLYLINE,ARC,AEC_SVFIGURE";
+                sSearchEntities = SearchEntitiesDefault;
             }
 
             var SearchLayerArr = new string[0];
