@@ -625,7 +625,7 @@ namespace CydaTro;
                             if (vDrawLinks != 0L)
                             {
                                 var corridorPoint2 = pCorridorPoints.Add(offset, elevation, "");
-                                var corridorLink = pCorridorLinks.Add(corridorPoint, corridorPoint2, LinkCode);
+                                pCorridorLinks.Add(corridorPoint, corridorPoint2, LinkCode);
                             }
 
                             // Slope is rise over run between consecutive break points, both
@@ -787,27 +787,25 @@ namespace CydaTro;
             finally
             {
                 if (myTransaction != null)
-                    ((IDisposable)myTransaction).Dispose();
+                    myTransaction.Dispose();
             }
 
             var streamOut = new StreamWriter(fileName);
             streamOut.WriteLine("Corridor Name: " + corrState.CurrentCorridorName);
             streamOut.WriteLine("Baseline Alignment: " + align.Name);
-            StreamWriter streamWriter = streamOut;
             stationDigits = corrState.CurrentRegionStartStation;
             string text = "Station Range: " + PELTELINSubAssemblyUtilities.FDOTSAUtilities.ConvertStationValueToString(ref stationDigits, 2);
-            string text2 = " to ";
             stationDigits = corrState.CurrentRegionEndStation;
-            streamWriter.WriteLine(text + text2 + PELTELINSubAssemblyUtilities.FDOTSAUtilities.ConvertStationValueToString(ref stationDigits, 2));
+            streamOut.WriteLine(text + " to " + PELTELINSubAssemblyUtilities.FDOTSAUtilities.ConvertStationValueToString(ref stationDigits, 2));
             streamOut.WriteLine(" ");
 
             checked
             {
                 // Every stored global string is written, one per line, after the three header
                 // lines and a blank line.
-                int lastRowIndex = ((ParamStringCollection)oParamsStringGlobal).Count - 1;
+                int lastRowIndex = oParamsStringGlobal.Count - 1;
                 for (int j = 0; j <= lastRowIndex; j++)
-                    streamOut.WriteLine(((ParamStringCollection)oParamsStringGlobal)[j].Value);
+                    streamOut.WriteLine(oParamsStringGlobal[j].Value);
                 streamOut.Close();
             }
 
@@ -930,9 +928,8 @@ namespace CydaTro;
             int index = 0;
             var currentPoint = new Point3d(pt.X, pt.Y, 0.0);
 
-            foreach (Point3d item in pts)
+            foreach (Point3d point3d in pts)
             {
-                var point3d = item;
                 var point3dZ0 = new Point3d(point3d.X, point3d.Y, 0.0);
                 double currentDistance = Math.Abs(point3dZ0.DistanceTo(currentPoint));
                 if (currentDistance < smallest)
