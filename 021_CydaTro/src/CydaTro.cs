@@ -835,18 +835,18 @@ namespace CydaTro;
                 align.StationOffset(currPt.X, currPt.Y, 0.0, ref station, ref offset);
                 checked
                 {
-                    int num = Pts.Count - 1;
-                    double offset2 = 0.0;
-                    double offset3 = 0.0;
-                    for (int i = 0; i <= num; i += 2)
+                    int lastEdgeIndex = Pts.Count - 1;
+                    double leftEdgeOffset = 0.0;
+                    double rightEdgeOffset = 0.0;
+                    for (int i = 0; i <= lastEdgeIndex; i += 2)
                     {
                         station = corridorstate.CurrentStation;
-                        align.StationOffset(Pts[i].X, Pts[i].Y, 0.0, ref station, ref offset2);
+                        align.StationOffset(Pts[i].X, Pts[i].Y, 0.0, ref station, ref leftEdgeOffset);
                         station = corridorstate.CurrentStation;
-                        align.StationOffset(Pts[checked(i + 1)].X, Pts[checked(i + 1)].Y, 0.0, ref station, ref offset3);
-                        if (offset > offset2 & offset < offset3 &&
-                            Math.Abs(offset - offset2) > pavementToLaneLineTolerance &&
-                            Math.Abs(offset - offset3) > pavementToLaneLineTolerance)
+                        align.StationOffset(Pts[checked(i + 1)].X, Pts[checked(i + 1)].Y, 0.0, ref station, ref rightEdgeOffset);
+                        if (offset > leftEdgeOffset & offset < rightEdgeOffset &&
+                            Math.Abs(offset - leftEdgeOffset) > pavementToLaneLineTolerance &&
+                            Math.Abs(offset - rightEdgeOffset) > pavementToLaneLineTolerance)
                             return true;
                     }
                 }
@@ -902,8 +902,8 @@ namespace CydaTro;
                         continue;
                     }
 
-                    double num = Math.Abs(offset);
-                    if (num < smallest)
+                    double distance = Math.Abs(offset);
+                    if (distance < smallest)
                     {
                         smallest = offset;
                         found = true;
