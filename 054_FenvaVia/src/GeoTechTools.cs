@@ -119,11 +119,11 @@ namespace FenvaVia
                 {
                     string alignmentError = "Incomplete Alignment/Station/Offset data: ";
                     string stationError = "";
-                    string magGeoDataErrornmentError = "";
+                    string alignmentNameError = "";
                     string offsetError = "";
                     if (bore.Alignment == "")
                     {
-                        magGeoDataErrornmentError = "alignment";
+                        alignmentNameError = "alignment";
                     }
                     if (bore.Station == "")
                     {
@@ -134,7 +134,7 @@ namespace FenvaVia
                         offsetError = "offset";
                     }
                     alignmentDataError.Add(bore.BoreholeId);
-                    if (magGeoDataErrornmentError != "")
+                    if (alignmentNameError != "")
                     {
                         alignmentError += "Alignment: Not provided ";
                     }
@@ -244,15 +244,15 @@ namespace FenvaVia
             XDocument document = XDocument.Load(filepath);
             // Every BoreHole element must carry an Alignment attribute, or .Value throws. Names
             // are compared case-sensitively here, unlike GetAlignmentByName.
-            List<string> borehole = document.Descendants("BoreHole").Select(item => item.Attribute("Alignment").Value).Distinct().ToList();
+            List<string> boreholeAlignments = document.Descendants("BoreHole").Select(item => item.Attribute("Alignment").Value).Distinct().ToList();
             List<string> alignmentNames = GetAlignmentNames();
-            foreach (string irregularity in borehole)
+            foreach (string alignment in boreholeAlignments)
             {
-                if (irregularity != "")
+                if (alignment != "")
                 {
-                    if (!alignmentNames.Contains(irregularity))
+                    if (!alignmentNames.Contains(alignment))
                     {
-                        missisngAlignments.Add(irregularity);
+                        missisngAlignments.Add(alignment);
                     }
                 }
 
@@ -1370,20 +1370,18 @@ namespace FenvaVia
                         var sampleLineNumber = GetNextSampleLineNumber(AlignObj, sampleLineGroupName);
 
 
-                        var labelGroupId = sampelLineLabelStyle.Id;
+                        var labelStyleId = sampelLineLabelStyle.Id;
 
-                        var labelGroups = SampleLineLabelGroup.Create(sampleLineGroup.Id, labelGroupId);
+                        var labelGroups = SampleLineLabelGroup.Create(sampleLineGroup.Id, labelStyleId);
 
                         foreach (BoreHole bore in boreHoleXMLData.BoreHoles)
                         {
                             Point3d pointFromBore = new Point3d(Convert.ToDouble(bore.Location.Easting), Convert.ToDouble(bore.Location.Northing), 0);
-                            double northing = 0, easting = 0;
-                            // The first out value is the station, even though the variable is
-                            // named easting. It is passed as the station below.
-                            AlignObj.StationOffset(pointFromBore.X, pointFromBore.Y, ref easting, ref northing);
+                            double station = 0, offset = 0;
+                            AlignObj.StationOffset(pointFromBore.X, pointFromBore.Y, ref station, ref offset);
                             // Left offsets are negative along the alignment, so the left width is
                             // negated.
-                            AddSampleLineToSampleLineGroup(transaction, AlignObj, sampleLineGroup, easting, right, left * -1,
+                            AddSampleLineToSampleLineGroup(transaction, AlignObj, sampleLineGroup, station, right, left * -1,
                                 Properties.Settings.Default.SampleLineName + alignment + sampleLineNumber.ToString());
                             sampleLineNumber++;
                         }
@@ -1576,22 +1574,22 @@ namespace FenvaVia
                 return count;
             }
         }
-        private static ObjectId GetSectionStyleByName(Autodesk.AutoCAD.DatabaseServices.Transaction transaction, string sampleLineStyle)
+        private static ObjectId GetSectionStyleByName(Autodesk.AutoCAD.DatabaseServices.Transaction transaction, string sectionStyleName)
         {
-            Autodesk.Civil.DatabaseServices.Styles.SectionStyle sampeLineStyle = null;
+            Autodesk.Civil.DatabaseServices.Styles.SectionStyle sectionStyle = null;
 
             Autodesk.Civil.DatabaseServices.Styles.SectionStyleCollection sectionStyles = Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument.Styles.SectionStyles;
             foreach (ObjectId styleId in sectionStyles)
             {
-                sampeLineStyle = transaction.GetObject(styleId, OpenMode.ForRead) as Autodesk.Civil.DatabaseServices.Styles.SectionStyle;
+                sectionStyle = transaction.GetObject(styleId, OpenMode.ForRead) as Autodesk.Civil.DatabaseServices.Styles.SectionStyle;
 
-                if (sampeLineStyle != null && sampeLineStyle.Name == sampleLineStyle)
+                if (sectionStyle != null && sectionStyle.Name == sectionStyleName)
                 {
-                    return sampeLineStyle.Id;
+                    return sectionStyle.Id;
                 }
             }
             // Falls back to the last section style examined when none has the name.
-            return sampeLineStyle.Id;
+            return sectionStyle.Id;
         }
 
         internal static void Regen()
