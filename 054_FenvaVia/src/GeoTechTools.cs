@@ -428,7 +428,7 @@ namespace FenvaVia
                                 if (localPoint.Y > 0 && localPoint.X > 0)
                                 {
                                     Autodesk.Civil.DatabaseServices.Alignment AlignObj = GetAlignmentByName(alignment);
-                                    AlignObj.StationOffset(Convert.ToDouble(localPoint.X), Convert.ToDouble(localPoint.Y), ref stationOut, ref offsetOut);
+                                    AlignObj.StationOffset(localPoint.X, localPoint.Y, ref stationOut, ref offsetOut);
                                     bore.Station = stationOut.ToString();
                                     bore.Offset = offsetOut.ToString();
                                 }
@@ -460,7 +460,7 @@ namespace FenvaVia
                                     bore.Location.Northing = noff.ToString();
                                     bore.Location.StatePlaneZone = zoneCAD;
 
-                                    Autodesk.AutoCAD.Geometry.Point3d localPoint = new Point3d(Convert.ToDouble(eff), Convert.ToDouble(noff), 0);
+                                    Autodesk.AutoCAD.Geometry.Point3d localPoint = new Point3d(eff, noff, 0);
                                     Autodesk.AutoCAD.Geometry.Point3d latLonAlt = gld.TransformToLonLatAlt(localPoint);
                                     bore.Location.Latitude = latLonAlt.Y.ToString();
                                     bore.Location.Longitude = latLonAlt.X.ToString();
@@ -513,8 +513,8 @@ namespace FenvaVia
             {
                 if (statePlaneXML != "")
                 {
-                    string firstTwo = statePlaneXML.Substring(0, 2).ToString();
-                    string lastTwo = statePlaneXML.Substring(statePlaneXML.Length - 2, 2).ToString();
+                    string firstTwo = statePlaneXML.Substring(0, 2);
+                    string lastTwo = statePlaneXML.Substring(statePlaneXML.Length - 2, 2);
                     if (!zoneCAD.Contains(firstTwo))
                     {
                         if (!zoneCAD.Contains(lastTwo))
