@@ -223,7 +223,7 @@ namespace TordaVel
 
             if(other.Station != Station)
             {
-                result = ((double)Station).CompareTo(other.Station);
+                result = Station.CompareTo(other.Station);
             }
             else
             {
