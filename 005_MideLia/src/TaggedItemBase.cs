@@ -41,31 +41,31 @@ namespace MideLia
         {
             add
             {
-                EventHandler<TagChangedEventArgs> EventHandler2;
+                EventHandler<TagChangedEventArgs> ExpectedEventHandler;
                 EventHandler<TagChangedEventArgs> PreviousEventHandler = TagChangedEvent;
                 do
                 {
-                    EventHandler2 = PreviousEventHandler;
-                    EventHandler<TagChangedEventArgs> CombinedEventHandler = (EventHandler<TagChangedEventArgs>)Delegate.Combine(EventHandler2, value);
+                    ExpectedEventHandler = PreviousEventHandler;
+                    EventHandler<TagChangedEventArgs> CombinedEventHandler = (EventHandler<TagChangedEventArgs>)Delegate.Combine(ExpectedEventHandler, value);
                     // Retry until no other thread swapped the list between the read and the
                     // exchange, so a concurrent add or remove is never lost.
-                    PreviousEventHandler = System.Threading.Interlocked.CompareExchange(ref TagChangedEvent, CombinedEventHandler, EventHandler2);
+                    PreviousEventHandler = System.Threading.Interlocked.CompareExchange(ref TagChangedEvent, CombinedEventHandler, ExpectedEventHandler);
                 }
-                while ((object)PreviousEventHandler != (object)EventHandler2);
+                while ((object)PreviousEventHandler != (object)ExpectedEventHandler);
             }
             remove
             {
-                EventHandler<TagChangedEventArgs> EventHandler2;
+                EventHandler<TagChangedEventArgs> ExpectedEventHandler;
                 EventHandler<TagChangedEventArgs> PreviousEventHandler = TagChangedEvent;
                 do
                 {
-                    EventHandler2 = PreviousEventHandler;
-                    EventHandler<TagChangedEventArgs> RemovedEventHandler = (EventHandler<TagChangedEventArgs>)Delegate.Remove(EventHandler2, value);
+                    ExpectedEventHandler = PreviousEventHandler;
+                    EventHandler<TagChangedEventArgs> RemovedEventHandler = (EventHandler<TagChangedEventArgs>)Delegate.Remove(ExpectedEventHandler, value);
                     // Same lock-free retry as add; removing a handler that was never added leaves
                     // the list unchanged and still ends the loop.
-                    PreviousEventHandler = System.Threading.Interlocked.CompareExchange(ref TagChangedEvent, RemovedEventHandler, EventHandler2);
+                    PreviousEventHandler = System.Threading.Interlocked.CompareExchange(ref TagChangedEvent, RemovedEventHandler, ExpectedEventHandler);
                 }
-                while ((object)PreviousEventHandler != (object)EventHandler2);
+                while ((object)PreviousEventHandler != (object)ExpectedEventHandler);
             }
         }
 
