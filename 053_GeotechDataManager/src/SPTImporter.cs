@@ -119,7 +119,7 @@ namespace GeotechDataManager
         /// </summary>
         public static BoreHolesXmlData GetBoreHoleData(string filename)
         {
-            BoreHolesXmlData dsttData = new BoreHolesXmlData();
+            BoreHolesXmlData boreHolesXmlData = new BoreHolesXmlData();
             using (var wb = new XLWorkbook(filename))
             {
                 foreach (var w in wb.Worksheets)
@@ -144,11 +144,11 @@ namespace GeotechDataManager
                         LoadBlowCountData(borehole, w);
                         LoadStratumData(borehole, w);
                         LoadLabTestingData(borehole, w);
-                        dsttData.BoreHoles.Add(borehole);
+                        boreHolesXmlData.BoreHoles.Add(borehole);
                     }
                 }
             }
-            return dsttData;
+            return boreHolesXmlData;
         }
         private static void LoadDescriptionData(BoreHole borehole, IXLWorksheet workSheet)
         {
