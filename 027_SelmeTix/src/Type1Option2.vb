@@ -141,9 +141,9 @@ Public Class Type1Option2
         Dim lTrafficSeparatorBase(3) As Link
         Dim TrafficSeparatorBaseShapeCode As String = TrafficSeparator.ShapeCodeBase
 
-        ' Mode 1 draws the fixed-size template from SeparatorSize. Every other mode stretches it
+        ' Layout mode draws the fixed-size template from SeparatorSize. Every other mode stretches it
         ' to the marked point and may crown the top.
-        If corridorState.Mode = CType(1, CorridorMode) Then
+        If corridorState.Mode = CorridorMode.Layout Then
 
             ' P0 is the origin at the foot of the left face. Each face rises Inch2, then its top
             ' corner steps Inch9 inward and Inch3 up. P3 and P7 drop the friction course depth

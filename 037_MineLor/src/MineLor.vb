@@ -362,7 +362,7 @@ Public Class MineLor
         'Output Parameters and their default display names
         Dim paramWallBackSlope As ParamDouble = newParamsDouble.Add("WallBackSlope", WallBackSlopeDefault)
         paramWallBackSlope.DisplayName = "Wall Back Slope"
-        If paramWallBackSlope IsNot Nothing Then paramWallBackSlope.Access = CType(2, ParamAccessType)
+        If paramWallBackSlope IsNot Nothing Then paramWallBackSlope.Access = ParamAccessType.Output
 
     End Sub
 
@@ -444,7 +444,7 @@ Public Class MineLor
         'Routine Code
         If lSide = 1 Then dirMult = -1
         'Determine Wall Height
-        If corridorState.Mode <> CType(1, CorridorMode) Then
+        If corridorState.Mode <> CorridorMode.Layout Then
             ' Any failure while getting the alignment or origin falls back to the parameter
             ' height, the same as having no profile.
             Try

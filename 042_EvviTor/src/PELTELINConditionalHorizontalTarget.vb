@@ -212,7 +212,7 @@ Public Class PELTELINConditionalHorizontalTarget
 
                                             ' This branch draws the layout marker and runs no
                                             ' search. Every other mode runs the search instead.
-                                            If corridorState.Mode = CType(1, CorridorMode) Then
+                                            If corridorState.Mode = CorridorMode.Layout Then
 
 
                                                 ' The marker slopes up for Type 1 and down for Type
@@ -241,7 +241,7 @@ Public Class PELTELINConditionalHorizontalTarget
                                                 shap(0) = origin
                                                 shap(1) = target
                                                 links(0) = corridorState.Links.Add(shap, "")
-                                                corridorState.LayoutModeDisplayType = CType(4, CorridorLayoutModeDisplay)
+                                                corridorState.LayoutModeDisplayType = CorridorLayoutModeDisplay.Conditional
                                                 ' Layout mode always records this error at level 1,
                                                 ' whatever the inputs.
                                                 corridorState.RecordError(CType(&H80040002, CorridorError), CType(1, CorridorErrorLevel), "", "ConditionalHorizontalTarget", False)
