@@ -117,7 +117,7 @@ Public Class SybeRel
 
         ' This registers the logical name under the same key that is read from
         ' ParamsElevationTarget in DrawImplement. Renaming one side means renaming the other.
-        Dim wallTopControl As ParamLong = longParameters.Add("WallTopControlElevation", 5)
+        Dim wallTopControl As ParamLong = longParameters.Add("WallTopControlElevation", ParamLogicalNameType.ElevationTarget)
         wallTopControl.DisplayName = "Top of Wall Profile"
 
     End Sub

@@ -18,9 +18,9 @@ Inherits SATemplate
     Protected Overrides Sub GetLogicalNamesImplement(ByVal corridorState As Autodesk.Civil.Runtime.CorridorState)
         MyBase.GetLogicalNamesImplement(corridorState)
         With corridorState.ParamsLong
-            Dim longName As ParamLong = .Add("Slab3Trigger", 4)
+            Dim longName As ParamLong = .Add("Slab3Trigger", ParamLogicalNameType.OffsetTarget)
             longName.DisplayName = "Trigger Slab 3 To Draw"
-            longName = .Add("DrivewayTiedown", 1)
+            longName = .Add("DrivewayTiedown", ParamLogicalNameType.Surface)
             longName.DisplayName = "Driveway Tiedown"
         End With
     End Sub

@@ -33,9 +33,9 @@ Public Class BelteVexSlab1
         'Get all lists of Parameters
         Dim ParamsLong As Autodesk.Civil.Runtime.ParamLongCollection = corridorState.ParamsLong
         Dim newLogicalNames As Autodesk.Civil.Runtime.ParamLong
-        newLogicalNames = ParamsLong.Add("Slab1OffsetTarget", 4)
+        newLogicalNames = ParamsLong.Add("Slab1OffsetTarget", Autodesk.Civil.Runtime.ParamLogicalNameType.OffsetTarget)
         newLogicalNames.DisplayName = "Back of Slab 1 Offset Target"
-        newLogicalNames = ParamsLong.Add("Slab1ElevationTarget", 5)
+        newLogicalNames = ParamsLong.Add("Slab1ElevationTarget", Autodesk.Civil.Runtime.ParamLogicalNameType.ElevationTarget)
         newLogicalNames.DisplayName = "Back of Slab 1 Elevation Target"
     End Sub
 
@@ -438,7 +438,7 @@ Public Class BelteVexSlab2
         'Get all lists of Parameters
         Dim ParamsLong As Autodesk.Civil.Runtime.ParamLongCollection = corridorState.ParamsLong
         Dim newLogicalNames As Autodesk.Civil.Runtime.ParamLong
-        newLogicalNames = ParamsLong.Add("Slab2OffsetTarget", 4)
+        newLogicalNames = ParamsLong.Add("Slab2OffsetTarget", Autodesk.Civil.Runtime.ParamLogicalNameType.OffsetTarget)
         newLogicalNames.DisplayName = "Back of Slab 2 Offset Target"
     End Sub
 

@@ -375,7 +375,7 @@ Public Class MineLor
         Dim newParamsLong As ParamLongCollection = corridorState.ParamsLong
 
         'Logical Names and their default display names
-        Dim paramWallTopElevation As ParamLong = newParamsLong.Add("WallTopElevation", 5)
+        Dim paramWallTopElevation As ParamLong = newParamsLong.Add("WallTopElevation", ParamLogicalNameType.ElevationTarget)
         paramWallTopElevation.DisplayName = "Top of Wall Profile"
 
     End Sub

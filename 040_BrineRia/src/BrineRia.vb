@@ -87,7 +87,7 @@ Public Class BrineRia
                corridorState.ParamsLong
         ' This logical name is the key read from ParamsElevationTarget in DrawImplement. Rename
         ' both together, or the target is never read and TargetDaylight stays 0.
-        oLongParam = daLongParams.Add("FinishGradeElevation", 5)
+        oLongParam = daLongParams.Add("FinishGradeElevation", ParamLogicalNameType.ElevationTarget)
         oLongParam.DisplayName = "Outbound Wall Connection"
 
     End Sub

@@ -30,7 +30,7 @@ Public Class PELTELINConditionalHorizontalTarget
     Protected Overloads Overrides Sub GetLogicalNamesImplement(ByVal corridorState As CorridorState)
         MyBase.GetLogicalNamesImplement(corridorState)
         With corridorState.ParamsLong
-            With .Add("Target", 4)
+            With .Add("Target", ParamLogicalNameType.OffsetTarget)
                 .DisplayName = "Target"
             End With
         End With

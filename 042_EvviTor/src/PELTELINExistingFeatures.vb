@@ -158,7 +158,7 @@ Public Class PELTELINExistingFeatures
         ' change together.
         MyBase.GetLogicalNamesImplement(corridorState)
         Dim longInputs As ParamLongCollection = corridorState.ParamsLong
-        Dim targetSurn As ParamLong = longInputs.Add("TargetSurface", 1)
+        Dim targetSurn As ParamLong = longInputs.Add("TargetSurface", ParamLogicalNameType.Surface)
         targetSurn.DisplayName = "7990"
     End Sub 'GetLogicalNamesImplement
 

@@ -30,9 +30,9 @@ Public Class PELTELINLinkOffsetAndSlope
 
         ' These are the logical names of the offset and elevation targets. DrawImplement reads the
         ' same names back.
-        ParamLong = ParamsLong.Add("Offset", 4)
+        ParamLong = ParamsLong.Add("Offset", ParamLogicalNameType.OffsetTarget)
         ParamLong.DisplayName = "3390"
-        ParamLong = ParamsLong.Add("Slope", 5)
+        ParamLong = ParamsLong.Add("Slope", ParamLogicalNameType.ElevationTarget)
         ParamLong.DisplayName = "3391"
     End Sub
     Protected Overrides Sub GetInputParametersImplement(ByVal corridorState As CorridorState)

@@ -66,13 +66,13 @@ Public Class FenteRen
         With corridorState.ParamsLong
             Dim pLong As ParamLong
             'Displayed naming attributes for the targets
-            pLong = .Add("TargetSurface", 1)
+            pLong = .Add("TargetSurface", ParamLogicalNameType.Surface)
             pLong.DisplayName = "Target Surface"
-            pLong = .Add("InsideWidthTarget", 4)
+            pLong = .Add("InsideWidthTarget", ParamLogicalNameType.OffsetTarget)
             pLong.DisplayName = "Inside Sample Target"
-            pLong = .Add("OutsideWidthTarget", 4)
+            pLong = .Add("OutsideWidthTarget", ParamLogicalNameType.OffsetTarget)
             pLong.DisplayName = "Outside Sample Target"
-            pLong = .Add("MillWidthTarget", 4)
+            pLong = .Add("MillWidthTarget", ParamLogicalNameType.OffsetTarget)
             pLong.DisplayName = "Milling Width Target"
         End With
     End Sub
