@@ -89,7 +89,7 @@ Public Class XData
                                 Dim rb As New ResultBuffer
                                 ' A buffer holding only the application name deletes that
                                 ' application's data and leaves other applications' data intact.
-                                rb.Add(New TypedValue(1001, App))
+                                rb.Add(New TypedValue(DxfCode.ExtendedDataRegAppName, App))
                                 sDBObject.XData = rb
                             End If
                         Next

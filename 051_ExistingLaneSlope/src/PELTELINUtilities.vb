@@ -292,37 +292,37 @@ Public Class PELTELINUtilities
         ' Group code -4 carries the filter's logical operators. Each non-empty list becomes an OR
         ' group, and the groups are ANDed together, so an entity must match one name from every
         ' list that is supplied.
-        lstType.Add(New TypedValue(-4, "<and"))
+        lstType.Add(New TypedValue(DxfCode.Operator, "<and"))
 
         ' sLayer, sEntities and sXDataAppNames must not be Nothing. Pass an empty array to leave a
         ' list out of the filter.
         If sLayer.Length > 0 Then
-            lstType.Add(New TypedValue(-4, "<or"))
+            lstType.Add(New TypedValue(DxfCode.Operator, "<or"))
             For Each name In sLayer
                 lstType.Add(New TypedValue(DxfCode.LayerName, name))
             Next
-            lstType.Add(New TypedValue(-4, "or>"))
+            lstType.Add(New TypedValue(DxfCode.Operator, "or>"))
         End If
 
         ' then entities, if any:
         If sEntities.Length > 0 Then
-            lstType.Add(New TypedValue(-4, "<or"))
+            lstType.Add(New TypedValue(DxfCode.Operator, "<or"))
             For Each entname In sEntities
                 lstType.Add(New TypedValue(DxfCode.Start, entname))
             Next
-            lstType.Add(New TypedValue(-4, "or>"))
+            lstType.Add(New TypedValue(DxfCode.Operator, "or>"))
         End If
 
         ' then XData application names, if any:
         If sXDataAppNames.Length > 0 Then
-            lstType.Add(New TypedValue(-4, "<or"))
+            lstType.Add(New TypedValue(DxfCode.Operator, "<or"))
             For Each appName In sXDataAppNames
                 lstType.Add(New TypedValue(DxfCode.ExtendedDataRegAppName, appName))
             Next
-            lstType.Add(New TypedValue(-4, "or>"))
+            lstType.Add(New TypedValue(DxfCode.Operator, "or>"))
         End If
 
-        lstType.Add(New TypedValue(-4, "and>"))
+        lstType.Add(New TypedValue(DxfCode.Operator, "and>"))
 
         Dim tvs As TypedValue() = lstType.ToArray()
 
@@ -397,10 +397,10 @@ Public Class PELTELINUtilities
                                         ReferencedFileName = System.IO.Path.GetFileNameWithoutExtension(acXrefDb.Filename)
 
                                         Dim lstType2 As New List(Of TypedValue)()
-                                        lstType2.Add(New TypedValue(-4, "<and"))
+                                        lstType2.Add(New TypedValue(DxfCode.Operator, "<and"))
 
                                         If sLayer.Length > 0 Then
-                                            lstType2.Add(New TypedValue(-4, "<or"))
+                                            lstType2.Add(New TypedValue(DxfCode.Operator, "<or"))
                                             For Each name In sLayer
                                                 ' Layers of an attached reference appear in the host
                                                 ' drawing as "<name>|<layer>". The prefix used here
@@ -408,28 +408,28 @@ Public Class PELTELINUtilities
                                                 ' its extension.
                                                 lstType2.Add(New TypedValue(DxfCode.LayerName, (ReferencedFileName + "|" + name)))
                                             Next
-                                            lstType2.Add(New TypedValue(-4, "or>"))
+                                            lstType2.Add(New TypedValue(DxfCode.Operator, "or>"))
                                         End If
 
                                         ' then entities, if any:
                                         If sEntities.Length > 0 Then
-                                            lstType2.Add(New TypedValue(-4, "<or"))
+                                            lstType2.Add(New TypedValue(DxfCode.Operator, "<or"))
                                             For Each entname In sEntities
                                                 lstType2.Add(New TypedValue(DxfCode.Start, entname))
                                             Next
-                                            lstType2.Add(New TypedValue(-4, "or>"))
+                                            lstType2.Add(New TypedValue(DxfCode.Operator, "or>"))
                                         End If
 
                                         ' then XData application names, if any:
                                         If sXDataAppNames.Length > 0 Then
-                                            lstType2.Add(New TypedValue(-4, "<or"))
+                                            lstType2.Add(New TypedValue(DxfCode.Operator, "<or"))
                                             For Each appName In sXDataAppNames
                                                 lstType2.Add(New TypedValue(DxfCode.ExtendedDataRegAppName, appName))
                                             Next
-                                            lstType2.Add(New TypedValue(-4, "or>"))
+                                            lstType2.Add(New TypedValue(DxfCode.Operator, "or>"))
                                         End If
 
-                                        lstType2.Add(New TypedValue(-4, "and>"))
+                                        lstType2.Add(New TypedValue(DxfCode.Operator, "and>"))
 
                                         Dim tvs2 As TypedValue() = lstType2.ToArray()
 
