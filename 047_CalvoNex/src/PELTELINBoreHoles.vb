@@ -1254,7 +1254,7 @@ Public Class PELTELINBoreHoles
                         ' 1.5 when the field is not numeric.
                         If prop.PropertyName.ToLower = "overall_width" Then
 
-                            prop.Value = CType(horizontalBoreSize, Double)
+                            prop.Value = horizontalBoreSize
                         End If
 
                     Next
