@@ -74,6 +74,7 @@ Public Class Blocks
         Catch ex As Exception
             Throw New Exception("Error retrieving blocks.")
         Finally
+            db.Dispose()
         End Try
     End Function
 End Class
