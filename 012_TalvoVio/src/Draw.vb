@@ -37,7 +37,7 @@ Public Class Draw
                 If CurveEntity IsNot Nothing Then
                     ' A non-negative distance means the picked start lies on the curve. Otherwise
                     ' the start of the selected curve is used.
-                    If CurveEntity.GetDistAtPoint(StartPoint) >= 0 Then
+                    If DistAtPointOrNegative(StartPoint) >= 0 Then
                         ' This writes the backing field of ActualStartingPoint directly.
                         _actualStartingPoint = StartPoint
                     Else
@@ -58,7 +58,7 @@ Public Class Draw
                         End If
                     End If
 
-                    If (CurveEntity.GetDistAtPoint(EndPoint)) >= 0 Then
+                    If (DistAtPointOrNegative(EndPoint)) >= 0 Then
                         _actualEndingPoint = EndPoint
                     Else
                         _actualEndingPoint = SelectedCurveEndingPoint
@@ -91,6 +91,14 @@ Public Class Draw
             End Try
         End Using
     End Sub
+
+    Private Function DistAtPointOrNegative(pt As Point3d) As Double
+        Try
+            Return CurveEntity.GetDistAtPoint(pt)
+        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Return -1
+        End Try
+    End Function
 #End Region
 #Region "Methods for getting direction"
 
