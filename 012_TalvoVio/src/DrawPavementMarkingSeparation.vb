@@ -288,6 +288,7 @@ Public Class DrawPavementMarkingSeparation
 
                                     If slashLine IsNot Nothing Then
                                         slashLine.Dispose()
+                                        slashLine = Nothing
                                     End If
 
                                     ' Only a single offset result is followed. Zero results or
@@ -820,8 +821,10 @@ Public Class DrawPavementMarkingSeparation
 
         ' Open the entity for read 
 
-        CurveObj = civilTran.GetObject(
-      PromptEntityResult1.ObjectId, OpenMode.ForRead)
+        If PromptEntityResult1.Status = PromptStatus.OK Then
+            CurveObj = civilTran.GetObject(
+          PromptEntityResult1.ObjectId, OpenMode.ForRead)
+        End If
         Return CurveObj
     End Function
 
