@@ -305,8 +305,8 @@ Public Class DrawPavmentMarkings
     End Sub
 
     ''' <summary>
-    ''' Returns a new end point and never a new start. Unless the marking is solid, the pattern
-    ''' lengths must sum to more than zero. The distance is measured from the start of the kept
+    ''' Returns a new end point and never a new start. A solid marking, or a pattern whose lengths
+    ''' sum to zero, keeps the given end point. The distance is measured from the start of the kept
     ''' piece, so sPoint must already be the lower distance.
     ''' </summary>
     Private Function CalcFormula(p As Polyline, sPoint As Point3d, ePoint As Point3d, isInside As Boolean) As Point3d
@@ -333,7 +333,7 @@ Public Class DrawPavmentMarkings
         Dim dist As Double = p.GetDistAtPoint(ePoint)
         Dim totalLen As Double = 0
         If isInside = True Then
-            If InsideSolid = False Then
+            If InsideSolid = False AndAlso InsideStripe1 + InsideStripe2 + InsideSkip > 0 Then
                 ' Snaps the length to whole pattern repeats, then ends the run on the last
                 ' complete stripe. With stripe 10, no second stripe and skip 30, the repeat is 40.
                 ' At 95 the floor gives 80, and the 15 left covers the stripe, so the end moves to
@@ -347,12 +347,13 @@ Public Class DrawPavmentMarkings
                         totalLen += InsideStripe1 + InsideStripe2
                     Else
                         totalLen -= InsideSkip
+                        If totalLen < 0 Then totalLen = dist
                     End If
                 End If
                 ePoint = p.GetPointAtDist(totalLen)
             End If
         Else
-            If OutsideSolid = False Then
+            If OutsideSolid = False AndAlso OutsideStripe1 + OutsideStripe2 + OutsideSkip > 0 Then
                 ' Same trimming as the inside branch, using the outside lengths.
                 totalLen = Math.Floor(dist / (OutsideStripe1 + OutsideStripe2 + OutsideSkip)) * (OutsideStripe1 + OutsideStripe2 + OutsideSkip)
                 If OutsideStartSkip = False Then
@@ -361,11 +362,15 @@ Public Class DrawPavmentMarkings
                         totalLen += OutsideStripe1 + OutsideStripe2
                     Else
                         totalLen -= OutsideSkip
+                        If totalLen < 0 Then totalLen = dist
                     End If
                 End If
                 ePoint = p.GetPointAtDist(totalLen)
             End If
         End If
+        For Each obj As DBObject In objs
+            obj.Dispose()
+        Next
         Return ePoint
     End Function
     Private Function CreatePline(c As Curve, isInside As Boolean) As Polyline
@@ -385,6 +390,7 @@ Public Class DrawPavmentMarkings
         coll.Remove(firstLine)
         Dim origCount As Integer = coll.Count + 1
         Dim curPoint As Point3d = firstLine.EndPoint
+        If firstLine IsNot c Then firstLine.Dispose()
         ' Chains segments end to end, starting from the end of the first segment. A pass that
         ' attaches nothing leaves the count unchanged and ends the loop. Pieces that touch no
         ' chained end, or that lie before the first segment's start, are left out. origCount
@@ -405,10 +411,14 @@ Public Class DrawPavmentMarkings
                     End If
                     pline.AddVertexAt(pline.NumberOfVertices, curPoint.Convert2d(plane), 0, 0, 0)
                     coll.Remove(seg)
+                    seg.Dispose()
                     Exit For
                 End If
             Next
         End While
+        For Each rest As DBObject In coll
+            rest.Dispose()
+        Next
 
         'extend or cut to start and end points
         Dim sPoint As Point3d
@@ -431,6 +441,7 @@ Public Class DrawPavmentMarkings
         Dim pts As New Point3dCollection
         pts.Add(sPoint)
         pts.Add(ePoint)
+        Dim origPline As Polyline = pline
         Dim objs As DBObjectCollection = pline.GetSplitCurves(pts)
         If objs.Count = 3 Then ' closest points are same
             pline = objs(1)
@@ -446,6 +457,11 @@ Public Class DrawPavmentMarkings
             pline = objs(0)
         End If
 
+        For Each obj As DBObject In objs
+            If obj IsNot pline Then obj.Dispose()
+        Next
+        If origPline IsNot pline Then origPline.Dispose()
+
         Return pline
     End Function
     Private Sub CreateLine(tr As Transaction, Doc As Document, startPoint As Point3d, civilBlockTableRecord As BlockTableRecord, ByRef objIdCol As ObjectIdCollection)
@@ -455,6 +471,8 @@ Public Class DrawPavmentMarkings
         ' their ends.
         Dim sPoint As Point3d = insideliOffset.GetClosestPointTo(startPoint, True)
         Dim ePoint As Point3d = outsideliOffset.GetClosestPointTo(startPoint, True)
+        insideliOffset.Dispose()
+        outsideliOffset.Dispose()
         Dim liAcCmLine As New Line(sPoint, ePoint)
 
         ' Cross lines always take the inside marking's layer and XData.
@@ -544,10 +562,12 @@ Public Class DrawPavmentMarkings
                 If posDistance < negDistance Then
                     offset = offset
                     side = "+"
+                    If negOffset IsNot Nothing Then negOffset.Dispose()
                     Return posOffset
                 Else
                     offset = -offset
                     side = "-"
+                    If posOffset IsNot Nothing Then posOffset.Dispose()
                     Return negOffset
                 End If
             Else
