@@ -78,6 +78,7 @@ Public Class DrawShape
         Dim bt As BlockTable = Nothing
         Dim btr As BlockTableRecord = Nothing
         Dim ppr As PromptPointResult = ed.GetPoint(vbCrLf & "Select a point in a shape: ")
+        If ppr.Status <> PromptStatus.OK Then Return
 
         ed.WriteMessage(vbCrLf)
 
