@@ -141,13 +141,15 @@ Public Class JigPavementMarkingChevrons
 
                 If res.Status = PromptStatus.OK Then
                     ' Only an OK drag result keeps the working vertex. Enter or Esc ends the
-                    ' loop, and the vertices gathered so far are still drawn.
+                    ' loop, and the vertices gathered so far are still drawn if there are two or more.
                     jigger.mAllVertexes.Add(jigger.mLastVertex)
                 Else
                     ' Exit the loop in any other case - we're done
                     Exit Do
                 End If
             Loop
+
+            If jigger.mAllVertexes.Count < 2 Then Exit Sub
 
             ' Start a transaction
             ' Open the current space BlockTableRecord
