@@ -64,7 +64,7 @@ Public Class PointMonitorEventHandlers
                     currentEditor.WriteMessage(vbCrLf)
                     ' False keeps the result on the curve itself, between its ends, instead of on
                     ' its extension.
-                    _pointOnCurve = curveEntity.GetClosestPointTo(getPointResult.Value, False)
+                    _pointOnCurve = curveEntity.GetClosestPointTo(getPointResult.Value.TransformBy(currentEditor.CurrentUserCoordinateSystem), False)
                     ' A cancelled or failed prompt returns an empty Point3d (0,0,0) rather than a
                     ' point on the curve.
                     If getPointResult.Status <> PromptStatus.OK Then
@@ -159,7 +159,7 @@ Public Class PointMonitorEventHandlers
                         ' The label sits one marker size up and to the right of the cursor.
                         station.Position = pointOutside + New Vector3d(sizeX, sizeY, 0)
                         station.TextString = PointText
-                        station.Height = sizeY + 1
+                        station.Height = sizeY
                         ' These entities are transient and never added to the database, so each is
                         ' disposed right after it is drawn.
                         e.Context.DrawContext.Geometry.Draw(station)
