@@ -194,6 +194,10 @@ Public Class PromptForEntityEndingEventHandler
                                     End If
 
                                 Catch ex As Exception
+                                    selEnt.Message = String.Empty
+                                    ed.WriteMessage(ControlChars.CrLf & ex.Message)
+                                Finally
+                                    HostApplicationServices.WorkingDatabase = db
                                 End Try
                             End If
                         End If
