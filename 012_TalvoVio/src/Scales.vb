@@ -71,10 +71,10 @@ Public Class Scales
         Dim doc As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
         Dim db As Autodesk.AutoCAD.DatabaseServices.Database = doc.Database
         Try
-            ' The cache may not have been loaded yet. When it is created empty here, lookups by
-            ' name only see scales added during this session.
+            ' The cache may not have been loaded yet. It is then filled from the drawing so that
+            ' lookups by name see the scales already defined there.
             If ScaleCollection Is Nothing Then
-                ScaleCollection = New List(Of Scale)
+                GetAnnotationScales()
             End If
 
             'Get the object contect manager...
