@@ -96,6 +96,7 @@ Public Class Utilities
                 isWow = False
             End If
         End If
+        If regKey IsNot Nothing Then regKey.Close()
         Return isWow
     End Function
 End Class
