@@ -26,6 +26,7 @@ Public Class XData
         ' The result becomes True only after every object is written. Because the Finally block
         ' commits, objects written before an exception keep their new data.
         CopyResultBufferToXData = False
+        If doc Is Nothing Then doc = acApp.DocumentManager.MdiActiveDocument
         Using olck As DocumentLock = doc.LockDocument
             Using t As Transaction = doc.TransactionManager.StartTransaction
 
