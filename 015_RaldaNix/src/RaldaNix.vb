@@ -189,6 +189,9 @@ Public Class RaldaNix
             Case 2
                 insSlope = 0.5
 
+            Case 3
+                insSlope = 1.0 / 3.0
+
             Case 4
                 insSlope = 0.25
 
@@ -500,7 +503,7 @@ Public Class RaldaNix
             linkDitch(0) = links.Add(pointDitch(0), pointDitch(1), FDOTSAUtilities.FormatCodes(pointCodeTop, ","))
             linkDitch(1) = links.Add(pointDitch(1), pointDitch(2), FDOTSAUtilities.FormatCodes(linkCodeDefault, ","))
             linkDitch(2) = links.Add(pointDitch(2), pointDitch(3), FDOTSAUtilities.FormatCodes(pointCodeTop, ","))
-            linkDitch(3) = links.Add(pointDitch(3), pointDitch(4), FDOTSAUtilities.FormatCodes(pointCodeTop, ","))
+            linkDitch(3) = links.Add(pointDitch(3), pointDitch(4), FDOTSAUtilities.FormatCodes(pointCodeSlope, ","))
             linkDitch(4) = links.Add(pointDitch(4), pointDitch(5), FDOTSAUtilities.FormatCodes(linkCodeDefault, ","))
             ' With a vertical back, link 5 is the outer face and gets the plain ditch code. With a
             ' sloped back, it is part of the lining underside and gets the bottom codes.
@@ -654,7 +657,7 @@ Public Class RaldaNix
 
             End If
             '***Definition of Links
-            linkDitch(0) = links.Add(pointDitch(0), pointDitch(1), FDOTSAUtilities.FormatCodes(pointCodeTop, ","))
+            linkDitch(0) = links.Add(pointDitch(0), pointDitch(1), FDOTSAUtilities.FormatCodes(pointCodeSlope, ","))
             linkDitch(1) = links.Add(pointDitch(1), pointDitch(2), FDOTSAUtilities.FormatCodes(pointCodeTop, ","))
 
             linkDitch(2) = links.Add(pointDitch(2), pointDitch(3), FDOTSAUtilities.FormatCodes(linkCodeDefault, ","))
