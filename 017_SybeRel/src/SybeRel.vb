@@ -341,9 +341,9 @@ Public Class SybeRel
 
         End If
 
-        ' With the default IncludeCap of 0, the capped outline (DrawWithCap) is drawn. Only that
-        ' branch passes includeSheetPileWall on.
-        If includeCap = 0 Then
+        ' With the default IncludeCap of 0, the plain outline (DrawWithoutCap) is drawn. Only the
+        ' capped branch passes includeSheetPileWall on.
+        If includeCap <> 0 Then
             DrawWithCap(InsertionPoint, baseBarrierHeight, flip, includeSheetPileWall)
         Else
             DrawWithoutCap(InsertionPoint, baseBarrierHeight, flip)
@@ -410,8 +410,8 @@ Public Class SybeRel
 
             corridorShapes.Add(links, FormatCodes(barrierShapeCode, ","))
 
-            ' A value of 0 draws the pile wall, so the default adds it.
-            If includePileWall = 0 Then
+            ' A value of 0 leaves out the pile wall, so the default omits it.
+            If includePileWall <> 0 Then
                 Dim pilePoints(3) As Point
                 Dim pileLinks(3) As Link
                 'Create the attached wall points
