@@ -747,13 +747,13 @@ Public Class DallaVikTypeRA
             End If
 
             'Curb link list
-            lnkCl.Add(lks.Add(cP(0), cP(1), FDOTSAUtilities.FormatCodes(CodeLinkCurbTop, ",")))
+            lnkCl.Add(lks.Add(cP(0), cP(1), ""))
             ' Same closed-loop order from cP0 back to cP0, which the curb shape depends on.
-            lnkCl.Add(lks.Add(cP(1), cP(2), FDOTSAUtilities.FormatCodes(CodeLinkCurbTop, ",")))
-            lnkCl.Add(lks.Add(cP(2), cP(3), FDOTSAUtilities.FormatCodes(CodeLinkCurbTop, ",")))
-            lnkCl.Add(lks.Add(cP(3), cP(4), ""))
-            lnkCl.Add(lks.Add(cP(4), cP(5), FDOTSAUtilities.FormatCodes(CodeLinkDatum, ",")))
-            lnkCl.Add(lks.Add(cP(5), cP(0), ""))
+            lnkCl.Add(lks.Add(cP(1), cP(2), FDOTSAUtilities.FormatCodes(CodeLinkDatum, ",")))
+            lnkCl.Add(lks.Add(cP(2), cP(3), ""))
+            lnkCl.Add(lks.Add(cP(3), cP(4), FDOTSAUtilities.FormatCodes(CodeLinkCurbTop, ",")))
+            lnkCl.Add(lks.Add(cP(4), cP(5), FDOTSAUtilities.FormatCodes(CodeLinkCurbTop, ",")))
+            lnkCl.Add(lks.Add(cP(5), cP(0), FDOTSAUtilities.FormatCodes(CodeLinkCurbTop, ",")))
         End If
 
         'Curb shape
