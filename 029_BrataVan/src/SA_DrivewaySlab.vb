@@ -99,7 +99,7 @@ Public Class BelteVexSlab1
         End Try
         Dim slope2 As Double
         Dim slope1 As Double
-        Dim lengthPad1 As Integer
+        Dim lengthPad1 As Double
         Dim lengthPad2 As Integer
         ' lengthPad1 is the slab width and lengthPad2 is the rise of the back edge above the start
         ' point. slope1 is used as the slab thickness, so the bottom edge runs slope1 below the
@@ -367,6 +367,7 @@ Public Class BelteVexSlab1
             Dim TOMoffset As Double
             Dim TOMElevation As Double
             Dim TOMSlope As Double
+            lengthPad1 = lengthPad1 * CivilSide
 
             Try
                 ' Both an unassigned target and a lookup failure end in the empty catch. The table
@@ -377,10 +378,10 @@ Public Class BelteVexSlab1
                     If FDOTSAUtilities.CalcAlignmentOffsetToThisAlignment(feature, SACL.Station,
                                                             SlabOffsetTarget, CAD_Side,
                                                             TOMoffset, TOMElevation, TOMSlope) Then
-                        ' lengthPad1 is an Integer, so CInt rounds the distance to a whole number:
-                        ' a target at 22.6 from an origin at 10.0 gives 12.6, drawn as 13. The
-                        ' sign of the difference decides which way the slab extends.
-                        lengthPad1 = CInt(TOMoffset - OMoffset)
+                        ' lengthPad1 keeps the fractional distance: a target at 22.6 from an
+                        ' origin at 10.0 gives 12.6. The sign of the difference decides which
+                        ' way the slab extends.
+                        lengthPad1 = TOMoffset - OMoffset
                     Else
                         ' If the offset to the target cannot be computed, the method returns
                         ' before adding any point, link or shape at this station.
@@ -392,8 +393,8 @@ Public Class BelteVexSlab1
 
             'assemble corridor shape
             pts(0) = Points.Add(0.0, 0.0, FDOTSAUtilities.FormatCodes("Top", ","))
-            ' Unlike layout mode, no CivilSide factor is applied here. With a target, the
-            ' direction comes only from TOMoffset - OMoffset.
+            ' Without a target, the table width was already signed by CivilSide. With a target,
+            ' the direction comes only from TOMoffset - OMoffset.
             pts(1) = Points.Add(lengthPad1, lengthPad2, "Top")
             ' The thickness is subtracted from the rise, so the back bottom corner sits at
             ' lengthPad2 - slope1, e.g. 1 - 0.5 = 0.5.
@@ -499,9 +500,9 @@ Public Class BelteVexSlab2
         End Try
 
         Try
-            lengthPad2 = ParamsDouble.Value("DrivewayThickness")
+            lengthPad2 = ParamsDouble.Value("DrivewayPad2Offset")
         Catch ex As Exception
-            lengthPad2 = DrivewayThicknessDefault
+            lengthPad2 = DrivewayPad2OffsetDefault
         End Try
 
         Dim pts(4) As Autodesk.Civil.DatabaseServices.Point
@@ -532,7 +533,7 @@ Public Class BelteVexSlab2
             Dim elev As Double = 0.0
             Dim SlabOffsetTarget As Autodesk.Civil.DatabaseServices.WidthOffsetTarget = Nothing
             ' This is the width used when no target is assigned or the target lookup throws.
-            Dim lengthPad1 As Double = 5.0
+            Dim lengthPad1 As Double = lengthPad2
             Dim OMoffset As Double = SACL.Offset
             Dim TOMoffset As Double
             Dim TOMElevation As Double
@@ -544,8 +545,7 @@ Public Class BelteVexSlab2
                     If FDOTSAUtilities.CalcAlignmentOffsetToThisAlignment(feature, SACL.Station,
                                                             SlabOffsetTarget, CAD_Side,
                                                             TOMoffset, TOMElevation, TOMSlope) Then
-                        ' With Double arithmetic the offset difference keeps its fraction, unlike
-                        ' the Integer width in BelteVexSlab1.
+                        ' With Double arithmetic the offset difference keeps its fraction.
                         lengthPad1 = TOMoffset - OMoffset
                     Else
                         ' If the target offset cannot be computed, nothing is drawn at this
