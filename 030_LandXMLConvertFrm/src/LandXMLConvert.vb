@@ -99,10 +99,10 @@ Public Class LandXMLConvert
 
             'First pass is to determine input file/output content selection
             If CmdArgs.Length > 0 Then
-                ' Substring(0, 2) needs at least two characters in each argument. Any argument
+                ' Only the first two characters of each argument are compared. Any argument
                 ' starting with -z or /z, in either case, is the Z switch and does not take a file
                 ' slot. If several Z switches are given, the last one wins.
-                If CmdArgs(0).ToLower.Substring(0, 2) <> "-z" And CmdArgs(0).ToLower.Substring(0, 2) <> "/z" Then
+                If Left(CmdArgs(0).ToLower, 2) <> "-z" And Left(CmdArgs(0).ToLower, 2) <> "/z" Then
                     Arguments(0) = CmdArgs(0)
                     ArgIndex += 1
                 Else
@@ -118,7 +118,7 @@ Public Class LandXMLConvert
             ' is "in.xml" and Arguments(1) is "out.srv". Only the first five command-line
             ' arguments are examined.
             If CmdArgs.Length > 1 Then
-                If CmdArgs(1).ToLower.Substring(0, 2) <> "-z" And CmdArgs(1).ToLower.Substring(0, 2) <> "/z" Then
+                If Left(CmdArgs(1).ToLower, 2) <> "-z" And Left(CmdArgs(1).ToLower, 2) <> "/z" Then
                     Arguments(ArgIndex) = CmdArgs(1)
                     ArgIndex += 1
                 Else
@@ -130,7 +130,7 @@ Public Class LandXMLConvert
                 End If
             End If
             If CmdArgs.Length > 2 Then
-                If CmdArgs(2).ToLower.Substring(0, 2) <> "-z" And CmdArgs(2).ToLower.Substring(0, 2) <> "/z" Then
+                If Left(CmdArgs(2).ToLower, 2) <> "-z" And Left(CmdArgs(2).ToLower, 2) <> "/z" Then
                     Arguments(ArgIndex) = CmdArgs(2)
                     ArgIndex += 1
                 Else
@@ -142,7 +142,7 @@ Public Class LandXMLConvert
                 End If
             End If
             If CmdArgs.Length > 3 Then
-                If CmdArgs(3).ToLower.Substring(0, 2) <> "-z" And CmdArgs(3).ToLower.Substring(0, 2) <> "/z" Then
+                If Left(CmdArgs(3).ToLower, 2) <> "-z" And Left(CmdArgs(3).ToLower, 2) <> "/z" Then
                     Arguments(ArgIndex) = CmdArgs(3)
                     ArgIndex += 1
                 Else
@@ -154,7 +154,7 @@ Public Class LandXMLConvert
                 End If
             End If
             If CmdArgs.Length > 4 Then
-                If CmdArgs(4).ToLower.Substring(0, 2) <> "-z" And CmdArgs(4).ToLower.Substring(0, 2) <> "/z" Then
+                If Left(CmdArgs(4).ToLower, 2) <> "-z" And Left(CmdArgs(4).ToLower, 2) <> "/z" Then
                     Arguments(ArgIndex) = CmdArgs(4)
                     ArgIndex += 1
                 Else
@@ -165,7 +165,9 @@ Public Class LandXMLConvert
                     End If
                 End If
             End If
-            thisFile = System.IO.Path.GetFullPath(Arguments(0))
+            If Arguments(0).Trim <> "" Then
+                thisFile = System.IO.Path.GetFullPath(Arguments(0))
+            End If
 
             ' The third file argument becomes the .inp path, and it is read only when a .srv path
             ' is also given. GEOPAKFile_KCP is never taken from the command line.
@@ -184,13 +186,20 @@ Public Class LandXMLConvert
                     zSwitch = CDbl(zSwitch).ToString("F4")
                 End If
             Catch exZswitch As Exception
-                Console.WriteLine("Invalid Z value, """ & zSwitch & """. Must be valid double or nothing.")
+                If AttachedToConsole Then
+                    Console.WriteLine("Invalid Z value, """ & zSwitch & """. Must be valid double or nothing.")
+                Else
+                    MessageBox.Show("Invalid Z value, """ & zSwitch & """. Must be valid double or nothing.", My.Application.Info.Title + " - Processing Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End If
 
                 Exit Sub
             End Try
 
             Try
 
+                If thisFile Is Nothing Then
+                    Throw New System.IO.FileNotFoundException("Missing input file")
+                End If
                 Dim fi As New System.IO.FileInfo(thisFile)
                 If fi.Exists Then
                     ' Outputs that were not named are placed beside the input file, using the
@@ -222,7 +231,11 @@ Public Class LandXMLConvert
                         Try
                             ofi.Delete()
                         Catch exdel As Exception
-                            Console.WriteLine("Error overwriting output file. " & exdel.Message)
+                            If AttachedToConsole Then
+                                Console.WriteLine("Error overwriting output file. " & exdel.Message)
+                            Else
+                                MessageBox.Show("Error overwriting output file. " & exdel.Message, My.Application.Info.Title + " - Processing Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            End If
                             Exit Sub
                         End Try
                     End If
@@ -232,7 +245,11 @@ Public Class LandXMLConvert
                         Try
                             ofi.Delete()
                         Catch exdel As Exception
-                            Console.WriteLine("Error overwriting output file. " & exdel.Message)
+                            If AttachedToConsole Then
+                                Console.WriteLine("Error overwriting output file. " & exdel.Message)
+                            Else
+                                MessageBox.Show("Error overwriting output file. " & exdel.Message, My.Application.Info.Title + " - Processing Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            End If
                             Exit Sub
                         End Try
                     End If
