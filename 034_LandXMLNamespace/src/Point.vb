@@ -273,12 +273,12 @@ Public Class PointValue
         End Function
 
         ''' <summary>
-        ''' Empty while there is no prefix. Gives "PT12-15" once Hi passes Lo, otherwise just
+        ''' Empty while there is no prefix and no number. Gives "PT12-15" once Hi passes Lo, otherwise just
         ''' "PT12".
         ''' </summary>
         Public ReadOnly Property Range As String
             Get
-                If Prefix <> "" Then
+                If Prefix <> "" OrElse Lo > 0 Then
                     If Hi > Lo Then
                         Return Prefix & Lo.ToString & "-" & Hi.ToString
                     Else
@@ -309,8 +309,8 @@ Public Class PointValue
         ''' Cuts the trailing digits off s1. It returns them as a number and leaves s1 holding
         ''' what came before them, so "PT12" leaves s1 = "PT" and returns 12. With no trailing
         ''' digits, as in "PT", s1 stays whole and CInt("") throws, so the result is -1. A
-        ''' number too large for Integer also gives -1. A string of digits only, or an empty
-        ''' one, is left as it is and 0 is returned.
+        ''' number too large for Integer also gives -1. A string of digits only leaves s1 empty
+        ''' and returns its number. An empty one is left as it is and 0 is returned.
         ''' </summary>
         Private Function SplitPrefixNum(ByRef s1 As String) As Integer
             Dim s As String = s1
@@ -321,6 +321,11 @@ Public Class PointValue
                         Return CInt(s.Substring(i + 1))
                     End If
                 Next
+                If s <> "" Then
+                    Dim n As Integer = CInt(s)
+                    s1 = ""
+                    Return n
+                End If
             Catch ex As Exception
                 ' Eat it
                 Return -1
