@@ -77,7 +77,7 @@ Public Class MineLor
             Try
                 ParamsLong("Side").Value = CInt(Value)
             Catch
-                ParamsLong.Add("Side", CInt(SideDefault))
+                ParamsLong.Add("Side", CInt(Value))
             End Try
             _side = Value
         End Set
