@@ -105,7 +105,7 @@ Public Class PropertySetter
                 ' back over the same path.
                 db.CloseInput(True)
 
-                Dim builder1 As New DatabaseSummaryInfoBuilder()
+                Dim builder1 As New DatabaseSummaryInfoBuilder(db.SummaryInfo)
                 Dim originalSummaryInfo As DatabaseSummaryInfo = db.SummaryInfo
                 Dim fileinfo As New IO.FileInfo(filename)
                 Dim dbSummaryInfo As DatabaseSummaryInfo
