@@ -596,7 +596,7 @@ Public Class PELTELINLane
                 linksSafety1(1) = linkCol.Add(pointsArray(3), pointsArray(4), FDOTSUtils.FormatCodes(codeLinkBottom, ","))
                 linksSafety1(2) = linkCol.Add(pointsArray(4), pointsBaselineArray(0), FDOTSUtils.FormatCodes(codeLinkFinishGrade, ","))
                 'CREATE SHAPE
-                shpPavement1 = shapesCol.Add(linksSafety1, FDOTSUtils.FormatCodes(codeShapePavement1, ","))
+                shpPavement1 = shapesCol.Add(linksSafety1, FDOTSUtils.FormatCodes(codeShapeSafetyEdge, ","))
             End If
 
 
@@ -612,7 +612,7 @@ Public Class PELTELINLane
                 linksSafety1(1) = linkCol.Add(pointsArray(2), pointsArray(4), FDOTSUtils.FormatCodes(codeLinkBottom, ","))
                 linksSafety1(2) = linkCol.Add(pointsArray(4), pointsBaselineArray(1), FDOTSUtils.FormatCodes(codeLinkFinishGrade, ","))
                 'CREATE SHAPE
-                shpPavement1 = shapesCol.Add(linksSafety1, FDOTSUtils.FormatCodes(codeShapePavement1, ","))
+                shpPavement1 = shapesCol.Add(linksSafety1, FDOTSUtils.FormatCodes(codeShapeSafetyEdge, ","))
             End If
         End If
 
@@ -621,17 +621,17 @@ Public Class PELTELINLane
 
             linksSafety2(0) = linkCol.Add(pointsBaselineArray(0), pointsArray(3), String.Empty)
             linksSafety2(1) = linkCol.Add(pointsArray(3), pointsArray(4), FDOTSUtils.FormatCodes(codeLinkBottom, ","))
-            linksSafety2(2) = linkCol.Add(pointsArray(4), pointsBaselineArray(0), FDOTSUtils.FormatCodes(codeShapePavement1, ","))
+            linksSafety2(2) = linkCol.Add(pointsArray(4), pointsBaselineArray(0), FDOTSUtils.FormatCodes(codeLinkFinishGrade, ","))
             'CREATE SHAPE
-            shpPavement1 = shapesCol.Add(linksSafety2, FDOTSUtils.FormatCodes(codeShapePavement1, ","))
+            shpPavement1 = shapesCol.Add(linksSafety2, FDOTSUtils.FormatCodes(codeShapeSafetyEdge, ","))
 
             'right sided
             pointsArray(5) = pointsCol.Add(pointsArray(2).Offset + (safetyEdgeTotalDepth * sideMultiplier), pointsArray(2).Elevation + (safetyEdgeTotalDepth * slopeDbl), FDOTSUtils.FormatCodes(codeListPointEdgeOfPavement, ","))
             linksSafety3(0) = linkCol.Add(pointsBaselineArray(1), pointsArray(2), String.Empty)
             linksSafety3(1) = linkCol.Add(pointsArray(2), pointsArray(5), FDOTSUtils.FormatCodes(codeLinkBottom, ","))
-            linksSafety3(2) = linkCol.Add(pointsArray(5), pointsBaselineArray(1), FDOTSUtils.FormatCodes(codeShapePavement1, ","))
+            linksSafety3(2) = linkCol.Add(pointsArray(5), pointsBaselineArray(1), FDOTSUtils.FormatCodes(codeLinkFinishGrade, ","))
             'CREATE SHAPE
-            shpPavement1 = shapesCol.Add(linksSafety3, FDOTSUtils.FormatCodes(codeShapePavement1, ","))
+            shpPavement1 = shapesCol.Add(linksSafety3, FDOTSUtils.FormatCodes(codeShapeSafetyEdge, ","))
         End If
 
 
