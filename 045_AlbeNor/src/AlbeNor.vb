@@ -67,7 +67,7 @@ Public Class AlbeNor
 			Try
 				ParamsLong("Side").Value = value
 			Catch ex As Exception
-				ParamsLong.Add("Side", SideDefault)
+				ParamsLong.Add("Side", value)
 			End Try
 			_side = value
 		End Set
@@ -124,7 +124,7 @@ Public Class AlbeNor
 			Try
 				ParamsDouble("BeamHeight").Value = value
 			Catch ex As Exception
-				ParamsDouble.Add("BeamHeight", HeightDefault)
+				ParamsDouble.Add("BeamHeight", value)
 			End Try
 			_height = value
 		End Set
