@@ -417,6 +417,7 @@ Public Class formMLine
     ''' <summary>
     ''' Matching ignores case and stops at the first hit. If there is no match, or on any error, it
     ''' returns Nothing. A missing active document throws before the Try.
+    ''' The alignment is returned open for read (ObjectId.Open), so it outlives the transaction: the caller closes or disposes it.
     ''' </summary>
     Public Shared Function GetAlignmentByName(name As String) As Alignment
         Dim db As Database = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
@@ -428,7 +429,7 @@ Public Class formMLine
                 For Each alignmentId As ObjectId In alignmentIds
                     Dim entity As Alignment = CType(transaction.GetObject(alignmentId, OpenMode.ForRead), Alignment)
                     If name.ToLower = entity.Name.ToLower Then
-                        resAlignment = entity
+                        resAlignment = CType(alignmentId.Open(OpenMode.ForRead), Alignment)
                         Exit For
                     End If
                 Next
