@@ -221,11 +221,16 @@ Public Class PELTELINBoreHoles
         For Each bh As boreHole In boreData.boreHoleList
             ' Only bores with no elevation from the input file are looked up. Points off the
             ' surface or outside the station range are logged to the event viewer by
-            ' CalcLocationOnSurface rather than thrown, so they add no row here.
+            ' CalcLocationOnSurface rather than thrown and leave the point unset, so they add a row here.
             If bh.boreElevation = "" Then 'if not elevation value got from elevation file, get it from the surface
                 Try
+                    elevationpoint = New Point3d(Double.NaN, Double.NaN, Double.NaN)
                     CalcLocationOnSurface(oSurface, oAlignment, bh.boreStation, bh.boreOffset, elevationpoint)
-                    bh.boreElevation = elevationpoint.Z
+                    If Double.IsNaN(elevationpoint.Z) Then
+                        errorList.Add("Bore Surface Elevation Calculation from Surface Error," & bh.boreLabel)
+                    Else
+                        bh.boreElevation = elevationpoint.Z
+                    End If
                 Catch err As System.Exception
                     errorList.Add("Bore Surface Elevation Calculation from Surface Error," & bh.boreLabel)
                 End Try
@@ -479,6 +484,8 @@ Public Class PELTELINBoreHoles
                                         ' Every matched bore is drawn in every section view of
                                         ' this sample line.
                                         For Each bh As boreHole In boresToPlace
+                                            ' A bore whose elevation was not found (listed among the errors) has no column top.
+                                            If bh.boreElevation = "" Then Continue For
                                             Dim boreStationLabel As String = ""
                                             elevation = bh.boreStation
 
@@ -632,7 +639,7 @@ Public Class PELTELINBoreHoles
             End Using
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Cursor.Current = Cursors.Default
-
+            MsgBox("Section graphics were not created: " & ex.Message, MsgBoxStyle.Critical)
         End Try
         Cursor.Current = Cursors.Default
     End Sub
@@ -641,11 +648,11 @@ Public Class PELTELINBoreHoles
     Private Function getBoreholesAtStationByDistance(ByVal station As Double, ByVal infront As Double, ByVal behind As Double, ByVal boreData As BoreHoleData) As List(Of boreHole)
         Dim boreholesAtStation As New List(Of boreHole)
         For Each bh As boreHole In boreData.boreHoleList
-            ' Both tests use the absolute distance, so the larger of the two distances applies on
-            ' both sides. Station 100 with infront 5 and behind 10 picks bores from 90 to 110.
-            If Math.Abs(station - bh.boreStation) <= infront Then
+            ' infront applies before the station and behind after it. Station 100 with infront 5
+            ' and behind 10 picks bores from 95 to 110.
+            If bh.boreStation <= station AndAlso station - bh.boreStation <= infront Then
                 boreholesAtStation.Add(bh)
-            ElseIf Math.Abs(bh.boreStation - station) <= behind Then
+            ElseIf bh.boreStation > station AndAlso bh.boreStation - station <= behind Then
                 boreholesAtStation.Add(bh)
 
             End If
@@ -665,12 +672,11 @@ Public Class PELTELINBoreHoles
         nextDistance = Math.Abs(nextStation - currStation) * behind * 0.01
 
         For Each bh As boreHole In boreData.boreHoleList
-            ' Both tests use the absolute distance, so a bore is picked if it lies within the
-            ' larger of the two windows on either side. A bore can match several sample lines and
-            ' is then drawn at each of them.
-            If Math.Abs(currStation - bh.boreStation) <= prevDistance Then
+            ' The previous window applies before the station and the next window after it. A bore
+            ' can match several sample lines and is then drawn at each of them.
+            If bh.boreStation <= currStation AndAlso currStation - bh.boreStation <= prevDistance Then
                 boreholesAtStation.Add(bh)
-            ElseIf Math.Abs(bh.boreStation - currStation) <= nextDistance Then
+            ElseIf bh.boreStation > currStation AndAlso bh.boreStation - currStation <= nextDistance Then
                 boreholesAtStation.Add(bh)
 
             End If
@@ -687,7 +693,9 @@ Public Class PELTELINBoreHoles
             Dim dpoint3d As New Point3d
 
             For Each bh As boreHole In boreData.boreHoleList
+                dpoint3d = New Point3d(Double.NaN, Double.NaN, Double.NaN)
                 CalcLocationOnSurface(oSurface, oAlignment, bh.boreStation, bh.boreOffset, dpoint3d)
+                If Double.IsNaN(dpoint3d.Z) Then Continue For
                 Dim attTags As New ArrayList
                 attTags.Add(bh.boreLabel)
 
@@ -1471,8 +1479,8 @@ Public Class PELTELINBoreHoles
             Dim iRegionIndex As Integer = 0 'start with the first region
             For Each StationRegion As StationEquationRegion In StationEquationRegionList
                 ' The region end is exclusive, so a station equal to one region's end is counted
-                ' in the next region.
-                If bh.boreStation >= StationRegion.StationBegin And bh.boreStation < StationRegion.StationEnd Then
+                ' in the next region. The last region also takes stations at or beyond its end.
+                If bh.boreStation >= StationRegion.StationBegin And (bh.boreStation < StationRegion.StationEnd Or iRegionIndex = StationEquationRegionList.Count - 1) Then
                     'we found the region
                     Exit For
                 Else
