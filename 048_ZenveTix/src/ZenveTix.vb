@@ -276,7 +276,7 @@ Public Class ZenveTix
                 PtArray(3) = Points.Add(PtArray(0).Offset, PtArray(0).Elevation - 6 / 12, FDOTSAUtilities.FormatCodes(SlabPointCode, ","))
                 PtArray(4) = Points.Add(PtArray(3).Offset, PtArray(3).Elevation - 1, FDOTSAUtilities.FormatCodes(SlabPointCode, ","))
                 PtArray(5) = Points.Add(PtArray(4).Offset + side_mult * b, PtArray(2).Elevation - 1, FDOTSAUtilities.FormatCodes(SlabPointCode & "," & CopingPointCode, ","))
-                PtArray(6) = Points.Add(PtArray(1).Offset + (e - 3 / 16) * side_mult, PtArray(5).Elevation, FDOTSAUtilities.FormatCodes(CopingPointCode, ","))
+                PtArray(6) = Points.Add(PtArray(1).Offset + (e - 0.5 + WallCopingClearanceDefault) * side_mult, PtArray(5).Elevation, FDOTSAUtilities.FormatCodes(CopingPointCode, ","))
                 ' The key drops KeyDepth below the bottom of the coping. It is 6 in wide, per
                 ' PtArray(8).
                 PtArray(7) = Points.Add(PtArray(6).Offset, PtArray(6).Elevation - KeyDepth, FDOTSAUtilities.FormatCodes(CopingPointCode, ","))
