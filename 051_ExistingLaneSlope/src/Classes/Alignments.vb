@@ -19,7 +19,7 @@ Namespace Classes
             Dim alnIds As ObjectIdCollection = Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument.GetAlignmentIds
             Using tr As Transaction = db.TransactionManager.StartTransaction()
                 For Each alnId As ObjectId In alnIds
-                    Dim align As Autodesk.Civil.DatabaseServices.Alignment = tr.GetObject(alnId, OpenMode.ForRead)
+                    Dim align As Autodesk.Civil.DatabaseServices.Alignment = alnId.Open(OpenMode.ForRead)
                     Add(align)
                 Next
             End Using ' tr is disposed
