@@ -20,11 +20,10 @@ Namespace Classes
                 ' appending to them.
                 LayersList = New List(Of LayerTableRecord)
                 For Each lyrID As ObjectId In lyrTbl
-                    Using lyrTblRcd As LayerTableRecord = tr.GetObject(lyrID, OpenMode.ForRead, False)
-                        If Not LayersList.Contains(lyrTblRcd) Then
-                            LayersList.Add(lyrTblRcd)
-                        End If
-                    End Using
+                    Dim lyrTblRcd As LayerTableRecord = tr.GetObject(lyrID, OpenMode.ForRead, False)
+                    If Not LayersList.Contains(lyrTblRcd) Then
+                        LayersList.Add(lyrTblRcd)
+                    End If
                 Next
             End Using
         End Sub
