@@ -19,7 +19,7 @@ Namespace Classes
             Dim surfIds As ObjectIdCollection = Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument.GetSurfaceIds
             Using tr As Transaction = db.TransactionManager.StartTransaction()
                 For Each surfId As ObjectId In surfIds
-                    Dim surface As Autodesk.Civil.DatabaseServices.Surface = tr.GetObject(surfId, OpenMode.ForRead)
+                    Dim surface As Autodesk.Civil.DatabaseServices.Surface = surfId.Open(OpenMode.ForRead)
                     Add(surface)
                 Next
             End Using ' tr is disposed
