@@ -188,8 +188,7 @@ Partial Public Class ExistingSlopeForm
     ''' <summary>
     ''' Builds the sample stations from beginStation in steps of stationInterval, including
     ''' endStation when a step lands on it exactly. For 100, 350 and 100 the result is 100, 200,
-    ''' 300. A begin past the end gives an empty list. The interval must be positive, because the
-    ''' loop only stops once currentStation passes endStation.
+    ''' 300. A begin past the end, or an interval that is not positive, gives an empty list.
     ''' </summary>
     Private Function GetStationSet(beginStation As Double,
                                    endStation As Double,
@@ -198,6 +197,10 @@ Partial Public Class ExistingSlopeForm
         Dim stationList As New List(Of Double)
 
         Dim currentStation = beginStation
+
+        If stationInterval <= 0 Then
+            Return stationList
+        End If
 
         While Not (currentStation > endStation)
 
@@ -217,6 +220,10 @@ Partial Public Class ExistingSlopeForm
 
         ' Tag is set by the station TextChanged handlers or by a pick, and holds the numeric
         ' station.
+        If TextBoxBegStation.Tag Is Nothing OrElse TextBoxEndStation.Tag Is Nothing Then
+            MessageBox.Show("The begin or end station is not a valid number.", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End If
         Dim beginStation As Double = TextBoxBegStation.Tag
         Dim endStation As Double = TextBoxEndStation.Tag
 
@@ -329,13 +336,15 @@ Partial Public Class ExistingSlopeForm
     End Sub
 
     ''' <summary>
-    ''' The list keeps its last non-empty value, because empty text is ignored here.
+    ''' Empty text sets the list to Nothing.
     ''' </summary>
     Private Sub TextBoxEOPLayers_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBoxEOPLayers.TextChanged
         If TextBoxEOPLayers.Text <> String.Empty Then
             ' Trim drops the trailing vbNewLine that every append leaves, so the split has no
             ' empty last entry. "A" & vbNewLine & "B" & vbNewLine gives the list {"A", "B"}.
             existEOPLayerList = TextBoxEOPLayers.Text.Trim().Split(New String() {vbNewLine}, StringSplitOptions.None).ToList()
+        Else
+            existEOPLayerList = Nothing
         End If
     End Sub
 
@@ -383,7 +392,7 @@ Partial Public Class ExistingSlopeForm
 
 
         Catch ex As Exception
-
+            MessageBox.Show("Could not add layer: " + ex.Message, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             Me.Show()
         End Try
@@ -429,7 +438,7 @@ Partial Public Class ExistingSlopeForm
 
 
         Catch ex As Exception
-
+            MessageBox.Show("Could not add layer: " + ex.Message, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             Me.Show()
         End Try
@@ -450,13 +459,12 @@ Partial Public Class ExistingSlopeForm
     Private Sub TextBoxBegStation_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBoxBegStation.TextChanged
         Try
 
-            ' Removing "+" turns "12+50" back into 1250. Text that does not parse leaves Tag at
-            ' its previous value.
+            ' Removing "+" turns "12+50" back into 1250. Text that does not parse clears Tag.
             Dim begStation As Double = CDbl(TextBoxBegStation.Text.Replace("+", ""))
             TextBoxBegStation.Tag = begStation
 
         Catch ex As Exception
-
+            TextBoxBegStation.Tag = Nothing
         End Try
 
     End Sub
@@ -469,7 +477,7 @@ Partial Public Class ExistingSlopeForm
             TextBoxEndStation.Tag = endStation
 
         Catch ex As Exception
-
+            TextBoxEndStation.Tag = Nothing
         End Try
 
     End Sub
@@ -612,9 +620,8 @@ Partial Public Class ExistingSlopeForm
             align.StationOffset(itm.X, itm.Y, stat, offPoint)
 
             If offPoint < 0 Then
-                ' The origin stands for "not yet set". If no point has a negative offset, the
-                ' origin itself becomes leftStartPoint and is still added below as the first
-                ' point.
+                ' The origin stands for "not yet set". If no point has a negative offset,
+                ' leftStartPoint stays at the origin and is not added below.
                 If (leftStartPoint = New Point3d()) Then
                     leftStartPoint = itm
                 Else
@@ -639,9 +646,11 @@ Partial Public Class ExistingSlopeForm
         Next
 
         'leftStartPoint set to first left point at stat. EOPClosestPoints has it added
-        EOPClosestPoints.Add(leftStartPoint)
-        'leftStartPoint removed from points to pair
-        pointsToPair.Remove(leftStartPoint)
+        If leftStartPoint <> New Point3d() Then
+            EOPClosestPoints.Add(leftStartPoint)
+            'leftStartPoint removed from points to pair
+            pointsToPair.Remove(leftStartPoint)
+        End If
 
         leftEndPoint = leftStartPoint
 
@@ -673,16 +682,16 @@ Partial Public Class ExistingSlopeForm
 
     ''' <summary>
     ''' Returns the point of pointCol nearest to point; an empty collection yields the origin.
-    ''' minLength = 0 marks "nothing found yet".
+    ''' A negative minLength marks "nothing found yet".
     ''' </summary>
     Private Function GetClosestPointToPoint(point As Point3d, ByRef pointCol As Point3dCollection) As Point3d
 
-        Dim minLength As Double = 0
+        Dim minLength As Double = -1
         Dim closestPoint As New Point3d()
 
         For Each cp As Point3d In pointCol
             Dim tempLength As Double = point.DistanceTo(cp)
-            If minLength = 0 Then
+            If minLength < 0 Then
                 minLength = tempLength
                 closestPoint = cp
             Else
@@ -857,7 +866,12 @@ Partial Public Class ExistingSlopeForm
 
         Try
 
-            If (sfDialog.ShowDialog() = DialogResult.OK) Then
+            Dim saveResult As DialogResult = sfDialog.ShowDialog()
+            If saveResult = DialogResult.Cancel Then
+                Return
+            End If
+
+            If (saveResult = DialogResult.OK) Then
 
                 Dim myStream As Stream
                 myStream = sfDialog.OpenFile()
@@ -880,7 +894,7 @@ Partial Public Class ExistingSlopeForm
                 Process.Start(sfDialog.FileName)
 
             Else
-                ' Cancelling the dialog also lands in the catch below and shows the save error.
+                ' A result other than OK or Cancel lands in the catch below and shows the save error.
                 Throw New Exception("Unable to save file, please make sure you have permission to this director, or contact your administrator.")
             End If
 
