@@ -382,7 +382,7 @@ Public Class PELTELINUtilities
                                 ' Check for an Xref              
                                 If acBlkTblRecBase.IsFromExternalReference = True Then
                                     ' Check to see if Xref is attached
-                                    Dim ReferencedFileName As String
+                                    Dim ReferencedBlockName As String
                                     ' Returns Nothing when the reference has no database
                                     ' available; such blocks are skipped.
                                     Dim acXrefDb As Database = acBlkTblRecBase.GetXrefDatabase(True)
@@ -394,7 +394,7 @@ Public Class PELTELINUtilities
                                         ' this pass. It is restored after the pass and again in
                                         ' the outer Finally block.
                                         HostApplicationServices.WorkingDatabase = acXrefDb
-                                        ReferencedFileName = System.IO.Path.GetFileNameWithoutExtension(acXrefDb.Filename)
+                                        ReferencedBlockName = acBlkTblRecBase.Name
 
                                         Dim lstType2 As New List(Of TypedValue)()
                                         lstType2.Add(New TypedValue(DxfCode.Operator, "<and"))
@@ -404,9 +404,8 @@ Public Class PELTELINUtilities
                                             For Each name In sLayer
                                                 ' Layers of an attached reference appear in the host
                                                 ' drawing as "<name>|<layer>". The prefix used here
-                                                ' is taken from the reference's file name without
-                                                ' its extension.
-                                                lstType2.Add(New TypedValue(DxfCode.LayerName, (ReferencedFileName + "|" + name)))
+                                                ' is taken from the reference's block name.
+                                                lstType2.Add(New TypedValue(DxfCode.LayerName, (ReferencedBlockName + "|" + name)))
                                             Next
                                             lstType2.Add(New TypedValue(DxfCode.Operator, "or>"))
                                         End If
