@@ -58,10 +58,21 @@ Public Class Pline
 
         Using tr As Transaction = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction
 
-            For Each vertexId As ObjectId In poly3d
-                Dim vertex As PolylineVertex3d = tr.GetObject(vertexId, OpenMode.ForRead)
-                ptCollection.Add(New Point3d(vertex.Position.X, vertex.Position.Y, 0))
-            Next
+            If poly3d.ObjectId.IsNull Then
+                ' A polyline that is not in a database has no vertex ids to open, so its
+                ' vertices are read at the whole-number parameters.
+                Dim lastParam As Integer = CInt(Math.Round(poly3d.EndParam))
+                If poly3d.Closed Then lastParam -= 1
+                For param As Integer = CInt(Math.Round(poly3d.StartParam)) To lastParam
+                    Dim pt As Point3d = poly3d.GetPointAtParameter(param)
+                    ptCollection.Add(New Point3d(pt.X, pt.Y, 0))
+                Next
+            Else
+                For Each vertexId As ObjectId In poly3d
+                    Dim vertex As PolylineVertex3d = tr.GetObject(vertexId, OpenMode.ForRead)
+                    ptCollection.Add(New Point3d(vertex.Position.X, vertex.Position.Y, 0))
+                Next
+            End If
 
             pline2d = New Polyline2d(Poly2dType.SimplePoly, ptCollection, 0.0, False, 0.0, 0.0, Nothing)
 
