@@ -128,8 +128,9 @@ Public Class PromptForEntityEndingEventHandler
                                         xrfTr.Commit()
                                     End Using
 
-                                    HostApplicationServices.WorkingDatabase = db
                                 Catch ex As System.Exception
+                                Finally
+                                    HostApplicationServices.WorkingDatabase = db
                                 End Try
                             End If
                         End If
