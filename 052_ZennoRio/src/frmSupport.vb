@@ -32,7 +32,9 @@ Public Class frmSupport
         For Each info In files
             ' Thumbnails are scaled to the image list's size so every list entry is drawn the same
             ' size.
-            thumbImage = Image.FromFile(info.FullName).GetThumbnailImage(ImageList1.ImageSize.Width, ImageList1.ImageSize.Height, Nothing, Nothing)
+            Using fullImage As Image = Image.FromFile(info.FullName)
+                thumbImage = fullImage.GetThumbnailImage(ImageList1.ImageSize.Width, ImageList1.ImageSize.Height, Nothing, Nothing)
+            End Using
             ' The tag is the upper-cased name without ".JPG" and becomes the base name of the info
             ' file. For example "Road (New).jpg" gives "ROAD (NEW)".
             thumbImage.Tag = info.Name.ToUpper().Replace(".JPG", "")
