@@ -44,6 +44,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return tr.GetObject(this, mode, openErased);
         }
 
+        /// <summary>Opens the object with no transaction (AutoCAD's older way); it stays open until closed or disposed.</summary>
+        public DBObject Open(OpenMode mode)
+        {
+            if (Target == null) throw new Runtime.Exception(ErrorStatus.NullObjectId);
+            return Target;
+        }
+
         public static bool operator ==(ObjectId a, ObjectId b) => a.Target == b.Target;
         public static bool operator !=(ObjectId a, ObjectId b) => a.Target != b.Target;
         public bool Equals(ObjectId other) => Target == other.Target;
