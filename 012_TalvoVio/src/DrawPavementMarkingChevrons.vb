@@ -1109,7 +1109,9 @@ Public Class DrawPavementMarkingChevrons
 
         Dim result As PromptEntityResult = civilEd.GetEntity(opt)
 
-        civObj = civilTran.GetObject(result.ObjectId, OpenMode.ForRead)
+        If result.Status = PromptStatus.OK Then
+            civObj = civilTran.GetObject(result.ObjectId, OpenMode.ForRead)
+        End If
 
         Return civObj
 
