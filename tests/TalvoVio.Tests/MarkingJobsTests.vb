@@ -85,6 +85,7 @@ Public Class MarkingJobsTests
     <InlineData("380,500", 370)>
     <InlineData("215,500", 210)>
     <InlineData("205,500", 170)>
+    <InlineData("125,500", 125)>
     Public Sub DashedStripeOnThePickedSideEndsOnTheLastWholeStripeOfItsLayersPattern(ByVal endPoint As String, ByVal stripeEnd As Double)
         session.Run("TVSTRIPING", "104", "120,500", endPoint, "6", "0", "0", "0711 11 131", "Skip 10-30", "PM-DASH (10-30)", "No", "200,510")
 
@@ -93,6 +94,13 @@ Public Class MarkingJobsTests
         Assert.Equal(New Point3d(stripeEnd, 506, 0), stripe.EndPoint)
         Assert.True(stripe.Plinegen)
         Assert.Equal("PayItem=0711 11 131", stripe.GetXDataForApplication("PELTELINEntityManager").AsArray()(1).Value)
+    End Sub
+
+    <Fact>
+    Public Sub StripeWhoseLayerNamesNoPatternRunsToTheEndPoint()
+        session.Run("TVSTRIPING", "104", "120,500", "380,500", "6", "0", "0", "0711 11 101", "Edge line 6""", "PM-AREA", "No", "200,510")
+
+        Assert.Equal(New Point3d(380, 506, 0), Assert.Single(Drawn(Of Polyline)("PM-AREA")).EndPoint)
     End Sub
 
     <Fact>
@@ -164,5 +172,12 @@ Public Class MarkingJobsTests
         Assert.Contains("Preview: text ""10+50""", output)
         Assert.Contains("Preview: line (550,520,0) (550,500,0)", output)
         Assert.Contains("Point on curve: (550,500,0)", output)
+    End Sub
+
+    <Fact>
+    Public Sub PointOnCurveReadsThePickInTheCurrentUcs()
+        session.Document.Editor.CurrentUserCoordinateSystem = Matrix3d.Displacement(New Vector3d(100, 0, 0))
+
+        Assert.Contains("Point on curve: (550,500,0)", session.Run("TVPOINTONCURVE", "107", "450,520"))
     End Sub
 End Class
