@@ -351,6 +351,8 @@ Partial Public Class ExistingSlopeForm
     Private Sub TextBoxLaneLayers_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBoxLaneLayers.TextChanged
         If TextBoxLaneLayers.Text <> String.Empty Then
             existLaneLayerList = TextBoxLaneLayers.Text.Trim().Split(New String() {vbNewLine}, StringSplitOptions.None).ToList()
+        Else
+            existLaneLayerList = Nothing
         End If
     End Sub
 
