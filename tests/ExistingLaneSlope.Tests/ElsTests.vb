@@ -41,6 +41,41 @@ Public Class ElsTests
         Return lines
     End Function
 
+    Private saveAsked As Boolean
+
+    ''' <summary>Runs ELS, the given window actions and Create, cancelling the save dialog if it opens; returns what the
+    ''' command line showed (message boxes as "[caption] text").</summary>
+    Private Function CreateCancelled(ParamArray actions As String()) As String
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
+        Dim cancel As New Timer With {.Interval = 200}
+        AddHandler cancel.Tick,
+            Sub()
+                Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Text = "Save As")
+                If dialog Is Nothing Then Return
+                cancel.Stop()
+                saveAsked = True
+                dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Cancel").PerformClick()
+            End Sub
+        cancel.Start()
+        Dim output As String = session.Run({"ELS"}.Concat(actions).Concat({"UICLICK", "ButtonCreate"}).ToArray())
+        cancel.Stop()
+        Return output
+    End Function
+
+    <Fact>
+    Public Sub Create_SaveCancelled_ShowsNoError()
+        Dim output As String = CreateCancelled()
+        Assert.True(saveAsked)
+        Assert.DoesNotContain("[Unable to Save File]", output)
+    End Sub
+
+    <Fact>
+    Public Sub Create_StationThatIsNoNumber_IsRefusedBeforeTheReport()
+        Dim output As String = CreateCancelled("UITYPE", "TextBoxEndStation", "3+OO")
+        Assert.Contains("[ERROR] The begin or end station is not a valid number.", output)
+        Assert.False(saveAsked)
+    End Sub
+
     <Fact>
     Public Sub Create_WritesEachStationsLeftAndRightPavement_AndNoRowWhereASideIsMissing()
         ' left: edges 36 and 12 left at 99.28 and 99.76 (0.02); right: 12 and 36 right at 99.64 and 98.92 (0.03); the
