@@ -40,6 +40,16 @@ Public Class RaldaNixTests
     End Sub
 
     <Fact>
+    Public Sub WallSlopeIndexThreeIsOneInThreeAndTheBackSlopeTakesTheSlopeCodes()
+        ' Wall slope 1/3, as back index 3: vertex 7 at (0.83 x 3, -0.83); the 0.5 deep wall face spans 1.5. The back
+        ' slope link carries LinkCodeSlope beside the top codes.
+        Dim listed As String = Section("Ditches", "0", "ThirdWall")
+        Assert.Contains("point n=1 offset=2.49 elevation=99.17 codes=Ditch", listed)
+        Assert.Contains("point n=3 offset=2.543552 elevation=99.5 codes=FlowlineDitch,Ditch", listed)
+        Assert.Contains("link n=3 points=4 5 codes=Top,DitchTop,Ditch,BackSlope", listed)
+    End Sub
+
+    <Fact>
     Public Sub VerticalBackEndsInACapAsWideAsTheLining()
         Dim listed As String = Section("Ditches", "0", "VerticalBack")
         Assert.Contains("point n=6 offset=2.16 elevation=100 codes=DitchOut,Ditch", listed)
