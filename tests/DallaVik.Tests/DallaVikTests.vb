@@ -54,4 +54,14 @@ Public Class DallaVikTests
         Assert.DoesNotContain("ParameterNotFound", Errors("Curbs"))
     End Sub
 
+    <Fact>
+    Public Sub TypeRAAtTheBackCodesItsTopAndBottomAsAtTheLip()
+        ' From the lip over the flowline and the face to the back: curb top; the bottom: datum; the upright ends: none.
+        Dim listed As String = Section("Curbs", "0", "BackLeft")
+        Assert.Contains("link n=0 points=0 1 codes=" & vbLf, listed)
+        Assert.Contains("link n=1 points=1 2 codes=Datum", listed)
+        Assert.Contains("link n=3 points=3 4 codes=TopCurb", listed)
+        Assert.Contains("link n=5 points=5 0 codes=TopCurb", listed)
+    End Sub
+
 End Class
