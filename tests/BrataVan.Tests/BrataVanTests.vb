@@ -4,14 +4,22 @@ Imports Xunit
 Public Class BrataVanTests
 
     <Fact>
-    Public Sub Slab1TakesItsTypeOrItsTargetRoundedToWholeFeet()
+    Public Sub Slab1TakesItsTypeOrReachesItsTarget()
         ' Type 5: 7 wide, rising 1, 0.5 thick; closed by four links into one shape.
         Dim typed As String = Section("Driveways", "0", "Typed")
         Assert.Contains("point n=1 offset=7 elevation=101 codes=Top", typed)
         Assert.Contains("point n=3 offset=0 elevation=99.5 codes=Datum", typed)
         Assert.Contains("shape n=0 links=0 1 2 3 codes=Driveway", typed)
-        ' Hanging from its edge at 7: the line 17.6 right gives 10.6, drawn 11 wide.
-        Assert.Contains("point n=1 offset=18 elevation=102 codes=Top", Section("Driveways", "0", "ToLine"))
+        ' Hanging from its edge at 7: the line 17.6 right gives 10.6, and the slab ends on the line.
+        Assert.Contains("point n=1 offset=17.6 elevation=102 codes=Top", Section("Driveways", "0", "ToLine"))
+    End Sub
+
+    <Fact>
+    Public Sub Slab1OnTheLeftIsDrawnToTheLeft()
+        ' Type 5 with Side 1 and no target: 7 wide to the left, rising 1, as its layout preview.
+        Dim typed As String = Section("Driveways", "0", "TypedLeft")
+        Assert.Contains("point n=1 offset=-7 elevation=101 codes=Top", typed)
+        Assert.Contains("point n=2 offset=-7 elevation=100.5 codes=Datum", typed)
     End Sub
 
     <Fact>
