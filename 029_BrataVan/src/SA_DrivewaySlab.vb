@@ -533,7 +533,7 @@ Public Class BelteVexSlab2
             Dim elev As Double = 0.0
             Dim SlabOffsetTarget As Autodesk.Civil.DatabaseServices.WidthOffsetTarget = Nothing
             ' This is the width used when no target is assigned or the target lookup throws.
-            Dim lengthPad1 As Double = lengthPad2
+            Dim lengthPad1 As Double = lengthPad2 * CivilSide
             Dim OMoffset As Double = SACL.Offset
             Dim TOMoffset As Double
             Dim TOMElevation As Double
@@ -559,7 +559,7 @@ Public Class BelteVexSlab2
             End Try
             pts(0) = Points.Add(0.0, 0.0, "Top")
             ' Example: slope 0.02, Side 0, width 5 puts the back top corner at (5, 0.1). On
-            ' another side it is at (5, -0.1).
+            ' another side it is at (-5, 0.1).
             pts(1) = Points.Add(lengthPad1, elev + slope2 * CivilSide * lengthPad1, "Top")
             ' The bottom edge stays parallel to the top edge, one thickness lower. With thickness
             ' 0.5 this corner is at (5, -0.4).

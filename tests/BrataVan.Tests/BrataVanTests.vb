@@ -33,6 +33,12 @@ Public Class BrataVanTests
     End Sub
 
     <Fact>
+    Public Sub Slab2OnTheLeftRunsItsOffsetToTheLeft()
+        ' DrivewayPad2Offset 8 with Side 1 and no target: 8 to the left, 0.16 up at 0.02, as toward a target on the left.
+        Assert.Contains("point n=1 offset=-8 elevation=100.16 codes=Top", Section("Driveways", "0", "PadLeft"))
+    End Sub
+
+    <Fact>
     Public Sub Slab3TiesToTheSurfaceWhereItsTriggerIs()
         ' At -0.04 from 100 the slab meets the surface at 99.5 12.5 right.
         Dim tied As String = Section("Driveways", "0", "Tied")
