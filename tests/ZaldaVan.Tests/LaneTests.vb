@@ -13,9 +13,10 @@ Public Class LaneTests
         Assert.Contains("point n=1 offset=20 elevation=99.6 codes=Lane", outer)
         Assert.Contains("link n=0 points=0 1 codes=Top,SlopeLabel", outer)
         Assert.Contains("output name=Slope value=-0.02", outer)
-        ' The outside safety edge runs (0.125 + 0.5) / tan 30° ≈ 1.083 past the pavement at the lane slope.
+        ' The outside safety edge runs (0.125 + 0.5) / tan 30° ≈ 1.083 past the pavement at the lane slope, its shape
+        ' coded with CodeSafetyEdge.
         Assert.Contains("offset=21.082532 elevation=98.953349 codes=EPS", outer)
-        Assert.Contains("shape n=2 links=8 9 10 codes=Pave1", outer)
+        Assert.Contains("shape n=2 links=8 9 10 codes=Pave3", outer)
     End Sub
 
     <Fact>
