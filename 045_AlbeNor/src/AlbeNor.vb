@@ -86,7 +86,7 @@ Public Class AlbeNor
 			Try
 				ParamsLong("Face").Value = value
 			Catch ex As Exception
-				ParamsLong.Add("Face", FaceDefault)
+				ParamsLong.Add("Face", value)
 			End Try
 			_face = value
 		End Set
@@ -105,7 +105,7 @@ Public Class AlbeNor
 			Try
 				ParamsLong("BeamType").Value = value
 			Catch ex As Exception
-				ParamsLong.Add("BeamType", BeamTypeDefault)
+				ParamsLong.Add("BeamType", value)
 			End Try
 			_beamType = value
 		End Set
@@ -144,7 +144,7 @@ Public Class AlbeNor
 			Try
 				ParamsDouble("PostDepth").Value = value
 			Catch ex As Exception
-				ParamsDouble.Add("PostDepth", DepthDefault)
+				ParamsDouble.Add("PostDepth", value)
 			End Try
 			_depth = value
 		End Set
@@ -164,7 +164,7 @@ Public Class AlbeNor
 			Try
 				ParamsLong("PostType").Value = value
 			Catch ex As Exception
-				ParamsLong.Add("PostType", PostTypeDefault)
+				ParamsLong.Add("PostType", value)
 			End Try
 			_postType = value
 		End Set
