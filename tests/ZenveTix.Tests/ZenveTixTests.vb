@@ -6,11 +6,11 @@ Public Class ZenveTixTests
     <Fact>
     Public Sub BarrierFromItsCenterlineSitsOnTheLaneSlope()
         ' 32 in barrier: the lane edge 6.375 out at -0.02 is 0.1275 below the origin; the slab top 6 in down at the origin,
-        ' the section 18 in deep there; four shapes.
+        ' the section 18 in deep there; four shapes. The barrier's back top stands e = 1.5 past its toe, as from the coping.
         Dim parapet As String = Section("Parapets", "0", "Short")
         Assert.Contains("point n=1 offset=6.375 elevation=99.8725 codes=Pave,Barrier,CIPCoping", parapet)
         Assert.Contains("point n=4 offset=0 elevation=98.5 codes=Slab", parapet)
-        Assert.Contains("point n=13 offset=8.145833 elevation=102.539167 codes=Barrier", parapet)
+        Assert.Contains("point n=13 offset=7.875 elevation=102.539167 codes=Barrier", parapet)
         Assert.Contains("shape n=1 links=4 5 6 7 8 9 codes=CIPCoping", parapet)
         Assert.Contains("shape n=3 links=14 15 16 17 18 19 20 21 codes=Barrier", parapet)
     End Sub
