@@ -13,6 +13,21 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string LastSavedBy { get; set; } = "";
         public string RevisionNumber { get; set; } = "";
 
+        public DatabaseSummaryInfoBuilder() { }
+
+        /// <summary>Starts from a drawing's file properties.</summary>
+        public DatabaseSummaryInfoBuilder(DatabaseSummaryInfo info)
+        {
+            Title = info.Title;
+            Author = info.Author;
+            Comments = info.Comments;
+            Subject = info.Subject;
+            Keywords = info.Keywords;
+            HyperlinkBase = info.HyperlinkBase;
+            LastSavedBy = info.LastSavedBy;
+            RevisionNumber = info.RevisionNumber;
+        }
+
         public DatabaseSummaryInfo ToDatabaseSummaryInfo() => new DatabaseSummaryInfo(this);
     }
 }
