@@ -114,6 +114,12 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub CommandLineReportsAMissingInputFileForAShortArgumentOrAZSwitchAlone()
+        Assert.Contains("Error converting data. Reason: Missing input file", Main("a"))
+        Assert.Contains("Error converting data. Reason: Missing input file", Main("/Z"))
+    End Sub
+
+    <Fact>
     Public Sub BadPointsAreSkippedAndLoggedAndNumberedNamesStayWhole()
         Dim text As String = Main(Site("<CgPoints><CgPoint name=""101"" code=""C"">1 2 3</CgPoint><CgPoint name=""102"" code=""C"">4" & vbLf & "  5 6</CgPoint>" &
             "<CgPoint name=""103"" code=""C"">7</CgPoint></CgPoints><PlanFeatures><PlanFeature name=""L""><CoordGeom><Line><Start pntRef=""101""/><End pntRef=""102""/></Line>" &
