@@ -112,6 +112,36 @@ Public Class BoreHoleCommandTests
     End Sub
 
     <Fact>
+    Public Sub ABoringOffTheSurfaceIsListed_AndYesPlacesTheOthers()
+        ' B-3 at 2+00, 100 right, lies off the surface EG and has no elevation of its own
+        Dim borings As String = Path.Combine(Path.GetTempPath(), "offsurface-" & Guid.NewGuid().ToString("N") & ".brh")
+        File.WriteAllText(borings, File.ReadAllText(Path.Combine(folder, "borings.brh")) & "B-3,2+00.00,100,,," & vbLf)
+        Dim rows As New List(Of String)
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick,
+            Sub()
+                Dim errors As CalvoNex.frmErrors = Application.OpenForms.OfType(Of CalvoNex.frmErrors)().FirstOrDefault()
+                If errors Is Nothing Then Return
+                answer.Stop()
+                For Each row As DataGridViewRow In errors.dataGridErrors.Rows
+                    rows.Add(row.Cells(0).Value & " | " & row.Cells(1).Value)
+                Next
+                errors.btnYes.PerformClick()
+            End Sub
+        answer.Start()
+        session.Open(Path.Combine(folder, "bores.xml"))
+        Dim printed As String = session.Run("PELTELINBoreHole", "UITYPE", "txtFilename", borings,
+                                            "UITYPE", "txtMaterialFilename", Path.Combine(folder, "borings.mtl"), "UICLICK", "btnRun", "LIST", "ALL", "")
+        answer.Dispose()
+        File.Delete(borings)
+
+        Assert.Contains("Bore Surface Elevation Calculation from Surface Error | B-3", rows)
+        Assert.DoesNotContain("text=B-3", printed)
+        Assert.Contains("block=BoreSection position=1030,325,0", printed)
+        Assert.Contains("[CalvoNex] Processing Complete", printed)
+    End Sub
+
+    <Fact>
     Public Sub ByDistanceChosenInTheScript_ProjectsOnlyBoringsWithinTheDistance()
         session.Open(Path.Combine(folder, "bores.xml"))
         Dim printed As String = session.Run("PELTELINBoreHole", "UITYPE", "txtFilename", Path.Combine(folder, "borings.brh"),
