@@ -387,7 +387,7 @@ namespace BelviRen
 
         public object GetValueRef()
         {
-            return this.Value as object;
+            return this.Value;
         }
 
         public Object Tag
@@ -398,7 +398,7 @@ namespace BelviRen
 
         public object GetTagRef()
         {
-            return this.Tag as Object;
+            return this.Tag;
         }
     }
 

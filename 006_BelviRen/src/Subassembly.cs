@@ -1158,7 +1158,7 @@ namespace BelviRen
 
             // The original text is returned untouched when nothing exceeded LastId, so spacing and
             // formatting survive for lists that need no change.
-            NewValue = RetVal ? (String)retVal.ToString() : OrigValue;
+            NewValue = RetVal ? retVal.ToString() : OrigValue;
             retVal.Length = 0;
             retVal = null;
             return RetVal;
@@ -1347,7 +1347,7 @@ namespace BelviRen
                 retVal = retVal.Append(ids[i].ToString());
             }
 
-            NewValue = RetVal ? (String)retVal.ToString() : OrigValue;
+            NewValue = RetVal ? retVal.ToString() : OrigValue;
             retVal.Length = 0;
             retVal = null;
             return RetVal;
@@ -1992,7 +1992,7 @@ namespace BelviRen
                                 }
                                 if (ccArr != null)
                                 {
-                                    foreach (ComplexCondition item in ccArr.Where(ccItem => (ccItem as ComplexCondition) != null))
+                                    foreach (ComplexCondition item in ccArr.Where(ccItem => ccItem != null))
                                     {
                                         if (item.GetConditionsSource() != null && item.GetConditionsSource().Count() > 0)
                                         {

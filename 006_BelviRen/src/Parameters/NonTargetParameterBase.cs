@@ -63,7 +63,7 @@ namespace BelviRen.Parameters
 
         public T GetValue<T>() where T : IConvertible
         {
-            return ConvertValue<T>(this.Value as IConvertible);
+            return ConvertValue<T>(this.Value);
         }
         public T GetCurrentValue<T>(T defaultVal) where T : IConvertible
         {

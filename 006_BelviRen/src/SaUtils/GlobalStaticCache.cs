@@ -95,7 +95,7 @@ namespace BelviRen.SaUtils {
         int idx = _GetKeyIdx(paramDict, ParamName);
 
         retval = paramDict == null || idx < 0
-                        ? (string)null
+                        ? null
                         : paramDict.ElementAt(idx).Value;
       }
       return retval;

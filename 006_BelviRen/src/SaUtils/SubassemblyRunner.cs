@@ -147,7 +147,7 @@ namespace BelviRen.SaUtils
         {
             string val = GetParamValueGseLayout(ParamValueString ?? string.Empty, ActiveSubassembly, GetPoint, MyMode, side);
             double num;
-            return ConversionUtils.TryParseDouble(val, out num) ? (object)num : val;
+            return ConversionUtils.TryParseDouble(val, out num) ? num : val;
         }
 
         /// <summary>Postback to an external (input/output) parameter of the subassembly.</summary>

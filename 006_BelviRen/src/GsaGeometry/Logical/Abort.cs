@@ -21,7 +21,7 @@ namespace BelviRen.GsaGeometry.Logical
             this.SilentAbort = "No";
 		}
 
-        [Param("Message", false, false, false, false, new Enumerations.ParamDataTypeEnum[] { Enumerations.ParamDataTypeEnum.String }, (Autodesk.Civil.Runtime.ParamLogicalNameType[])null, Category = "Misc")]
+        [Param("Message", false, false, false, false, new Enumerations.ParamDataTypeEnum[] { Enumerations.ParamDataTypeEnum.String }, null, Category = "Misc")]
         public string Message
         {
             get;

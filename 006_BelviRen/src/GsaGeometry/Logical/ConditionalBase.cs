@@ -290,7 +290,7 @@ namespace BelviRen.GsaGeometry.Logical
                     FalsePathLink.LinkType = LinkTypeEnum.Conditional;
                     FalsePathLink.Id = -1;
                     FalsePathLink.GeometryId = GeometryId;
-                    Links = (IEnumerable<ISaLinkBase>)new[] { TruePathLink, FalsePathLink };
+                    Links = new[] { TruePathLink, FalsePathLink };
                 }
 
             }
@@ -326,7 +326,7 @@ namespace BelviRen.GsaGeometry.Logical
                 Links = null;
             }
 
-            Points = (IEnumerable<ISaPointBase>)new ISaPointBase[] { TruePath, FalsePath };
+            Points = new ISaPointBase[] { TruePath, FalsePath };
 
             Shapes = null;
             return true;

@@ -58,7 +58,7 @@ namespace BelviRen.GsaGeometry.Logical
             ParamDataTypeEnum.String,
             ParamDataTypeEnum.SuperElevation,
             ParamDataTypeEnum.XRecordKey },
-            (ParamLogicalNameType[])null)]
+            null)]
         public string Value { get; set; }
 
         [Param("PostInSaS", ParamAttribute.ParamTypeEnum.BoolYesNo, Category = "Logical Properties")]

@@ -23,7 +23,7 @@ namespace BelviRen.GsaGeometry.Logical
     public abstract class RepeaterBase : InvokeSubassemblyBase
     {
         // logical
-        [Param("Max Iterations", false, false, false, false, new ParamDataTypeEnum[] { ParamDataTypeEnum.IntNonNegativeNonZero }, (ParamLogicalNameType[])null)]
+        [Param("Max Iterations", false, false, false, false, new ParamDataTypeEnum[] { ParamDataTypeEnum.IntNonNegativeNonZero }, null)]
         public string MaxIterations {get; set;}
 
         // hidden

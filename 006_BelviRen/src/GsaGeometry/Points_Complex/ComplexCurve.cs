@@ -143,7 +143,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
         }
 
         [Param("Stack", ParamAttribute.ParamTypeEnum.RpnStack, Category = "Logical Properties")]
-        public RpnStack Stack { get { return GetRpnStack(); } set { SetRpnStack((RpnStack)value); } }
+        public RpnStack Stack { get { return GetRpnStack(); } set { SetRpnStack(value); } }
 
         [Param("Link Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
         public string LinkId { get; set; }

@@ -34,7 +34,7 @@ using static BelviRen.GsaGeometry.GsaGeometryHelper;
         [Param("Reference Point 2 Id", ParamAttribute.ParamTypeEnum.PointId, false, Category = "_References")]
         public string RefPoint2 { get; set; }
 
-        [Param("PercentDist", false, true, true, false, new ParamDataTypeEnum[] { ParamDataTypeEnum.DoublePercent }, (ParamLogicalNameType[])null, Category = "Geometry")]
+        [Param("PercentDist", false, true, true, false, new ParamDataTypeEnum[] { ParamDataTypeEnum.DoublePercent }, null, Category = "Geometry")]
         public string PercentDist { get; set; }
         #endregion
         #region overrides

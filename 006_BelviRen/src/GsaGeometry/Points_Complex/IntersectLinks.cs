@@ -470,7 +470,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
             pt_p0.Codes = SaRtUtils.GetParamValue()(this.PointCodes, this.GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(this.RefPoint), side);
             pt_p0.SetGeom(this);
             // The point only exists when the reference point exists and a link was actually hit.
-            pt_p0.Exists = (RefPointExists) ? foundIntersection : (Boolean)false;
+            pt_p0.Exists = (RefPointExists) ? foundIntersection : false;
 
             Points = new ISaPointBase[] { pt_p0 };
             Links = null;

@@ -67,7 +67,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
         /// <summary>
         /// Link 1 end point reference, used to calculate slope1 for the intersect calc.
         /// </summary>
-        [Param("Link1EndPt", ParamAttribute.ParamTypeEnum.PointId, (bool)false, Category = "_References")]
+        [Param("Link1EndPt", ParamAttribute.ParamTypeEnum.PointId, false, Category = "_References")]
         public string Link1EndPt
         {
             get;
@@ -77,7 +77,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
         /// <summary>
         /// Link 2 end point reference, used to calculate slope2 for the intersect calc.
         /// </summary>
-        [Param("Link2EndPt", ParamAttribute.ParamTypeEnum.PointId, (bool)false, Category = "_References")]
+        [Param("Link2EndPt", ParamAttribute.ParamTypeEnum.PointId, false, Category = "_References")]
         public string Link2EndPt
         {
             get;
@@ -97,7 +97,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
         /// <summary>
         /// Codes
         /// </summary>
-        [Param("Link1 Codes", ParamAttribute.ParamTypeEnum.CodeList, (bool)false, Category = "Codes")]
+        [Param("Link1 Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
         public string Link1Codes
         {
             get;
@@ -107,7 +107,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
         /// <summary>
         /// Codes
         /// </summary>
-        [Param("Link2 Codes", ParamAttribute.ParamTypeEnum.CodeList, (bool)false, Category = "Codes")]
+        [Param("Link2 Codes", ParamAttribute.ParamTypeEnum.CodeList, false, Category = "Codes")]
         public string Link2Codes
         {
             get;
@@ -117,7 +117,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
         /// <summary>
         /// Id
         /// </summary>
-        [Param("Link1Id", ParamAttribute.ParamTypeEnum.LinkId, (bool)true, Category = "_Identity")]
+        [Param("Link1Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
         public string Link1Id
         {
             get;
@@ -127,7 +127,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
         /// <summary>
         /// Id
         /// </summary>
-        [Param("Link2Id", ParamAttribute.ParamTypeEnum.LinkId, (bool)true, Category = "_Identity")]
+        [Param("Link2Id", ParamAttribute.ParamTypeEnum.LinkId, true, Category = "_Identity")]
         public string Link2Id
         {
             get;
@@ -278,7 +278,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
             pt_p0.Codes = SaRtUtils.GetParamValue()(this.PointCodes, this.GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(this.RefPoint), normal);
             pt_p0.SetGeom(this);
             // Existence depends only on the four reference points, not on whether the lines met.
-            pt_p0.Exists = (RefPointExists && RefPoint2Exists && Link1EndPtExists && Link2EndPtExists) ? (Boolean)true : (Boolean)false;
+            pt_p0.Exists = (RefPointExists && RefPoint2Exists && Link1EndPtExists && Link2EndPtExists) ? true : false;
 
             Points = new ISaPointBase[] { pt_p0 };
 

@@ -38,10 +38,10 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 		/// vertical segments do.
 		/// </summary>
 		public static Double DeltaElevToLineString(this Point pt, IEnumerable<Point> LsVerts, Boolean IsSorted = true) {
-			var ret = (Double)Double.NaN;
+			var ret = Double.NaN;
 
 			// With IsSorted true, vertices must already be in ascending X order.
-			var verts = (Point[])(IsSorted ? LsVerts : LsVerts.OrderBy(p => p.X)).ToArray();
+			var verts = (IsSorted ? LsVerts : LsVerts.OrderBy(p => p.X)).ToArray();
 
 			for (var n = 1; n < verts.Count(); n++) {
 				if (pt.IsInProjectedBoundsX(verts.ElementAt(n - 1), verts.ElementAt(n))) {
@@ -60,9 +60,9 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 		}
 
 		public static Double ElevOnSurface(this Double offset, IEnumerable<Point> LsVerts, Boolean IsSorted = true) {
-			var ret = (Double)Double.NaN;
+			var ret = Double.NaN;
 
-			var verts = (Point[])(IsSorted ? LsVerts : LsVerts.OrderBy(p => p.X)).ToArray();
+			var verts = (IsSorted ? LsVerts : LsVerts.OrderBy(p => p.X)).ToArray();
 
 			for (var n = 1; n < verts.Count(); n++) {
 				if (offset.IsInProjectedBoundsX(verts.ElementAt(n - 1), verts.ElementAt(n))) {
@@ -185,7 +185,7 @@ namespace BelviRen.GsaGeometry.Points_Complex {
 		}
 
 		private static Boolean ProjectsToSegment(this Point testPt, Point startPt, Point endPt) {
-			var vect = (Vector)(endPt - startPt);
+			var vect = endPt - startPt;
 
 			// Axis-aligned segments are tested on their single varying coordinate only.
 			if (vect.X == 0d)

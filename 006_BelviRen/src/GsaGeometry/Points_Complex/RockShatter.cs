@@ -171,10 +171,10 @@ namespace BelviRen.GsaGeometry.Points_Complex
 			OutsideTopPt.Codes = SaRtUtils.GetParamValue()(this.PointCodes, this.GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(this.RefPoint), SaRtUtils.GetSide()());
 			OutsideTopPt.Id = int.Parse(this.PointId);
 
-            lPts.Add((ISaPointBase)TopPt);
-            lPts.Add((ISaPointBase)InBottomPt);
-            lPts.Add((ISaPointBase)OutsideBottomPt);
-            lPts.Add((ISaPointBase)OutsideTopPt);
+            lPts.Add(TopPt);
+            lPts.Add(InBottomPt);
+            lPts.Add(OutsideBottomPt);
+            lPts.Add(OutsideTopPt);
 
 			foreach (SaPointBase pt in lPts)
 			{
@@ -231,10 +231,10 @@ namespace BelviRen.GsaGeometry.Points_Complex
 					System.Windows.Vector dElevVect = new System.Windows.Vector(0.0, dElev);
 					List<IEnumerable<System.Windows.Point>> BottomLinkPoints = new List<IEnumerable<System.Windows.Point>>();
 
-					linksWIds.ForEach((Action<ISaLinkBase>)((l) =>
+					linksWIds.ForEach((l) =>
 					{
 						BottomLinkPoints.Add(l.GetAllPoints().Select<ISaPointBase, System.Windows.Point>(p => p.ToPoint()));
-					}));
+					});
 					for (int i = 0; i < BottomLinkPoints.Count; i++)            
 					{
 						// Each target link is shifted vertically by dElev to form the rock bottom.

@@ -101,7 +101,7 @@ namespace BelviRen.GsaGeometry.Logical.Intellassembly
 
         [TriggerUpdateGeomComponentIds]
         [Param("Target Groups", false, false, false, false, new Enumerations.ParamDataTypeEnum[] { Enumerations.ParamDataTypeEnum.String },
-            (Autodesk.Civil.Runtime.ParamLogicalNameType[])null, Category = "Misc")]
+            null, Category = "Misc")]
         public string TargetGroups
         {
             get { return _TargetGroups; }

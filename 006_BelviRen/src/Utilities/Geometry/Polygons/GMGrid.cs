@@ -38,7 +38,7 @@ namespace BelviRen.Utilities.Geometry.Polygons
         }
         private IGridKey NewKey(double d0, double d1)
         {
-            return ((IGridKey)(new KeyDouble2(d0, d1, gridWidth)));
+            return new KeyDouble2(d0, d1, gridWidth);
         }
         private IGridKey ComputeKey(double x, double y)
         {
