@@ -829,9 +829,9 @@ namespace NorbeNex
                     // last vertex never tessellates.
                     if (SegmentOverrideFreq > 0.0 && i1 < cnt - 1)
                     {
-                        double dist1 = (pline as Acdb.Curve).GetDistAtPoint(p3d);
+                        double dist1 = pline.GetDistAtPoint(p3d);
                         Acgm.Point3d nextp3d = pline.GetPoint3dAt(i1 + 1);
-                        double dist2 = (pline as Acdb.Curve).GetDistAtPoint(nextp3d);
+                        double dist2 = pline.GetDistAtPoint(nextp3d);
 
 
                         foreach (Acgm.Point3d p3d1 in TessCurve(pline, dist1, SegmentOverrideFreq, dist2 - dist1))
@@ -896,20 +896,20 @@ namespace NorbeNex
 
                     if (csd1.SegmentFrequencyOverride > 0.0 && i1 < oidslst.Count - 1)
                     {
-                        double dist1 = (pline as Acdb.Curve).GetDistAtPoint(p3d);
+                        double dist1 = pline.GetDistAtPoint(p3d);
 
                         v2d = OpenTr.GetObject(oidslst.ElementAt(i1 + 1), Acdb.OpenMode.ForRead) as Acdb.Vertex2d;
                         Acgm.Point3d nextp3d = new Point3d(v2d.Position.X, v2d.Position.Y, pline.Elevation);
                         v2d.Dispose();
                         v2d = null;
 
-                        double dist2 = (pline as Acdb.Curve).GetDistAtPoint(nextp3d);
+                        double dist2 = pline.GetDistAtPoint(nextp3d);
 
                         double SegmentOverrideFreq = FrequencyOverride;
                         if (bulge != 0.0)
                         {
-                            Acgm.Vector3d vector1 = (pline as Acdb.Curve).GetFirstDerivative(p3d);
-                            Acgm.Vector3d vector2 = (pline as Acdb.Curve).GetFirstDerivative(nextp3d);
+                            Acgm.Vector3d vector1 = pline.GetFirstDerivative(p3d);
+                            Acgm.Vector3d vector2 = pline.GetFirstDerivative(nextp3d);
                             double angle = vector1.GetAngleTo(vector2);
 
                             if (angle != 0.0)
@@ -986,20 +986,20 @@ namespace NorbeNex
 
                     if (csd1.SegmentFrequencyOverride > 0.0 && i1 < oidslst.Count - 1)
                     {
-                        double dist1 = (pline as Acdb.Curve).GetDistAtPoint(p3d);
+                        double dist1 = pline.GetDistAtPoint(p3d);
 
                         v3d = OpenTr.GetObject(oidslst.ElementAt(i1 + 1), Acdb.OpenMode.ForRead) as Acdb.PolylineVertex3d;
                         Acgm.Point3d nextp3d = new Point3d(v3d.Position.X, v3d.Position.Y, v3d.Position.Z);
                         v3d.Dispose();
                         v3d = null;
 
-                        double dist2 = (pline as Acdb.Curve).GetDistAtPoint(nextp3d);
+                        double dist2 = pline.GetDistAtPoint(nextp3d);
 
                         double SegmentOverrideFreq = FrequencyOverride;
                         if (bulge != 0.0)
                         {
-                            Acgm.Vector3d vector1 = (pline as Acdb.Curve).GetFirstDerivative(p3d);
-                            Acgm.Vector3d vector2 = (pline as Acdb.Curve).GetFirstDerivative(nextp3d);
+                            Acgm.Vector3d vector1 = pline.GetFirstDerivative(p3d);
+                            Acgm.Vector3d vector2 = pline.GetFirstDerivative(nextp3d);
                             double angle = vector1.GetAngleTo(vector2);
 
                             if (angle != 0.0)
@@ -1063,9 +1063,9 @@ namespace NorbeNex
 
             if (SegmentOverrideFreq > 0.0)
             {
-                double dist1 = (line as Acdb.Curve).GetDistAtPoint(p3d);
+                double dist1 = line.GetDistAtPoint(p3d);
                 Acgm.Point3d endp3d = line.EndPoint;
-                double dist2 = (line as Acdb.Curve).GetDistAtPoint(endp3d);
+                double dist2 = line.GetDistAtPoint(endp3d);
 
                 foreach (Acgm.Point3d p3d1 in TessCurve(line, dist1, SegmentOverrideFreq, dist2 - dist1))
                 {
@@ -1138,9 +1138,9 @@ namespace NorbeNex
             // SegmentOverrideFreq is still FrequencyOverride.
             if (SegmentOverrideFreq > 0.0)
             {
-                double dist1 = (arc as Acdb.Curve).GetDistAtPoint(p3d);
+                double dist1 = arc.GetDistAtPoint(p3d);
                 Acgm.Point3d endp3d = arc.EndPoint;
-                double dist2 = (arc as Acdb.Curve).GetDistAtPoint(endp3d);
+                double dist2 = arc.GetDistAtPoint(endp3d);
 
                 foreach (Acgm.Point3d p3d1 in TessCurve(arc, dist1, SegmentOverrideFreq, dist2 - dist1))
                 {
@@ -1216,9 +1216,9 @@ namespace NorbeNex
 
             if (SegmentOverrideFreq > 0.0)
             {
-                double dist1 = (ellipse as Acdb.Curve).GetDistAtPoint(p3d);
+                double dist1 = ellipse.GetDistAtPoint(p3d);
                 Acgm.Point3d endp3d = ellipse.EndPoint;
-                double dist2 = (ellipse as Acdb.Curve).GetDistAtPoint(endp3d);
+                double dist2 = ellipse.GetDistAtPoint(endp3d);
 
                 foreach (Acgm.Point3d p3d1 in TessCurve(ellipse, dist1, SegmentOverrideFreq, dist2 - dist1))
                 {
