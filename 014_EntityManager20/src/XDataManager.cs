@@ -297,7 +297,7 @@ namespace EntityManager20
                 {
                     foreach (var selId in selectedObjectIds)
                     {
-                        var acEnt = (DBObject)acTrans.GetObject(selId, OpenMode.ForWrite);
+                        var acEnt = acTrans.GetObject(selId, OpenMode.ForWrite);
 
                         // Each entity is written in its own try block. A failure on one entity is
                         // reported and the loop moves on. Everything that succeeded is still
