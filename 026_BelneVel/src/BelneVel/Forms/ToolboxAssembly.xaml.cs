@@ -126,11 +126,11 @@ namespace BelneVel.Forms
                 postDefFilter = PeltelinSignsXmlPosts.GetPostDefs();
 
                 // The search lists start with only the first ten definitions.
-                lvPanels.ItemsSource = (IEnumerable<PanelDef>)PeltelinSigns.appSettings.panelDefs.Take<PanelDef>(10);
-                lvPosts.ItemsSource = (IEnumerable<PostDef>)postDefFilter.Take<PostDef>(10);
+                lvPanels.ItemsSource = PeltelinSigns.appSettings.panelDefs.Take<PanelDef>(10);
+                lvPosts.ItemsSource = postDefFilter.Take<PostDef>(10);
                 
-                cbPanelState.ItemsSource = (IEnumerable)PeltelinSigns.appSettings.GetStateNames();
-                cbPostState.ItemsSource = (IEnumerable)PeltelinSigns.appSettings.GetStateNames();
+                cbPanelState.ItemsSource = PeltelinSigns.appSettings.GetStateNames();
+                cbPostState.ItemsSource = PeltelinSigns.appSettings.GetStateNames();
                 AlignmentUtility.SetAlignmentNames(this);
                 DataContext = SignsApp.peltelinSigns;
                 PeltelinSigns.Mode = "View";
@@ -278,7 +278,7 @@ namespace BelneVel.Forms
                         buttonSignPlacement.Visibility = Visibility.Collapsed;
                         buttonPostPlacement.Visibility = Visibility.Visible;
                         cbInstallation.Items.Clear();
-                        foreach (string installation in (IEnumerable<string>)postDefFilter.Select<PostDef, string>((Func<PostDef, string>)(a => a.Installation)).Distinct<string>().ToList<string>())
+                        foreach (string installation in (IEnumerable<string>)postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
                             cbInstallation.Items.Add(installation);
                     }
                     else
@@ -413,17 +413,17 @@ namespace BelneVel.Forms
                     return true;
                 if (minType == ">")
                 {
-                    if (value <= (double)min)
+                    if (value <= min)
                         return false;
                 }
-                else if (value < (double)min)
+                else if (value < min)
                     return false;
                 if (maxType == "<")
                 {
-                    if (value >= (double)max)
+                    if (value >= max)
                         return false;
                 }
-                else if (value > (double)max)
+                else if (value > max)
                     return false;
                 return true;
             }
@@ -586,7 +586,7 @@ namespace BelneVel.Forms
                     if (PeltelinSigns.CurAssembly.Panels.Any(a => a.Location == relocateLocation))
                     {
                         SignPanel panel1 = PeltelinSigns.CurAssembly.Panels.First(a => a.Location == relocateLocation);
-                        SignPanel panel2 = (SignPanel)null;
+                        SignPanel panel2 = null;
                         if (PeltelinSigns.CurAssembly.Panels.Any(a => a.Location == location))
                             panel2 = PeltelinSigns.CurAssembly.Panels.First(a => a.Location == location);
                         panel1.Location = location;
@@ -669,8 +669,8 @@ namespace BelneVel.Forms
                 // hit, so if several items contain the name, the last one wins.
                 for (int index = 0; index < (cbName.Items).Count; ++index)
                 {
-                    if (((ItemCollection)cbName.Items)[index].ToString().Contains(content.PanelName))
-                        cbName.Text = ((ItemCollection)cbName.Items)[index].ToString();
+                    if (cbName.Items[index].ToString().Contains(content.PanelName))
+                        cbName.Text = cbName.Items[index].ToString();
                 }
             }
             catch (Exception ex)
@@ -837,7 +837,7 @@ namespace BelneVel.Forms
                         stringList.Add(panelDef.PanelName + " [" + panelDef.PanelDesc + "]");
                     // Natural ordering puts "X2" before "X10". Plain string ordering would put
                     // "X10" first.
-                    List<string> list = stringList.OrderBy<string, string>((Func<string, string>)(x => x), (IComparer<string>)new Common.Forms.NaturalStringComparer()).ToList<string>();
+                    List<string> list = stringList.OrderBy<string, string>(x => x, new Common.Forms.NaturalStringComparer()).ToList<string>();
                     foreach (string item in list)
                         cbName.Items.Add(item);
                 }
@@ -865,7 +865,7 @@ namespace BelneVel.Forms
                 cbSize.Items.Clear();
                 if (cbName.SelectedItem == null)
                 {
-                    imgPanel.Source = (ImageSource)null;
+                    imgPanel.Source = null;
                     gbPanel.Visibility = Visibility.Collapsed;
                 }
                 else
@@ -1163,7 +1163,7 @@ namespace BelneVel.Forms
             {
                 if (cbOption.SelectedItem == null || cbInstallation.SelectedItem == null || cbPostState.SelectedItem == null || cbSignType.SelectedItem == null)
                 {
-                    imgPost.Source = (ImageSource)null;
+                    imgPost.Source = null;
                 }
                 else
                 {
@@ -1369,15 +1369,15 @@ namespace BelneVel.Forms
             // image's existing RenderTransform in place.
             if (panel.PanelRotation.Equals(270.0))
             {
-                imgPanel.RenderTransform = (Transform)rotateTransform270;
+                imgPanel.RenderTransform = rotateTransform270;
             }
             if (panel.PanelRotation.Equals(180.0))
             {
-                imgPanel.RenderTransform = (Transform)rotateTransform180;
+                imgPanel.RenderTransform = rotateTransform180;
             }
             if (panel.PanelRotation.Equals(90.0))
             {
-                imgPanel.RenderTransform = (Transform)rotateTransform90;
+                imgPanel.RenderTransform = rotateTransform90;
             }
         }
 
@@ -1404,7 +1404,7 @@ namespace BelneVel.Forms
 
                 // Previews are square, using the same width for both sides. imageWidth stays 0
                 // until the first qualifying size change.
-                this.imgPanel.Source = (ImageSource)PeltelinSigns.BuildPreview(PeltelinSigns.CurPanel, this.imageWidth, this.imageWidth);
+                this.imgPanel.Source = PeltelinSigns.BuildPreview(PeltelinSigns.CurPanel, this.imageWidth, this.imageWidth);
                 if (this.imgPanel.Source != null)
                     this.gbPanel.Visibility = Visibility.Visible;
                 else
@@ -1425,7 +1425,7 @@ namespace BelneVel.Forms
                 if (this.imgAssembly == null)
                     return;
 
-                this.imgAssembly.Source = (ImageSource)PeltelinSigns.BuildPreview(PeltelinSigns.CurAssembly, this.imageWidth, this.imageWidth);
+                this.imgAssembly.Source = PeltelinSigns.BuildPreview(PeltelinSigns.CurAssembly, this.imageWidth, this.imageWidth);
                 if (this.imgAssembly.Source != null)
                     this.gbAssembly.Visibility = Visibility.Visible;
                 else
@@ -1457,7 +1457,7 @@ namespace BelneVel.Forms
                 string postBlockNameFromAssembly = PeltelinSigns.GetPostBlockNameFromAssembly(PeltelinSigns.CurAssembly.Name);
                 if (postBlockNameFromAssembly.Trim() != string.Empty)
                     PeltelinSigns.CurAssembly.Post.BlockName = postBlockNameFromAssembly;
-                this.imgPost.Source = (ImageSource)PeltelinSigns.BuildPreview(PeltelinSigns.CurAssembly.Post, this.imageWidth, this.imageWidth);
+                this.imgPost.Source = PeltelinSigns.BuildPreview(PeltelinSigns.CurAssembly.Post, this.imageWidth, this.imageWidth);
             }
             catch (Exception ex)
             {
@@ -2042,7 +2042,7 @@ namespace BelneVel.Forms
                     string curPostOption = PeltelinSigns.CurAssembly.Post.Option;
                     string curPostCellName = PeltelinSigns.CurAssembly.Post.BlockName;
                     cbInstallation.Items.Clear();
-                    foreach (string item in postDefFilter.Select<PostDef, string>((Func<PostDef, string>)(a => a.Installation)).Distinct<string>().ToList<string>())
+                    foreach (string item in postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
                         cbInstallation.Items.Add(item);
                     AddAndSetToComboBox(curPostInstallation, cbInstallation);
                     AddAndSetToComboBox(curPostMounting, cbMounting);
@@ -2483,7 +2483,7 @@ namespace BelneVel.Forms
                     if (stringList.Contains("Spec") && !cbClass.Items.Contains("Spec"))
                     {
                         int index = 0;
-                        foreach (string item in (IEnumerable)cbClass.Items)
+                        foreach (string item in cbClass.Items)
                         {
                             // "Spec" is inserted before the first item that sorts after it,
                             // assuming the list is already sorted. Example: with A, B, T it lands
