@@ -425,9 +425,9 @@ namespace EvneDex
             {
                 // get the model space block
                 BlockTable acBlkTbl = (BlockTable)myT.GetObject(db.BlockTableId,
-                                                                 OpenMode.ForRead) as BlockTable;
+                                                                 OpenMode.ForRead);
                 BlockTableRecord acBlkTblRec = (BlockTableRecord)myT.GetObject(acBlkTbl[BlockTableRecord.ModelSpace],
-                                                                               OpenMode.ForWrite) as BlockTableRecord;
+                                                                               OpenMode.ForWrite);
 
                 // add entity
                 acBlkTblRec.AppendEntity(entity);
