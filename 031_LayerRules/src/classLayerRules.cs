@@ -33,7 +33,7 @@ namespace LayerRules {
                     // If the argument is not an existing file, it is taken as the name of an
                     // environment variable holding a root folder, and the workbook is expected
                     // under Support\QC\MasterStandards.xlsx there.
-                    _database = Path.Combine((string)Environment.GetEnvironmentVariable(PELTELINRuleStandards), "Support\\QC\\MasterStandards.xlsx");
+                    _database = Path.Combine(Environment.GetEnvironmentVariable(PELTELINRuleStandards), "Support\\QC\\MasterStandards.xlsx");
                 }
 
                 // These lists are created before the workbook is read, so a failure while
