@@ -37,7 +37,7 @@ namespace PavementMarkingToolsCore
 
                 if (entityResult.Status == PromptStatus.OK)
                 {
-                    selectedEntity.SelectedObject = (DBObject)tr.GetObject(entityResult.ObjectId, OpenMode.ForRead);
+                    selectedEntity.SelectedObject = tr.GetObject(entityResult.ObjectId, OpenMode.ForRead);
                     // Only fills a default message if the handler did not already set a more
                     // specific one, such as an alignment name.
                     if (string.IsNullOrEmpty(selectedEntity.Message)) selectedEntity.Message = "Object Id: " + selectedEntity.SelectedObject.ObjectId.ToString();

@@ -95,7 +95,7 @@ public static class CenterLineBetween2Plines
 		try
 		{
 			BlockTable bt = (BlockTable)trans.GetObject(Active.Database.BlockTableId, OpenMode.ForWrite);
-			BlockTableRecord ms = (BlockTableRecord)trans.GetObject((ObjectId)bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
+			BlockTableRecord ms = (BlockTableRecord)trans.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
 
 			Point3dCollection pointCollection = ParameterizeCurve(curve1, 100, startpoint, endpoint);
 
