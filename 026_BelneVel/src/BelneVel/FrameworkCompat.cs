@@ -1,4 +1,4 @@
-// What the first commit calls from newer .NET and net48 lacks: ArgumentNullException.ThrowIfNull, SHA256.HashData and
+// What the plug-in calls from newer .NET and net48 lacks: ArgumentNullException.ThrowIfNull, SHA256.HashData and
 // WPF's OpenFolderDialog (handed on to the WinForms folder dialog).
 using System;
 using System.Security.Cryptography;

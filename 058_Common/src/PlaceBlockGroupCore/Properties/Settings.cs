@@ -1,4 +1,4 @@
-// The plug-in's user settings (the designer file the first commit lacks), saved per user by ApplicationSettingsBase.
+// The plug-in's user settings, saved per user by ApplicationSettingsBase.
 using System.Configuration;
 
 namespace PlaceBlockGroupCore.Properties
