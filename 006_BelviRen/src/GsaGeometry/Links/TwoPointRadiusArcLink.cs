@@ -169,9 +169,9 @@ namespace BelviRen.GsaGeometry.Links
                     if (theta1 < theta0)
                     {
                         IsReversed = true;
-                        double foo = theta0;
+                        double temp = theta0;
                         theta0 = theta1;
-                        theta1 = foo;
+                        theta1 = temp;
                     }
 
                     if (SegAngle != 0.0)

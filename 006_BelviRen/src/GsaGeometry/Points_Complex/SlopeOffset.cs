@@ -100,7 +100,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 // assume we dont have a target point
                 double MySlope = double.NaN;
                 bool dosepelv = false;
-                double foo = double.NaN;
+                double parsedValue = double.NaN;
                 // Superelevation and the targets are read only in modes whose integer value is
                 // above zero. A Mode at or below zero, such as the editor preview, uses the plain
                 // Slope and Offset.
@@ -111,11 +111,11 @@ namespace BelviRen.GsaGeometry.Points_Complex
                     if ((Superelevation.Trim() != string.Empty) && (MyEnums.SuperelevationTypeEnum.DoNotUse.ToString().EndsWith(Superelevation) == false))
                     {   // we must do a superelevation
                         if (SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(
-                            SaRtUtils.GetParamValue()(SEReferenceUtilities.AdjustSERefForLiteral(Superelevation), GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out foo))
+                            SaRtUtils.GetParamValue()(SEReferenceUtilities.AdjustSERefForLiteral(Superelevation), GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out parsedValue))
                         { // Superelevation is valid
                             // The superelevation slope replaces the normal Slope only when its
                             // value parses.
-                            MySlope = MySide * foo;
+                            MySlope = MySide * parsedValue;
                             dosepelv = true;
                         }
                     }
@@ -124,36 +124,36 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 if (dosepelv == false)
                 {
                     // do normal slope
-                    foo = double.NaN;
+                    parsedValue = double.NaN;
                     // If Slope does not parse either, MySlope stays NaN, and so does the elevation
                     // worked out from it.
-                    if (SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue()(Slope, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out foo))
+                    if (SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue()(Slope, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out parsedValue))
                     {
-                        MySlope = MySide * foo;
+                        MySlope = MySide * parsedValue;
                     }
                 }
 
                 // get the Offset
                 bool doSlope = false;
-                foo = double.NaN;
+                parsedValue = double.NaN;
                 double MyOffset = 0.0;
-                if (SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue()(Offset, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out foo))
+                if (SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(SaRtUtils.GetParamValue()(Offset, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out parsedValue))
                 {
                     // Offset is measured from the baseline, so subtracting the reference offset
                     // makes it relative to the reference point. With side -1, Offset 3 and a
                     // reference at -2, this gives -3 - (-2) = -1, which puts the point at -3.
-                    MyOffset = MySide * foo - MyRefPoint.Offset;
+                    MyOffset = MySide * parsedValue - MyRefPoint.Offset;
                 }
 
                 // A parsed offset target replaces the Offset parameter. It goes through the same
                 // side sign and is made relative to the reference point the same way.
                 if (((int)Mode) > 0 && (OffsetTarget != string.Empty))
                 {   // At design or Runtime and have a particular target
-                    foo = double.NaN;
+                    parsedValue = double.NaN;
                     if (SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(
-                        SaRtUtils.GetParamValue()(OffsetTarget, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out foo))
+                        SaRtUtils.GetParamValue()(OffsetTarget, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out parsedValue))
                     { // got the Offset
-                        MyOffset = MySide * foo - MyRefPoint.Offset;
+                        MyOffset = MySide * parsedValue - MyRefPoint.Offset;
                     }
                 }
                 ///////////////////////////////////
@@ -170,14 +170,14 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 
                 if (((int)Mode) > 0)
                 {   // At design or Runtime
-                    foo = double.NaN;
+                    parsedValue = double.NaN;
                     if ((ElevationTarget != string.Empty) && SybeTraAppUtils.Conversion.ConversionUtils.TryParseDouble(
-                        SaRtUtils.GetParamValue()(ElevationTarget, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out foo))
+                        SaRtUtils.GetParamValue()(ElevationTarget, GetParentSubassembly(), SaRtUtils.GetPoint(), int.Parse(RefPoint), MySide), out parsedValue))
                     {   //  Do the Elevation as a relative offset from ref '0'
                         // The elevation target is absolute, so subtracting the reference elevation
                         // makes the final point land exactly on it. A target of 101.5 with a
                         // reference at 100.0 gives +1.5.
-                        FinalElevation = (foo - MyRefPoint.Elevation);
+                        FinalElevation = (parsedValue - MyRefPoint.Elevation);
                     }
                 }
             }
