@@ -157,8 +157,8 @@ namespace PavementMarkingToolsCore
             // caller.
             using (TextReader reader = new StreamReader(Program.GetAECMergePathAndFileName))
             {
-                var foo = new XmlSerializer(typeof(AECMergeDatabase));
-                return (AECMergeDatabase)foo.Deserialize(reader);
+                var serializer = new XmlSerializer(typeof(AECMergeDatabase));
+                return (AECMergeDatabase)serializer.Deserialize(reader);
             }
         }
 
