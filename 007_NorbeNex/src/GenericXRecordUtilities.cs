@@ -293,7 +293,7 @@ namespace NorbeNex
 
 							// Group code 1 marks the value as a text string, so the record always
 							// holds exactly one string.
-							TypedValue tv = new TypedValue(1, SerializedData);
+							TypedValue tv = new TypedValue((int)DxfCode.Text, SerializedData);
 
 							xRec = new Xrecord();
 							xRec.Data = new ResultBuffer(tv);
@@ -764,7 +764,7 @@ namespace NorbeNex
 									dbDict.Remove(kv.Key);
 								}
 
-								TypedValue tv = new TypedValue(1, kv.Value);
+								TypedValue tv = new TypedValue((int)DxfCode.Text, kv.Value);
 								xRec = new Xrecord();
 								xRec.Data = new ResultBuffer(tv);
 								dbDict.SetAt(kv.Key, xRec);
