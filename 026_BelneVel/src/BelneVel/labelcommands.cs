@@ -1074,7 +1074,7 @@ namespace BelneVel
                     Xrecord recordPostLabelCountGroupName = new Xrecord();
 
                     ResultBuffer rb = new ResultBuffer();
-                    rb.Add(new TypedValue(1, groupName));
+                    rb.Add(new TypedValue((int)DxfCode.Text, groupName));
 
                     recordPostLabelCountGroupName.Data = rb;
                     extensionDictionary.SetAt("PostLabelCount", recordPostLabelCountGroupName);
