@@ -380,7 +380,7 @@ namespace PavementMarkingToolsCore
                 // Group code 1000 stores a string. The "PayItem" key must match the one read back
                 // in EndCapMatch_Click.
                 XDataUtility.AddXrecord(endCapHatch.ObjectId, "PayItem",
-                    new ResultBuffer(new TypedValue(1000, payItem.Description)));
+                    new ResultBuffer(new TypedValue((int)DxfCode.ExtendedDataAsciiString, payItem.Description)));
             }
         }
 
@@ -390,7 +390,7 @@ namespace PavementMarkingToolsCore
             // parses it back with decimal.Parse.
             var strOffSetDistance = OffSetDistanceText.Text;
             XDataUtility.AddXrecord(endCapHatch.ObjectId, "EndCapPaint",
-                new ResultBuffer(new TypedValue(1000, strOffSetDistance ?? string.Empty)));
+                new ResultBuffer(new TypedValue((int)DxfCode.ExtendedDataAsciiString, strOffSetDistance ?? string.Empty)));
         }
 
         private void selectArcs()

@@ -51,10 +51,10 @@ public static class StripingUtilityDWG
         int next = 1;
         while (next < values.Length && values[next].TypeCode != (short)DxfCode.ExtendedDataRegAppName) next++;
         foreach (TypedValue value in values.Take(next)) rb.Add(value);
-        rb.Add(new TypedValue(1000, "Side=" + side));
-        rb.Add(new TypedValue(1000, "TotalLength=" + totalLength));
-        rb.Add(new TypedValue(1000, "SkipLength=" + pm.SkipLength));
-        rb.Add(new TypedValue(1000, "StripeLength=" + pm.StripeLength));
+        rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, "Side=" + side));
+        rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, "TotalLength=" + totalLength));
+        rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, "SkipLength=" + pm.SkipLength));
+        rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, "StripeLength=" + pm.StripeLength));
         foreach (TypedValue value in values.Skip(next)) rb.Add(value);
     }
 
