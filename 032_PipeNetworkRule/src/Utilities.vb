@@ -194,16 +194,16 @@ Public Class Utilities
             Dim key_MaxSlope As String = "107"
             Dim key_MinSlope As String = "106"
             'Valid values are -1000 to 1000
-            Dim maxSlope As Double = doubleMap.[Value](key_MinSlope) / 100
+            Dim minSlope As Double = doubleMap.[Value](key_MinSlope) / 100
 
             'Valid values are -1000 to 1000
-            Dim minSlope As Double = doubleMap.[Value](key_MaxSlope) / 100
+            Dim maxSlope As Double = doubleMap.[Value](key_MaxSlope) / 100
 
             'Valid values are between 0 and 100%
             Dim slope As Double
             ' The parameter is a percent. A value of 2 gives 0.02, so over 50 units of 2D length
             ' the downstream end drops 1.
-            slope = maxSlope
+            slope = minSlope
 
             If flowDirection = FlowDirectionType.EndToStart Then
                 PipeElevationModifer.startElevation(oPipe) = oPipe.EndPoint.Z - (slope * pipeLength2DCenterToCenter)
@@ -229,7 +229,7 @@ Public Class Utilities
                     testSlope = testSlope + slopeIncrement
                     ' While testSlope is within the limit, only the downstream end is regraded
                     ' from the upstream end.
-                    If FuzzyLessThan(testSlope, minSlope) Or FuzzyEqualTo(testSlope, minSlope) Then 'min slope
+                    If FuzzyLessThan(testSlope, maxSlope) Or FuzzyEqualTo(testSlope, maxSlope) Then 'max slope
                         If flowDirection = FlowDirectionType.EndToStart Then
                             PipeElevationModifer.startElevation(oPipe) = oPipe.EndPoint.Z - (testSlope * pipeLength2DCenterToCenter)
                         ElseIf flowDirection = FlowDirectionType.StartToEnd Then
@@ -274,14 +274,14 @@ Public Class Utilities
         Dim pipeLength2DCenterToCenter As Double = oPipe.Length2DCenterToCenter
         Dim lastPipeElevation As Double = oNetworkState.LastPipeElevation
         Dim flowDirection As FlowDirectionType = oPipe.FlowDirection
-        Dim key_MaxSlope As String = "106"
+        Dim key_MinSlope As String = "106"
         Dim key_MaxCover As String = "111"
         Dim slope As Double
         Dim maxCover As Double
 
         ' In cover-only mode the slope is never read and stays 0.
         If bCoverOnly = False Then
-            slope = doubleMap.[Value](key_MaxSlope) / 100
+            slope = doubleMap.[Value](key_MinSlope) / 100
         End If
         maxCover = doubleMap.[Value](key_MaxCover)
 
