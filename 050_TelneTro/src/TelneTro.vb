@@ -414,7 +414,7 @@ Public Class TelneTro
             Dim AlignmentOrigin As New PointInMem
 
             Dim MarkedPoint0 As ParamPoint
-            Dim LabelPointNorthing As Double = 0, LabelPointEasting As Double = 0
+            Dim MarkedPointStation As Double = 0, MarkedPointOffset As Double = 0
             Dim OffsetCurb As Double
             Dim ElevationDif As Double = 0
             Dim Slope As Double
@@ -450,9 +450,9 @@ Public Class TelneTro
                 ' fails, the alignment slopes still apply.
                 MarkedPoint0 = FDOTSAUtilities.GetMarkedPoint(MarkedPoint, corridorState)
 
-                m_Alignment.StationOffset(MarkedPoint0.Station, MarkedPoint0.Offset, LabelPointNorthing, LabelPointEasting)
+                m_Alignment.StationOffset(MarkedPoint0.Station, MarkedPoint0.Offset, MarkedPointStation, MarkedPointOffset)
                 ' The horizontal width is measured from the alignment origin's offset.
-                OffsetCurb = LabelPointEasting - AlignmentOrigin.Offset
+                OffsetCurb = MarkedPointOffset - AlignmentOrigin.Offset
                 ElevationDif = MarkedPoint0.Elevation - AlignmentOrigin.Elevation
                 ' The width out to the marked point becomes the outer link length, so the outer
                 ' top edge lands at the marked point. OffsetCurb carries the side's sign, which
