@@ -101,7 +101,7 @@ Public Class BrineRia
         ' point 1 draws the profile from the back side, negating Signs on every offset step.
         Dim Daylight As Double   'daylight is negative when in cutting condition and positive when in filling
         Dim BackDistance As Double
-        Dim CorridorDiameter As Double
+        Dim FinishGradeHeight As Double
         Dim Signs As Integer
 
         Dim daLongs As ParamLongCollection = corridorState.ParamsLong
@@ -147,9 +147,9 @@ Public Class BrineRia
 
         ' If the parameter cannot be read, the default here keeps Daylight at 0.333.
         Try
-            CorridorDiameter = daDoubles.Value("FinishGradeHeight")
+            FinishGradeHeight = daDoubles.Value("FinishGradeHeight")
         Catch ix As Exception
-            CorridorDiameter = FinishGradeHeightDefault
+            FinishGradeHeight = FinishGradeHeightDefault
         End Try
 
         Dim PointCodeString As String
@@ -185,7 +185,7 @@ Public Class BrineRia
 
         ' With the default FinishGradeHeight of 2.333 this is 0.333, so point 5 is drawn at
         ' -0.333. Outside layout mode, wall types 0 and 2 replace it with the target value.
-        Daylight = CorridorDiameter - 2.0
+        Daylight = FinishGradeHeight - 2.0
         ' This is the horizontal run from the barrier's back face to the back edge of the footing.
         BackDistance = FootingWidth - (BarrierWidth + FrontLegWidth)
 
