@@ -393,7 +393,7 @@ Public Class MileVio
             Dim SWEle = SidewalkWidth * SidewalkSlope
 
             Dim param_AlignmentID As Autodesk.AutoCAD.DatabaseServices.ObjectId = Nothing
-            Dim stationAlignment As Double = 0
+            Dim targetOffset As Double = 0
             Dim offsetAlignment As Double = 0
             Dim elevationAlignment As Double = 0
 
@@ -427,12 +427,12 @@ Public Class MileVio
 
                         If (PELTELINSubAssemblyUtilities.FDOTSAUtilities.CalcAlignmentOffsetToThisAlignment(param_AlignmentID,
                                                                                    param_Origin.Station, FSWKTarget, (sideValue),
-                                                                                   stationAlignment, offsetAlignment, elevationAlignment) = True) Then
+                                                                                   targetOffset, offsetAlignment, elevationAlignment) = True) Then
 
                             ' Removing the origin offset and GrOff makes this relative to
                             ' containerTopPoint(0). Adding that offset back at LeftPoints(1) puts
                             ' the front edge on the target.
-                            FSWKOffset = stationAlignment - (param_Origin.Offset() + GrOff)
+                            FSWKOffset = targetOffset - (param_Origin.Offset() + GrOff)
                             FSWKNew = True
                         Else
                             ' A target the utility cannot resolve only raises a warning. The edge
@@ -474,9 +474,9 @@ Public Class MileVio
 
                         If (PELTELINSubAssemblyUtilities.FDOTSAUtilities.CalcAlignmentOffsetToThisAlignment(param_AlignmentID,
                                                                                    param_Origin.Station, BSWKTarget, (sideValue),
-                                                                                   stationAlignment, offsetAlignment, elevationAlignment) = True) Then
+                                                                                   targetOffset, offsetAlignment, elevationAlignment) = True) Then
 
-                            BSWKOffset = stationAlignment - (param_Origin.Offset() + GrOff)
+                            BSWKOffset = targetOffset - (param_Origin.Offset() + GrOff)
                             BSWKNew = True
                         Else
                             FDOTSAUtilities.RecordWarning(corridorState, CorridorError.TargetNotFound, "Target object not found (BSWKOffsetTarget).", "PELTELIN Sidewalk Subassembly")
