@@ -242,9 +242,9 @@ Public Class PELTELINConditionalHorizontalTarget
                                                 shap(1) = target
                                                 links(0) = corridorState.Links.Add(shap, "")
                                                 corridorState.LayoutModeDisplayType = CorridorLayoutModeDisplay.Conditional
-                                                ' Layout mode always records this error at level 1,
+                                                ' Layout mode always records this error as a warning,
                                                 ' whatever the inputs.
-                                                corridorState.RecordError(CType(&H80040002, CorridorError), CType(1, CorridorErrorLevel), "", "ConditionalHorizontalTarget", False)
+                                                corridorState.RecordError(CType(&H80040002, CorridorError), CorridorErrorLevel.Warning, "", "ConditionalHorizontalTarget", False)
                                             Else
                                                 Dim objIds As ObjectIdCollection = New ObjectIdCollection
                                                 Dim pts As Point3dCollection = New Point3dCollection
@@ -280,14 +280,14 @@ Public Class PELTELINConditionalHorizontalTarget
                                                         ' recorded.
                                                         Exit Sub
                                                     Else
-                                                        corridorState.RecordError(CType(&H80040023, CorridorError), CType(0, CorridorErrorLevel), "", "ConditionalHorizontalTarget", False)
+                                                        corridorState.RecordError(CType(&H80040023, CorridorError), CorridorErrorLevel.Information, "", "ConditionalHorizontalTarget", False)
                                                     End If
 
                                                 Else
                                                     ' Under the raise-when-found rule, finding nothing
                                                     ' records no error.
                                                     If found = True Then
-                                                        corridorState.RecordError(CType(&H80040023, CorridorError), CType(0, CorridorErrorLevel), "", "ConditionalHorizontalTarget", False)
+                                                        corridorState.RecordError(CType(&H80040023, CorridorError), CorridorErrorLevel.Information, "", "ConditionalHorizontalTarget", False)
                                                     End If
                                                 End If
                                             End If
