@@ -266,10 +266,10 @@ Public Class PELTELINConditionalHorizontalTarget
 
                                                 Dim i As Integer
                                                 Dim objid As ObjectId
-                                                Dim jig As Autodesk.AutoCAD.DatabaseServices.Entity
+                                                Dim ent As Autodesk.AutoCAD.DatabaseServices.Entity
                                                 For i = 0 To objIds.Count - 1
                                                     objid = objIds(i)
-                                                    jig = tm.GetObject(objid, OpenMode.ForRead, False, False)
+                                                    ent = tm.GetObject(objid, OpenMode.ForRead, False, False)
                                                 Next
 
 
