@@ -303,7 +303,7 @@ Public Class BoreHoleData
                     ' A missing D3 cell returns Nothing. In VB, Nothing = "" is True, so a missing
                     ' name also falls back to the sheet name.
                     If boreName = "" Then
-                        boreName = DirectCast(curWorksheet, Sheet).Name
+                        boreName = curWorksheet.Name
                     End If
 
                     '---------------------------------------------------
@@ -333,7 +333,7 @@ Public Class BoreHoleData
                     boreElevment = XLGetCellValueRowCol(wbPart, lithKey, "D", 7)
                     ' An empty or missing elevation is allowed and stored as text. Only a
                     ' non-numeric value rejects the sheet.
-                    If CStr(boreElevment) = "" Then
+                    If boreElevment = "" Then
                     Else
                         If Not IsNumeric(boreElevment) Then
                             sheetIsValid = False
@@ -353,7 +353,7 @@ Public Class BoreHoleData
 
                         ' For example, curSoilNumber 1 reads I4 and curSoilNumber 10 reads I13.
                         layerElev = XLGetCellValueRowCol(wbPart, lithKey, "I", curSoilNumber + 3)
-                        If CStr(layerElev) = "" Then
+                        If layerElev = "" Then
                             Exit For
                         Else
                             If IsNumeric(layerElev) Then
