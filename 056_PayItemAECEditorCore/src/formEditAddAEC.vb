@@ -134,7 +134,7 @@ Public Class formEditAddAEC
         Try
             With DataGridViewAdhocs
                 Dim SelectedRows As Selected = New Selected(.SelectedRows.SyncRoot)
-                Dim iCurrentIndex As Integer = CInt(SelectedRows.First.Index)       ' Find where the user clicked.
+                Dim iCurrentIndex As Integer = SelectedRows.First.Index             ' Find where the user clicked.
                 Dim iNumberOfRows As Integer = .SelectedRows.Count                  ' determine how many rows they selected.
                 ' Puts iNumberOfRows copies of the row at iCurrentIndex at that index, above it.
                 ' Any failure is silently ignored.
