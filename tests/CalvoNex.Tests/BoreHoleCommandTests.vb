@@ -85,11 +85,8 @@ Public Class BoreHoleCommandTests
         Assert.Equal({500.0, 1070.0}, data.boreHoleList.Select(Function(b) b.boreStation))
     End Sub
 
-    <Fact>
-    Public Sub DataErrorsAreListed_AndNoPlacesNothing()
-        Dim material As String = Path.Combine(Path.GetTempPath(), "orphan-" & Guid.NewGuid().ToString("N") & ".mtl")
-        File.WriteAllText(material, File.ReadAllText(Path.Combine(folder, "borings.mtl")) & "B-9,1,depth,2" & vbLf)
-        Dim rows As New List(Of String)
+    ''' <summary>Once the errors dialog opens, copies its rows ("text | bore") into rows and clicks the button chosen.</summary>
+    Private Shared Function AnswerErrors(rows As List(Of String), choose As Func(Of CalvoNex.frmErrors, Button)) As Timer
         Dim answer As New Timer With {.Interval = 100}
         AddHandler answer.Tick,
             Sub()
@@ -99,9 +96,18 @@ Public Class BoreHoleCommandTests
                 For Each row As DataGridViewRow In errors.dataGridErrors.Rows
                     rows.Add(row.Cells(0).Value & " | " & row.Cells(1).Value)
                 Next
-                errors.btnNo.PerformClick()
+                choose(errors).PerformClick()
             End Sub
         answer.Start()
+        Return answer
+    End Function
+
+    <Fact>
+    Public Sub DataErrorsAreListed_AndNoPlacesNothing()
+        Dim material As String = Path.Combine(Path.GetTempPath(), "orphan-" & Guid.NewGuid().ToString("N") & ".mtl")
+        File.WriteAllText(material, File.ReadAllText(Path.Combine(folder, "borings.mtl")) & "B-9,1,depth,2" & vbLf)
+        Dim rows As New List(Of String)
+        Dim answer As Timer = AnswerErrors(rows, Function(errors) errors.btnNo)
         session.Open(Path.Combine(folder, "bores.xml"))
         Dim printed As String = session.Run("PELTELINBoreHole", "UITYPE", "txtFilename", Path.Combine(folder, "borings.brh"),
                                             "UITYPE", "txtMaterialFilename", material, "UICLICK", "btnRun", "LIST", "ALL", "")
@@ -117,18 +123,7 @@ Public Class BoreHoleCommandTests
         Dim borings As String = Path.Combine(Path.GetTempPath(), "offsurface-" & Guid.NewGuid().ToString("N") & ".brh")
         File.WriteAllText(borings, File.ReadAllText(Path.Combine(folder, "borings.brh")) & "B-3,2+00.00,100,,," & vbLf)
         Dim rows As New List(Of String)
-        Dim answer As New Timer With {.Interval = 100}
-        AddHandler answer.Tick,
-            Sub()
-                Dim errors As CalvoNex.frmErrors = Application.OpenForms.OfType(Of CalvoNex.frmErrors)().FirstOrDefault()
-                If errors Is Nothing Then Return
-                answer.Stop()
-                For Each row As DataGridViewRow In errors.dataGridErrors.Rows
-                    rows.Add(row.Cells(0).Value & " | " & row.Cells(1).Value)
-                Next
-                errors.btnYes.PerformClick()
-            End Sub
-        answer.Start()
+        Dim answer As Timer = AnswerErrors(rows, Function(errors) errors.btnYes)
         session.Open(Path.Combine(folder, "bores.xml"))
         Dim printed As String = session.Run("PELTELINBoreHole", "UITYPE", "txtFilename", borings,
                                             "UITYPE", "txtMaterialFilename", Path.Combine(folder, "borings.mtl"), "UICLICK", "btnRun", "LIST", "ALL", "")
