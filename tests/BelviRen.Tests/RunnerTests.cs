@@ -93,6 +93,20 @@ public class RunnerTests
         Assert.Equal(2.5, Point(sa, 4).Elevation, 9);
     }
 
+    [Fact]
+    public void CurbPointsFollowTheirReferencePointOfEachRun()
+    {
+        // the curb stands on point 5, made on the true path only: it is there in the first run, gone in the second
+        Subassembly sa = MakeSubassembly("3");
+        sa.AddGeometry(new Curb_CaltransTypeA1_6 { GeometryId = 7, PointId = "7", BackPointId = "8", RefPoint = "5" });
+        SubassemblyRunner runner = new SubassemblyRunner(sa, null);
+        runner.Run(SaMode.Runtime, 1.0);
+        Assert.True(Point(sa, 7).Exists);
+        ((Conditional)sa.GeometryList.GetItem(3)).TestCase.GetConditionsSource()[0].Value1 = "5";
+        runner.Run(SaMode.Runtime, 1.0);
+        Assert.False(Point(sa, 7).Exists);
+    }
+
     [Theory]
     [InlineData(ConditionalComparatorEnum.IsMultipleOf, "7.5", "2.5", true)]
     [InlineData(ConditionalComparatorEnum.IsMultipleOf, "7", "2.5", false)]

@@ -66,8 +66,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
         public virtual string dxFromVert { get; set; }
 
         /// <summary>
-        /// Origin and OriginExists hold state between GetGeometry calls; see the note where the
-        /// reference point is resolved.
+        /// Origin and OriginExists hold the reference point of the current GetGeometry call.
         /// </summary>
         protected bool OriginExists = false;
         protected ISaPointBase Origin = new SaPointBase();
@@ -115,6 +114,7 @@ namespace BelviRen.GsaGeometry.Points_Complex
             // The side is cached on the instance because GetPointsImplement reads it to mirror
             // widths; it must be set before that call.
             this.side = SaRtUtils.GetSide().Invoke();
+            Origin = SaRtUtils.GetRefPoint().Invoke(this.RefPoint,out OriginExists);
             SaPointBase FL = new SaPointBase();
             FL.Exists = this.OriginExists;
             FL.GeometryId = this.GeometryId;
@@ -133,10 +133,8 @@ namespace BelviRen.GsaGeometry.Points_Complex
             pointslist.Add(FL);
             pointslist.Add(BOC);
             
-            // The reference point is resolved only after FL and BOC are built, so those two take
-            // the origin and existence flag left by the previous call; the profile below then
-            // repositions FL and BOC.
-            Origin = SaRtUtils.GetRefPoint().Invoke(this.RefPoint,out OriginExists);
+            // FL and BOC start on the reference point with its existence flag; the profile below
+            // then repositions them.
             if (OriginExists)
             {
                 // Set Independent Variables ...
