@@ -94,17 +94,19 @@ public class RunnerTests
     }
 
     [Fact]
-    public void CurbPointsFollowTheirReferencePointOfEachRun()
+    public void CurbAndDikePointsFollowTheirReferencePointOfEachRun()
     {
-        // the curb stands on point 5, made on the true path only: it is there in the first run, gone in the second
+        // curb and dike stand on point 5, made on the true path only: it is there in the first run, gone in the second
         Subassembly sa = MakeSubassembly("3");
         sa.AddGeometry(new Curb_CaltransTypeA1_6 { GeometryId = 7, PointId = "7", BackPointId = "8", RefPoint = "5" });
+        sa.AddGeometry(new Dike_CaltransTypeA { GeometryId = 8, PointId = "9", RefPoint = "5" });
         SubassemblyRunner runner = new SubassemblyRunner(sa, null);
         runner.Run(SaMode.Runtime, 1.0);
-        Assert.True(Point(sa, 7).Exists);
+        Assert.True(Point(sa, 7).Exists && Point(sa, 9).Exists);
         ((Conditional)sa.GeometryList.GetItem(3)).TestCase.GetConditionsSource()[0].Value1 = "5";
         runner.Run(SaMode.Runtime, 1.0);
         Assert.False(Point(sa, 7).Exists);
+        Assert.False(Point(sa, 9).Exists);
     }
 
     [Theory]

@@ -107,11 +107,10 @@ namespace BelviRen.GsaGeometry.Points_Complex
         public override bool GetGeometry(SaMode Mode, GsaGeometryHelper.SubassemblyRuntimeUtilities SaRtUtils, out IEnumerable<ISaPointBase> Points, out IEnumerable<ISaLinkBase> Links, out IEnumerable<ISaShapeBase> Shapes)
         {
             this.side = SaRtUtils.GetSide().Invoke();
+            Origin = SaRtUtils.GetRefPoint().Invoke(this.RefPoint, out OriginExists);
 
-
-            // The back base point is always emitted, even when nothing else is. Its position comes
-            // from the Origin stored on the previous call, because Origin is refreshed further
-            // down.
+            // The back base point is always emitted, even when nothing else is. It starts on the
+            // reference point, with its existence flag.
             SaPointBase P = new SaPointBase();
             P.Exists = OriginExists;
             P.GeometryId = this.GeometryId;
@@ -131,7 +130,6 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 // parsing fails, the slope from the previous call is kept.
                 SideAdjustedLevelLineSlope = side * d;
             }
-            Origin = SaRtUtils.GetRefPoint().Invoke(this.RefPoint, out OriginExists);
 
             // The profile is built only when the level line does not rise away from the origin on
             // that side, that is slope*side <= 0 after adjustment.
@@ -228,8 +226,8 @@ namespace BelviRen.GsaGeometry.Points_Complex
             }
             else
             {
-                // With no origin, or the wrong side, only the back base point is returned, and its
-                // Exists flag comes from the previous call's OriginExists.
+                // With no origin, or the wrong side, only the back base point is returned, on the
+                // reference point and with its Exists flag.
                 Links = null;
                 Shapes = null;
             }
