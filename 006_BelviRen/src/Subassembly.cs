@@ -2430,7 +2430,10 @@ namespace BelviRen
             _JSONDeser_InvokedConcurrentStationIsNaN = double.IsNaN(InvokedConcurrentStation);
 
             // serializing double.NaN is an issue, so a token value is written instead
-            InvokedConcurrentStation = float.MinValue;
+            if (_JSONDeser_InvokedConcurrentStationIsNaN)
+            {
+                InvokedConcurrentStation = float.MinValue;
+            }
         }
 
         #endregion

@@ -32,6 +32,16 @@ public class ModelTests
     }
 
     [Fact]
+    public void JsonHooksKeepARealConcurrentStation()
+    {
+        // only a NaN station is written as a token; a real one is written and kept as it is
+        Subassembly sa = new Subassembly { InvokedConcurrentStation = 125.5 };
+        sa.OnBeforeSerialize();
+        sa.OnAfterSerialize();
+        Assert.Equal(125.5, sa.InvokedConcurrentStation);
+    }
+
+    [Fact]
     public void EditionsGateTheComponents()
     {
         Assert.Equal(new[] { typeof(Origin) }, GeometryTypeCodeHelper.GetAllTypes(FeatureSetEnum.Unlicensed));   // only the origin
