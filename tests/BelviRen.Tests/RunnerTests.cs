@@ -143,6 +143,17 @@ public class RunnerTests
     }
 
     [Fact]
+    public void GetSubassemblyNameWritesTheNameItself()
+    {
+        // a name that would read as the ratio 0.25 if it were evaluated as a value
+        Subassembly sa = new Subassembly { Name = "1:4" };
+        sa.InternalParameters.AddParameter(new InputParameter { Name = "Name", Value = "" });
+        sa.AddGeometry(new GetSubassemblyName { GeometryId = 1, RefPoint = "1", VariableName = "Name" });
+        Assert.True(new SubassemblyRunner(sa, null).Run(SaMode.Runtime, 1.0));
+        Assert.Equal("1:4", sa.InternalParameters.GetParameter("Name").GetValue().ToString());
+    }
+
+    [Fact]
     public void AbortEndsTheRun()
     {
         Subassembly sa = MakeSubassembly("3");

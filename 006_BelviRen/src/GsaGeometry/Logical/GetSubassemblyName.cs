@@ -12,7 +12,7 @@ using BelviRen.Utilities.Geometry.Links;
 namespace BelviRen.GsaGeometry.Logical
 {
     /// <summary>
-    /// Flow element that writes a value looked up by the current component name into one variable.
+    /// Flow element that writes the name of the current subassembly into one variable.
     /// </summary>
     [Serializable]
     [MinimumFeatureSet(FeatureSetEnum.BasicEdition)]
@@ -61,10 +61,7 @@ namespace BelviRen.GsaGeometry.Logical
                 // The component name from the runtime is used when available, and the parent
                 // component's name otherwise.
                 var subaName = SaRtUtils.GetSubassemblyName()() ?? GetParentSubassembly().Name;
-                // int.Parse throws if RefPoint is not an integer string. The written value is the
-                // result of GetParamValue for that name, not the name itself.
-                SaRtUtils.SetVariableValue()(VariableName, SaRtUtils.GetParamValue()(subaName, GetParentSubassembly(), SaRtUtils.GetPoint(),
-                                                                                     int.Parse(RefPoint), SaRtUtils.GetSide()()), GetParentSubassembly());
+                SaRtUtils.SetVariableValue()(VariableName, subaName, GetParentSubassembly());
             }
             var retVal = base.GetGeometry(Mode, SaRtUtils, out Points, out Links, out Shapes);
             if(Points != null && Points.Count() > 0)
