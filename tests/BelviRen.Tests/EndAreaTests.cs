@@ -47,6 +47,13 @@ public class EndAreaTests
     }
 
     [Fact]
+    public void EmptyBoundsStayEmptyWhenATakenOneIsUpdated()
+    {
+        Bounds.Empty.Update(1, 2);
+        Assert.True(Bounds.Empty.IsEmpty());
+    }
+
+    [Fact]
     public void InsidePointAndOffsetOfAPolygon()
     {
         GMPoint2d[] square = { new GMPoint2d(0, 0), new GMPoint2d(4, 0), new GMPoint2d(4, 4), new GMPoint2d(0, 4) };

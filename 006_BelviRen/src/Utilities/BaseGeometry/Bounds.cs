@@ -9,10 +9,10 @@ namespace BelviRen.Utilities.BaseGeometry
     public class Bounds
     {
         /// <summary>
-        /// Every call returns the same shared instance, so Update, Translate or Set on it changes
-        /// what all later callers get.
+        /// Every call returns its own copy of the empty bounds, so Update, Translate or Set on it
+        /// leaves what later callers get empty.
         /// </summary>
-        public static Bounds Empty { get { return _Empty; } }
+        public static Bounds Empty { get { return new Bounds(_Empty); } }
         private static Bounds _Empty = new Bounds();
 
         public double minX { get; set; }
