@@ -870,9 +870,8 @@ namespace NorbeNex
                 oidslst.Add(oid);
             }
 
-            // The index moves forward by two on each pass, so only every other vertex (0, 2, 4 and
-            // so on) is projected. Vertex i1+1 is read only to find where the segment ends.
-            for(int i1=0; i1<oidslst.Count; ++i1, ++i1)
+            // Vertex i1+1 is read only to find where the segment ends.
+            for(int i1=0; i1<oidslst.Count; ++i1)
             {
                 double Station = double.NaN, Offset = double.NaN;
 
@@ -961,8 +960,7 @@ namespace NorbeNex
                 oidslst.Add(oid);
             }
 
-            // As with the 2D polyline, only vertices at even indices are projected.
-            for (int i1 = 0; i1 < oidslst.Count; ++i1, ++i1)
+            for (int i1 = 0; i1 < oidslst.Count; ++i1)
             {
                 double Station = double.NaN, Offset = double.NaN;
 

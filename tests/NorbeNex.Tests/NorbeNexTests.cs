@@ -41,6 +41,20 @@ namespace NorbeNex.Tests
         }
 
         [Fact]
+        public void EveryVertexOfA2dAnd3dPolylineIsProjected()
+        {
+            string drawing = CopyOfDrawing();
+            File.WriteAllText(drawing, File.ReadAllText(drawing).Replace("</BlockTableRecord>",
+                "<Polyline2d handle=\"2B\"><Vertex2d position=\"40,20\" /><Vertex2d position=\"60,-20\" /><Vertex2d position=\"80,20\" /></Polyline2d>" +
+                "<Polyline3d handle=\"2C\"><PolylineVertex3d position=\"140,20,0\" /><PolylineVertex3d position=\"160,-20,0\" /><PolylineVertex3d position=\"180,20,0\" /></Polyline3d></BlockTableRecord>"));
+            session.Open(drawing);
+            string run = session.Run("EditIntellassemblyTargets", "Add", "2B", "Edge", "", "EditIntellassemblyTargets", "Add", "2C", "Edge", "", "DumpIassyXRecToEditor");
+            // the middle vertices, 20 right at stations 60 and 160
+            Assert.Contains("<Station>60</Station>\n              <OffsetToBaseline>20</OffsetToBaseline>", run.Replace("\r", ""));
+            Assert.Contains("<Station>160</Station>\n              <OffsetToBaseline>20</OffsetToBaseline>", run.Replace("\r", ""));
+        }
+
+        [Fact]
         public void RegionateAddsTheCriticalStationsToTheCorridorAndRebuildsIt()
         {
             string drawing = CopyOfDrawing();
