@@ -201,6 +201,9 @@ namespace BelneVel.Tests
             Assert.Equal(2 * (173 - 99), view.Width, 6);
             Assert.Equal(2 * (50 - 9), view.Height, 6);
             Assert.Equal(136, view.CenterPoint.X, 6);
+            // A name that matches nothing leaves the view as it was.
+            ZoomAndHighlight.ZoomAndHighlightAssembly("SA-404");
+            Assert.Equal(2 * (173 - 99), Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor.GetCurrentView().Width, 6);
         }
 
         [Fact]

@@ -142,7 +142,8 @@ namespace BelneVel
 
                 using (Transaction myT = Active.Database.TransactionManager.StartOpenCloseTransaction())
                 {
-                    Extents3d ext = new Extents3d();
+                    // Empty, its minimum above its maximum: new Extents3d() would hold the origin.
+                    Extents3d ext = new Extents3d(new Point3d(1e20, 1e20, 1e20), new Point3d(-1e20, -1e20, -1e20));
 
                     BlockTable bt = (BlockTable)myT.GetObject(Active.Database.BlockTableId, OpenMode.ForRead, false);
                     BlockTableRecord btr = (BlockTableRecord)myT.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForRead, false);
@@ -167,8 +168,8 @@ namespace BelneVel
         {
             try
             {
-                // A fresh Extents3d that received no entity keeps min above max, so nothing
-                // matched and the view is left unchanged.
+                // A box that received no entity keeps min above max, so nothing matched and the
+                // view is left unchanged.
                 if (ext.MinPoint.X > ext.MaxPoint.X || ext.MinPoint.Y > ext.MaxPoint.Y) return;
                 using (ViewTableRecord view = Active.Editor.GetCurrentView())
                 {
@@ -219,8 +220,7 @@ namespace BelneVel
                     else { myT.Commit(); return; }
                     if (name.ToLower().Trim() != assemblyName.ToLower().Trim()) { myT.Commit(); return; }
 
-                    Extents3d e = new Extents3d();
-                    e.AddExtents(oRef.GeometricExtents);
+                    Extents3d e = oRef.GeometricExtents;
 
                     ext.AddExtents(e);
 

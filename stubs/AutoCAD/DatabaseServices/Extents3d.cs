@@ -4,15 +4,10 @@ using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
+    /// <summary>As AutoCAD's, a value type with no constructor of its own without arguments: new Extents3d() holds the origin
+    /// as its minimum and maximum, so a point or box added to it is joined to the origin.</summary>
     public struct Extents3d
     {
-        /// <summary>Empty, as AutoCAD's: its minimum above its maximum, so the first point or box added is the extents.</summary>
-        public Extents3d()
-        {
-            MinPoint = new Point3d(1e20, 1e20, 1e20);
-            MaxPoint = new Point3d(-1e20, -1e20, -1e20);
-        }
-
         public Extents3d(Point3d min, Point3d max)
         {
             MinPoint = min;
