@@ -5,15 +5,16 @@ Imports acApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 Public Class Utilities
 
     ''' <summary>
-    ''' Every failure is rethrown as System.Exception with a message prefix, so callers only need to
-    ''' catch that one type.
+    ''' The object is opened for read outside the transaction, which ends on return, so it stays
+    ''' readable; the caller closes it (Dispose). Every failure is rethrown as System.Exception with
+    ''' a message prefix, so callers only need to catch that one type.
     ''' </summary>
     Public Shared Function GetDBObject(objectID As ObjectId) As DBObject
         Dim dbObjectTemp As DBObject = Nothing
         Dim db As Database = acApp.DocumentManager.MdiActiveDocument.Database
         Using trans As Transaction = db.TransactionManager.StartTransaction
             Try
-                dbObjectTemp = trans.GetObject(objectID, OpenMode.ForRead)
+                dbObjectTemp = objectID.Open(OpenMode.ForRead)
                 Return dbObjectTemp
             Catch ex_civ As Autodesk.Civil.CivilException
                 Throw New System.Exception("Error retrieving object by id: " & ex_civ.Message)
@@ -32,9 +33,10 @@ Public Class Utilities
         Using trans As Transaction = db.TransactionManager.StartTransaction()
             Try
                 ' False means no id is created for a handle that isn't found, so such a handle
-                ' throws and is wrapped below. The last argument is reserved.
+                ' throws and is wrapped below. The last argument is reserved. As in GetDBObject,
+                ' the object is opened outside the transaction and the caller closes it.
                 Dim foundId As ObjectId = db.GetObjectId(False, objectHandle, 0)
-                dbObjectTemp = trans.GetObject(foundId, OpenMode.ForRead)
+                dbObjectTemp = foundId.Open(OpenMode.ForRead)
                 Return dbObjectTemp
             Catch ex_civ As Autodesk.Civil.CivilException
                 Throw New System.Exception("Error retrieving object by handle: " & ex_civ.Message)
