@@ -512,9 +512,10 @@ Public Class MileVio
                     SWOff = BSWKOffset - FSWKOffset
                     SWEle = BSWKElevation - FSWKElevation
                     ' The targeted slope replaces SidewalkSlope, so the rail notch and handrail
-                    ' base follow the targeted top. It is rise over the signed run SWOff. Equal
-                    ' offsets divide by zero, which gives Infinity or NaN, not an exception.
-                    SidewalkSlope = SWEle / SWOff
+                    ' base follow the targeted top. It is rise over the absolute run, as
+                    ' SidewalkSlope is on either side. Equal offsets divide by zero, which gives
+                    ' Infinity or NaN, not an exception.
+                    SidewalkSlope = SWEle / Math.Abs(SWOff)
 
                 ElseIf FSWKNew And FSWKEleNew And BSWKNew And Not BSWKEleNew Then
                     'FSlope BOff BSlope

@@ -17,6 +17,15 @@ Public Class MileVioTests
     End Sub
 
     <Fact>
+    Public Sub FourTargetsOnTheLeftSetTheRailPostOnTheSidewalkTop()
+        ' Front 3 left at 0.3 up, back 9 left at 0.42 up: 0.02 rising outward; the post 0.375 in from the back, 0.0075
+        ' below it, and the notch 0.75 in from the back 0.015 below the footing bottom.
+        Dim listed As String = Section("Walks", "0", "RailLeft")
+        Assert.Contains("point n=10 offset=-8.625 elevation=100.4125 codes=Rail", listed)
+        Assert.Contains("point n=8 offset=-8.25 elevation=99.405 codes=", listed)
+    End Sub
+
+    <Fact>
     Public Sub WithoutTargetsTheWidthsAndSlopesAreTheTypedOnes()
         ' Inside 3 at 0.02, sidewalk 5 at 0.02 (5 x 0.02 = 0.1), 0.33 deep.
         Dim listed As String = Section("Walks", "0", "Plain")
