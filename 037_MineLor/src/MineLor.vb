@@ -23,9 +23,10 @@ Public Class MineLor
     Const WallThicknessDefault = 0.5
     ''' <summary>
     ''' Used as horizontal run per unit of height: back-face offsets are height times this value.
-    ''' With the default and a clearance of 0.33, the hinge sits about 5.5 out from the wall back.
+    ''' The default is a back face of 1 in 16.667: with a clearance of 0.33, the hinge sits 0.02
+    ''' out from the wall back.
     ''' </summary>
-    Const WallBackSlopeDefault = 16.666666666666668
+    Const WallBackSlopeDefault = 0.06
     Const BackFillClearanceDefault = 0.33
     Const FootingCoverDefault = 2.0
     Const FootingDepthDefault = 0.67

@@ -31,6 +31,14 @@ Public Class MineLorTests
     End Sub
 
     <Fact>
+    Public Sub DefaultBackSlopeKeepsTheBackFaceBehindTheHeel()
+        ' Every parameter at its default: the back face runs 7.67 x 0.06 back to the footing top, the heel 2.48 back.
+        Dim wall As String = Section("Walls", "0", "Default")
+        Assert.Contains("point n=11 offset=-2.4802 elevation=91.33 codes=", wall)
+        Assert.Contains("point n=13 offset=-0.4602 elevation=92 codes=", wall)
+    End Sub
+
+    <Fact>
     Public Sub ProfileOnTheWrongSideOfTheConnectorWarnsAndDrawsNothing()
         ' Built downward, but the profile is 5 above the connector.
         Assert.DoesNotContain("point n=", Section("Walls", "0", "Below"))
