@@ -3238,11 +3238,13 @@ Public Class PELTELINExistingFeatures
         For Each oLSampledSectionLink In slicePts
             ptCount += 1
         Next oLSampledSectionLink
-        ' An empty sample is recorded as a corridor error against TargetSurface.
+        ' An empty sample is recorded as a corridor error against TargetSurface, and this layer
+        ' is not drawn.
         If ptCount < 1 Then
             PELTELINSubAssemblyUtilities.FDOTSAUtilities.RecordError(corridorState, _
                 CType(-2147221488, Autodesk.Civil.Runtime.CorridorError), _
                 "TargetSurface", "PELTELINExistingFeatures")
+            Exit Sub
         End If
 
         Dim Boffsets(ptCount - 1) As Double

@@ -132,6 +132,16 @@ Public Class EvviTorTests
     End Sub
 
     <Fact>
+    Public Sub PavementOffTheSurfaceIsReportedAndTheFeaturesAfterItAreStillDrawn()
+        ' EGRight ends 10 left: the asphalt (-24/-12) samples nothing; the concrete, guardrail and centerline follow it.
+        Dim listed As String = Section("OffSurface", "0", "Features")
+        Assert.Contains(": TargetSurface (PELTELINExistingFeatures)", Errors("OffSurface", "0"))
+        Assert.Contains("offset=24 elevation=100.5 codes=Existing Edge of Pavement", listed)
+        Assert.Contains("codes=Guardrail", listed)
+        Assert.Contains("offset=0 elevation=100.5 codes=Centerline", listed)
+    End Sub
+
+    <Fact>
     Public Sub ExistingFeaturesDrawOnlyAPlaceholderInLayoutMode()
         Dim listed As String = Section("Preview", "0", "Features")
         Assert.Contains("point n=0 offset=5 elevation=100 codes=", listed)
