@@ -293,9 +293,9 @@ Public Class BrineRia
                 oLinksArray(5) = oLinks.Add(oPointsArray(5), oPointsArray(6), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                 oLinksArray(6) = oLinks.Add(oPointsArray(6), oPointsArray(7), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                 oLinksArray(7) = oLinks.Add(oPointsArray(7), oPointsArray(8), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
-                ' The footing underside carries BottomLinkCodeDefault, which is the Barrier and
-                ' Datum codes together.
-                oLinksArray(8) = oLinks.Add(oPointsArray(8), oPointsArray(9), FDOTSAUtilities.FormatCodes(BottomLinkCodeDefault, ","))
+                ' The footing underside carries the typed BottomLinkCode before its default, the
+                ' Barrier and Datum codes together.
+                oLinksArray(8) = oLinks.Add(oPointsArray(8), oPointsArray(9), FDOTSAUtilities.FormatCodes(BottomLinkCodeString, ","))
                 oLinksArray(9) = oLinks.Add(oPointsArray(9), oPointsArray(10), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                 oLinksArray(10) = oLinks.Add(oPointsArray(10), oPointsArray(11), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                 oLinksArray(11) = oLinks.Add(oPointsArray(11), oPointsArray(0), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
@@ -376,7 +376,7 @@ Public Class BrineRia
                     oLinksArray(4) = oLinks.Add(oPointsArray(4), oPointsArray(5), FDOTSAUtilities.FormatCodes(TopLinkCodeString, ","))
                     oLinksArray(5) = oLinks.Add(oPointsArray(5), oPointsArray(6), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                     oLinksArray(6) = oLinks.Add(oPointsArray(6), oPointsArray(7), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
-                    oLinksArray(7) = oLinks.Add(oPointsArray(7), oPointsArray(8), FDOTSAUtilities.FormatCodes(BottomLinkCodeDefault, ","))
+                    oLinksArray(7) = oLinks.Add(oPointsArray(7), oPointsArray(8), FDOTSAUtilities.FormatCodes(BottomLinkCodeString, ","))
                     oLinksArray(8) = oLinks.Add(oPointsArray(8), oPointsArray(9), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                     oLinksArray(9) = oLinks.Add(oPointsArray(9), oPointsArray(10), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                     oLinksArray(10) = oLinks.Add(oPointsArray(10), oPointsArray(0), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
@@ -501,7 +501,7 @@ Public Class BrineRia
                     oLinksArray(5) = oLinks.Add(oPointsArray(5), oPointsArray(6), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                     oLinksArray(6) = oLinks.Add(oPointsArray(6), oPointsArray(7), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                     oLinksArray(7) = oLinks.Add(oPointsArray(7), oPointsArray(8), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
-                    oLinksArray(8) = oLinks.Add(oPointsArray(8), oPointsArray(9), FDOTSAUtilities.FormatCodes(BottomLinkCodeDefault, ","))
+                    oLinksArray(8) = oLinks.Add(oPointsArray(8), oPointsArray(9), FDOTSAUtilities.FormatCodes(BottomLinkCodeString, ","))
                     oLinksArray(9) = oLinks.Add(oPointsArray(9), oPointsArray(0), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
 
                     oShape = oShapes.Add(oLinksArray, FDOTSAUtilities.FormatCodes(ShapeCodeString, ","))

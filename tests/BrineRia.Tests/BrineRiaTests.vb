@@ -10,8 +10,8 @@ Public Class BrineRiaTests
         Assert.Contains("point n=4 offset=1.25 elevation=102.666667 codes=Barrier", wall)
         Assert.Contains("point n=5 offset=1.25 elevation=101.5 codes=Barrier", wall)
         Assert.Contains("point n=9 offset=-1 elevation=97 codes=Barrier", wall)
-        Assert.Contains("link n=8 points=8 9 codes=Barrier,Datum", wall)
-        ' The shape code typed in "ShapeCode" goes before the default.
+        ' The codes typed in "BottomLinkCode" and "ShapeCode" go before the defaults.
+        Assert.Contains("link n=8 points=8 9 codes=Footing,Barrier,Datum", wall)
         Assert.Contains("shape n=0 links=0 1 2 3 4 5 6 7 8 9 10 11 codes=Wall,Barrier", wall)
     End Sub
 
