@@ -3391,7 +3391,7 @@ Public Class PELTELINExistingFeatures
     ''' <summary>
     ''' Reads Pts as pavement edge pairs (0,1), (2,3) and so on, and reports whether currPt's
     ''' offset lies strictly inside any pair. A point exactly on an edge counts as outside.
-    ''' Pts.Count must be even. A pair contains points only when its first offset is the
+    ''' An odd last edge is skipped. A pair contains points only when its first offset is the
     ''' smaller, so each pair must run left to right. Example: edges -24, -12, 12, 24 contain
     ''' -18 and 18 but not 0. An empty Pts returns False.
     ''' </summary>
@@ -3410,7 +3410,7 @@ Public Class PELTELINExistingFeatures
 
             alignment.StationOffset(currPt.X, currPt.Y, 0.0, corridorState.CurrentStation, oOffset)
 
-            For i As Integer = 0 To Pts.Count - 1 Step 2
+            For i As Integer = 0 To Pts.Count - 2 Step 2
                 Dim offsetLeft As Double
                 alignment.StationOffset(Pts(i).X, Pts(i).Y, 0.0, corridorState.CurrentStation, offsetLeft)
                 Dim offsetRight As Double

@@ -126,9 +126,13 @@ Public Class EvviTorTests
 
     <Fact>
     Public Sub SearchLimitCutsTheScanShortOfThePavementBeyondIt()
-        ' The limit line at -20 leaves three pavement edges (-12, 12, 24): an odd number, so no pavement.
+        ' The limit line at -20 leaves three pavement edges (-12, 12, 24): an odd number, so no pavement; the unpaired
+        ' edge is passed over when the guardrail at 28 is tested against the pavement, and the features after it are drawn.
         Assert.Contains("Odd number of pavement lines detected (3)", Errors("Limited", "0"))
-        Assert.DoesNotContain("Existing Edge of Pavement", Section("Limited", "0", "Features"))
+        Dim listed As String = Section("Limited", "0", "Features")
+        Assert.DoesNotContain("Existing Edge of Pavement", listed)
+        Assert.Contains("offset=27.625 elevation=100.5 codes=Guardrail", listed)
+        Assert.Contains("offset=0 elevation=100.5 codes=Centerline", listed)
     End Sub
 
     <Fact>
