@@ -1801,7 +1801,8 @@ Public Class FenteRen
 
     ''' <summary>
     ''' Overwrites the file with three header rows and one line per stored row, then optionally
-    ''' opens it with the shell's default program. Failures are shown in a message box, not thrown.
+    ''' opens it with the shell's default program, if it is a .csv. Failures are shown in a message
+    ''' box, not thrown.
     ''' </summary>
     Private Sub WriteLogFile(ByVal logFilename As String, ByVal entries As ParamStringCollection, ByVal corridorName As String, ByVal alignmentName As String, ByVal assemblyName As String, ByVal showLogFile As Boolean)
 
@@ -1820,7 +1821,7 @@ Public Class FenteRen
             Next
             thisWriter.Close()
 
-            If showLogFile Then
+            If showLogFile AndAlso IO.Path.GetExtension(logFilename).ToLower = ".csv" Then
                 Dim theFile As New ProcessStartInfo
                 With theFile
                     .FileName = logFilename

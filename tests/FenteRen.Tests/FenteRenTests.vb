@@ -56,4 +56,13 @@ Public Class FenteRenTests
         Assert.StartsWith("Right-Right,50,0,100,+ 0,100,- 0,12,99.76,", log(7))
     End Sub
 
+    <Fact>
+    Public Sub LogNamedAsAProgramIsWrittenButNotOpened()
+        ' Batch names its log .bat with ShowLogFile 1: it is written, but not started (a start fails here with a message).
+        Dim session As New Host.Session()
+        session.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "road.xml"))
+        Assert.DoesNotContain("Could not write to log file", session.Run("REBUILDCORRIDOR"))
+        Assert.True(IO.File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Batch", "FenteRen_GeometryLog.bat")))
+    End Sub
+
 End Class
