@@ -1657,11 +1657,11 @@ Public Class FenteRen
             If Not ErrorComment = "" Then
 
                 ' The overlay corners are read before RemovePointsLinksShapes runs, because the
-                ' error link is drawn between them.
-                Dim topPoint = OverlayArray(1).Elevation
-                Dim topOffset = OverlayArray(1).Offset
-                Dim bottomPoint = OverlayArray(3).Elevation
-                Dim bottomOffset = OverlayArray(3).Offset
+                ' error link is drawn between them; with no overlay built, the mill's top corners.
+                Dim topPoint = If(OverlayArray(1), millPtArray(0)).Elevation
+                Dim topOffset = If(OverlayArray(1), millPtArray(0)).Offset
+                Dim bottomPoint = If(OverlayArray(3), millPtArray(1)).Elevation
+                Dim bottomOffset = If(OverlayArray(3), millPtArray(1)).Offset
 
                 FDOTSAUtilities.RemovePointsLinksShapes(corridorPoints, corridorLinks, corridorShapes)
 

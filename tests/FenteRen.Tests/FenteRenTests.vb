@@ -36,6 +36,15 @@ Public Class FenteRenTests
     End Sub
 
     <Fact>
+    Public Sub OverlayWithNoRoomLeftDrawsOnlyTheErrorLink()
+        ' Hold 1 on STEEP: the overbuild tops the insertion point, leaving the overlay -0.329; the mill's top corners stand.
+        Dim listed As String = Section("Hold", "0", "Right")
+        Assert.Contains("link n=0 points=0 1 codes=Mill and Overlay Error", listed)
+        Assert.Contains("point n=1 offset=12 elevation=100.6 codes=Mill and Overlay Error", listed)
+        Assert.DoesNotContain("shape", listed)
+    End Sub
+
+    <Fact>
     Public Sub LayoutModeDrawsThePlaceholderMirroredToTheLeft()
         ' Width 12 at -0.02: point 1 0.24 down at -12; the friction course 0.05 on the overlay's top.
         Dim listed As String = Section("Preview", "0", "Left")
