@@ -809,7 +809,8 @@ namespace CydaTro;
                 streamOut.Close();
             }
 
-            //  Finally open the output file
+            //  Finally open the output file, if it is a .csv: a report named otherwise is written, not started
+            if (Path.GetExtension(fileName).ToLower() != ".csv") return;
             var startInfo = new ProcessStartInfo();
             startInfo.FileName = fileName;
             startInfo.UseShellExecute = true;

@@ -11,7 +11,7 @@ namespace CydaTro.Tests
         private static readonly Lazy<string> Listing = new Lazy<string>(() =>
         {
             // Reports of an earlier run go first.
-            foreach (string corridor in new[] { "Lanes", "Crown" })
+            foreach (string corridor in new[] { "Lanes", "Crown", "Batch" })
                 if (Directory.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, corridor))) Directory.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, corridor), true);
             var session = new Session();
             session.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "road.xml"));
@@ -72,6 +72,14 @@ namespace CydaTro.Tests
             // No lane line on the baseline: -12 to 12 lies level; DrawLinks 0 draws nothing.
             Assert.Equal("0+50.00,-0.02,0.000,-0.04,", Report("Crown", "CydaTro_SlopeReport-50-50.csv")[4]);
             Assert.DoesNotContain("point n=0", Section("Crown", "50"));
+        }
+
+        [Fact]
+        public void ReportNamedAsAProgramIsWrittenButNotStarted()
+        {
+            // Batch names its report .bat: it is written, but not started (a start fails here and is recorded).
+            Assert.DoesNotContain("Access denied", Section("Batch", "50"));
+            Assert.True(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Batch", "CydaTro_SlopeReport.bat")));
         }
 
         [Fact]
