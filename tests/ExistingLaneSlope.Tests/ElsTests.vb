@@ -22,19 +22,29 @@ Public Class ElsTests
         Next
     End Sub
 
-    Private Function CreateReport() As String()
+    ''' <summary>Starts a timer that hands the save dialog, once it opens, to answer; the caller stops it if no dialog
+    ''' came.</summary>
+    Private Function AnswerSaveAs(answer As Action(Of Form)) As Timer
         Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
-        Dim csv As String = Path.Combine(Path.GetTempPath(), "els-" & Guid.NewGuid().ToString("N") & ".csv")
-        Dim answer As New Timer With {.Interval = 200}
-        AddHandler answer.Tick,
+        Dim waiting As New Timer With {.Interval = 200}
+        AddHandler waiting.Tick,
             Sub()
                 Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Text = "Save As")
                 If dialog Is Nothing Then Return
-                answer.Stop()
+                waiting.Stop()
+                answer(dialog)
+            End Sub
+        waiting.Start()
+        Return waiting
+    End Function
+
+    Private Function CreateReport() As String()
+        Dim csv As String = Path.Combine(Path.GetTempPath(), "els-" & Guid.NewGuid().ToString("N") & ".csv")
+        AnswerSaveAs(
+            Sub(dialog)
                 dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*")).Text = csv
                 dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Save").PerformClick()
-            End Sub
-        answer.Start()
+            End Sub)
         session.Run("ELS", "UICLICK", "ButtonCreate")
         Dim lines As String() = File.ReadAllLines(csv)
         File.Delete(csv)
@@ -46,17 +56,11 @@ Public Class ElsTests
     ''' <summary>Runs ELS, the given window actions and Create, cancelling the save dialog if it opens; returns what the
     ''' command line showed (message boxes as "[caption] text").</summary>
     Private Function CreateCancelled(ParamArray actions As String()) As String
-        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
-        Dim cancel As New Timer With {.Interval = 200}
-        AddHandler cancel.Tick,
-            Sub()
-                Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Text = "Save As")
-                If dialog Is Nothing Then Return
-                cancel.Stop()
+        Dim cancel As Timer = AnswerSaveAs(
+            Sub(dialog)
                 saveAsked = True
                 dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Cancel").PerformClick()
-            End Sub
-        cancel.Start()
+            End Sub)
         Dim output As String = session.Run({"ELS"}.Concat(actions).Concat({"UICLICK", "ButtonCreate"}).ToArray())
         cancel.Stop()
         Return output
