@@ -81,7 +81,9 @@ public class ExampleTests
         lane.ExternalParameters.AddParameter(new InputParameter { Name = "Width", Value = "1" });
         lane.AddGeometry(new SlopeDistance { GeometryId = 1, PointId = "2", RefPoint = "1", Distance = @"\\XPWidth", Slope = "0.75" });
         lane.AddGeometry(new Link { GeometryId = 2, LinkId = "1", StartPointId = "1", EndPointId = "2", LinkCodes = "Top" });
+        lane.InternalParameters.AddParameter(new InputParameter { Name = "Rise", Value = "6" });
         Subassembly road = new Subassembly { Name = "Road" };
+        road.InternalParameters.AddParameter(new InputParameter { Name = "Got", Value = "0" });
         road.AddGeometry(new SlopeDistance { GeometryId = 1, PointId = "2", RefPoint = "1", Distance = "5", Slope = "0.75" });
         InvokeSubassemblyBase invoker = repeat ? new RepeatNTimes { n = "2" } : (InvokeSubassemblyBase)new InvokeSubassembly();
         invoker.GeometryId = 2;
@@ -117,5 +119,18 @@ public class ExampleTests
         Assert.Equal(20, Point(road, 3).Offset, 9);
         Assert.Equal(15, Point(road, 3).Elevation, 9);
         Assert.Equal(new[] { 12.0, 20.0 }, road.GetLinksCollection().Where(l => l.Codes == "Top").Select(l => l.GetAllPoints().Last().Offset));
+    }
+
+    [Theory]
+    [InlineData(false)]
+    [InlineData(true)]
+    public void PostbacksRunInACorridorWhenNotAskedForInLayout(bool repeat)
+    {
+        Subassembly road = MakeRoad(repeat);
+        dynamic invoker = road.GeometryList.GetItemsSource().Single(g => g.GeometryId == 2);
+        invoker.PostbackVariableMappings = "Rise->Got";
+        invoker.ApplyPostbacksInLayoutMode = "No";
+        new CorridorHost(ExampleFile("road.xml"), "CL", "FG").Run(road, 50, 1.0);
+        Assert.Equal("6", road.InternalParameters.GetParameter("Got").GetValue().ToString());
     }
 }

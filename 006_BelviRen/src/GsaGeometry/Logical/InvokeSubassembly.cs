@@ -57,9 +57,9 @@ namespace BelviRen.GsaGeometry.Logical
         /// getting a reference point, or getting an interpolated marked point.</param>
         protected override void HandlePostbackMappings(InternalParameters InvokedSaInternalParams, SubassemblyRuntimeUtilities SaRtUtils)
         {
-            // Postbacks run only when ApplyPostbacksInLayoutMode starts with "y" (any case) and at
-            // least one mapping is given.
-            if (ApplyPostbacksInLayoutMode.ToLower().StartsWith("y") && PostbackVariableMappings.Trim() != string.Empty)
+            // Postbacks run when at least one mapping is given; in Layout mode only when
+            // ApplyPostbacksInLayoutMode starts with "y" (any case).
+            if ((SaRtUtils.GetCurrentMode()() != SaMode.Layout || ApplyPostbacksInLayoutMode.ToLower().StartsWith("y")) && PostbackVariableMappings.Trim() != string.Empty)
             {
                 // Mappings take the form "src->tgt|src2->tgt2". Each entry copies a variable of
                 // the invoked subassembly into a variable of the parent subassembly.

@@ -67,10 +67,10 @@ namespace BelviRen.GsaGeometry.Logical
         // override
         protected override void HandlePostbackMappings(InternalParameters InvokedSaInternalParams, GsaGeometryHelper.SubassemblyRuntimeUtilities SaRtUtils)
         {
-            // Postbacks run only when ApplyPostbacksInLayoutMode starts with "y" and at least one
-            // mapping exists. Mappings take the form "src->var|src2->var2", and malformed or empty
-            // entries are skipped.
-            if (ApplyPostbacksInLayoutMode.ToLower().StartsWith("y") && PostbackVariableMappings.Trim() != string.Empty)
+            // Postbacks run when at least one mapping exists; in Layout mode only when
+            // ApplyPostbacksInLayoutMode starts with "y". Mappings take the form "src->var|src2->var2",
+            // and malformed or empty entries are skipped.
+            if ((SaRtUtils.GetCurrentMode()() != SaMode.Layout || ApplyPostbacksInLayoutMode.ToLower().StartsWith("y")) && PostbackVariableMappings.Trim() != string.Empty)
             {
                 string[] pms = PostbackVariableMappings.Split("|".ToCharArray());
                 foreach (string pm in pms)
