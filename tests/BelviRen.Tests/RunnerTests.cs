@@ -109,6 +109,18 @@ public class RunnerTests
         Assert.False(Point(sa, 9).Exists);
     }
 
+    [Fact]
+    public void CurbWhoseFilletFailsMakesNoBackOfCurb()
+    {
+        // with no tight-curb height the face and the top lie on one line, so no fillet is found
+        Subassembly sa = MakeSubassembly("3");
+        sa.AddGeometry(new Curb_CaltransTypeA1_6 { GeometryId = 7, PointId = "7", BackPointId = "8", RefPoint = "2", H2 = "0" });
+        Assert.True(new SubassemblyRunner(sa, null).Run(SaMode.Runtime, 1.0));
+        Assert.True(Point(sa, 7).Exists);
+        Assert.False(Point(sa, 8).Exists);
+        Assert.DoesNotContain(sa.GetLinksCollection(), l => l.GeometryId == 7);
+    }
+
     [Theory]
     [InlineData(ConditionalComparatorEnum.IsMultipleOf, "7.5", "2.5", true)]
     [InlineData(ConditionalComparatorEnum.IsMultipleOf, "7", "2.5", false)]

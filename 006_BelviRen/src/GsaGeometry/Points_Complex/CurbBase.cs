@@ -154,10 +154,17 @@ namespace BelviRen.GsaGeometry.Points_Complex
                 
                 List<SaPointBase> CurbPointList = new List<SaPointBase>();
                 List<SaPointBase> BackCurbPointList = new List<SaPointBase>();
-                // profilePoints is always a two-element array from the derived classes, so this
-                // count is 2 and the flag follows OriginExists alone; an empty fillet result still
-                // leaves both lists empty.
-                bool isProfileCreated = this.OriginExists && profilePoints.Count() > 0;
+                // The derived classes leave both lists empty when the fillet fails; then, as without
+                // an origin, no back-of-curb point, links or shape are made.
+                bool isProfileCreated = this.OriginExists && profilePoints[1].Count() > 0;
+                if (!isProfileCreated)
+                {
+                    BOC.Exists = false;
+                    Points = pointslist.Cast<ISaPointBase>().ToArray();
+                    Links = null;
+                    Shapes = null;
+                    return true;
+                }
                 // When FlowlinePointIdx is negative the flowline stays on the origin; otherwise it
                 // is taken from the back-of-curb list, never from the curb list.
                 FL.FromPoint( FlowlinePointIdx < 0 ? Origin.ToPoint() : profilePoints[1].ElementAt( FlowlinePointIdx ) );
@@ -188,9 +195,6 @@ namespace BelviRen.GsaGeometry.Points_Complex
                     BackCurbPointList.Add( newPt );
                 }
                 BOC.Exists = isProfileCreated;
-                // Last() throws if the back-of-curb list is empty, which happens when the fillet
-                // fails in GetPointsImplement; the same applies to the Last() and First() calls on
-                // the link lists below.
                 BOC.FromPoint(profilePoints[1].Last());
 
                 pointslist.AddRange(CurbPointList);
