@@ -1,5 +1,9 @@
+using BelviRen;
 using BelviRen.Enumerations;
 using BelviRen.GsaGeometry;
+using BelviRen.Parameters;
+using BelviRen.Parameters.Modifiers;
+using BelviRen.Parameters.Runtime;
 using Xunit;
 
 public class ParameterExpressionTests
@@ -38,6 +42,23 @@ public class ParameterExpressionTests
         Assert.Equal("0.5", Eval(@"\\SLOPE(3,4)"));
         Assert.Equal(@"\\XPWidth", Eval(@"@\\XPWidth"));         // "@" keeps the text as written
         Assert.Equal("_NULL", Eval(@"\\NULLCODE"));
+    }
+
+    class VariableReference : ParamVarReferenceBase
+    {
+        protected override bool IsInternal() => true;
+        public override void ParseKey() { }
+        protected override void OnDispose() { }
+    }
+
+    [Fact]
+    public void VariableReferenceAppliesItsModifiers()
+    {
+        Subassembly sa = new Subassembly();
+        sa.InternalParameters.AddParameter(new InputParameter { Name = "Width", RuntimeValue = "4" });
+        VariableReference reference = new VariableReference { ParamName = "Width", modifiers = new ModifierBase[] { new Reciprocal() } };
+        reference.SetParentSubassembly(sa);
+        Assert.Equal("0.25", reference.GetValue().ToString());
     }
 
     [Theory]

@@ -28,9 +28,10 @@ namespace BelviRen.Parameters.Runtime {
 				bool ApplyModifiers = false;
 
 
-				// Corridor family targets give no value and leave val empty.
+				// Corridor family targets give no value, leave val empty and get no modifiers.
 				if (_ParamObject.IsTarget() == false) { // Exclude Corridor Family Targets!
 					val = _ParamObject.GetValue() as IConvertible;
+					ApplyModifiers = true;
 				}
 
 
