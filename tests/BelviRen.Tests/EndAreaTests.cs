@@ -47,6 +47,17 @@ public class EndAreaTests
     }
 
     [Fact]
+    public void CollinearOverlapSplitsAtEachEndInsideTheOtherLine()
+    {
+        // a line from 2 to 8 lies on one from 0 to 10: both its ends split the longer line
+        GMLineGrid2d grid = new GMLineGrid2d();
+        grid.AddLine(new GMPoint2d(0, 0), null, new GMPoint2d(10, 0), null, "EG");
+        grid.AddLine(new GMPoint2d(2, 0), null, new GMPoint2d(8, 0), null, "TOP");
+        grid.Build();
+        Assert.Equal(new[] { 0.0, 2, 8, 10 }, grid.GetAllLineGridPoints(grid.Lines[0]).Select(p => p.Point.X));
+    }
+
+    [Fact]
     public void EmptyBoundsStayEmptyWhenATakenOneIsUpdated()
     {
         Bounds.Empty.Update(1, 2);

@@ -247,9 +247,9 @@ namespace BelviRen.Utilities.Geometry.Polygons
 
 		} // AddLines
 
-		private IntersectionPointData ComputeLinePairIntersection( GridLine line1, GridLine line2, GMPoint2d p1, GMPoint2d p2, GMPoint2d p3, GMPoint2d p4 )
+		private List<IntersectionPointData> ComputeLinePairIntersection( GridLine line1, GridLine line2, GMPoint2d p1, GMPoint2d p2, GMPoint2d p3, GMPoint2d p4 )
 		{
-			IntersectionPointData intPt = null;
+			var intPts = new List<IntersectionPointData>();
 			GMLineIntersection2d.IntersectionType intType = GMLineIntersection2d.IntersectionType.None;
 
 			var li = new GMLineIntersection2d( p1.X, p1.Y, p2.X, p2.Y, p3.X, p3.Y, p4.X, p4.Y );
@@ -260,39 +260,39 @@ namespace BelviRen.Utilities.Geometry.Polygons
 				// PointIndex -1 marks a point that is not yet in the point grid and still needs an
 				// id.
 				var intPoint = li.GetIntersectionPoint();
-				intPt = new IntersectionPointData { Line1 = line1, Line2 = line2, IntersectionPoint = intPoint, PointIndex = -1 };
+				intPts.Add( new IntersectionPointData { Line1 = line1, Line2 = line2, IntersectionPoint = intPoint, PointIndex = -1 } );
 			}
 			else if (intType == GMLineIntersection2d.IntersectionType.OverlappingLines)
 			{
-				// only possible if lines are collinear
+				// only possible if lines are collinear; each end point lying inside the other line is one point
 				var pc = li.GetOverlappingPointClassifications();
 				// line1.P1 lies between line2.P1 and line2.P2
 				if (pc[0] == GMLineIntersection2d.PointLineClassification.Between)
 				{
-					intPt = new IntersectionPointData { Line1 = null, Line2 = line2, PointIndex = line1.P1Id };
+					intPts.Add( new IntersectionPointData { Line1 = null, Line2 = line2, PointIndex = line1.P1Id } );
 				}
 
 				// line1.P2 lies between line2.P1 and line2.P2
 				if (pc[1] == GMLineIntersection2d.PointLineClassification.Between)
 				{
-					intPt = new IntersectionPointData { Line1 = null, Line2 = line2, PointIndex = line1.P2Id };
+					intPts.Add( new IntersectionPointData { Line1 = null, Line2 = line2, PointIndex = line1.P2Id } );
 				}
 
 				// line2.P1 lies between line1.P1 and line1.P2
 				if (pc[2] == GMLineIntersection2d.PointLineClassification.Between)
 				{
-					intPt = new IntersectionPointData { Line1 = line1, Line2 = null, PointIndex = line2.P1Id };
+					intPts.Add( new IntersectionPointData { Line1 = line1, Line2 = null, PointIndex = line2.P1Id } );
 				}
 
 				// line2.P2 lies between line1.P1 and line1.P2
 				if (pc[3] == GMLineIntersection2d.PointLineClassification.Between)
 				{
-					intPt = new IntersectionPointData { Line1 = line1, Line2 = null, PointIndex = line2.P2Id };
+					intPts.Add( new IntersectionPointData { Line1 = line1, Line2 = null, PointIndex = line2.P2Id } );
 				}
 
 			} // if (intType ...
 
-			return intPt;
+			return intPts;
 		} // ComputeLinePairIntersection
 
 		private HashSet<KeyDouble2> GetLinePairsForIntersections( Func<GridLine, GridLine, bool> validateFunc = null )
@@ -446,7 +446,7 @@ namespace BelviRen.Utilities.Geometry.Polygons
 				.SelectMany( kvp => kvp.Value.Select( v => new { l1 = kvp.Key, l2 = v } ) ) // convert from dictionary to line index pairs
 				.Select( lp => new { line1 = this.Lines[lp.l1], line2 = this.Lines[lp.l2], p1 = this.PointGrid[this.Lines[lp.l1].P1Id], p2 = this.PointGrid[this.Lines[lp.l1].P2Id], p3 = this.PointGrid[this.Lines[lp.l2].P1Id], p4 = this.PointGrid[this.Lines[lp.l2].P2Id] } )
 				.AsParallel( )
-				.Select( lp => ComputeLinePairIntersection( lp.line1, lp.line2, lp.p1, lp.p2, lp.p3, lp.p4 ) )
+				.SelectMany( lp => ComputeLinePairIntersection( lp.line1, lp.line2, lp.p1, lp.p2, lp.p3, lp.p4 ) )
 				.Where( intPt => intPt.IsNotNull() ).ToList();
 
 			bool parallelFlag = false;
