@@ -535,9 +535,14 @@ namespace PavementMarkingToolsCore
             double inwardSign = justification < 0.0 ? 1.0 : -1.0;
             yDir = yDir * inwardSign;
 
+            // Across the lane: the 0.5 ft white edge band (a 2 in offset with edge of pavement),
+            // the green band, 0.5 ft white, an 8 in gap and 0.5 ft white, adding up to the width.
+            double greenStart = edgeOfPavement ? 0.16666666666666666 : 0.5;
+            double greenEnd = greenStart + skipYOffset;
+
             PavementMarking iStripe = ResolveBikeLaneMarking();
 
-            var bandEnt = GreenBikeLaneHelpers.CreateBand(start, end, yDir, 0.0, skipYOffset, justification);
+            var bandEnt = GreenBikeLaneHelpers.CreateBand(start, end, yDir, greenStart, greenEnd, justification);
             ApplyBikeLaneSymbology(bandEnt, iStripe);
             btr.AppendEntity(bandEnt);
             tr.AddNewlyCreatedDBObject(bandEnt, true);
@@ -558,12 +563,12 @@ namespace PavementMarkingToolsCore
                 if (btr.Cast<ObjectId>().LastOrDefault() != ObjectId.Null) addedRectIds.Add(btr.Cast<ObjectId>().Last());
             }
             
-            var gap2 = GreenBikeLaneHelpers.CreateBand(start, end, yDir, 0.0, 0.5, justification);
+            var gap2 = GreenBikeLaneHelpers.CreateBand(start, end, yDir, greenEnd, greenEnd + 0.5, justification);
             GreenBikeLaneHelpers.PlaceWhiteRect(gap2, btr, tr, owner);
             addedRectIds.Add(gap2.ObjectId);
             if (btr.Cast<ObjectId>().LastOrDefault() != ObjectId.Null) addedRectIds.Add(btr.Cast<ObjectId>().Last());
 
-            var gap3 = GreenBikeLaneHelpers.CreateBand(start, end, yDir, 0.0, 0.5, justification);
+            var gap3 = GreenBikeLaneHelpers.CreateBand(start, end, yDir, greenEnd + 1.1666666666666667, greenEnd + 1.6666666666666667, justification);
             GreenBikeLaneHelpers.PlaceWhiteRect(gap3, btr, tr, owner);
             if (btr.Cast<ObjectId>().LastOrDefault() != ObjectId.Null) addedRectIds.Add(btr.Cast<ObjectId>().Last());
 
