@@ -234,18 +234,24 @@ namespace PavementMarkingToolsCore.Tests
         }
 
         [Fact]
-        public void ASkipBikeLaneByElementBordersEachGreenPieceWithItsWhiteBands()
+        public void ASkipBikeLaneByElementBordersAndGroupsEachGreenPieceWithItsWhiteBands()
         {
             Session session = Start();
             Settings.Default.userBikeLaneMode = "By Element";
             Settings.Default.userBikeLaneType = "Skip(2-4)";
             Settings.Default.userBikeLaneWidth = "6' 0\"";
+            Settings.Default.userBikeLaneGroupCheckBox = true;
             session.Run("PMTPAYITEM", "bikelane", "0711-11-250", "Bike Lane,Solid,Green", "PMTBIKELANE", "1C");
             string list = session.Run("LIST", "ALL", "");
             // across the 6 ft lane from y 47: white 0.5, green 6 - 2 ft 2 in, white 0.5, an 8 in gap, white 0.5
             Assert.Equal(new[] { "0,47 0,47.5 2,47.5 2,47", "0,51.333 0,51.833 2,51.833 2,51.333", "0,52.5 0,53 2,53 2,52.5" },
                 Polylines(list, "0").Where(p => p.StartsWith("0,") && p.Split(' ').Length == 4).OrderBy(p => p).ToArray());
             Assert.Contains("0,47.5 0,51.333 2,51.333 2,47.5", Polylines(list, "PM-GREEN"));
+            // each of the 7 pieces' groups: the green band, the three white bands and their hatches
+            var db = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database;
+            using (var tr = db.TransactionManager.StartTransaction())
+                Assert.Equal(Enumerable.Repeat(8, 7), ((Autodesk.AutoCAD.DatabaseServices.DBDictionary)tr.GetObject(db.GroupDictionaryId, 0))
+                    .Select(g => ((Autodesk.AutoCAD.DatabaseServices.Group)tr.GetObject(g.Value, 0)).NumEntities));
         }
 
         [Fact]

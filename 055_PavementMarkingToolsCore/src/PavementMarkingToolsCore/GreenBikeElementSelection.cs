@@ -570,6 +570,7 @@ namespace PavementMarkingToolsCore
 
             var gap3 = GreenBikeLaneHelpers.CreateBand(start, end, yDir, greenEnd + 1.1666666666666667, greenEnd + 1.6666666666666667, justification);
             GreenBikeLaneHelpers.PlaceWhiteRect(gap3, btr, tr, owner);
+            addedRectIds.Add(gap3.ObjectId);
             if (btr.Cast<ObjectId>().LastOrDefault() != ObjectId.Null) addedRectIds.Add(btr.Cast<ObjectId>().Last());
 
             if (addedRectIds.Count > 0)
