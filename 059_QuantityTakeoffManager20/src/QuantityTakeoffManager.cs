@@ -146,9 +146,27 @@ namespace QuantityTakeoffManager20
             {
                 MessageBox.Show("Unable to Compute Pay Item Quantities!\n" + "\n" + "Message: " + ex.Message, "ComputePayItemQuantities", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
+            finally
+            {
+                // The exploded copies committed to an external reference's model space are erased when the takeoff
+                // ends, so the reference is left as it was and the next takeoff does not count them again.
+                foreach (Autodesk.AutoCAD.DatabaseServices.ObjectId copyId in XRefExplodedCopyIds)
+                {
+                    using (Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.LockDocument())
+                    using (Autodesk.AutoCAD.DatabaseServices.Transaction acXRefTrans = copyId.Database.TransactionManager.StartTransaction())
+                    {
+                        acXRefTrans.GetObject(copyId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite).Erase();
+                        acXRefTrans.Commit();
+                    }
+                }
+                XRefExplodedCopyIds.Clear();
+            }
         } // End ComputeQuantityTakeoff method.
 
         public static List<EventViewerData> EventViewerMessageList = new List<EventViewerData>();
+
+        /// <summary>Exploded copies appended to an external reference's model space during a takeoff.</summary>
+        private static readonly List<Autodesk.AutoCAD.DatabaseServices.ObjectId> XRefExplodedCopyIds = new List<Autodesk.AutoCAD.DatabaseServices.ObjectId>();
 
         /// <summary>
         /// Gets all ObjectIds in the current drawing that have pay item xdata. Explodes INSERT type objects to get any pay item objects that are part of blocks. 
@@ -239,8 +257,9 @@ namespace QuantityTakeoffManager20
                                     {
                                         // Explode returns copies of the block contents. Copies
                                         // that carry pay item xdata are appended to model space
-                                        // and committed, so they persist in that database and each
-                                        // run adds new copies.
+                                        // and committed; the drawing's go with the caller's
+                                        // aborted transaction, an external reference's are erased
+                                        // when the takeoff ends.
                                         var inserts = idsOfEntitiesInBlock.Where(id => id.ObjectClass.DxfName.StartsWith("INSERT"));
 
                                         foreach (Autodesk.AutoCAD.DatabaseServices.ObjectId id in inserts)
@@ -260,6 +279,10 @@ namespace QuantityTakeoffManager20
                                                     acDbXRefTrans.AddNewlyCreatedDBObject(insertedEntity, true);
                                                     entityList.Add(insertedEntity);
                                                     objectIdCollection.Add(insertedEntity.ObjectId);
+                                                    if (acDbXRef != acDoc.Database)
+                                                    {
+                                                        XRefExplodedCopyIds.Add(insertedEntity.ObjectId);
+                                                    }
                                                 }
                                             }
                                         }

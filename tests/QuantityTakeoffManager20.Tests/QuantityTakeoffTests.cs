@@ -84,6 +84,27 @@ namespace QuantityTakeoffManager20.Tests
         }
 
         [Fact]
+        public void Takeoff_WithXRefs_CountsATaggedLineInAnXRefsBlockOnce_RunAfterRun()
+        {
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "xref-" + Guid.NewGuid().ToString("N"))).FullName;
+            // an external reference whose model space inserts a block holding a curb line tagged as the classic Entity Manager tags it
+            File.WriteAllText(Path.Combine(folder, "curbs.dwg"), "<Drawing><BlockTable><BlockTableRecord name=\"CURB\"><Line start=\"0,0\" end=\"20,0\">" +
+                "<xdata app=\"PELTELINEntityManager\"><value code=\"1000\">PayItem=0520 1 10</value><value code=\"1000\">ComputeMethod=1,LF,ELEMENT_LENGTH*QF)</value></xdata>" +
+                "<xdata app=\"AeccUiQTOEntityPayItemData\"><value code=\"1070\">2</value><value code=\"1000\">0520 1 10</value></xdata></Line></BlockTableRecord>" +
+                "<BlockTableRecord name=\"*Model_Space\"><BlockReference block=\"CURB\" position=\"0,0\" /></BlockTableRecord></BlockTable></Drawing>");
+            File.WriteAllText(Path.Combine(folder, "host.dwg"), "<Drawing><BlockTable><BlockTableRecord name=\"*Model_Space\" /><BlockTableRecord name=\"CURBS\" path=\"curbs.dwg\" /></BlockTable></Drawing>");
+            session.Open(Path.Combine(folder, "host.dwg"));
+            session.Run("QuantityTakeoffManager20");
+            Form().checkBoxIncludeXrefs.Checked = true;
+            Form().textBoxAecMergeFile.Text = Path.Combine(Path.GetDirectoryName(Tagged), "AEC_Merge.xml");
+            Form().Compute();
+            List<SummaryTableData> again = Form().Compute();
+            Directory.Delete(folder, true);
+
+            Assert.Equal(21, Assert.Single(again).QuantityP, 9); // 20 x QF 1.05
+        }
+
+        [Fact]
         public void Takeoff_WithoutItsPayItemFile_StopsAndLogs()
         {
             session.Run("QuantityTakeoffManager20");
