@@ -64,7 +64,7 @@ namespace EntityManager20.Tests
         }
 
         [Fact]
-        public void Emx20_OpensBothPalettes_AndADrawButtonTagsTheNewEntity()
+        public void Emx20_OpensBothPalettes_AndADrawButtonTagsTheNewEntity_AndNoneWhenItsCommandIsCancelled()
         {
             Form palettes = Application.OpenForms.Cast<Form>().Single(f => f.Text == "Entity Manager 2.0");
             Assert.True(palettes.Visible);
@@ -72,6 +72,7 @@ namespace EntityManager20.Tests
 
             Pick("Roadway", "0520 1 10");
             string listed = session.Run("UICLICK", "toolStripButtonDrawLine", "0,10", "100,10", "", "LIST", "0,10", "");
+            session.Run("LINE", "0,40", "100,40", "", "UICLICK", "toolStripButtonDrawPolyline", "*Cancel*");
 
             Assert.Contains("Line handle=", listed);
             Assert.Contains("layer=C-ROAD-CURB start=0,10,0 end=100,10,0", listed);
@@ -80,6 +81,7 @@ namespace EntityManager20.Tests
             Assert.Contains("xdata app=AeccUiQTOEntityPayItemData\n      value code=1070 2\n      value code=1000 0520 1 10", listed);
             Assert.Contains("PropertySet handle=", listed);
             Assert.Contains("value id=7 CL Main", listed);
+            Assert.Null(Open<Line>(Last()).GetXDataForApplication("EntityManager20"));
         }
 
         [Fact]

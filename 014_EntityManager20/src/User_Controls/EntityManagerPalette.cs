@@ -25,6 +25,8 @@ namespace EntityManager20.User_Controls
         /// attaches item data only while this is true, and clears it when any command ends.
         /// </summary>
         private bool myCommand = false;
+        /// <summary>The last entity when myCommand was set: only a newer one was made by the command.</summary>
+        private ObjectId lastEntityBeforeCommand;
         private static string PELTELINAppsFilePath = System.IO.Path.Combine(PELTELIN.CADD.Common.PELTELIN2027C3DEnvironment.LocalDirectoryReg, @"Apps\");
         private static string EntityManagerItemDatabaseFilePath = System.IO.Path.Combine(PELTELIN.CADD.Common.PELTELIN2027C3DEnvironment.ProjectsDirectoryReg, "EntityManagerItemDatabase.xml");
         public static List<ItemXmlData> MasterItemsList = new List<ItemXmlData>();
@@ -52,8 +54,10 @@ namespace EntityManager20.User_Controls
             toolStripTextBoxPayItemSearch.AutoCompleteCustomSource = autoCompleteCollection;
             // Subscribes to the document active now and to each document as it becomes active, so
             // that drawing in any document reaches ActiveDocument_EndCommand (once per document).
+            // A cancelled command ends there too.
             Application.DocumentManager.MdiActiveDocument.CommandEnded += ActiveDocument_EndCommand;
-            Application.DocumentManager.DocumentActivated += (sender, e) => { e.Document.CommandEnded -= ActiveDocument_EndCommand; e.Document.CommandEnded += ActiveDocument_EndCommand; };
+            Application.DocumentManager.MdiActiveDocument.CommandCancelled += ActiveDocument_EndCommand;
+            Application.DocumentManager.DocumentActivated += (sender, e) => { e.Document.CommandEnded -= ActiveDocument_EndCommand; e.Document.CommandEnded += ActiveDocument_EndCommand; e.Document.CommandCancelled -= ActiveDocument_EndCommand; e.Document.CommandCancelled += ActiveDocument_EndCommand; };
     }
         #region TreeView and DataGridView Methods          
         private void LoadTreeViewCategories(EntityManagerItemXmlData entityManagerXmlData)
@@ -567,6 +571,7 @@ namespace EntityManager20.User_Controls
                                 UnitOfMeasureXmlData uomDataDC = UnitsOfMeasureXmlData.GetUnitOfMeasure(itemXmlDataDC.UnitOfMeasure);
                                 bool blockInDatatable = (!string.IsNullOrWhiteSpace(itemXmlDataDC.Block));
                                 myCommand = uomDataDC.Type == "Linear" || blockInDatatable;
+                                lastEntityBeforeCommand = Utils.EntLast();
                                 // A Linear unit takes priority over a block, so a linear item that
                                 // also names a block is drawn as a polyline.
                                 if (uomDataDC.Type == "Linear")
@@ -635,6 +640,7 @@ namespace EntityManager20.User_Controls
                         if (layerExists)
                         {
                             myCommand = true;
+                            lastEntityBeforeCommand = Utils.EntLast();
                             // The layer is made current before the command is queued, so the new
                             // object is created on the item's layer.
                             Layers.SetActiveLayer(item.Layer);
@@ -670,6 +676,7 @@ namespace EntityManager20.User_Controls
                         if (layerExists)
                         {
                             myCommand = true;
+                            lastEntityBeforeCommand = Utils.EntLast();
                             Layers.SetActiveLayer(item.Layer);
                             // The Place Block menu item stays enabled even when the row has no
                             // block name; the name is passed on as it stands.
@@ -878,6 +885,7 @@ namespace EntityManager20.User_Controls
                         if (layerExists)
                         {
                             myCommand = true;
+                            lastEntityBeforeCommand = Utils.EntLast();
                             Layers.SetActiveLayer(item.Layer);
                             // Dispatches on the sender's designer Name. Each case must match a
                             // button name exactly, and an unknown name queues nothing while
@@ -965,9 +973,9 @@ namespace EntityManager20.User_Controls
             if (myCommand)
             {
                 // Only the single last entity is tagged. A command that creates several objects
-                // has data attached to the final one alone.
+                // has data attached to the final one alone, and one that creates none tags nothing.
                 var objectId = Utils.EntLast();
-                if (objectId.IsValid)
+                if (objectId.IsValid && objectId != lastEntityBeforeCommand)
                 {
                     objectIds.Add(objectId);
                     // The "None" entry is stored as an empty alignment string, not as the literal
