@@ -72,6 +72,32 @@ namespace JalreTec.Tests
             Assert.Contains(" location=20,0.3,0 ", Listed("Unplaced"));
         }
 
+        /// <summary>Applies one StructureInsertionRotation to the structures (handles) in turn in a new session on network.xml,
+        /// the answers picking the curve and side of each, and gives what LIST then prints for the last.</summary>
+        private static string Rotated(string[] structures, params string[] answers)
+        {
+            var session = new Host.Session();
+            session.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "network.xml"));
+            var rule = new StructureInsertionRotation();
+            Autodesk.AutoCAD.DatabaseServices.Database db = session.Document.Database;
+            session.Click(() =>
+            {
+                foreach (string handle in structures)
+                    rule.ApplyRule(new Autodesk.Civil.Runtime.PipeNetworkState
+                    {
+                        CurrentStructureId = db.GetObjectId(false, new Autodesk.AutoCAD.DatabaseServices.Handle(Convert.ToInt64(handle, 16)), 0)
+                    });
+            }, answers);
+            return session.Run("LIST", structures.Last(), "");
+        }
+
+        [Fact]
+        public void StructureInsertionRotation_WhenTheOffsetPointIsOffTheSurfaceLeavesTheStructureUnturned()
+        {
+            // 50 m to the side lies beyond the surface's edge: the elevation can't be found after the rotation was set
+            Assert.Contains(" location=70,0.3,0 rotation=0 ", Rotated(new[] { "95" }, "2A", "70,-10"));
+        }
+
         [Fact]
         public void MeasureStructure_DrawsHeightSumpAndSlabBottom()
         {

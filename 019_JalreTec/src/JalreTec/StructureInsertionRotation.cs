@@ -122,6 +122,7 @@ namespace JalreTec
                             if (!RotateAndOffsetStructure(structure, insertionPoint, curve, offsetTolerance, offset, sidePoint))
                             {
                                 ed.WriteMessage("\nUnable to rotate and/or offset the position of the structure!\n\nPlease check you tolerance settings!");
+                                abort = true;
                             }
                         }
                     }
