@@ -99,6 +99,13 @@ namespace JalreTec.Tests
         }
 
         [Fact]
+        public void StructureInsertionRotation_MovesTheNextStructureHalfItsWidthWhateverTheUnitsOfAnEarlierInOff()
+        {
+            // Far's InOff in meters sets a conversion to feet; Inlet has no InOff and moves half its width of 4
+            Assert.Contains(" location=50,2,100 rotation=0 ", Rotated(new[] { "95", "91" }, "2A", "70,-10", "2A", "50,10"));
+        }
+
+        [Fact]
         public void MeasureStructure_DrawsHeightSumpAndSlabBottom()
         {
             Assert.Contains(" color=1 start=199.5,0,100 end=199.5,0,92", Printed.Value);

@@ -203,9 +203,10 @@ namespace JalreTec
                 }
             }
 
-            // apply unit conversion
-            offset *= _conversionFactor;
-            // Example: half of a width of 4, times a factor of 1, gives an offset of 2.
+            // apply unit conversion to the InOff value; the width is in drawing units already
+            if (hasDataField)
+                offset *= _conversionFactor;
+            // Example: half of a width of 4 gives an offset of 2.
             return offset;
         }
 
