@@ -329,10 +329,13 @@ namespace PipeNetworkRule
             }
 
             // The factor is a field, so a value set by an earlier structure's InOff units stays in
-            // effect. It is 1.0 until InOff units are first mapped. The length or diameter
-            // fallback is scaled by it as well. Example: InOff 2 with a factor of 0.3048 gives an
-            // offset of 0.6096.
-            inOff = inOff * _conversionFactor;
+            // effect. It is 1.0 until InOff units are first mapped. Only InOff is scaled by it: the
+            // length or diameter fallback is in drawing units already. Example: InOff 2 with a
+            // factor of 0.3048 gives an offset of 0.6096.
+            if (gotIt)
+            {
+              inOff = inOff * _conversionFactor;
+            }
 
             // choose a surface for the elevation calculation
             if (!ChooseSurface(ts, structure, ed, civilDocument))

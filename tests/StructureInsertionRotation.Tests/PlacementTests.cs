@@ -20,11 +20,16 @@ namespace StructureInsertionRotation.Tests
 
         private static readonly Lazy<string> PrintedInMeters = new Lazy<string>(() =>
         {
+            OpenInMeters();
+            return Session.Run("APPLYRULES", "64", "", "10,30.1,100.2", "10,20", "LIST", "64", "");
+        });
+
+        private static void OpenInMeters()
+        {
             string metric = Path.Combine(Path.GetTempPath(), "base-meters-" + Guid.NewGuid().ToString("N") + ".xml");
             File.WriteAllText(metric, File.ReadAllText(Path.Combine(Folder, "base.xml")).Replace("INSUNITS=\"2\"", "INSUNITS=\"6\""));
             Session.Open(metric);
-            return Session.Run("APPLYRULES", "64", "", "10,30.1,100.2", "10,20", "LIST", "64", "");
-        });
+        }
 
         private static string Listed(string printed, string name) => printed.Split('\n').Single(l => l.Contains(" name=" + name + " "));
 
@@ -66,6 +71,25 @@ namespace StructureInsertionRotation.Tests
             Assert.Contains(" location=10,28,100.2 ", Listed(Printed.Value, "WithInOff"));
             // 2 feet in a metric drawing: 0.6096
             Assert.Contains(" location=10,29.3904,", Listed(PrintedInMeters.Value, "WithInOff"));
+        }
+
+        [Fact]
+        public void InOff_UnitsLeaveTheNextStructuresHalfDiameterUnscaled()
+        {
+            // one rule placing WithInOff (2 feet, in a metric drawing), then OnPolyline without InOff (diameter 4)
+            _ = Printed.Value;   // the try first: it starts with no surface chosen yet, and the rule keeps the one chosen
+            var rule = new PipeNetworkRule.StructureInsertionRotation();
+            OpenInMeters();
+            Autodesk.AutoCAD.DatabaseServices.Database db = Session.Document.Database;
+            Session.Click(() =>
+            {
+                foreach (long handle in new long[] { 0x64, 0x62 })
+                    rule.ApplyRule(new Autodesk.Civil.Runtime.PipeNetworkState
+                    {
+                        CurrentStructureId = db.GetObjectId(false, new Autodesk.AutoCAD.DatabaseServices.Handle(handle), 0)
+                    });
+            }, "10,30.1,100.2", "10,20", "40,30.2,100.8", "40,40");
+            Assert.Contains(" location=40,32,", Session.Run("LIST", "62", ""));
         }
     }
 }
