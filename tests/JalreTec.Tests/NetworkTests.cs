@@ -76,6 +76,7 @@ namespace JalreTec.Tests
         /// the answers picking the curve and side of each, and gives what LIST then prints for the last.</summary>
         private static string Rotated(string[] structures, params string[] answers)
         {
+            _ = Printed.Value;   // the try first: it starts with no surface chosen yet, and the rule keeps the one chosen
             var session = new Host.Session();
             session.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "network.xml"));
             var rule = new StructureInsertionRotation();
