@@ -513,7 +513,8 @@ Public Class TelneTro
 
 
             ' Outside layout each lower layer is tested on its own depth, while Depth still
-            ' accumulates every positive depth above it.
+            ' accumulates every positive depth above it. A skipped layer passes its top points on,
+            ' so the next layer hangs from the bottom of the deepest layer drawn above it.
             If Pave2Depth > 0 Then
                 Depth = Depth + Pave2Depth
 
@@ -528,6 +529,10 @@ Public Class TelneTro
                 Link12(4) = Links.Add(Point(7), Point(6), FDOTSAUtilities.FormatCodes(LinkCodePave2, ","))
                 Link12(5) = Links.Add(Point(6), Point(5), LinkCodeEmpty)
                 Pave2 = Shapes.Add(Link12, FDOTSAUtilities.FormatCodes(Me.ShapeCodePave2, ","))
+            Else
+                Point(6) = Point(5)
+                Point(7) = Point(4)
+                Point(8) = Point(3)
             End If
 
             If Pave3Depth > 0 Then
@@ -544,6 +549,10 @@ Public Class TelneTro
                 Link21(4) = Links.Add(Point(10), Point(9), FDOTSAUtilities.FormatCodes(LinkCodePave3, ","))
                 Link21(5) = Links.Add(Point(9), Point(6), LinkCodeEmpty)
                 Pave3 = Shapes.Add(Link21, FDOTSAUtilities.FormatCodes(Me.ShapeCodePave3, ","))
+            Else
+                Point(9) = Point(6)
+                Point(10) = Point(7)
+                Point(11) = Point(8)
             End If
 
             If Pave4Depth > 0 Then

@@ -17,6 +17,15 @@ Public Class TelneTroTests
     End Sub
 
     <Fact>
+    Public Sub ASkippedLayerLetsTheNextHangFromTheLayerAbove()
+        ' Pave2Depth 0: the third layer hangs from the first layer's bottom (99.67) down 0.33, the fourth 1 under it.
+        Dim listed As String = Section("Separator", "0", "NoSecond")
+        Assert.Contains("point n=6 offset=0 elevation=99.34 codes=", listed)
+        Assert.Contains("point n=9 offset=0 elevation=98.34 codes=", listed)
+        Assert.Contains("shape n=2 links=12 13 14 15 16 17 codes=SubBase", listed)
+    End Sub
+
+    <Fact>
     Public Sub LeftSideMirrorsTheRight()
         ' Side 1, marked point 9 left, 0.04 up: the slopes meet 25 * 0.04 + 4.5 = 5.5 left, 0.11 up; the edge at -9.
         Dim listed As String = Section("Separator", "0", "Left")
