@@ -574,17 +574,17 @@ Public Class TelneTro
             ' The datum code goes on the two bottom links of the deepest layer with a positive
             ' depth. If no lower layer is drawn, it goes on the first layer's bottom.
             If Pave4Depth > 0 Then
-                Link22(3).Codes.Add(LinkCodeDatum)
-                Link22(4).Codes.Add(LinkCodeDatum)
+                Link22(3).Codes.Add(FDOTSAUtilities.FormatCodes(LinkCodeDatum, ","))
+                Link22(4).Codes.Add(FDOTSAUtilities.FormatCodes(LinkCodeDatum, ","))
             ElseIf Pave3Depth > 0 Then
-                Link21(3).Codes.Add(LinkCodeDatum)
-                Link21(4).Codes.Add(LinkCodeDatum)
+                Link21(3).Codes.Add(FDOTSAUtilities.FormatCodes(LinkCodeDatum, ","))
+                Link21(4).Codes.Add(FDOTSAUtilities.FormatCodes(LinkCodeDatum, ","))
             ElseIf Pave2Depth > 0 Then
-                Link12(3).Codes.Add(LinkCodeDatum)
-                Link12(4).Codes.Add(LinkCodeDatum)
+                Link12(3).Codes.Add(FDOTSAUtilities.FormatCodes(LinkCodeDatum, ","))
+                Link12(4).Codes.Add(FDOTSAUtilities.FormatCodes(LinkCodeDatum, ","))
             Else
-                Link11(3).Codes.Add(LinkCodeDatum)
-                Link11(4).Codes.Add(LinkCodeDatum)
+                Link11(3).Codes.Add(FDOTSAUtilities.FormatCodes(LinkCodeDatum, ","))
+                Link11(4).Codes.Add(FDOTSAUtilities.FormatCodes(LinkCodeDatum, ","))
             End If
 
         End If

@@ -12,7 +12,7 @@ Public Class TelneTroTests
         Assert.Contains("point n=4 offset=5 elevation=99.77 codes=", listed)
         Assert.Single(Text.RegularExpressions.Regex.Matches(listed, "codes=Crown"))
         Assert.Contains("point n=2 offset=8 elevation=100.04 codes=", listed)
-        Assert.Contains("codes=SubBase,Datum", listed)
+        Assert.Contains("codes=SubBase,Datum" & vbLf, listed)
         Assert.Contains("shape n=3 links=18 19 20 21 22 23 codes=SubBase", listed)
     End Sub
 
