@@ -265,9 +265,9 @@ Public Class ZalbeTra
             BarrierPts(5) = curPoints.Add(BarrierPts(4).Offset, BarrierPts(0).Elevation + WHeight, FDOTSAUtilities.FormatCodes(PointCode, ","))
             BarrierPts(6) = curPoints.Add(BarrierPts(5).Offset - 10.0 / 12.0 * dirMult, BarrierPts(5).Elevation, FDOTSAUtilities.FormatCodes(PointCode, ","))
             BarrierPts(7) = curPoints.Add(BarrierPts(6).Offset, BarrierPts(6).Elevation - 1, FDOTSAUtilities.FormatCodes(PointCode, ","))
-            BarrierPts(8) = curPoints.Add(BarrierPts(7).Offset + 1.5 / 12.0 * dirMult, BarrierPts(7).Elevation - 1.25 / 12.0, FDOTSAUtilities.FormatCodes(PointCode, ","))
+            BarrierPts(8) = curPoints.Add(BarrierPts(7).Offset + 1.5 / 12.0 * dirMult, BarrierPts(7).Elevation - 1.5 / 12.0, FDOTSAUtilities.FormatCodes(PointCode, ","))
             BarrierPts(9) = curPoints.Add(BarrierPts(8).Offset, BarrierPts(4).Elevation, FDOTSAUtilities.FormatCodes(PointCode, ","))
-            BarrierPts(10) = curPoints.Add(BarrierPts(9).Offset - 1.5 / 12.0 * dirMult, BarrierPts(9).Elevation, FDOTSAUtilities.FormatCodes(PointCode, ","))
+            BarrierPts(10) = curPoints.Add(BarrierPts(9).Offset - 2.25 / 12.0 * dirMult, BarrierPts(9).Elevation, FDOTSAUtilities.FormatCodes(PointCode, ","))
             BarrierPts(11) = curPoints.Add(BarrierPts(10).Offset, BarrierPts(10).Elevation - 1, FDOTSAUtilities.FormatCodes(PointCode, ","))
             ' Point 12 reuses point 0's offset, so the closing link back to point 0 is
             ' vertical.

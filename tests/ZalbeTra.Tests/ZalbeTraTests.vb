@@ -38,6 +38,16 @@ Public Class ZalbeTraTests
     End Sub
 
     <Fact>
+    Public Sub FarCornerOutlineMirrorsTheOther()
+        ' As in Stem, mirrored about the base: the upper chamfer 1.5 by 1.5 in (107 - 0.125), the ledge 2.25 in, so the
+        ' lower chamfer comes back 1.25 in (0.104167) by 1.25 in to the corner.
+        Dim listed As String = Section("Barriers", "0", "BackLeft")
+        Assert.Contains("point n=8 offset=-0.083333 elevation=106.875 codes=Barrier", listed)
+        Assert.Contains("point n=10 offset=0.104167 elevation=102.666667 codes=Barrier", listed)
+        Assert.Contains("point n=12 offset=0 elevation=101.5625 codes=Barrier", listed)
+    End Sub
+
+    <Fact>
     Public Sub TallWallGetsTheDeeperBlockAtTheInsertionOffset()
         ' 14 ft wall: an 8.5 ft block (else 6.5) under the barrier, moved 2 right.
         Dim listed As String = Section("Barriers", "0", "Tall")
