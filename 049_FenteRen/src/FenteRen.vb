@@ -1139,8 +1139,9 @@ Public Class FenteRen
                     Dim B1 As Point
                     Dim A1ReverseCollectionTin As New PointInMem
                     Dim slantTinLnk() As Link
-                    ' Each pass handles one pair of crossings, j and j + 1.
-                    For j As Integer = 0 To (millCoord.Count() / 2 - 1) Step 2
+                    ' Each pass handles one pair of crossings, j and j + 1: the mill piece before
+                    ' crossing j, then the overbuild between j and j + 1.
+                    For j As Integer = 0 To (millCoord.Count() - 1) Step 2
                         A1ReverseCollectionTin.Elevation = millCoord(0).Y
                         A1ReverseCollectionTin.Station = corrState.CurrentStation
                         A1ReverseCollectionTin.Offset = millCoord(0).X
@@ -1188,9 +1189,9 @@ Public Class FenteRen
                             End If
 
                         Else
-                            'Determine sampled section between this intersection and the next intersection
-                            A1 = corridorPoints.Add(millCoord(j).X, millCoord(j).Y, String.Empty)
-                            B1 = corridorPoints.Add(millCoord(j + 1).X, millCoord(j + 1).Y, String.Empty)
+                            'Determine sampled section between the previous intersection and this intersection
+                            A1 = corridorPoints.Add(millCoord(j - 1).X, millCoord(j - 1).Y, String.Empty)
+                            B1 = corridorPoints.Add(millCoord(j).X, millCoord(j).Y, String.Empty)
                             Dim A1Left As Point = A1
                             Dim B1Left As Point = B1
                             fillLinkCodes = corrState.SampleSection(oTargetSurfaceID, oAlignmentID, A1, B1)

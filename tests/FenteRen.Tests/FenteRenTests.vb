@@ -30,6 +30,19 @@ Public Class FenteRenTests
     End Sub
 
     <Fact>
+    Public Sub MillBottomCrossingTheGroundFourTimesAlternatesMillAndOverbuild()
+        ' WAVY dips to 99.5 at 3 and 9: the bottom 0.33 under the level top crosses it at 1.98, 4.02, 7.98 and 10.02;
+        ' mill to 1.98, overbuild to 4.02, mill to 7.98 (closed along the bottom), overbuild to 10.02, mill to the edge.
+        Dim listed As String = Section("Wavy", "0", "Right")
+        Assert.Contains("point n=18 offset=4.02 elevation=99.67 codes=", listed)
+        Assert.Contains("point n=19 offset=7.98 elevation=99.67 codes=", listed)
+        Assert.Contains("link n=16 points=19 18 codes=Mill", listed)
+        Assert.Contains("shape n=2 links=16 17 18 19 codes=Mill", listed)
+        Assert.Contains("point n=25 offset=10.02 elevation=99.67 codes=", listed)
+        Assert.Contains("shape n=3 links=20 21 22 23 codes=Overbuild", listed)
+    End Sub
+
+    <Fact>
     Public Sub MillDepthOverTheMaximumDrawsOnlyTheErrorLink()
         Assert.Contains("link n=0 points=0 1 codes=Mill and Overlay Error", Section("TooDeep", "0", "Right"))
         Assert.Contains("Mill Depth > Maximum Mill Depth (FenteRen)", Errors("TooDeep"))
