@@ -1090,13 +1090,13 @@ Public Class FenteRen
                 'Collection of the vertices of the polyline along the surface profile
                 Dim pmillCoord As New Point3dCollection
 
-                ' Profile elevations are taken relative to the surface at the origin and Z is 0,
-                ' so the intersection below works in the XY plane.
-                pmillCoord.Add(New Point3d(vSurfaceLinks(0).StartPointOffset, vSurfaceLinks(0).StartPointElevation - surfaceElevationAtOrigin, 0.0))
+                ' Profile elevations are taken relative to the insertion point, as the mill points
+                ' are, and Z is 0, so the intersection below works in the XY plane.
+                pmillCoord.Add(New Point3d(vSurfaceLinks(0).StartPointOffset, vSurfaceLinks(0).StartPointElevation - oOrigin.Elevation, 0.0))
 
                 ' Get all the rest of the vertices by looping through the vSurfaceLinks
                 For i As Integer = 0 To (vSurfaceLinks.Count() - 1)
-                    pmillCoord.Add(New Point3d(vSurfaceLinks(i).EndPointOffset, vSurfaceLinks(i).EndPointElevation - surfaceElevationAtOrigin, 0.0))
+                    pmillCoord.Add(New Point3d(vSurfaceLinks(i).EndPointOffset, vSurfaceLinks(i).EndPointElevation - oOrigin.Elevation, 0.0))
                 Next
 
                 'Create the 3D polyline vertices

@@ -31,8 +31,9 @@ Public Class FenteRenTests
 
     <Fact>
     Public Sub MillBottomCrossingTheGroundFourTimesAlternatesMillAndOverbuild()
-        ' WAVY dips to 99.5 at 3 and 9: the bottom 0.33 under the level top crosses it at 1.98, 4.02, 7.98 and 10.02;
-        ' mill to 1.98, overbuild to 4.02, mill to 7.98 (closed along the bottom), overbuild to 10.02, mill to the edge.
+        ' WAVY dips to 99.5 at 3 and 9: the bottom 0.33 under the level top crosses it at 1.98, 4.02, 7.98 and 10.02, also
+        ' with the insertion 0.2 under the surface (LOW); mill to 1.98, overbuild to 4.02, mill to 7.98 (closed along the
+        ' bottom), overbuild to 10.02, mill to the edge.
         Dim listed As String = Section("Wavy", "0", "Right")
         Assert.Contains("point n=18 offset=4.02 elevation=99.67 codes=", listed)
         Assert.Contains("point n=19 offset=7.98 elevation=99.67 codes=", listed)
