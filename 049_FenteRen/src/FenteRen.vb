@@ -1090,13 +1090,13 @@ Public Class FenteRen
                 'Collection of the vertices of the polyline along the surface profile
                 Dim pmillCoord As New Point3dCollection
 
-                ' Profile elevations are taken relative to the insertion point, as the mill points
+                ' Profile offsets and elevations are taken relative to the insertion point, as the mill points
                 ' are, and Z is 0, so the intersection below works in the XY plane.
-                pmillCoord.Add(New Point3d(vSurfaceLinks(0).StartPointOffset, vSurfaceLinks(0).StartPointElevation - oOrigin.Elevation, 0.0))
+                pmillCoord.Add(New Point3d(vSurfaceLinks(0).StartPointOffset - oOrigin.Offset, vSurfaceLinks(0).StartPointElevation - oOrigin.Elevation, 0.0))
 
                 ' Get all the rest of the vertices by looping through the vSurfaceLinks
                 For i As Integer = 0 To (vSurfaceLinks.Count() - 1)
-                    pmillCoord.Add(New Point3d(vSurfaceLinks(i).EndPointOffset, vSurfaceLinks(i).EndPointElevation - oOrigin.Elevation, 0.0))
+                    pmillCoord.Add(New Point3d(vSurfaceLinks(i).EndPointOffset - oOrigin.Offset, vSurfaceLinks(i).EndPointElevation - oOrigin.Elevation, 0.0))
                 Next
 
                 'Create the 3D polyline vertices
@@ -1144,7 +1144,7 @@ Public Class FenteRen
                     For j As Integer = 0 To (millCoord.Count() - 1) Step 2
                         A1ReverseCollectionTin.Elevation = millCoord(0).Y
                         A1ReverseCollectionTin.Station = corrState.CurrentStation
-                        A1ReverseCollectionTin.Offset = millCoord(0).X
+                        A1ReverseCollectionTin.Offset = millCoord(0).X + oOrigin.Offset
 
                         If j = 0 Then
 
@@ -1169,11 +1169,11 @@ Public Class FenteRen
                                 Dim vPt(0 To (fillLinkCodes.Count()) + 1) As Point
                                 For i As Integer = 0 To (fillLinkCodes.Count() - 1)
                                     If i > 0 Then
-                                        A1 = corridorPoints.Add(fillLinkCodes(i).StartPointOffset, _
+                                        A1 = corridorPoints.Add(fillLinkCodes(i).StartPointOffset - oOrigin.Offset, _
                                                                 fillLinkCodes(i).StartPointElevation - oOrigin.Elevation, _
                                                                 String.Empty)
                                     End If
-                                    B1 = corridorPoints.Add(fillLinkCodes(i).EndPointOffset, _
+                                    B1 = corridorPoints.Add(fillLinkCodes(i).EndPointOffset - oOrigin.Offset, _
                                                                 fillLinkCodes(i).EndPointElevation - oOrigin.Elevation, _
                                                                 String.Empty)
                                     ' Ground links fill from index 2, after the two mill links.
@@ -1211,7 +1211,7 @@ Public Class FenteRen
                                         ' points so the mill piece closes without a gap.
                                         A1 = A1Left
                                     Else
-                                        A1 = corridorPoints.Add(fillLinkCodes(i).StartPointOffset, _
+                                        A1 = corridorPoints.Add(fillLinkCodes(i).StartPointOffset - oOrigin.Offset, _
                                                              fillLinkCodes(i).StartPointElevation - oOrigin.Elevation, _
                                                              String.Empty)
                                     End If
@@ -1220,7 +1220,7 @@ Public Class FenteRen
                                     If i = fillLinkCodes.Count() - 1 Then
                                         B1 = B1Left
                                     Else
-                                        B1 = corridorPoints.Add(fillLinkCodes(i).EndPointOffset, _
+                                        B1 = corridorPoints.Add(fillLinkCodes(i).EndPointOffset - oOrigin.Offset, _
                                                                     fillLinkCodes(i).EndPointElevation - oOrigin.Elevation, _
                                                                     String.Empty)
                                     End If
@@ -1238,12 +1238,12 @@ Public Class FenteRen
                         localPointInMem = New PointInMem
                         localPointInMem.Elevation = millCoord(j).Y
                         localPointInMem.Station = corrState.CurrentStation
-                        localPointInMem.Offset = millCoord(j).X
+                        localPointInMem.Offset = millCoord(j).X + oOrigin.Offset
 
                         leftStationEndPoint = New PointInMem
                         leftStationEndPoint.Elevation = millCoord(j + 1).Y
                         leftStationEndPoint.Station = corrState.CurrentStation
-                        leftStationEndPoint.Offset = millCoord(j + 1).X
+                        leftStationEndPoint.Offset = millCoord(j + 1).X + oOrigin.Offset
 
                         'Sample the overbuild section for the region between the intersections
                         vSurfaceLinks = corrState.SampleSection(oTargetSurfaceID, oAlignmentID, localPointInMem, leftStationEndPoint)
@@ -1251,8 +1251,8 @@ Public Class FenteRen
                         'Create and add the overbuild link(s)
                         Dim newLinkCodes1(0 To vSurfaceLinks.Count()) As Link
 
-                        Dim newPt As Point = corridorPoints.Add(localPointInMem.Offset, localPointInMem.Elevation, String.Empty)
-                        Dim leftStationEndPt As Point = corridorPoints.Add(leftStationEndPoint.Offset, leftStationEndPoint.Elevation, String.Empty)
+                        Dim newPt As Point = corridorPoints.Add(localPointInMem.Offset - oOrigin.Offset, localPointInMem.Elevation, String.Empty)
+                        Dim leftStationEndPt As Point = corridorPoints.Add(leftStationEndPoint.Offset - oOrigin.Offset, leftStationEndPoint.Elevation, String.Empty)
 
                         ' Slot 0 takes the closing link, so the ground links below fill from index
                         ' 1.
@@ -1261,8 +1261,8 @@ Public Class FenteRen
                         If vSurfaceLinks.Count > 0 Then
                             Dim newPointCodes(0 To (vSurfaceLinks.Count()) + 1) As Point
                             For i As Integer = 0 To (vSurfaceLinks.Count() - 1)
-                                newPt = corridorPoints.Add(vSurfaceLinks(i).StartPointOffset, vSurfaceLinks(i).StartPointElevation - oOrigin.Elevation, String.Empty)
-                                leftStationEndPt = corridorPoints.Add(vSurfaceLinks(i).EndPointOffset, vSurfaceLinks(i).EndPointElevation - oOrigin.Elevation, String.Empty)
+                                newPt = corridorPoints.Add(vSurfaceLinks(i).StartPointOffset - oOrigin.Offset, vSurfaceLinks(i).StartPointElevation - oOrigin.Elevation, String.Empty)
+                                leftStationEndPt = corridorPoints.Add(vSurfaceLinks(i).EndPointOffset - oOrigin.Offset, vSurfaceLinks(i).EndPointElevation - oOrigin.Elevation, String.Empty)
                                 newLinkCodes1(i + 1) = corridorLinks.Add(newPt, leftStationEndPt, FDOTSAUtilities.FormatCodes(CodesSpecific.Codes.ExistingGround.Code, ","))
                             Next i
                         End If
@@ -1282,13 +1282,13 @@ Public Class FenteRen
                     localPointInMem = New PointInMem
                     localPointInMem.Elevation = millCoord(millCoord.Count - 1).Y
                     localPointInMem.Station = corrState.CurrentStation
-                    localPointInMem.Offset = millCoord(millCoord.Count - 1).X
+                    localPointInMem.Offset = millCoord(millCoord.Count - 1).X + oOrigin.Offset
 
                     leftStationEndPoint = New PointInMem
                     leftStationEndPoint.Elevation = A1.Elevation
-                    leftStationEndPoint.Offset = A1.Offset
+                    leftStationEndPoint.Offset = A1.Offset + oOrigin.Offset
                     leftStationEndPoint.Station = corrState.CurrentStation
-                    Dim leftEndPoint As Point = corridorPoints.Add(localPointInMem.Offset, localPointInMem.Elevation, String.Empty)
+                    Dim leftEndPoint As Point = corridorPoints.Add(localPointInMem.Offset - oOrigin.Offset, localPointInMem.Elevation, String.Empty)
 
                     'Sample the surface between the last intersection and the outside edge
                     vSurfaceLinks = corrState.SampleSection(oTargetSurfaceID, oAlignmentID, localPointInMem, leftStationEndPoint)
@@ -1301,8 +1301,8 @@ Public Class FenteRen
                     If vSurfaceLinks.Count > 0 Then
                         Dim newPointCodes(0 To (vSurfaceLinks.Count()) + 1) As Point
                         For i As Integer = 0 To (vSurfaceLinks.Count() - 1)
-                            A1 = corridorPoints.Add(vSurfaceLinks(i).StartPointOffset, vSurfaceLinks(i).StartPointElevation - oOrigin.Elevation, String.Empty)
-                            B1 = corridorPoints.Add(vSurfaceLinks(i).EndPointOffset, vSurfaceLinks(i).EndPointElevation - oOrigin.Elevation, String.Empty)
+                            A1 = corridorPoints.Add(vSurfaceLinks(i).StartPointOffset - oOrigin.Offset, vSurfaceLinks(i).StartPointElevation - oOrigin.Elevation, String.Empty)
+                            B1 = corridorPoints.Add(vSurfaceLinks(i).EndPointOffset - oOrigin.Offset, vSurfaceLinks(i).EndPointElevation - oOrigin.Elevation, String.Empty)
                             newLinkCodes2(i + 2) = corridorLinks.Add(A1, B1, FDOTSAUtilities.FormatCodes(CodesSpecific.Codes.ExistingGround.Code, ","))
                         Next i
                         Dim millout_shape As Shape = AddMillShape(newLinkCodes2, vMillLinkCode, vMillShapeCode, corridorLinks, corridorShapes)

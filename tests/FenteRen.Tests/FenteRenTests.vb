@@ -41,6 +41,16 @@ Public Class FenteRenTests
         Assert.Contains("shape n=2 links=16 17 18 19 codes=Mill", listed)
         Assert.Contains("point n=25 offset=10.02 elevation=99.67 codes=", listed)
         Assert.Contains("shape n=3 links=20 21 22 23 codes=Overbuild", listed)
+        ' Second, inserted on Right's outside edge (offset 12, elevation 100), over WAVY's dips at 15 and 21: the same
+        ' crossings and pieces 12 further out (13.98, 16.02, 19.98, 22.02).
+        listed = Section("Wavy", "0", "Second")
+        Assert.Contains("point n=8 offset=12.5 elevation=99.916667 codes=", listed)
+        Assert.Contains("point n=14 offset=15 elevation=99.5 codes=", listed)
+        Assert.Contains("point n=11 offset=16.02 elevation=99.67 codes=", listed)
+        Assert.Contains("point n=21 offset=18 elevation=100 codes=", listed)
+        Assert.Contains("point n=34 offset=22.02 elevation=99.67 codes=", listed)
+        Assert.Contains("point n=36 offset=24 elevation=100 codes=", listed)
+        Assert.Contains("shape n=4 links=27 28 29 codes=Mill", listed)
     End Sub
 
     <Fact>
