@@ -446,8 +446,7 @@ namespace BelviRen.Utilities.Geometry.Polygons
 				.SelectMany( kvp => kvp.Value.Select( v => new { l1 = kvp.Key, l2 = v } ) ) // convert from dictionary to line index pairs
 				.Select( lp => new { line1 = this.Lines[lp.l1], line2 = this.Lines[lp.l2], p1 = this.PointGrid[this.Lines[lp.l1].P1Id], p2 = this.PointGrid[this.Lines[lp.l1].P2Id], p3 = this.PointGrid[this.Lines[lp.l2].P1Id], p4 = this.PointGrid[this.Lines[lp.l2].P2Id] } )
 				.AsParallel( )
-				.SelectMany( lp => ComputeLinePairIntersection( lp.line1, lp.line2, lp.p1, lp.p2, lp.p3, lp.p4 ) )
-				.Where( intPt => intPt.IsNotNull() ).ToList();
+				.SelectMany( lp => ComputeLinePairIntersection( lp.line1, lp.line2, lp.p1, lp.p2, lp.p3, lp.p4 ) ).ToList();
 
 			bool parallelFlag = false;
 
