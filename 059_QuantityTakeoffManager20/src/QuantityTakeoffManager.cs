@@ -150,13 +150,15 @@ namespace QuantityTakeoffManager20
             {
                 // The exploded copies committed to an external reference's model space are erased when the takeoff
                 // ends, so the reference is left as it was and the next takeoff does not count them again.
-                foreach (Autodesk.AutoCAD.DatabaseServices.ObjectId copyId in XRefExplodedCopyIds)
+                using (Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.LockDocument())
                 {
-                    using (Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.LockDocument())
-                    using (Autodesk.AutoCAD.DatabaseServices.Transaction acXRefTrans = copyId.Database.TransactionManager.StartTransaction())
+                    foreach (Autodesk.AutoCAD.DatabaseServices.ObjectId copyId in XRefExplodedCopyIds)
                     {
-                        acXRefTrans.GetObject(copyId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite).Erase();
-                        acXRefTrans.Commit();
+                        using (Autodesk.AutoCAD.DatabaseServices.Transaction acXRefTrans = copyId.Database.TransactionManager.StartTransaction())
+                        {
+                            acXRefTrans.GetObject(copyId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite).Erase();
+                            acXRefTrans.Commit();
+                        }
                     }
                 }
                 XRefExplodedCopyIds.Clear();
