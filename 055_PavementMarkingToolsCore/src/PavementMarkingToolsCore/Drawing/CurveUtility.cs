@@ -132,7 +132,9 @@ public static class CurveUtility
 		ObjectId refID = GetObjectId(Active.Database, id);
 		using (Transaction myT = Active.Document.TransactionManager.StartTransaction())
 		{
-			Curve alignment = (Curve)myT.GetObject(refID, OpenMode.ForRead);
+			// Opened for read outside the transaction, which ends on return, so it stays readable;
+			// the caller closes it (Dispose).
+			Curve alignment = (Curve)refID.Open(OpenMode.ForRead);
 			return alignment;
 		}
 	}
