@@ -138,9 +138,9 @@ namespace PlaceBlockGroupCore.Drawing
             ObjectId curveId = GetObjectId(Active.Database, id);
             using (Transaction tr = Active.Document.TransactionManager.StartTransaction())
             {
-                // The object is returned after the transaction is disposed, so callers should only
-                // read values that are still valid once it is closed.
-                Curve curve = (Curve)tr.GetObject(curveId, OpenMode.ForRead);
+                // The object is opened for read outside the transaction, which ends on return, so
+                // it stays readable; the caller closes it (Dispose).
+                Curve curve = (Curve)curveId.Open(OpenMode.ForRead);
                 return curve;
             }
         }
