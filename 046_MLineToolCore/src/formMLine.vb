@@ -244,6 +244,14 @@ Public Class formMLine
             Me.Hide()
             ' The combo is bound to strings, so SelectedValue is the alignment name, or "None".
             assAlignment = comboBoxAssociateAlignment.SelectedValue
+            ' TextChanged clears a box's Tag when its typed station is not on the entity.
+            If AppVars.CurveEntity IsNot Nothing AndAlso (Me.TextBoxBeginPoint.Tag Is Nothing OrElse Me.TextBoxEndPoint.Tag Is Nothing) Then
+                System.Windows.MessageBox.Show("Error drawing multi-line: the begin or end station is not on the selected entity.",
+                    "Error Drawing Pattern",
+                    System.Windows.MessageBoxButton.OK,
+                    System.Windows.MessageBoxImage.Error)
+                Return
+            End If
             MLine.ActualStartingPoint = Me.TextBoxBeginPoint.Tag
             MLine.ActualEndingPoint = Me.TextBoxEndPoint.Tag
             Dim offset As Double = 0.0
@@ -610,7 +618,8 @@ Public Class formMLine
     ''' Station text is turned back into a point here. For example, with StartingStation 1000,
     ''' "12+34.5" becomes 1234.5, which is 234.5 along the alignment. Text without "+", such as
     ''' coordinates or an empty box, leaves Tag unchanged. Any failure, including a null
-    ''' selAlignment or unparsable text, is swallowed and the previous Tag is kept.
+    ''' selAlignment, unparsable text or a station off the alignment, clears Tag, so Draw refuses
+    ''' the box rather than use its previous point.
     ''' </summary>
     Private Sub TextBoxBeginPoint_TextChanged(sender As Object, e As EventArgs) Handles TextBoxEndPoint.TextChanged, TextBoxBeginPoint.TextChanged
         Try
@@ -632,6 +641,7 @@ Public Class formMLine
                 End If
             End If
         Catch
+            CType(sender, TextBox).Tag = Nothing
         End Try
 
 

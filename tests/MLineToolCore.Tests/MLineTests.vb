@@ -98,6 +98,18 @@ Public Class MLineTests
     End Sub
 
     <Fact>
+    Public Sub AStationTypedOffTheAlignmentIsRefusedByAMessageAndNothingIsDrawn()
+        WithDialogs(Sub() form.buttonAdd.PerformClick(), SubLine("EOP R", "EOP", "12'"))
+        CommandLine.TypeAhead("A1")
+        form.buttonSelectEntity.PerformClick()
+        form.TextBoxEndPoint.Text = "12+00"
+        form.buttonDraw.PerformClick()
+
+        Assert.Contains("[Error Drawing Pattern] Error drawing multi-line: the begin or end station is not on the selected entity.", screen.ToString())
+        Assert.DoesNotContain("layer=EOP", session.Run("LIST", "ALL", ""))
+    End Sub
+
+    <Fact>
     Public Sub PickedPointsBoundTheLinesAndTheBufferMovesEachSideOutward()
         AddSubLines()
         CommandLine.TypeAhead("B1")
