@@ -180,12 +180,15 @@ namespace EntityManager20.User_Controls
             foreach (Alignment alignment in alignments)
             {
                 toolStripComboBoxAlignments.Items.Add(alignment.Name);
+                alignment.Dispose();
             }
             toolStripComboBoxAlignments.SelectedItem = "None";
         }
 
         /// <summary>
-        /// Returns the alignments sorted by name, so the combo box order matches this list.
+        /// Returns the alignments sorted by name, so the combo box order matches this list. They
+        /// are opened for read outside the transaction, which ends on return, so they stay
+        /// readable; the caller closes them (Dispose).
         /// </summary>
         internal static List<Alignment> GetAlignments()
         {
@@ -197,7 +200,7 @@ namespace EntityManager20.User_Controls
             {
                 foreach (ObjectId alignmentId in alignmentsIds)
                 {
-                    alignment = (Alignment)transaction.GetObject(alignmentId, OpenMode.ForRead);
+                    alignment = (Alignment)alignmentId.Open(OpenMode.ForRead);
                     alignments.Add(alignment);
                 }
                 transaction.Commit();
