@@ -32,7 +32,8 @@ namespace FenvaVia
     #region Geotech Powerline Tools
     /// <summary>
     /// Static helpers for the geotech commands. Each method works on the active document and opens
-    /// its own transactions, so callers do not need to hold one open.
+    /// its own transactions, so callers do not need to hold one open, except to use the alignment
+    /// GetAlignmentByName returns.
     /// </summary>
     class GeoTechTools
     {
@@ -212,6 +213,9 @@ namespace FenvaVia
                         break;
                     }
                 }
+                // Committed, so the alignment passes to the caller's transaction and stays open
+                // until that one ends (with none, it is closed on return).
+                acTrans.Commit();
             }
             return alignment;
         }
@@ -1348,11 +1352,11 @@ namespace FenvaVia
         /// </summary>
         internal static void SetSampleLineData(BoreHolesXmlData boreHoleXMLData, string alignment, double left, double right, string surfaceName)
         {
-            Autodesk.Civil.DatabaseServices.Alignment AlignObj = GetAlignmentByName(alignment);
             Document doc = Application.DocumentManager.MdiActiveDocument;
             Database database = doc.Database;
             using (Autodesk.AutoCAD.DatabaseServices.Transaction transaction = database.TransactionManager.StartTransaction())
             {
+                Autodesk.Civil.DatabaseServices.Alignment AlignObj = GetAlignmentByName(alignment);
                 try
                 {
                     // The group number is the highest trailing "-n" among existing groups plus
