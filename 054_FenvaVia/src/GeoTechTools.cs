@@ -32,8 +32,8 @@ namespace FenvaVia
     #region Geotech Powerline Tools
     /// <summary>
     /// Static helpers for the geotech commands. Each method works on the active document and opens
-    /// its own transactions, so callers do not need to hold one open, except to use the alignment
-    /// GetAlignmentByName returns.
+    /// its own transactions, so callers do not need to hold one open, except to use the objects
+    /// GetAlignmentByName and GetSurfaces return.
     /// </summary>
     class GeoTechTools
     {
@@ -315,11 +315,11 @@ namespace FenvaVia
                     surface = (Autodesk.Civil.DatabaseServices.Surface)transaction.GetObject(surfId, OpenMode.ForRead);
                     surfaces.Add(surface);
                 }
+                // Sorted by name for display, while the surfaces are open. Committed, so they pass
+                // to the caller's transaction (with none, they are closed on return).
+                surfaces = surfaces.OrderBy(x => x.Name).ToList();
                 transaction.Commit();
             }
-            // Sorted by name for display. The surfaces are returned after their transaction has
-            // closed.
-            surfaces = surfaces.OrderBy(x => x.Name).ToList();
             return surfaces;
         }
 
