@@ -76,7 +76,6 @@ namespace JalreTec.Tests
         /// the answers picking the curve and side of each, and gives what LIST then prints for the last.</summary>
         private static string Rotated(string[] structures, params string[] answers)
         {
-            _ = Printed.Value;   // the try first: it starts with no surface chosen yet, and the rule keeps the one chosen
             var session = new Host.Session();
             session.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "network.xml"));
             var rule = new StructureInsertionRotation();
@@ -104,6 +103,22 @@ namespace JalreTec.Tests
         {
             // Far's InOff in meters sets a conversion to feet; Inlet has no InOff and moves half its width of 4
             Assert.Contains(" location=50,2,100 rotation=0 ", Rotated(new[] { "95", "91" }, "2A", "70,-10", "2A", "50,10"));
+        }
+
+        [Fact]
+        public void StructureInsertionRotation_InAnotherDrawingTakesASurfaceOfThatDrawing()
+        {
+            // Far's reference surface EG (at 100) is used in one drawing; Inlet, in a copy whose EG lies at 90, has none
+            _ = Rotated(new[] { "95" }, "2A", "70,-10");
+            string copy = Path.Combine(Path.GetTempPath(), "network-" + Guid.NewGuid().ToString("N") + ".xml");
+            File.WriteAllText(copy, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "network.xml"))
+                .Replace(",100 ", ",90 ").Replace(",100\" triangles", ",90\" triangles"));
+            var session = new Host.Session();
+            session.Open(copy);
+            Autodesk.AutoCAD.DatabaseServices.ObjectId inlet = session.Document.Database.GetObjectId(false, new Autodesk.AutoCAD.DatabaseServices.Handle(0x91), 0);
+            session.Click(() => new StructureInsertionRotation().ApplyRule(new Autodesk.Civil.Runtime.PipeNetworkState { CurrentStructureId = inlet }),
+                          "2A", "50,10", "0");
+            Assert.Contains(" location=50,2,90 rotation=0 ", session.Run("LIST", "91", ""));
         }
 
         [Fact]

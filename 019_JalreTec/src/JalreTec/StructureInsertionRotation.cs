@@ -253,8 +253,9 @@ namespace JalreTec
         }
 
         /// <summary>
-        /// The static _surface is shared across calls; it is reset when its wrapper throws, and a
-        /// reference surface on the structure always takes priority over the cached one.
+        /// The static _surface is shared across calls and opened again in each transaction; it is
+        /// reset when its wrapper throws or it lies in another drawing, and a reference surface on
+        /// the structure always takes priority over the cached one.
         /// </summary>
         private static bool ChooseSurface(Transaction transaction, Structure structure, Editor editor, CivilDocument civilDocument)
         {
@@ -264,6 +265,8 @@ namespace JalreTec
                 {
                     // Touching a property here is only a probe for a disposed or erased object.
                     var temporary = _surface.IsModified;
+                    // opened by an earlier transaction, perhaps in another drawing: open it in this one, or choose again
+                    _surface = _surface.Database == structure.Database ? transaction.GetObject(_surface.ObjectId, OpenMode.ForRead) as Autodesk.Civil.DatabaseServices.Surface : null;
                 }
                 catch (Exception)
                 {
