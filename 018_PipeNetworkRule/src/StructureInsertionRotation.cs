@@ -642,11 +642,13 @@ namespace PipeNetworkRule
                                       CivilDocument civilDocument)
     {
       // Touching a property of a surface that is erased or disposed throws. The cached surface is
-      // then dropped so that a new one is chosen.
+      // then dropped so that a new one is chosen, as it is when it lies in another drawing.
       try
       {
         // test for object validation
         _ = _surface?.IsModified;
+        // opened by an earlier transaction: open it in this one
+        _surface = _surface?.Database == structure.Database ? ts.GetObject(_surface.ObjectId, OpenMode.ForRead) as Surface : null;
       }
       catch
       {

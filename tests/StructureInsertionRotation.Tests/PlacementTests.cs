@@ -77,7 +77,6 @@ namespace StructureInsertionRotation.Tests
         public void InOff_UnitsLeaveTheNextStructuresHalfDiameterUnscaled()
         {
             // one rule placing WithInOff (2 feet, in a metric drawing), then OnPolyline without InOff (diameter 4)
-            _ = Printed.Value;   // the try first: it starts with no surface chosen yet, and the rule keeps the one chosen
             var rule = new PipeNetworkRule.StructureInsertionRotation();
             OpenInMeters();
             Autodesk.AutoCAD.DatabaseServices.Database db = Session.Document.Database;
@@ -90,6 +89,20 @@ namespace StructureInsertionRotation.Tests
                     });
             }, "10,30.1,100.2", "10,20", "40,30.2,100.8", "40,40");
             Assert.Contains(" location=40,32,", Session.Run("LIST", "62", ""));
+        }
+
+        [Fact]
+        public void InAnotherDrawing_TakesASurfaceOfThatDrawing()
+        {
+            // the try chooses EG in base.xml; OnPolyline, in a copy whose EG rises to 116 in the east, has no reference surface
+            _ = Printed.Value;
+            string copy = Path.Combine(Path.GetTempPath(), "base-" + Guid.NewGuid().ToString("N") + ".xml");
+            File.WriteAllText(copy, File.ReadAllText(Path.Combine(Folder, "base.xml")).Replace(",106 ", ",116 "));
+            Session.Open(copy);
+            Autodesk.AutoCAD.DatabaseServices.ObjectId onPolyline = Session.Document.Database.GetObjectId(false, new Autodesk.AutoCAD.DatabaseServices.Handle(0x62), 0);
+            Session.Click(() => new PipeNetworkRule.StructureInsertionRotation().ApplyRule(new Autodesk.Civil.Runtime.PipeNetworkState { CurrentStructureId = onPolyline }),
+                          "40,30.2,100.8", "40,40", "0");
+            Assert.Contains(" location=40,32,104.29999999999998 ", Session.Run("LIST", "62", ""));
         }
     }
 }
