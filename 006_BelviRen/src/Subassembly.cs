@@ -2209,9 +2209,9 @@ namespace BelviRen
                 CompletedPointIds = new List<int>();
             }
 
-            // The completed list is shared across the recursion, which stops cycles and repeated
-            // visits. A point already marked complete yields no paths, so callers must trace
-            // before the point is listed as complete.
+            // The completed list is shared across the recursion, which stops repeated visits (each
+            // step goes on to later components only, so the trace ends). A point already marked
+            // complete yields no paths, so callers must trace before the point is listed as complete.
             if (!CompletedPointIds.Contains(DependencyPointId))
             {
                 if (GeometryListField != null)
@@ -2230,10 +2230,10 @@ namespace BelviRen
                                                                 .Select(pid => int.Parse(pid))
                                                                 .Where(pid => !CompletedPointIds.Contains(pid)))
                                 {
-                                    CompletedPointIds.Add(ptid);
                                     // The points made by the dependent component are traced in
                                     // turn, so indirect dependents are included.
                                     List<int> extArr = TraceGeomIdsForward(CompletedPointIds, ptid, geom.GeometryId);
+                                    CompletedPointIds.Add(ptid);
                                     if (extArr != null && extArr.Count > 0)
                                     {
                                         arr.AddRange(extArr);

@@ -51,7 +51,8 @@ public class RunnerTests
         Assert.False(Point(sa, 6).Exists);
         Assert.Equal("9", sa.InternalParameters.GetParameter("Width").GetValue().ToString());
         // the components on each path of the conditional, as the nullify-path bookkeeping holds them
-        Assert.Equal(new[] { 4 }, sa.GetDependentPathGeometryIds(3));
+        // (6 through point 5, which 4 makes)
+        Assert.Equal(new[] { 4, 6 }, sa.GetDependentPathGeometryIds(3));
         Assert.Equal(new[] { 5 }, sa.GetDependentPathGeometryIds(4));
     }
 
