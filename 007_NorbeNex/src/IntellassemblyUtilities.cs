@@ -731,6 +731,9 @@ namespace NorbeNex
 
                             if (lclgeom != null)
                             {
+                                // A spline, alignment, feature line or survey figure is projected through a
+                                // polyline made for it: the record keeps the source object's handle.
+                                lclgeom.SrcObjectHandle = dbo.ObjectId.Handle.Value;
                                 Autodesk.Civil.DatabaseServices.Entity civdbo = dbo as Autodesk.Civil.DatabaseServices.Entity;
                                 if (civdbo != null)
                                 {

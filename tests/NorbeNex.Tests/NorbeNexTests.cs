@@ -1,4 +1,5 @@
 using System.IO;
+using System.Text.RegularExpressions;
 using Autodesk.AutoCAD.DatabaseServices;
 using Host;
 using Xunit;
@@ -52,6 +53,25 @@ namespace NorbeNex.Tests
             // the middle vertices, 20 right at stations 60 and 160
             Assert.Contains("<Station>60</Station>\n              <OffsetToBaseline>20</OffsetToBaseline>", run.Replace("\r", ""));
             Assert.Contains("<Station>160</Station>\n              <OffsetToBaseline>20</OffsetToBaseline>", run.Replace("\r", ""));
+        }
+
+        [Fact]
+        public void AnAlignmentOrSplineTargetIsRecordedUnderItsOwnHandle()
+        {
+            // both are projected through a polyline made for it: added twice, each is recorded once, and can be removed
+            string drawing = CopyOfDrawing();
+            File.WriteAllText(drawing, File.ReadAllText(drawing).Replace("</BlockTableRecord>",
+                "<Alignment handle=\"2D\" name=\"Edge\" start=\"20,10\" direction=\"0\" startStation=\"0\"><tangent length=\"50\" /></Alignment>" +
+                "<Spline handle=\"2E\" fitPoints=\"40,20,0 60,-20,0 80,20,0\" /></BlockTableRecord>"));
+            session.Open(drawing);
+            string run = session.Run("EditIntellassemblyTargets", "Add", "2D", "Edge", "CL", "EditIntellassemblyTargets", "Add", "2D", "Edge", "CL",
+                "EditIntellassemblyTargets", "Add", "2E", "Edge", "CL", "EditIntellassemblyTargets", "Add", "2E", "Edge", "CL", "DumpIassyXRecToEditor");
+            Assert.Single(Regex.Matches(run, "<SrcObjectHandle>45</SrcObjectHandle>"));
+            Assert.Single(Regex.Matches(run, "<SrcObjectHandle>46</SrcObjectHandle>"));
+            Assert.Equal(2, Regex.Matches(run, "<SrcObjectHandle>").Count);
+
+            string removed = session.Run("EditIntellassemblyTargets", "Remove", "2D", "EditIntellassemblyTargets", "Remove", "2E", "DumpIassyXRecToEditor");
+            Assert.DoesNotContain("<SrcObjectHandle>", removed);
         }
 
         [Fact]
