@@ -1289,14 +1289,16 @@ namespace NorbeNex
         {
             GeometryRecord retval = null;
 
-            // The alignment's polyline is projected the same way a drawn polyline is.
+            // The alignment's polyline is projected the same way a drawn polyline is. GetPolyline adds
+            // it to the drawing, so it is erased once projected.
             ObjectId oid = align.GetPolyline();
             Autodesk.AutoCAD.DatabaseServices.Polyline crv = null;
 
             try
             {
-                crv = (Autodesk.AutoCAD.DatabaseServices.Polyline)OpenTr.GetObject(oid, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead);
+                crv = (Autodesk.AutoCAD.DatabaseServices.Polyline)OpenTr.GetObject(oid, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite);
                 retval = ProjectPolylineToAlignment(crv, Code, FrequencyOverride, AngularFrequencyOverride, CriticalGeometryFilterDistance, OpenTr, BlAlign);
+                crv.Erase();
                 crv = null;
             }
             finally

@@ -72,6 +72,8 @@ namespace NorbeNex.Tests
 
             string removed = session.Run("EditIntellassemblyTargets", "Remove", "2D", "EditIntellassemblyTargets", "Remove", "2E", "DumpIassyXRecToEditor");
             Assert.DoesNotContain("<SrcObjectHandle>", removed);
+            // the alignment's polyline is not left in the drawing
+            Assert.DoesNotContain("Polyline", session.Run("LIST", "ALL", ""));
         }
 
         [Fact]
