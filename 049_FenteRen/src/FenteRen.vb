@@ -672,7 +672,7 @@ Public Class FenteRen
             'Get Pavement Cross Slope
             FDOTSAUtilities.CalcElevationOnSurface(millID, baseIDObjectId, corridorState.CurrentStation, corridorState.CurrentOffset, surfaceElevationAtOrigin)
             FDOTSAUtilities.CalcElevationOnSurface(millID, baseIDObjectId, corridorState.CurrentStation, corridorState.CurrentOffset + vPavementStructureWidth * flipSlope, surfaceElevationAtOutsideOffsetTarget)
-            vSurfaceSlope = (surfaceElevationAtOutsideOffsetTarget - surfaceElevationAtOrigin) / prevailingSlope
+            vSurfaceSlope = (surfaceElevationAtOutsideOffsetTarget - surfaceElevationAtOrigin) / vPavementStructureWidth
 
             Dim vMillArray(0 To 3) As Point
             Dim vNewLinkArray(0 To 2) As Link

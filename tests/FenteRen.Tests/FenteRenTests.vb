@@ -26,7 +26,7 @@ Public Class FenteRenTests
         Assert.Contains("point n=5 offset=12 elevation=99.97 codes=", listed)
         Assert.Contains("point n=6 offset=0 elevation=100.21 codes=", listed)
         Assert.Contains("shape n=1 links=8 9 10 11 codes=Overbuild", listed)
-        Assert.Contains("output name=DesiredSlope value=0.04999999", listed) ' the sampled slope, reported
+        Assert.Contains("output name=DesiredSlope value=0.04999999", listed) ' the rise over the width, sampled 1 inside each edge
     End Sub
 
     <Fact>
