@@ -647,8 +647,8 @@ Public Class FenteRen
 
             'Get the existing ground elevations
             FDOTSAUtilities.CalcElevationOnSurface(millID, baseIDObjectId, corridorState.CurrentStation, corridorState.CurrentOffset, surfaceElevationAtOrigin)
-            FDOTSAUtilities.CalcElevationOnSurface(millID, baseIDObjectId, corridorState.CurrentStation, vInsideSampleOffset * flipSlope, surfaceElevationAtInsideSample)
-            FDOTSAUtilities.CalcElevationOnSurface(millID, baseIDObjectId, corridorState.CurrentStation, vOutsideSampleOffset * flipSlope, surfaceElevationAtOutsideSample)
+            FDOTSAUtilities.CalcElevationOnSurface(millID, baseIDObjectId, corridorState.CurrentStation, corridorState.CurrentOffset + vInsideSampleOffset * flipSlope, surfaceElevationAtInsideSample)
+            FDOTSAUtilities.CalcElevationOnSurface(millID, baseIDObjectId, corridorState.CurrentStation, corridorState.CurrentOffset + vOutsideSampleOffset * flipSlope, surfaceElevationAtOutsideSample)
 
             'Calculate actual road Cross Slope between the sample offsets
             Dim vCrossSlope As Double = (surfaceElevationAtOutsideSample - surfaceElevationAtInsideSample) / prevailingSlope

@@ -14,6 +14,8 @@ Public Class FenteRenTests
         Assert.Contains("link n=9 points=5 7 codes=Overlay,Top,SlopeLabel", listed)
         Assert.Contains("shape n=0 links=4 5 6 7 codes=Mill", listed)
         Assert.Contains("shape n=1 links=8 9 10 11 codes=Overlay", listed)
+        ' Second, hung at 12 past a lane rising 0.05 on SHOULDER, samples its own width, falling 0.06: milled 0.33 under it.
+        Assert.Contains("point n=2 offset=24 elevation=99.55 codes=", Section("Shoulder", "0", "Second"))
     End Sub
 
     <Fact>
