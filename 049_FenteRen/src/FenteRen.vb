@@ -614,12 +614,12 @@ Public Class FenteRen
                     ' A found inside target replaces the InsideSampleOffset parameter for this
                     ' station only; if the target is missing or not found, the parameter value
                     ' stays.
-                    vInsideSampleOffset = (FoundOffset - corridorState.CurrentOffset * flipSlope)
+                    vInsideSampleOffset = (FoundOffset - corridorState.CurrentOffset) * flipSlope
                 End If
             End If
             If Not vOutsideOffsetTargets Is Nothing Then
                 If FDOTSAUtilities.CalcAlignmentOffsetToThisAlignment(baseIDObjectId, corridorState.CurrentStation, vOutsideOffsetTargets, FoundOffset, FoundStation, FoundElevation) Then
-                    vOutsideSampleOffset = (FoundOffset - corridorState.CurrentOffset * flipSlope)
+                    vOutsideSampleOffset = (FoundOffset - corridorState.CurrentOffset) * flipSlope
                 End If
             End If
             If Not vMillOffsetTargets Is Nothing Then

@@ -16,6 +16,8 @@ Public Class FenteRenTests
         Assert.Contains("shape n=1 links=8 9 10 11 codes=Overlay", listed)
         ' Second, hung at 12 past a lane rising 0.05 on SHOULDER, samples its own width, falling 0.06: milled 0.33 under it.
         Assert.Contains("point n=2 offset=24 elevation=99.55 codes=", Section("Shoulder", "0", "Second"))
+        ' Left on STEEP, its outside sample at a line 11 left, falling 0.05 outward (within tolerance): milled 0.33 under it.
+        Assert.Contains("point n=2 offset=-12 elevation=99.07 codes=", Section("Overbuild", "0", "Left"))
     End Sub
 
     <Fact>
