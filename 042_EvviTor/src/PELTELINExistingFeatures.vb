@@ -1786,7 +1786,7 @@ Public Class PELTELINExistingFeatures
                             DrawHorizontalLinks(corridorState, oAlignmentID, oTargetSurfaceID, oLeftOffsetElev, oRightOffsetElev, _
                                                                                        TrafficSeparatorCode, TrafficSeparatorCode, _
                                                                                        ExistingTrafficSeparatorLinkCode, trafficSeparatorDepth, "")
-                            i = i + 2
+                            i = i + 1
                         ElseIf insidePavement = False And insidePavement2 = False Then
                             alignment.StationOffset(pts(i).X, pts(i).Y, 0.0, corridorState.CurrentStation, pieceLeftOffset)
                             oLeftOffsetElev.Station = corridorState.CurrentStation
@@ -1806,7 +1806,7 @@ Public Class PELTELINExistingFeatures
                             DrawHorizontalLinks(corridorState, oAlignmentID, oTargetSurfaceID, oLeftOffsetElev, oRightOffsetElev, _
                                                 TrafficSeparatorCode, TrafficSeparatorCode, _
                                                 ExistingTrafficSeparatorLinkCode, trafficSeparatorDepth, "")
-                            i = i + 2
+                            i = i + 1
                         End If
                     Else
                         ' A point inside a pavement pair gets no separator. Instead, a 5-unit
@@ -1921,7 +1921,7 @@ Public Class PELTELINExistingFeatures
                             DrawSurfaceFollowingLinks(corridorState, oAlignmentID, oTargetSurfaceID, oLeftOffsetElev, oRightOffsetElev, _
                                                                                        MiscPavementCode, MiscPavementCode, _
                                                                                        MiscPavementCode, miscPavementDepth)
-                            i = i + 2
+                            i = i + 1
                         ElseIf insidePavement = False And insidePavement2 = False Then
                             alignment.StationOffset(pts(i).X, pts(i).Y, 0.0, corridorState.CurrentStation, pieceLeftOffset)
                             oLeftOffsetElev.Station = corridorState.CurrentStation
@@ -1941,7 +1941,7 @@ Public Class PELTELINExistingFeatures
                             DrawSurfaceFollowingLinks(corridorState, oAlignmentID, oTargetSurfaceID, oLeftOffsetElev, oRightOffsetElev, _
                                                                                        MiscPavementCode, MiscPavementCode, _
                                                                                                       MiscPavementCode, miscPavementDepth)
-                            i = i + 2
+                            i = i + 1
                         End If
                     Else
                         ' A point inside a pavement pair is flagged with a 5-unit vertical

@@ -88,6 +88,14 @@ Public Class EvviTorTests
     End Sub
 
     <Fact>
+    Public Sub SeparatorPairBeyondThePavementIsDrawnAfterThePairBetweenThem()
+        ' Separators on the curb lines too: -4/4 fill the gap -12 to 12, then the next pair, 40/42, is drawn as it is.
+        Dim listed As String = Section("Separators", "0", "Features")
+        Assert.Contains("offset=-12 elevation=100.5 codes=Traffic Separator", listed)
+        Assert.Contains("offset=42 elevation=100.5 codes=Traffic Separator", listed)
+    End Sub
+
+    <Fact>
     Public Sub GuardrailIsDrawnAsRailAndPostWhereItsLineCrosses()
         ' GuardrailRt_ep at 28: the rail 0.75 wide and 2.25 high, the post 0.667 behind it (to the left).
         Dim listed As String = Section("Existing", "0", "Features")
