@@ -755,7 +755,8 @@ Public Class PELTELINLaneWithCG
         ' Used only as a direction length for the level try line, so any positive value works.
         RunR = FndCurbDef.Bottom + WidthTransition + 1
 
-        If DepPave1 < FrontCurbHeight Then
+        ' Pavement 1 is measured as in regions 4 and 6: from the curb front, a quarter inch down when the lane falls to it.
+        If DepPave1 - If(BitBahind, 0.0, QuarterInch) <= FrontCurbHeight Then
             If RiseR < FrontCurbHeight Then
                 'pavement layers end above the curb bottom
                 PtArrayBaseSlab(0) = points.Add(PtArrayPave2(3).Offset, PtArrayPave2(3).Elevation, CodePointEdgeOfBaseDefault)
@@ -796,13 +797,14 @@ Public Class PELTELINLaneWithCG
 
             ElseIf RiseR > FrontCurbHeight Then
                 'pavement layers cut into the base below the curb bottom
-                PtArrayBaseSlab(0) = points.Add(PtArrayPave2(4).Offset, PtArrayPave2(4).Elevation, CodePointEdgeOfBaseDefault)
-                PtArrayBaseSlab(1) = points.Add(PtArrayPave2(3).Offset, PtArrayPave2(3).Elevation, String.Empty)
+                ' ArrayLastIndex is still pavement 2's: 4, or 3 when pavement 1 ends at the curb bottom (four points).
+                PtArrayBaseSlab(0) = points.Add(PtArrayPave2(ArrayLastIndex).Offset, PtArrayPave2(ArrayLastIndex).Elevation, CodePointEdgeOfBaseDefault)
+                PtArrayBaseSlab(1) = points.Add(PtArrayPave2(ArrayLastIndex - 1).Offset, PtArrayPave2(ArrayLastIndex - 1).Elevation, String.Empty)
                 PtArrayBaseSlab(2) = points.Add(PtArrayCurb(5).Offset, PtArrayCurb(5).Elevation, String.Empty)
                 PtArrayBaseSlab(3) = points.Add(PtArrayCurb(4).Offset, PtArrayCurb(4).Elevation, String.Empty)
                 PtArrayBaseSlab(4) = points.Add(PtArrayCurb(4).Offset + WidthTransition * Mult, PtArrayCurb(4).Elevation, CodePointEdgeOfBaseDefault)
-                PtArrayBaseSlab(6) = points.Add(PtArrayPave2(3).Offset, PtArrayPave2(3).Elevation - DepBase, String.Empty)
-                PtArrayBaseSlab(7) = points.Add(PtArrayPave2(4).Offset, PtArrayPave2(4).Elevation - DepBase, String.Empty)
+                PtArrayBaseSlab(6) = points.Add(PtArrayPave2(ArrayLastIndex - 1).Offset, PtArrayPave2(ArrayLastIndex - 1).Elevation - DepBase, String.Empty)
+                PtArrayBaseSlab(7) = points.Add(PtArrayPave2(ArrayLastIndex).Offset, PtArrayPave2(ArrayLastIndex).Elevation - DepBase, String.Empty)
 
                 ptTryLine = New Point2d(PtArrayBaseSlab(6).Offset, PtArrayBaseSlab(6).Elevation)
                 ptTryLineEnd = New Point2d(PtArrayBaseSlab(6).Offset + RunR * Mult, PtArrayBaseSlab(6).Elevation)

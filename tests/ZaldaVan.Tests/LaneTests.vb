@@ -50,4 +50,13 @@ Public Class LaneTests
         Assert.Contains("Error ShapeError: Pavement depth must be greater then zero! (NoPavement)", Errors("Checks"))
     End Sub
 
+    <Fact>
+    Public Sub PavementAsDeepAsTheCurbFrontStillGetsItsBase()
+        ' Pavement 1 at the front curb height: 0.625 below an edge that falls to the curb (its front a quarter inch lower),
+        ' 0.5 below one that rises to it (the curb bottom). The base starts under pavement 2 (0.5 deep) at the origin.
+        Assert.Contains("offset=0 elevation=98.875 codes=ETWBase", Section("Checks", "0", "Deep"))
+        Assert.Contains("offset=0 elevation=99 codes=ETWBase", Section("Checks", "0", "DeepRising"))
+        Assert.DoesNotContain("(Deep", Errors("Checks"))
+    End Sub
+
 End Class
