@@ -1720,9 +1720,9 @@ Public Class PELTELINExistingFeatures
         Using acTr As Transaction = tm.StartTransaction()
             Dim alignment As Alignment = DirectCast(acTr.GetObject(oAlignmentId, OpenMode.ForRead, False, True), Alignment)
             ' With fewer than two pavement objects, separator points are taken as left and
-            ' right pairs (0,1), (2,3) and so on, and pts.Count must be even.
+            ' right pairs (0,1), (2,3) and so on; an odd last point is left out.
             If paveObjs Is Nothing Or paveObjs.Count < 2 Then
-                For i As Integer = 0 To pts.Count - 1 Step 2
+                For i As Integer = 0 To pts.Count - 2 Step 2
 
                     alignment.StationOffset(pts(i).X, pts(i).Y, 0.0, corridorState.CurrentStation, leftOffset)
                     oLeftOffsetElev.Station = corridorState.CurrentStation
@@ -1862,9 +1862,9 @@ Public Class PELTELINExistingFeatures
         Using acTr As Transaction = tm.StartTransaction()
             Dim alignment As Alignment = DirectCast(acTr.GetObject(oAlignmentId, OpenMode.ForRead, False, True), Alignment)
             ' With fewer than two pavement objects, misc pavement points are paired (0,1),
-            ' (2,3) and so on, and pts.Count must be even.
+            ' (2,3) and so on; an odd last point is left out.
             If paveObjs Is Nothing Or paveObjs.Count < 2 Then
-                For i As Integer = 0 To pts.Count - 1 Step 2
+                For i As Integer = 0 To pts.Count - 2 Step 2
 
                     alignment.StationOffset(pts(i).X, pts(i).Y, 0.0, corridorState.CurrentStation, leftOffset)
                     oLeftOffsetElev.Station = corridorState.CurrentStation

@@ -96,6 +96,14 @@ Public Class EvviTorTests
     End Sub
 
     <Fact>
+    Public Sub OddSeparatorCrossingWithoutPavementPairsIsLeftOutAndTheFeaturesAfterItAreDrawn()
+        ' One pavement edge (the limit line) and separators at -4, 4 and 40: -4 to 4 is drawn, 40 has no partner.
+        Dim listed As String = Section("Separators", "0", "Odd")
+        Assert.Contains("offset=4 elevation=100.5 codes=Traffic Separator", listed)
+        Assert.Contains("offset=27.625 elevation=100.5 codes=Guardrail", listed)
+    End Sub
+
+    <Fact>
     Public Sub GuardrailIsDrawnAsRailAndPostWhereItsLineCrosses()
         ' GuardrailRt_ep at 28: the rail 0.75 wide and 2.25 high, the post 0.667 behind it (to the left).
         Dim listed As String = Section("Existing", "0", "Features")
