@@ -338,8 +338,8 @@ Public Class PELTELINExistingFeatures
             End Try
             Dim srchPtArray As String() = New String() {}
             Dim pavementArray As String() = New String() {}
-            ' "none" in any case, or an empty string, leaves the layer list empty. The ROW
-            ' sections below skip any category whose list is empty.
+            ' "none" in any case, or an empty string, leaves the layer list empty. Every step
+            ' below skips a category whose list is empty, which Scan would take as any layer.
             If ExistPavementLayer.Length > 0 Then
                 If (ExistPavementLayer.ToLower <> "none") Then
                     pavementArray = ExistPavementLayer.Split(New [Char]() {","c})
@@ -1097,7 +1097,7 @@ Public Class PELTELINExistingFeatures
             ' This scan result is kept and passed to the separator, misc pavement and
             ' guardrail steps, which treat pavePts as edge pairs. Those steps run whatever
             ' count this scan gives.
-            Scan(oAlignment, corridorState.CurrentStation, _
+            If pavementArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                      LeftSearch, RightSearch, _
                      pavementArray, searchEnts, lnAr, _
                      pavePts3d, paveObjs, _
@@ -1131,7 +1131,7 @@ Public Class PELTELINExistingFeatures
             If TrafficSeparatorThickness > 0 Then
                 Dim trafficObjIDs As New ObjectIdCollection
                 Dim trafficPts3d As New Point3dCollection
-                Scan(oAlignment, corridorState.CurrentStation, _
+                If separatorArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                      LeftSearch, RightSearch, _
                      separatorArray, searchEnts, lnAr, trafficPts3d, _
                      trafficObjIDs, IncludeXRefEntities, "")
@@ -1151,7 +1151,7 @@ Public Class PELTELINExistingFeatures
             If MiscPavementThickness > 0 Then
                 Dim miscObjs As New ObjectIdCollection
                 Dim miscPts As New Point3dCollection
-                Scan(oAlignment, corridorState.CurrentStation, _
+                If miscArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                          LeftSearch, RightSearch, _
                          miscArray, searchEnts, lnAr, _
                          miscPts, miscObjs, _
@@ -1168,10 +1168,10 @@ Public Class PELTELINExistingFeatures
 #End Region
 
 #Region "Guardrail "
-            ' Guardrail has no thickness switch and is scanned at every station.
+            ' Guardrail has no thickness switch; only an empty layer list turns it off.
             Dim guardObjs As New ObjectIdCollection
             Dim guardPts As New Point3dCollection
-            Scan(oAlignment, corridorState.CurrentStation, _
+            If guardrails.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                  LeftSearch, RightSearch, _
                  guardrails, searchEnts, lnAr, _
                  guardPts, guardObjs, _
@@ -1220,13 +1220,13 @@ Public Class PELTELINExistingFeatures
                 Dim connectorObjs As New ObjectIdCollection
                 Dim connectorPts As New Point3dCollection
 
-                Scan(oAlignment, corridorState.CurrentStation, _
+                If cgArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                     LeftSearch, RightSearch, _
                     cgArray, searchEnts, lnAr, _
                     cgPts, cgObjs, _
                     IncludeXRefEntities, "")
                 'scans for objects on the connector layer(s) to be utilized in Draw Existing Curb and Gutter
-                Scan(oAlignment, corridorState.CurrentStation, _
+                If curbArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                     LeftSearch, RightSearch, _
                     curbArray, searchEnts, lnAr, _
                     connectorPts, connectorObjs, _
@@ -1255,17 +1255,17 @@ Public Class PELTELINExistingFeatures
                 Dim swFrontPts As New Point3dCollection
                 Dim swConnectorObjs As New ObjectIdCollection
                 Dim swConnectorPts As New Point3dCollection
-                Scan(oAlignment, corridorState.CurrentStation, _
+                If SidewalkBackArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                      LeftSearch, RightSearch, _
                      SidewalkBackArray, searchEnts, lnAr, _
                      swBackPts, swBackObjs, _
                      IncludeXRefEntities, "")
-                Scan(oAlignment, corridorState.CurrentStation, _
+                If SidewalkFrontArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                      LeftSearch, RightSearch, _
                      SidewalkFrontArray, searchEnts, lnAr, _
                      swFrontPts, swFrontObjs, _
                      IncludeXRefEntities, "")
-                Scan(oAlignment, corridorState.CurrentStation, _
+                If connectorArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                      LeftSearch, RightSearch, _
                      connectorArray, searchEnts, lnAr, _
                      swConnectorPts, swConnectorObjs, _
@@ -1297,7 +1297,7 @@ Public Class PELTELINExistingFeatures
                 Dim shoulderPts As New Point3dCollection
                 ' Shoulders are placed against pavement edges, so this scan reads the pavement
                 ' layers; the shoulder layers are scanned below.
-                Scan(oAlignment, corridorState.CurrentStation, _
+                If pavementArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                      LeftSearch, RightSearch, _
                      pavementArray, searchEnts, lnAr, _
                      shoulderPts, shoulderObjs, _
@@ -1308,7 +1308,7 @@ Public Class PELTELINExistingFeatures
                     Dim keepObjIDs As New ObjectIdCollection
                     Dim keepPts3d As New Point3dCollection
                     If Not shoulderObjs Is Nothing AndAlso shoulderObjs.Count > 0 Then
-                        Scan(oAlignment, corridorState.CurrentStation, _
+                        If ShoulderArray.Length > 0 Then Scan(oAlignment, corridorState.CurrentStation, _
                              LeftSearch, RightSearch, _
                              ShoulderArray, searchEnts, lnAr, _
                              keepPts3d, keepObjIDs, _

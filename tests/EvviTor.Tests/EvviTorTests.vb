@@ -104,6 +104,15 @@ Public Class EvviTorTests
     End Sub
 
     <Fact>
+    Public Sub LayerListOfNoneDrawsNothingOfThatKind()
+        ' Pavement and guardrail layers "none": neither is drawn (an empty list would scan every line); the fence still is.
+        Dim listed As String = Section("Separators", "0", "Off")
+        Assert.DoesNotContain("Existing Edge of Pavement", listed)
+        Assert.DoesNotContain("codes=Guardrail", listed)
+        Assert.Contains("offset=60 elevation=100.5 codes=Existing Fence", listed)
+    End Sub
+
+    <Fact>
     Public Sub GuardrailIsDrawnAsRailAndPostWhereItsLineCrosses()
         ' GuardrailRt_ep at 28: the rail 0.75 wide and 2.25 high, the post 0.667 behind it (to the left).
         Dim listed As String = Section("Existing", "0", "Features")
