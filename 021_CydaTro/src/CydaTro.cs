@@ -857,8 +857,8 @@ namespace CydaTro;
         }
 
         /// <summary>
-        /// For "left" returns the most negative offset found, for "right" the smallest non-negative
-        /// one, otherwise the point nearest the baseline. foundDistance is left at
+        /// For "left" returns the non-positive offset nearest the baseline, for "right" the smallest
+        /// non-negative one, otherwise the point nearest the baseline. foundDistance is left at
         /// 999999999999999.0 when nothing qualifies, and the return value then is false.
         /// </summary>
         public bool findClosestPoint(CorridorState corridorstate, ref ObjectId oAlignmentId, Point3dCollection pts,
@@ -879,11 +879,9 @@ namespace CydaTro;
                 {
                     station = corridorstate.CurrentStation;
                     align.StationOffset(pointIntersectInMem.X, pointIntersectInMem.Y, 0.0, ref station, ref offset);
-                    // The leftmost point rather than the nearest is taken on the left, because
-                    // smallest starts large and only decreases.
                     if (direction.ToLower() == "left")
                     {
-                        if (offset < smallest & offset <= 0.0)
+                        if (Math.Abs(offset) < Math.Abs(smallest) & offset <= 0.0)
                         {
                             smallest = offset;
                             found = true;

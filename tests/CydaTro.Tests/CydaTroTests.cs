@@ -83,6 +83,13 @@ namespace CydaTro.Tests
         }
 
         [Fact]
+        public void SearchLimitsNarrowEachSideToTheNearestLimitLine()
+        {
+            // Limit lines 30 and 40 left: the edge 36 left lies beyond the nearer and stays out.
+            Assert.Contains("point n=0 offset=-24 elevation=99.52 codes=", Section("Limits", "150"));
+        }
+
+        [Fact]
         public void LayoutModeDrawsTheTenFootPlaceholder()
         {
             string listed = Section("Preview", "0");
