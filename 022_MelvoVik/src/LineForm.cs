@@ -419,9 +419,8 @@ namespace MelvoVik
             {
                 foreach (DataGridViewRow row in DataGridTotals.Rows)
                 {
-                    // Every listed curve is set to ByLayer colour, not to the Color recorded when
-                    // it was picked.
-                    UpdateSelection((ObjectId)row.Cells["ObjectId"].Value, ReturnColorToByLayer((ObjectId)row.Cells["ObjectId"].Value), false);
+                    // Every listed curve gets back the Color recorded when it was picked.
+                    UpdateSelection((ObjectId)row.Cells["ObjectId"].Value, (Autodesk.AutoCAD.Colors.Color)row.Cells["Color"].Value, false);
                 }
             }
             Application.UpdateScreen();
@@ -465,8 +464,8 @@ namespace MelvoVik
 
         /// <summary>
         /// Selected rows turn their curves red and highlighted; all other listed curves go back to
-        /// ByLayer. Each row opens its own lock and transaction, so the cost grows with the row
-        /// count.
+        /// the colour they had when picked. Each row opens its own lock and transaction, so the
+        /// cost grows with the row count.
         /// </summary>
         private void DataGridTotals_SelectionChanged(object sender, EventArgs e)
         {
@@ -483,7 +482,7 @@ namespace MelvoVik
                     else
                     {
                         UpdateSelection((ObjectId)row.Cells["ObjectId"].Value,
-                        ReturnColorToByLayer((ObjectId)row.Cells["ObjectId"].Value), false);
+                        (Autodesk.AutoCAD.Colors.Color)row.Cells["Color"].Value, false);
                     }
                 }
             }
@@ -509,7 +508,7 @@ namespace MelvoVik
                         // as text.
                         if (dataRow.Cells["Index"].Value.ToString() == ent.Index.ToString())
                         {
-                            UpdateSelection(ent.ObjectId, ReturnColorToByLayer(ent.ObjectId), false);
+                            UpdateSelection(ent.ObjectId, ent.Color, false);
                             entCollection.Remove(ent);
                         }
                     }

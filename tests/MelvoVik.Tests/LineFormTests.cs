@@ -86,7 +86,7 @@ namespace MelvoVik.Tests
         }
 
         [Fact]
-        public void SelectedRowsTurnTheirCurvesRedAndResetReturnsThemToByLayer()
+        public void SelectedRowsTurnTheirCurvesRedAndResetGivesThemBackTheirOwnColours()
         {
             Pick("A1", "A2");
 
@@ -96,7 +96,8 @@ namespace MelvoVik.Tests
             Assert.Equal(Autodesk.AutoCAD.Colors.Color.FromRgb(255, 0, 0), Entity<Line>("A2").Color);
             Assert.True(Entity<Line>("A1").Color.IsByLayer);
             form.ButtonReset.PerformClick();
-            Assert.True(Entity<Line>("A2").Color.IsByLayer);
+            // A2 was drawn green (colour 3), not ByLayer
+            Assert.Equal(3, Entity<Line>("A2").ColorIndex);
             Assert.Empty(form.entCollection);
             Assert.False(form.ButtonSave.Enabled);
         }
