@@ -58,6 +58,8 @@ namespace WeldaNia.Tests
             File.WriteAllText(Path.Combine(Directory.CreateDirectory(PELTELINAutoCADEnvironment.GSTempDirectory).FullName, "left.tmp"), "");
 
             Assert.True(GSUtilities.CreateProjectPDF(root, new List<string> { first, second }));
+            // made again, as after a sheet changed: the first Project.pdf is not left open
+            Assert.True(GSUtilities.CreateProjectPDF(root, new List<string> { first, second }));
 
             PdfReader project = new PdfReader(Path.Combine(root, "Project.pdf"));
             Assert.Equal(3, project.NumberOfPages);

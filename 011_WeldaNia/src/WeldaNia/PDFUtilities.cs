@@ -33,6 +33,7 @@ namespace WeldaNia
             PdfWriter writer = null;
             PdfContentByte contentByte = null;
             PdfImportedPage page = null;
+            FileStream output = null;
 
             bool firstfile = true;
 
@@ -62,7 +63,8 @@ namespace WeldaNia
                 {
                     document = new Document(reader.GetPageSizeWithRotation(1));
 
-                    writer = PdfWriter.GetInstance(document, new FileStream(outputFilePath, FileMode.Create));
+                    output = new FileStream(outputFilePath, FileMode.Create);
+                    writer = PdfWriter.GetInstance(document, output);
 
                     document.Open();
                     contentByte = writer.DirectContent;
@@ -99,6 +101,8 @@ namespace WeldaNia
             if (document != null)
             {
                 document.Close();
+                // the writer flushes the stream it was handed but leaves it open
+                output.Close();
             }
         }
     }
