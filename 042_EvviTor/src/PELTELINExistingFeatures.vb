@@ -3011,7 +3011,7 @@ Public Class PELTELINExistingFeatures
                                 If ShoulderPointsCol.Count = 1 Then
                                     Dim oShoulderOffsetElev3 As New PointInMem
                                     oShoulderOffsetElev3.Station = corridorState.CurrentStation
-                                    oShoulderOffsetElev3.Offset = (oShoulderOffsetElev2.Offset - oShoulderOffsetElev.Offset) / 2
+                                    oShoulderOffsetElev3.Offset = (oShoulderOffsetElev2.Offset + oShoulderOffsetElev.Offset) / 2
                                     oShoulderOffsetElev3.Elevation = corridorState.CurrentElevation
 
                                     If ShoulderPointsCol(0).Offset <= oShoulderOffsetElev3.Offset Then

@@ -138,6 +138,14 @@ Public Class EvviTorTests
     End Sub
 
     <Fact>
+    Public Sub ShoulderBetweenThePavementsTakesTheNearerEdge()
+        ' The one shoulder line in the gap -12 to 12 lies at 5, right of its middle (0): drawn to the edge at 12.
+        Dim listed As String = Section("Median", "0", "Shoulder")
+        Assert.Contains("offset=5 elevation=100.5 codes=Existing Shoulder", listed)
+        Assert.Contains("offset=12 elevation=100.5 codes=Existing Shoulder", listed)
+    End Sub
+
+    <Fact>
     Public Sub FenceAndRightOfWayLinesAreMarkedWithAShortUpright()
         ' A coded point on the surface and a link 1 long centred on it, whatever the profile (101 at station 50).
         Dim listed As String = Section("Existing", "50", "Features")
