@@ -2980,7 +2980,7 @@ Public Class PELTELINExistingFeatures
                     PELTELINSubAssemblyUtilities.FDOTSAUtilities.CalcElevationOnSurface(oTargetSurfaceID, oAlignmentID, _
                                 oShoulderOffsetElev2.Station, oShoulderOffsetElev2.Offset, oShoulderOffsetElev2.Elevation)
 
-                    For j As Integer = 0 To shoulderPts.Count - 2
+                    For j As Integer = 0 To shoulderPts.Count - 1
                         alignment.StationOffset(shoulderPts(j).X, shoulderPts(j).Y, 0.0, corridorState.CurrentStation, oOffset)
                         oOffsetElev = New PointInMem
 

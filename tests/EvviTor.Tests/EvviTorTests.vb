@@ -139,7 +139,7 @@ Public Class EvviTorTests
 
     <Fact>
     Public Sub ShoulderBetweenThePavementsTakesTheNearerEdge()
-        ' The one shoulder line in the gap -12 to 12 lies at 5, right of its middle (0): drawn to the edge at 12.
+        ' The one shoulder line (so also the last crossing) lies at 5 in the gap -12 to 12, right of its middle (0): drawn to 12.
         Dim listed As String = Section("Median", "0", "Shoulder")
         Assert.Contains("offset=5 elevation=100.5 codes=Existing Shoulder", listed)
         Assert.Contains("offset=12 elevation=100.5 codes=Existing Shoulder", listed)
