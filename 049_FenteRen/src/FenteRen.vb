@@ -1087,6 +1087,7 @@ Public Class FenteRen
                 Dim pline As New Polyline3d()
                 'Add the polyline to the drawing
                 btr.AppendEntity(pline)
+                tr.AddNewlyCreatedDBObject(pline, True)
                 'Collection of the vertices of the polyline along the surface profile
                 Dim pmillCoord As New Point3dCollection
 
