@@ -1044,8 +1044,8 @@ Public Class FenteRen
         InsideMillDepth = vMillDepth
         OutsideMillDepth = vMillDepth
 
-        ' The Catch at the end is empty. Any exception stops building silently, keeping the
-        ' geometry already added and the ByRef values set so far.
+        ' Any exception stops building, keeping the geometry already added and the ByRef values
+        ' set so far; the Catch at the end flags the row through ErrorComment.
         Try
 
             '****************************Initialize values****************************************************
@@ -1687,6 +1687,7 @@ Public Class FenteRen
             End If
 
         Catch ex As Exception
+            ErrorComment &= "WARNING: Shapes could not be built"
         End Try
     End Sub
 

@@ -73,6 +73,14 @@ Public Class FenteRenTests
     End Sub
 
     <Fact>
+    Public Sub ShapesThatCannotBeBuiltAreFlaggedInTheLog()
+        ' PastSurface is drawn at 100, past SHORT's end at 50: no ground can be sampled there, so no shape is built.
+        Section("PastSurface", "100", "Right")
+        Dim log As String() = IO.File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PastSurface", "FenteRen_GeometryLog-100-100.csv"))
+        Assert.EndsWith(",WARNING: Shapes could not be built", log(6))
+    End Sub
+
+    <Fact>
     Public Sub LayoutModeDrawsThePlaceholderMirroredToTheLeft()
         ' Width 12 at -0.02: point 1 0.24 down at -12; the friction course 0.05 on the overlay's top.
         Dim listed As String = Section("Preview", "0", "Left")
