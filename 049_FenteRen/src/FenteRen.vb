@@ -940,7 +940,7 @@ Public Class FenteRen
                                                     vInsideSampleOffset.ToString & "," & _
                                                     HighInsidePointElevation.ToString & ",- " & _
                                                     (vPavementStructureWidth - vOutsideSampleOffset).ToString & "," & _
-                                                    (pimAlignOrigin.Offset + vPavementStructureWidth).ToString & "," & _
+                                                    (pimAlignOrigin.Offset + vPavementStructureWidth * flipSlope).ToString & "," & _
                                                     HighOutsidePointElevation.ToString & "," & _
                                                     vDesiredSlopeString & "," & _
                                                     vSuperElevation.ToString & "," & _

@@ -99,6 +99,9 @@ Public Class FenteRenTests
         Assert.Equal("Assembly Name: Resurface", log(2))
         Assert.Equal(9, log.Length)
         Assert.StartsWith("Right-Right,50,0,100,+ 0,100,- 0,12,99.76,", log(7))
+        ' Overbuild's Left: its outside edge at 12 left.
+        log = IO.File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Overbuild", "FenteRen_GeometryLog-0-0.csv"))
+        Assert.StartsWith("Left-Left,0,0,100,+ 0,100,- 1,-12,", log(7))
     End Sub
 
     <Fact>
