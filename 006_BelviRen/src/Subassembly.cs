@@ -1218,7 +1218,7 @@ namespace BelviRen
                     MatchCollection mc = _PtRefRegex.Matches(OrigValue);
                     if (mc.Count > 0)
                     {
-                        foreach (Match m in mc)
+                        foreach (Match m in mc.Cast<Match>().Reverse())
                         {
                             int pid = -1;
                             string pidList = m.Value;
@@ -1248,10 +1248,8 @@ namespace BelviRen
                                     // other numbers elsewhere in the field from being rewritten.
                                     pidList = pidList.Replace(numericPart, pid.ToString());
                                     // The replace is limited to the match's index and length.
-                                    // Earlier replacements may change the string length, and later
-                                    // match indexes are taken from the original string, so a
-                                    // digit-count change such as 10 to 9 can shift later
-                                    // positions.
+                                    // The matches are taken last first, so a digit-count change
+                                    // such as 10 to 9 moves no match still to be replaced.
                                     sb.Replace(m.Value, pidList, m.Index, m.Length);
                                     retVal = true;
                                 }
@@ -1294,7 +1292,7 @@ namespace BelviRen
                     MatchCollection mc = _PtRefRegex.Matches(OrigValue);
                     if (mc.Count > 0)
                     {
-                        foreach (Match m in mc)
+                        foreach (Match m in mc.Cast<Match>().Reverse())
                         {
                             int pid = -1;
                             string pidList = m.Value;

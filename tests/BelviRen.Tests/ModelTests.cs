@@ -32,6 +32,21 @@ public class ModelTests
     }
 
     [Fact]
+    public void RemovingAndInsertingAComponentRenumbersEveryPointReferenceOfAField()
+    {
+        // points 2 to 11 from components 1 to 10; 11 names points 10 and 11 in one field, whose first id changes digit count
+        Subassembly sa = new Subassembly();
+        for (int i = 1; i <= 10; i++)
+            sa.AddGeometry(new SlopeDistance { GeometryId = i, PointId = (i + 1).ToString(), RefPoint = "1", Distance = "1", Slope = "0" });
+        CombineMultipleStrings combine = new CombineMultipleStrings { GeometryId = 11, RefPoint = "11", Values = @"\\PT(10).OFFSET|\\PT(11).OFFSET" };
+        sa.AddGeometry(combine);
+        sa.RemoveComponent(1, false);
+        Assert.Equal(@"\\PT(9).OFFSET|\\PT(10).OFFSET", combine.Values);
+        sa.InsertComponent(new SlopeDistance { PointId = "2", RefPoint = "1", Distance = "1", Slope = "0" }, 1);
+        Assert.Equal(@"\\PT(10).OFFSET|\\PT(11).OFFSET", combine.Values);
+    }
+
+    [Fact]
     public void JsonHooksKeepARealConcurrentStation()
     {
         // only a NaN station is written as a token; a real one is written and kept as it is
