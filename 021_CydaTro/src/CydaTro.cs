@@ -6,6 +6,7 @@ using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Diagnostics;
+using System.Globalization;
 using System.IO;
 using ApplicationServices = Autodesk.AutoCAD.ApplicationServices.Core;
 using PointCollection = Autodesk.Civil.DatabaseServices.PointCollection;
@@ -646,7 +647,9 @@ namespace CydaTro;
                             // below turns either into a message box for this strip.
                             int decimals = checked((int)vRoundingDecimalPoints);
                             slope = Math.Round(slope, decimals);
-                            listRow += FormatDecimalString(slope.ToString(), checked((int)vRoundingDecimalPoints)) +
+                            // Written with a point and without an exponent (1E-05), whatever the culture.
+                            listRow += FormatDecimalString(slope.ToString("0.###############", CultureInfo.InvariantCulture),
+                                           checked((int)vRoundingDecimalPoints)) +
                                        ",";
                         }
                     }
@@ -672,16 +675,14 @@ namespace CydaTro;
         }
 
         /// <summary>
-        /// Pads a whole number to "0.00…" with the requested decimals; a value containing a dot is
+        /// Pads a whole number n to "n.00…" with the requested decimals; a value containing a dot is
         /// returned split-and-rejoined, so it keeps the digits Math.Round left and is not padded.
         /// </summary>
         private string FormatDecimalString(string inputString, int numberDecimalPlaces)
         {
             if (!inputString.Contains("."))
             {
-                // A whole slope is always written as zero here, so a rounded value of 1 or -1 is
-                // reported as "0.0".
-                string wholeNum = "0";
+                string wholeNum = inputString;
                 string decimalsStr = string.Empty.PadRight(numberDecimalPlaces, '0');
                 return wholeNum + "." + decimalsStr;
             }

@@ -11,7 +11,7 @@ namespace CydaTro.Tests
         private static readonly Lazy<string> Listing = new Lazy<string>(() =>
         {
             // Reports of an earlier run go first.
-            foreach (string corridor in new[] { "Lanes", "Crown", "Batch" })
+            foreach (string corridor in new[] { "Lanes", "Crown", "Batch", "Bank" })
                 if (Directory.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, corridor))) Directory.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, corridor), true);
             var session = new Session();
             session.Open(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "road.xml"));
@@ -72,6 +72,13 @@ namespace CydaTro.Tests
             // No lane line on the baseline: -12 to 12 lies level; DrawLinks 0 draws nothing.
             Assert.Equal("0+50.00,-0.02,0.000,-0.04,", Report("Crown", "CydaTro_SlopeReport-50-50.csv")[4]);
             Assert.DoesNotContain("point n=0", Section("Crown", "50"));
+        }
+
+        [Fact]
+        public void WholeAndTinySlopesAreReportedAsTheyAre()
+        {
+            // Bank, to five decimals: the left lane falls 1 to 1 away from the baseline, the others rise 0.00005 a foot.
+            Assert.Equal("0+50.00,-1.00000,0.00005,0.00005,", Report("Bank", "CydaTro_SlopeReport-50-50.csv")[4]);
         }
 
         [Fact]
