@@ -1344,10 +1344,9 @@ namespace NorbeNex
             // infinity or NaN here.
             double counter = (int)(startStation / Interval) + 1.0;
             double CurrSta = counter * Interval;
-            // This is a do-while, so one point is always produced even when MaxDist is zero or
-            // smaller than Interval. That point can lie past startStation + MaxDist, up to one
-            // Interval beyond it.
-            do
+            // No point is produced when MaxDist is zero or smaller than the distance to the first
+            // multiple, so no point lies past startStation + MaxDist.
+            while (CurrSta < startStation + MaxDist)
             {
                 Acgm.Point3d newp3d = crvObj.GetPointAtDist(CurrSta);
                 retval.Add(newp3d);
@@ -1356,7 +1355,7 @@ namespace NorbeNex
                 // 12.5, MaxDist 10, Interval 5 yields points at 15 and 20, but not 25, because 25
                 // is not less than 22.5.
                 CurrSta = ++counter * Interval;
-            } while (CurrSta < startStation + MaxDist);
+            }
 
             return retval;
         }

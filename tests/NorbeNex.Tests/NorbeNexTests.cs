@@ -56,6 +56,16 @@ namespace NorbeNex.Tests
         }
 
         [Fact]
+        public void ALineShorterThanTheFrequencyIntervalIsRecorded()
+        {
+            session.Open(CopyOfDrawing());
+            // the line 2A is about 108 long: at an interval of 200 no point lies between its ends
+            ObjectId line = HostApplicationServices.WorkingDatabase.GetObjectId(false, new Handle(0x2A), 0);
+            Assert.True(IntellassemblyUtilities.AddToBaselineRecords(line, "Curb", null, 200.0, 0.0, 0.0, "Name", ".*"));
+            Assert.Contains("<Station>130</Station>", session.Run("DumpIassyXRecToEditor"));
+        }
+
+        [Fact]
         public void AnAlignmentOrSplineTargetIsRecordedUnderItsOwnHandle()
         {
             // both are projected through a polyline made for it: added twice, each is recorded once, and can be removed
