@@ -651,6 +651,7 @@ namespace NorbeNex
                     Acdb.DBObject dbo = null;
                     Acdb.DBObject alignDbo = null;
                     Alignment align = null;
+                    GeometryRecord oldgeom = null;
                     try
                     {
                         dbo = tr.GetObject(Id, Acdb.OpenMode.ForRead);
@@ -660,12 +661,13 @@ namespace NorbeNex
                         {
                             // Any earlier geometry record for this source object is dropped first.
                             // Re-projecting an object therefore replaces its stations instead of
-                            // adding a second copy.
+                            // adding a second copy. If the projection throws, it is put back.
                             GeometryRecord lclgeom = (blRec.GetGeometryListSrc().Count > 0) ? blRec.GetGeometryRecord(Id.Handle.Value) : null;
                             if (lclgeom != null)
                             {
                                 // remove the old record.  it will be replaced with a new one...
                                 blRec.GetGeometryListSrc().Remove(lclgeom);
+                                oldgeom = lclgeom;
                                 lclgeom = null;
                             }
 
@@ -769,6 +771,7 @@ namespace NorbeNex
                     }
                     catch (System.Exception)
                     {
+                        if (oldgeom != null) blRec.GetGeometryListSrc().Add(oldgeom);
                     }
                     finally
                     {
