@@ -892,14 +892,14 @@ namespace NorbeNex
                 {
                     if (retval == null) retval = new GeometryRecord();
 
-                    // Bulged vertices start with a frequency of 0. The tessellation guard below
-                    // then skips them, so the angular recalculation inside that block is reached
-                    // only when the bulge is 0.
+                    // Bulged vertices start with a frequency of 0. Their arc is tessellated when an
+                    // angular frequency is given, and the block below then works out their
+                    // frequency from it.
                     CriticalStationData csd1 = new CriticalStationData(Station, Offset, p3d.Z, bulge, TypeCodeEnum.Polyline2D, bulge == 0.0 ? SubTypeCodeEnum.Line : SubTypeCodeEnum.Arc, bulge == 0.0 ? FrequencyOverride : 0.0);
 
                     retval.AddStation(csd1);
 
-                    if (csd1.SegmentFrequencyOverride > 0.0 && i1 < oidslst.Count - 1)
+                    if ((bulge == 0.0 ? csd1.SegmentFrequencyOverride : AngularFrequencyOverride) > 0.0 && i1 < oidslst.Count - 1)
                     {
                         double dist1 = pline.GetDistAtPoint(p3d);
 

@@ -66,6 +66,19 @@ namespace NorbeNex.Tests
         }
 
         [Fact]
+        public void AnArcSegmentOfA2dPolylineIsTessellatedAtTheAngularFrequency()
+        {
+            string drawing = CopyOfDrawing();
+            File.WriteAllText(drawing, File.ReadAllText(drawing).Replace("</BlockTableRecord>",
+                "<Polyline2d handle=\"2B\"><Vertex2d position=\"40,20\" bulge=\"1\" /><Vertex2d position=\"80,20\" /><Vertex2d position=\"100,20\" /></Polyline2d></BlockTableRecord>"));
+            session.Open(drawing);
+            // a half circle through 60,0: a point every 50 degrees, at 50, 100 and 150
+            ObjectId pline = HostApplicationServices.WorkingDatabase.GetObjectId(false, new Handle(0x2B), 0);
+            IntellassemblyUtilities.AddToBaselineRecords(pline, "Edge", null, 0.0, 50.0, 0.0, "Name", ".*");
+            Assert.Equal(3, Regex.Matches(session.Run("DumpIassyXRecToEditor"), "<SubTypeCode>TessCrv</SubTypeCode>").Count);
+        }
+
+        [Fact]
         public void AnAlignmentOrSplineTargetIsRecordedUnderItsOwnHandle()
         {
             // both are projected through a polyline made for it: added twice, each is recorded once, and can be removed
