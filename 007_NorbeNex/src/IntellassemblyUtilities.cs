@@ -915,7 +915,9 @@ namespace NorbeNex
                         {
                             Acgm.Vector3d vector1 = pline.GetFirstDerivative(p3d);
                             Acgm.Vector3d vector2 = pline.GetFirstDerivative(nextp3d);
-                            double angle = vector1.GetAngleTo(vector2);
+                            // Measured the way the arc turns (counter-clockwise for a positive
+                            // bulge), so an arc over a half circle gets its whole sweep.
+                            double angle = vector1.GetAngleTo(vector2, bulge > 0.0 ? Acgm.Vector3d.ZAxis : -Acgm.Vector3d.ZAxis);
 
                             if (angle != 0.0)
                             {

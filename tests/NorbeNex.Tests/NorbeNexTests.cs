@@ -70,12 +70,15 @@ namespace NorbeNex.Tests
         {
             string drawing = CopyOfDrawing();
             File.WriteAllText(drawing, File.ReadAllText(drawing).Replace("</BlockTableRecord>",
-                "<Polyline2d handle=\"2B\"><Vertex2d position=\"40,20\" bulge=\"1\" /><Vertex2d position=\"80,20\" /><Vertex2d position=\"100,20\" /></Polyline2d></BlockTableRecord>"));
+                "<Polyline2d handle=\"2B\"><Vertex2d position=\"40,20\" bulge=\"1\" /><Vertex2d position=\"80,20\" /><Vertex2d position=\"100,20\" /></Polyline2d>" +
+                "<Polyline2d handle=\"2C\"><Vertex2d position=\"140,10\" bulge=\"2.414213562373095\" /><Vertex2d position=\"150,20\" /></Polyline2d></BlockTableRecord>"));
             session.Open(drawing);
-            // a half circle through 60,0: a point every 50 degrees, at 50, 100 and 150
-            ObjectId pline = HostApplicationServices.WorkingDatabase.GetObjectId(false, new Handle(0x2B), 0);
-            IntellassemblyUtilities.AddToBaselineRecords(pline, "Edge", null, 0.0, 50.0, 0.0, "Name", ".*");
-            Assert.Equal(3, Regex.Matches(session.Run("DumpIassyXRecToEditor"), "<SubTypeCode>TessCrv</SubTypeCode>").Count);
+            // a point every 50 degrees: a half circle through 60,0 gets three (at 50, 100 and 150), three quarters of a circle
+            // round 150,10 five
+            Database db = HostApplicationServices.WorkingDatabase;
+            IntellassemblyUtilities.AddToBaselineRecords(db.GetObjectId(false, new Handle(0x2B), 0), "Edge", null, 0.0, 50.0, 0.0, "Name", ".*");
+            IntellassemblyUtilities.AddToBaselineRecords(db.GetObjectId(false, new Handle(0x2C), 0), "Edge", null, 0.0, 50.0, 0.0, "Name", ".*");
+            Assert.Equal(8, Regex.Matches(session.Run("DumpIassyXRecToEditor"), "<SubTypeCode>TessCrv</SubTypeCode>").Count);
         }
 
         [Fact]
