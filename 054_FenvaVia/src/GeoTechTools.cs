@@ -404,9 +404,17 @@ namespace FenvaVia
                             if (!string.IsNullOrWhiteSpace(alignment))
                             {
                                 Autodesk.Civil.DatabaseServices.Alignment AlignObj = GetAlignmentByName(alignment);
-                                AlignObj.StationOffset(Convert.ToDouble(easting), Convert.ToDouble(northing), ref stationOut, ref offsetOut);
-                                bore.Station = stationOut.ToString();
-                                bore.Offset = offsetOut.ToString();
+                                if (AlignObj != null)
+                                {
+                                    AlignObj.StationOffset(Convert.ToDouble(easting), Convert.ToDouble(northing), ref stationOut, ref offsetOut);
+                                    bore.Station = stationOut.ToString();
+                                    bore.Offset = offsetOut.ToString();
+                                }
+                                else
+                                {
+                                    error.Add(boreholeID);
+                                    error.Add("No alignment found named " + alignment + "");
+                                }
                             }
                             Point3d localPoint = new Point3d(Convert.ToDouble(easting), Convert.ToDouble(northing), 0);
                             // The transform returns X as longitude and Y as latitude, hence the
@@ -432,9 +440,17 @@ namespace FenvaVia
                                 if (localPoint.Y > 0 && localPoint.X > 0)
                                 {
                                     Autodesk.Civil.DatabaseServices.Alignment AlignObj = GetAlignmentByName(alignment);
-                                    AlignObj.StationOffset(localPoint.X, localPoint.Y, ref stationOut, ref offsetOut);
-                                    bore.Station = stationOut.ToString();
-                                    bore.Offset = offsetOut.ToString();
+                                    if (AlignObj != null)
+                                    {
+                                        AlignObj.StationOffset(localPoint.X, localPoint.Y, ref stationOut, ref offsetOut);
+                                        bore.Station = stationOut.ToString();
+                                        bore.Offset = offsetOut.ToString();
+                                    }
+                                    else
+                                    {
+                                        error.Add(boreholeID);
+                                        error.Add("No alignment found named " + alignment + "");
+                                    }
                                 }
                                 else
                                 {
