@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Text;
 using iTextSharp.text;
 using iTextSharp.text.pdf;
@@ -67,6 +68,23 @@ namespace WeldaNia.Tests
             Assert.Contains("0 -1 1 0 0 1224 cm", Encoding.ASCII.GetString(project.GetPageContent(2)));
             project.Close();
             Assert.Empty(Directory.GetFiles(PELTELINAutoCADEnvironment.GSTempDirectory));
+        }
+
+        [Fact]
+        public void ProjectPdfTakesTheMissingPageForAnInputThatIsNotThere()
+        {
+            string root = TempFolder.Create();
+            string sheet = Path.Combine(root, "sheet.pdf");
+            WritePdf(sheet, PageSize.Legal);
+
+            Assert.True(GSUtilities.CreateProjectPDF(root, new List<string> { Path.Combine(root, "gone.pdf"), sheet }));
+
+            PdfReader project = new PdfReader(Path.Combine(root, "Project.pdf"));
+            Assert.Equal(2, project.NumberOfPages);
+            PdfDictionary forms = project.GetPageN(1).GetAsDict(PdfName.Resources).GetAsDict(PdfName.Xobject);
+            PrStream form = (PrStream)PdfReader.GetPdfObject(forms.Get(forms.Keys.Cast<PdfName>().First()));
+            Assert.Contains("(File missing)", Encoding.ASCII.GetString(PdfReader.GetStreamBytes(form)));
+            project.Close();
         }
 
         private static void WritePdf(string path, params Rectangle[] pageSizes)

@@ -54,11 +54,12 @@ namespace WeldaNia
                 }
                 else
                 {
-                    inputFilePdf = "C:\\Source Code\\Visual Studio 2010\\BRIRINIX Libraries\\WeldaNia\\WeldaNia\\missing.pdf";
+                    // a missing input gets the library's own "missing" page (Properties.Resources.missing)
+                    inputFilePdf = null;
                 }
 
                 //merge pdf files
-                PdfReader reader = new PdfReader(inputFilePdf);
+                PdfReader reader = inputFilePdf == null ? new PdfReader(Properties.Resources.missing) : new PdfReader(inputFilePdf);
                 if (firstfile)
                 {
                     document = new Document(reader.GetPageSizeWithRotation(1));
