@@ -55,7 +55,7 @@ namespace WeldaNia.Tests
             string first = Path.Combine(root, "first.pdf");
             string second = Path.Combine(root, "second.pdf");
             WritePdf(first, PageSize.Legal, PageSize.Ledger.Rotate());
-            WritePdf(second, PageSize.Letter);
+            WritePdf(second, PageSize.Letter, PageSize.Letter.Rotate().Rotate());
             File.WriteAllText(Path.Combine(Directory.CreateDirectory(PELTELINAutoCADEnvironment.GSTempDirectory).FullName, "left.tmp"), "");
 
             Assert.True(GSUtilities.CreateProjectPDF(root, new List<string> { first, second }));
@@ -63,9 +63,11 @@ namespace WeldaNia.Tests
             Assert.True(GSUtilities.CreateProjectPDF(root, new List<string> { first, second }));
 
             PdfReader project = new PdfReader(Path.Combine(root, "Project.pdf"));
-            Assert.Equal(3, project.NumberOfPages);
+            Assert.Equal(4, project.NumberOfPages);
             // the rotated ledger page is 1224 high as displayed, the legal page 1 of the same file 1008
             Assert.Contains("0 -1 1 0 0 1224 cm", Encoding.ASCII.GetString(project.GetPageContent(2)));
+            // the letter page turned upside down: its sheet is placed back onto the page, not beside it
+            Assert.Contains("q -1 0 0 -1 612 792 cm /Xf4 Do Q", Encoding.ASCII.GetString(project.GetPageContent(4)));
             project.Close();
             Assert.Empty(Directory.GetFiles(PELTELINAutoCADEnvironment.GSTempDirectory));
         }

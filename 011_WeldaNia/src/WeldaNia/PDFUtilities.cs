@@ -88,7 +88,7 @@ namespace WeldaNia
                             contentByte.AddTemplate(page, 0, -1f, 1, 0, 0, reader.GetPageSizeWithRotation(i).Height);
                             break;
                         case 180:
-                            contentByte.AddTemplate(page, -1f, 0, 0, -1f, 0, 0);
+                            contentByte.AddTemplate(page, -1f, 0, 0, -1f, reader.GetPageSizeWithRotation(i).Width, reader.GetPageSizeWithRotation(i).Height);
                             break;
                         case 270:
                             contentByte.AddTemplate(page, 0, 1f, -1, 0, reader.GetPageSizeWithRotation(i).Width, 0);
