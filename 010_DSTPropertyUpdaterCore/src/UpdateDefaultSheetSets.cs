@@ -20,6 +20,7 @@ namespace DSTPropertyUpdaterCore
         public void UpdateSheetSets()
         {
             List<string> dstFilePaths = new List<string>();
+            bool failed = false;
 
             NewProjectLocationInfoXmlData newProjectLocationInfoXmlData = NewProjectLocationInfoXmlData.DeserializeNewProjectLocationInfoXmlData(@"C:\Projects\NewProjectLocationInfo.xml");
 
@@ -225,7 +226,7 @@ namespace DSTPropertyUpdaterCore
                     catch (Exception ex)
                     {
                         // On any failure the lock is released and the database closed so the file
-                        // is not left open, then the loop moves on to the next set.
+                        // is not left open, the failure is shown, then the loop moves on to the next set.
                         string strErrorMessage = ex.Message;
 
                         // Unlock Database 
@@ -233,6 +234,10 @@ namespace DSTPropertyUpdaterCore
 
                         // Close Sheet Set Manager
                         pSheetSetMgr.Close(sheetSetDatabase);
+
+                        failed = true;
+                        MessageBox.Show(Path.GetFileName(dstFilePath) + " was not updated:\n\n" + strErrorMessage
+                                        ,"Update Project Default DST Files",MessageBoxButtons.OK,MessageBoxIcon.Error);
                     }
 
                 }
@@ -241,8 +246,9 @@ namespace DSTPropertyUpdaterCore
             }
 
 
-            MessageBox.Show("Project DST files Successfully Updated.\n\nPlease Close Civil3D to complete the Create Project Process."
-                            ,"Update Project Default DST Files",MessageBoxButtons.OK,MessageBoxIcon.Information);
+            if (!failed)
+                MessageBox.Show("Project DST files Successfully Updated.\n\nPlease Close Civil3D to complete the Create Project Process."
+                                ,"Update Project Default DST Files",MessageBoxButtons.OK,MessageBoxIcon.Information);
         }
 
 

@@ -84,7 +84,11 @@ namespace DSTPropertyUpdaterCore.Tests
             Assert.Equal("<NotASheetSet />", File.ReadAllText(Path.Combine(data, "PELTELIN ARCHTECTURAL.dst")));
             Assert.Equal("123456-7-52-01", Properties(XElement.Load(Path.Combine(data, "PELTELIN SURVEYING.dst")))["FPID1"]);
             Assert.Equal("123456-7-52-01", Properties(XElement.Load(Path.Combine(data, "PELTELIN GEOLOGIST.dst")))["FPID1"]);
+            // the failure is shown, naming the set and why, and no success is claimed
             Assert.Single(printed.Split('\n'), l => l.StartsWith("[Update Project Default DST Files]"));
+            Assert.Contains("[Update Project Default DST Files] PELTELIN ARCHTECTURAL.dst was not updated:", printed);
+            Assert.Contains("is not a sheet set file.", printed);
+            Assert.DoesNotContain("Successfully Updated", printed);
         }
     }
 }
