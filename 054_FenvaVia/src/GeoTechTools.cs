@@ -406,9 +406,18 @@ namespace FenvaVia
                                 Autodesk.Civil.DatabaseServices.Alignment AlignObj = GetAlignmentByName(alignment);
                                 if (AlignObj != null)
                                 {
-                                    AlignObj.StationOffset(Convert.ToDouble(easting), Convert.ToDouble(northing), ref stationOut, ref offsetOut);
-                                    bore.Station = stationOut.ToString();
-                                    bore.Offset = offsetOut.ToString();
+                                    // StationOffset throws for a point beyond the alignment's ends.
+                                    try
+                                    {
+                                        AlignObj.StationOffset(Convert.ToDouble(easting), Convert.ToDouble(northing), ref stationOut, ref offsetOut);
+                                        bore.Station = stationOut.ToString();
+                                        bore.Offset = offsetOut.ToString();
+                                    }
+                                    catch
+                                    {
+                                        error.Add(boreholeID);
+                                        error.Add("Outside bounds of " + alignment);
+                                    }
                                 }
                                 else
                                 {
@@ -442,9 +451,17 @@ namespace FenvaVia
                                     Autodesk.Civil.DatabaseServices.Alignment AlignObj = GetAlignmentByName(alignment);
                                     if (AlignObj != null)
                                     {
-                                        AlignObj.StationOffset(localPoint.X, localPoint.Y, ref stationOut, ref offsetOut);
-                                        bore.Station = stationOut.ToString();
-                                        bore.Offset = offsetOut.ToString();
+                                        try
+                                        {
+                                            AlignObj.StationOffset(localPoint.X, localPoint.Y, ref stationOut, ref offsetOut);
+                                            bore.Station = stationOut.ToString();
+                                            bore.Offset = offsetOut.ToString();
+                                        }
+                                        catch
+                                        {
+                                            error.Add(boreholeID);
+                                            error.Add("Outside bounds of " + alignment);
+                                        }
                                     }
                                     else
                                     {

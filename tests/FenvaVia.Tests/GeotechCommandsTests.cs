@@ -86,18 +86,24 @@ namespace FenvaVia.Tests
         }
 
         [Fact]
-        public void ConvertReportsAGridPointsAlignmentNotInTheDrawingAndGoesOn()
+        public void ConvertReportsAGridPointsAlignmentNotInTheDrawingOrBeyondItsEndsAndGoesOn()
         {
             BoreHole grid = Bore("G-1", "", "", "100", "", "");
             grid.Alignment = "CL-9";
             grid.Location.Easting = "2410200";
             grid.Location.Northing = "610025";
             grid.Location.StatePlaneZone = "FL83-EF";
-            Write(grid, Bore("B-1", "12+00", "-25", "100", "", ""));
-            Assert.Contains("G-1: No alignment found named CL-9", Convert());
+            BoreHole before = Bore("G-2", "", "", "100", "", "");
+            before.Location.Easting = "2409900";
+            before.Location.Northing = "610025";
+            before.Location.StatePlaneZone = "FL83-EF";
+            Write(grid, before, Bore("B-1", "12+00", "-25", "100", "", ""));
+            string printed = Convert();
+            Assert.Contains("G-1: No alignment found named CL-9", printed);
+            Assert.Contains("G-2: Outside bounds of CL-1", printed);
             BoreHolesXmlData data = Read();
             Assert.Equal(28.5 + 25 * 0.3048006096 / 6378137 * 180 / System.Math.PI, double.Parse(data.BoreHoles[0].Location.Latitude), 9);
-            Assert.Equal(2410200, double.Parse(data.BoreHoles[1].Location.Easting), 6);
+            Assert.Equal(2410200, double.Parse(data.BoreHoles[2].Location.Easting), 6);
         }
 
         [Fact]
